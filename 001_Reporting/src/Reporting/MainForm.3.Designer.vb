@@ -1,0 +1,70 @@
+Namespace Reporting
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ContextHelp As System.Windows.Forms.HelpProvider
+    Friend WithEvents PopupGridNewWindowItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PopupGridInsightDetailsItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridInsightOptionsItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PopupGridRefreshItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PopupGridPreviewItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridExtraItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PopupGridSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents PopupNewWindowItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents tbrMain As System.Windows.Forms.ToolStrip
+    Public WithEvents powerexport As System.Windows.Forms.ToolStripDropDownButton
+    Public WithEvents tbrSep8 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents ScheduledTasks As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents MainMenu1 As System.Windows.Forms.MenuStrip
+    Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNewReport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNewInsightReport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSep1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileNewWindow As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSep2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileConnectAs As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSep4 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileExport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSep5 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFilePreview As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileSep6 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuFileExit As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuView As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuViewRefreshData As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuWindow As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuWindowTileHoriz As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuWindowTileVert As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuWindowCascade As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuWindowArrange As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHelp As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHelpContents As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHelpSep1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuHelpTips As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHelpSep2 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuHelpReadMe As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuHelpSep3 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuHelpAbout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuToolsPowerExport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPowerExportObjectReports As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPowerExportCustom As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPowerExportSep1 As System.Windows.Forms.ToolStripSeparator
+    Public WithEvents mnuPowerExportScheduledTasks As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents sbrMain As System.Windows.Forms.StatusStrip
+    Public WithEvents msg As System.Windows.Forms.ToolStripStatusLabel
+    Public WithEvents mnuContextMenuGrid As System.Windows.Forms.ContextMenuStrip
+    Public WithEvents mnuContextMenuTreeView As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ForestMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNewForestReport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNewPermissionsReport As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuFileNewCustomReportsManager As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CustomReportsItem As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPowerExportForestReports As System.Windows.Forms.ToolStripMenuItem
+    Public WithEvents mnuPowerExportPermissionsReports As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ReportToolBar As System.Windows.Forms.ToolStrip
+    Friend WithEvents ReportToolBarSeparator As System.Windows.Forms.ToolStripSeparator
+End Class
+End Namespace

@@ -1,0 +1,13 @@
+Namespace MelteRio
+Partial Public Class GroupPolicyObject
+
+    ''' <summary>
+    ''' Sets _cancelled once the processing dialog reports that report collection was cancelled.
+    ''' Nothing here clears it again.
+    ''' </summary>
+    Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+        _cancelled = True
+    End Sub
+
+End Class
+End Namespace

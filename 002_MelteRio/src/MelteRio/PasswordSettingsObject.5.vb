@@ -1,0 +1,236 @@
+Imports ActiveDirectory
+
+Namespace MelteRio
+Partial Public Class PasswordSettingsObject
+
+#Region " Private Constants"
+
+#End Region
+
+#Region " Private Members "
+
+#End Region
+
+#Region " Methods "
+
+    ''' <summary>
+    ''' Reads every inventory row in tblADEnum that matches _hostName and _className, binds to each
+    ''' object with the given login and _password, and writes one report row per trustee entry built
+    ''' from its audit list. It stops early when _stopRequested is set or a bind fails with a
+    ''' critical code.
+    ''' </summary>
+    Private Sub AuditPasswordSettings(ByRef strSourceFileName As String, ByRef strSourceDBName As String, ByRef strObjectDomainAdminLoginToDomain As String)
+        ' Failures do not raise. Each step that matters clears Err first and checks Err.Number
+        ' afterwards.
+        On Error Resume Next
+        Dim objSyncConnection As Object
+        Dim objADsObj As Object = Nothing
+        Dim objSyncCommand As Object = Nothing
+        Dim objSecurityDescriptorObj As Object
+        Dim strObjectOwner As String
+        Dim objAceObj As Object
+        Dim objSystemACL As Object
+        Dim objSecurityDescriptorsCollection As Object
+        Dim strObjectFullyQualifiedDomainName As String
+        Dim strObjectName As String
+        Dim strADsPath As String
+        Dim objADsPath As Object
+        Dim objRetInfo As Object = Nothing
+        Dim arrDACLTrustee As List(Of AccessControlEntry)
+        Dim dicSIDInfo As Dictionary(Of String, UserRightsEntry)
+        Dim bIsACLPresent As Boolean
+
+        objSyncConnection = Nothing
+        objSystemACL = Nothing
+        objAceObj = Nothing
+        objSecurityDescriptorObj = Nothing
+        objSecurityDescriptorsCollection = Nothing
+        objADsPath = Nothing
+
+        objSyncConnection = CreateObject("ADODB.Connection")
+
+        ' This connection opens the report database (strSourceDBName). The inventory comes from
+        ' strSourceFileName instead.
+        objSecurityDescriptorsCollection = CreateObject("ADODB.Connection")
+        arrDACLTrustee = New List(Of AccessControlEntry)
+        dicSIDInfo = New Dictionary(Of String, UserRightsEntry)
+
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
+        objProcessingDlg.EnableCancelButton(True)
+
+        objSecurityDescriptorsCollection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strSourceDBName)
+        If (CBool(objSecurityDescriptorsCollection.state)) Then
+            objADsPath = CreateObject("ADODB.Recordset")
+            ' The where clause matches no rows. It opens the report table empty so that AddNew can
+            ' append to it.
+            strObjectFullyQualifiedDomainName = ("Select * from " & _tableName & " where 1=2")
+            ' Cursor type 2 is a dynamic cursor and lock type 3 is optimistic locking, which
+            ' AddNew and Update require.
+            objADsPath.Open(strObjectFullyQualifiedDomainName, objSecurityDescriptorsCollection, 2, 3)
+            If (CBool(objADsPath.state)) Then
+                objSyncConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strSourceFileName)
+                If CBool(objSyncConnection.state) Then
+                    objSyncCommand = CreateObject("ADODB.Recordset")
+                    ' Cursor type 0 is forward-only and lock type 1 is read-only, which is enough
+                    ' for a single pass over the inventory.
+                    objSyncCommand.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objSyncConnection, 0, 1)
+                    If CBool(objSyncCommand.state) Then
+                        While Not _stopRequested And Not objSyncCommand.EOF
+                            ' Messages are pumped only when input is waiting. This keeps the
+                            ' progress dialog responsive without slowing every record.
+                            If DirectoryConstants.GetInputState() <> 0 Then
+                                System.Windows.Forms.Application.DoEvents()
+                            End If
+
+                            strADsPath = objSyncCommand("adspath").Value
+                            ' Clearing here stops an error from an earlier record being taken as
+                            ' this record's error.
+                            Err.Clear()
+                            If DirectoryUtilities.ADsOpenObject(strADsPath, strObjectDomainAdminLoginToDomain, _password, objADsObj, objRetInfo) Then
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objSyncCommand("Name").Value)
+                                Err.Clear()
+
+                                ' The mask includes SACL_SECURITY_INFORMATION. Without it, the
+                                ' descriptor read below would carry no audit list to walk.
+                                objADsObj.SetOption(DirectoryConstants.AdsOption.ADS_OPTION_SECURITY_MASK, DirectoryConstants.SecurityInformation.DACL_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.GROUP_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.OWNER_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.SACL_SECURITY_INFORMATION)
+
+                                Err.Clear()
+                                objADsObj.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)
+                                objSecurityDescriptorObj = objADsObj.Get("ntSecurityDescriptor")
+
+                                ' This covers both GetInfoEx and Get. On any failure the object is
+                                ' skipped, and no row or log entry is written.
+                                If Err.Number = 0 Then
+                                    Err.Clear()
+                                    strObjectFullyQualifiedDomainName = String.Empty
+                                    strObjectFullyQualifiedDomainName = objADsObj.Get("canonicalName")
+                                    ' If canonicalName cannot be read, the inventory's
+                                    ' distinguishedName is used instead.
+                                    If (Err.Number <> 0) Then
+                                        strObjectFullyQualifiedDomainName = objSyncCommand("distinguishedName").Value
+                                    End If
+                                    strObjectOwner = objSecurityDescriptorObj.Owner
+                                    objSystemACL = objSecurityDescriptorObj.SystemAcl
+
+                                    bIsACLPresent = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemACL, dicSIDInfo)
+
+                                    ' ProcessAce appends trustee entries for this audit entry to
+                                    ' arrDACLTrustee. The inner loop then empties that list, so
+                                    ' each entry is written exactly once.
+                                    For Each objAceObj In objSystemACL
+                                        Call ProcessAce(objAceObj, arrDACLTrustee, dicSIDInfo)
+
+                                        strObjectName = String.Empty
+                                        strObjectName = Trim(objADsObj.Get("cn"))
+
+                                        ' An empty or unreadable cn falls back to the object's
+                                        ' ADSI name.
+                                        If DirectoryUtilities.ISEmpty(strObjectName) Then
+                                            Err.Clear()
+                                            strObjectName = objADsObj.name
+                                        End If
+
+                                        While arrDACLTrustee.Count > 0
+                                            Err.Clear()
+                                            objADsPath.AddNew()
+                                            objADsPath("Object Name") = strObjectName
+                                            objADsPath("Fully qualified domain name of object") = strObjectFullyQualifiedDomainName
+                                            ' The Object Type column is filled only when
+                                            ' _objectType is 4. Otherwise the column is left
+                                            ' unset.
+                                            If _objectType = 4 Then
+                                                objADsPath("Object Type") = "Password Settings Object"
+                                            End If
+                                            objADsPath("DomainName") = _domainName
+                                            objADsPath("HostName") = _hostName
+                                            objADsPath("Owner") = strObjectOwner
+                                            objADsPath("Name") = arrDACLTrustee.Item(0).AccountName
+                                            objADsPath("Type") = arrDACLTrustee.Item(0).ACEType
+                                            objADsPath("Permissions") = arrDACLTrustee.Item(0).Permission
+
+                                            objADsPath("Inherited") = arrDACLTrustee.Item(0).InheritedAce
+                                            objADsPath("Apply To") = arrDACLTrustee.Item(0).ObjectNameToWhichACEApplies
+                                            objADsPath.Update()
+                                            ' A failed Update is logged, and CancelUpdate discards
+                                            ' the pending row so the next AddNew starts clean.
+                                            If (Err.Number <> 0) Then
+                                                Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "PasswordSettingsObject", GetReportTitle(_reportName))
+                                                objADsPath.CancelUpdate()
+                                            End If
+                                            Err.Clear()
+                                            ' This runs whether or not the write failed, so a row
+                                            ' that cannot be stored never makes the loop repeat.
+                                            arrDACLTrustee.RemoveAt(0)
+                                        End While
+                                    Next objAceObj
+                                End If
+                            Else
+                                ' Bind failures are logged with the code and message returned in
+                                ' objRetInfo.
+                                Call DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & strADsPath, objRetInfo(0), CStr(objRetInfo(1)), "PasswordSettingsObject", GetReportTitle(_reportName))
+                                ' A critical code ends the whole scan. Any other failure moves on
+                                ' to the next inventory row.
+                                If DirectoryUtilities.IsCriticalErrorCode(objRetInfo(0)) Then
+                                    Exit While
+                                End If
+                                ' This is reset so the next bind does not see this record's
+                                ' failure info.
+                                If Not IsNothing(objRetInfo) Then
+                                    objRetInfo = Nothing
+                                End If
+                            End If
+
+                            'Advance to the next record
+                            objSyncCommand.MoveNext()
+                        End While
+                    End If
+                End If
+
+                objADsPath.Close()
+                If objSyncCommand.state Then
+                    objSyncCommand.Close()
+                End If
+            End If
+
+            objSecurityDescriptorsCollection.Close()
+            If objSyncConnection.state Then
+                objSyncConnection.Close()
+            End If
+        End If
+
+        'Cleanup
+        dicSIDInfo.Clear()
+        ' Cleanup checks state before closing, so it also runs safely after an early exit or a
+        ' failed open.
+        If objSyncConnection.state Then
+            objSyncConnection.Close()
+        End If
+        If objSyncCommand.state Then
+            objSyncCommand.Close()
+        End If
+
+        If objSecurityDescriptorsCollection.state Then
+            objSecurityDescriptorsCollection.Close()
+        End If
+
+        If objADsPath.state Then
+            objADsPath.Close()
+        End If
+
+        If (Not IsNothing(objRetInfo)) Then
+            objRetInfo = Nothing
+        End If
+
+        arrDACLTrustee = Nothing
+        objADsObj = Nothing
+        objSyncConnection = Nothing
+        objSyncCommand = Nothing
+        objSecurityDescriptorsCollection = Nothing
+        objADsPath = Nothing
+
+    End Sub
+#End Region
+
+End Class
+
+End Namespace

@@ -1,0 +1,318 @@
+Namespace MelteRio
+Partial Public Class User
+
+#Region "Diclarations"
+#End Region
+
+#Region "Methods"
+    ''' <summary>
+    ''' This method is used to collect user's information
+    ''' sAccessDatabase input access database file path
+    ''' sSourceFilePath input source file path
+    ''' sADPath input AD path
+    ''' </summary>
+    ''' <param name="sAccessDatabase"></param>
+    ''' <param name="sSourceFilePath"></param>
+    ''' <param name="sADPath"></param>
+    ''' <remarks>This method will not return any value</remarks>
+    Private Sub ExportPermissions(ByRef sAccessDatabase As String, ByRef sSourceFilePath As String, _
+        ByRef sADPath As String)
+
+        ' With On Error Resume Next, a failing statement never stops the method. The Err.Clear
+        ' calls before each checked step and the later Err.Number tests are the only way failures
+        ' are noticed, so keep that pairing when adding calls.
+        On Error Resume Next
+
+        Dim objPermissionConnection As Object
+
+
+        Dim objPermissionResultset As Object = Nothing
+
+        Dim objADOResultSet As Object = Nothing
+        Dim objTempVar2 As Object = Nothing
+        Dim objPermission As Object
+        Dim objSecurityDescriptor As Object
+        Dim objObjectSecurity As Object
+        Dim objTempVar As Object
+        Dim bCreateOrDeletePermissionFound As Boolean
+        Dim sADName As String = String.Empty
+        Dim arrObjectSid() As Byte = Nothing
+        Dim arrObjectGUID() As Byte = Nothing
+        Dim lstAceEntries As List(Of ActiveDirectory.AceEntry)
+        Dim dicIdRightMapping As New Dictionary(Of String, ActiveDirectory.AceCache)
+        Dim objErrorInfo As Object = Nothing
+        objPermissionConnection = Nothing
+        objTempVar = Nothing
+        objADOResultSet = CreateObject("ADODB.Connection")
+
+        objPermissionConnection = CreateObject("ADODB.Connection")
+
+
+        lstAceEntries = New List(Of ActiveDirectory.AceEntry)()
+
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
+        objProcessingDlg.EnableCancelButton(True)
+
+        objPermissionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sSourceFilePath)
+        If (objPermissionConnection.state) Then
+
+            objTempVar = CreateObject("ADODB.Recordset")
+
+            ' The condition 1=2 matches no rows, so this opens an empty, updatable recordset on
+            ' the report table. AddNew can then append rows without loading the existing ones. 2
+            ' and 3 are the ADO dynamic cursor and optimistic lock.
+            Dim strInput As String = "Select * from " & _tableName & " where 1=2"
+            objTempVar.Open(strInput, objPermissionConnection, 2, 3)
+
+            If (objTempVar.state) Then
+
+
+                objADOResultSet.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sAccessDatabase)
+
+                If (objADOResultSet.state) Then
+
+
+                    objPermissionResultset = CreateObject("ADODB.Recordset")
+
+                    ' 0 and 1 are the ADO forward-only cursor and read-only lock, so the
+                    ' enumeration can only be walked once with MoveNext.
+                    objPermissionResultset.Open("Select * from tblADEnum" & " where [HostName] = " & _
+                                                ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & _
+                                                ActiveDirectory.AdHelper.Quotes(_className), objADOResultSet, 0, 1)
+
+
+                    If (objPermissionResultset.state) Then
+
+
+                        ' The loop ends on cancel, at the end of the enumeration, or on a critical
+                        ' bind error.
+                        While (Not _stopRequested And Not objPermissionResultset.EOF)
+
+                            ' DoEvents runs only when input is pending, so the cancel button can
+                            ' set _stopRequested without pumping messages on every object.
+                            If (ActiveDirectory.AdsConstants.GetInputState() <> 0) Then
+                                System.Windows.Forms.Application.DoEvents()
+                            End If
+
+                            sADName = objPermissionResultset("adspath").Value
+
+                            Err.Clear()
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADName, sADPath, _password, objTempVar2, objErrorInfo) Then
+
+
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objPermissionResultset("Name").Value)
+
+                                Err.Clear()
+                                ' Any error from the attribute preload is cleared and ignored.
+                                ' Only the security descriptor read below decides whether the
+                                ' object is exported.
+                                objTempVar2.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "ntSecurityDescriptor"}, 0)
+                                Err.Clear()
+                                objSecurityDescriptor = objTempVar2.[Get]("ntSecurityDescriptor")
+
+                                ' If the security descriptor cannot be read, the object is skipped
+                                ' with no row and no log entry.
+                                If (Err.Number = 0) Then
+                                    Err.Clear()
+
+                                    Dim sObjectGuid As String = String.Empty
+
+                                    ' If the GUID or SID cannot be read, its string stays empty
+                                    ' and the rows are still written.
+                                    arrObjectGUID = CType(objTempVar2.[Get]("objectGUID"), Byte())
+                                    If (Err.Number = 0) Then
+                                        ActiveDirectory.AdHelper.GetStringGUID(arrObjectGUID, sObjectGuid)
+
+                                        If (Not IsNothing(arrObjectGUID)) Then
+                                            arrObjectGUID = Nothing
+                                        End If
+                                    End If
+
+                                    Err.Clear()
+
+                                    Dim sObjectSID As String = String.Empty
+
+                                    arrObjectSid = CType(objTempVar2.[Get]("objectSID"), Byte())
+                                    If (Err.Number = 0) Then
+                                        ActiveDirectory.AdHelper.GetStringSID(arrObjectSid, sObjectSID)
+
+                                        If (Not IsNothing(arrObjectSid)) Then
+                                            arrObjectSid = Nothing
+                                        End If
+                                    End If
+
+                                    Err.Clear()
+
+                                    Dim sFQDN As String = String.Empty
+
+
+                                    ' If canonicalName is not available, the distinguishedName
+                                    ' from the enumeration table is used instead.
+                                    sFQDN = CType(objTempVar2.[Get]("canonicalName"), String)
+                                    If Err.Number <> 0 Then
+                                        sFQDN = CType(objPermissionResultset("distinguishedName").Value, String)
+                                    End If
+
+
+                                    Dim sOwner As String = String.Empty
+                                    sOwner = CType(objSecurityDescriptor.Owner, String)
+
+                                    objObjectSecurity = objSecurityDescriptor.DiscretionaryAcl
+
+
+                                    ' The same mapping dictionary is passed for every object and
+                                    ' is cleared only after the whole export.
+                                    bCreateOrDeletePermissionFound = ActiveDirectory.AdHelper.IsCreateOrDeleteRightPresentInACL(objObjectSecurity, dicIdRightMapping)
+
+                                    ' AppendAceSecurityInfo may add zero or more entries for one
+                                    ' ACE. The inner loop drains the list, so it is empty before
+                                    ' the next ACE is read.
+                                    For Each objPermission In objObjectSecurity
+
+                                        AppendAceSecurityInfo(objPermission, lstAceEntries, dicIdRightMapping)
+                                        Dim sDisplayObjectName As String = String.Empty
+                                        ' An empty or missing cn falls back to the object's Name.
+                                        sDisplayObjectName = Trim(objTempVar2.[Get]("cn"))
+
+                                        If (String.IsNullOrEmpty(sDisplayObjectName)) Then
+                                            Err.Clear()
+                                            sDisplayObjectName = objTempVar2.Name
+                                        End If
+
+                                        While (lstAceEntries.Count > 0)
+
+                                            Err.Clear()
+                                            objTempVar.AddNew()
+                                            objTempVar("Object Name") = sDisplayObjectName
+                                            objTempVar("Object GUID") = sObjectGuid
+                                            objTempVar("Object SID") = sObjectSID
+                                            objTempVar("Fully qualified domain name of object") = sFQDN
+
+                                            ' Object Type is filled only when _objectKind is 4.
+                                            ' For any other value the field is left unset.
+                                            If (_objectKind = 4) Then
+                                                objTempVar("Object Type") = "User"
+                                            End If
+
+                                            objTempVar("DomainName") = _domainName
+                                            objTempVar("HostName") = _hostName
+                                            objTempVar("TargetHostName") = _targetHostName
+
+                                            objTempVar("Owner") = sOwner
+
+                                            objTempVar("Name") = lstAceEntries(0).AccountName
+                                            objTempVar("Type") = lstAceEntries(0).ACEType
+                                            objTempVar("Permissions") = lstAceEntries(0).Permission
+                                            objTempVar("Inherited") = lstAceEntries(0).InheritedAce
+                                            objTempVar("Apply To") = lstAceEntries(0).ObjectNameToWhichACEApplies
+
+                                            objTempVar.Update()
+
+                                            ' A row that fails is logged and its pending insert is
+                                            ' cancelled, so the next AddNew starts clean and later
+                                            ' rows are still saved.
+                                            If (Err.Number <> 0) Then
+
+                                                ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "User", _
+                                                             GetReportCategory(_reportName))
+
+                                                objTempVar.CancelUpdate()
+                                            End If
+
+                                            ' The entry is removed even after a failed insert, so
+                                            ' the loop cannot repeat the same entry forever.
+                                            Err.Clear()
+                                            'remove first element from a list
+                                            lstAceEntries.RemoveAt(0)
+
+                                        End While
+                                    Next
+                                End If
+                            Else
+                                'here we are trying to collect only one BIND error for sADName
+                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _
+                                               _reportName, "Bind to: " & sADName, objErrorInfo(0), _
+                                               objErrorInfo(1), "User", GetReportCategory(_reportName))
+
+                                'If the error code is critical we stop processing the remaining objects
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(objErrorInfo(0)) Then
+                                    ' Leaving the loop here still runs the closing code below.
+                                    Exit While
+                                End If
+
+                                ' This is reset so the next failed bind reports its own error
+                                ' info.
+                                If (Not IsNothing(objErrorInfo)) Then
+                                    objErrorInfo = Nothing
+                                End If
+
+                            End If
+                            ' Reached after both a successful and a failed bind, so one bad object
+                            ' does not stall the enumeration.
+                            objPermissionResultset.MoveNext()
+                        End While
+
+                    End If
+                End If
+
+                'Close recordset.
+                objTempVar.Close()
+
+                If (objPermissionResultset.state) Then
+                    'Close the enumeration recordset if still open.
+                    objPermissionResultset.Close()
+                End If
+            End If
+
+            objPermissionConnection.Close()
+
+            If (objADOResultSet.state) Then
+                objADOResultSet.Close()
+            End If
+        End If
+
+        dicIdRightMapping.Clear()
+
+        ' The second round of closes covers paths where an open failed and the earlier block did
+        ' not run. The state test keeps already-closed objects from being closed again.
+        If (objADOResultSet.state) Then
+            objADOResultSet.Close()
+        End If
+
+        If (objPermissionResultset.state) Then
+            objPermissionResultset.Close()
+        End If
+
+        If (objPermissionConnection.state) Then
+            objPermissionConnection.Close()
+        End If
+
+        If (objTempVar.state) Then
+            objTempVar.Close()
+        End If
+
+        If (Not IsNothing(objErrorInfo)) Then
+            objErrorInfo = Nothing
+        End If
+
+        If (Not IsNothing(arrObjectGUID)) Then
+            arrObjectGUID = Nothing
+        End If
+
+        If (Not IsNothing(arrObjectSid)) Then
+            arrObjectSid = Nothing
+        End If
+
+        lstAceEntries = Nothing
+
+        objTempVar2 = Nothing
+
+        objADOResultSet = Nothing
+        objPermissionResultset = Nothing
+        objPermissionConnection = Nothing
+        objTempVar = Nothing
+    End Sub
+#End Region
+
+End Class
+End Namespace

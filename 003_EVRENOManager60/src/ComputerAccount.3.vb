@@ -1,0 +1,348 @@
+Imports System.Windows.Forms
+Imports EvrenoReporting
+
+Partial Public Class ComputerAccount
+
+    ''' <summary>
+    ''' Only items 1 to 16 get a query; any other ID returns an empty string. Domain, host and
+    ''' report ID go through Quotes before being joined into the SQL. Because the order clause is
+    ''' empty, the result ends in a space, e.g. "Select ... from T where [DomainName] = ... and
+    ''' [Report ID] = ... ".
+    ''' </summary>
+    Private Function BuildReportQuery(ByVal ReportID As String, ByVal DomainName As String, ByVal ComputerName As String, ByVal TableName As String) As String
+        Dim strQuery As String
+        Dim strWhereClause As String
+        Dim strOrderClause As String
+        Dim strSQL As String
+
+        strOrderClause = ""
+        strSQL = ""
+        strQuery = ""
+
+        Select Case ReportID
+            Case "ComputerAccountInsightReportItem1", "ComputerAccountInsightReportItem2", _
+                 "ComputerAccountInsightReportItem3", "ComputerAccountInsightReportItem4", "ComputerAccountInsightReportItem5", _
+                 "ComputerAccountInsightReportItem6", "ComputerAccountInsightReportItem7", "ComputerAccountInsightReportItem8", "ComputerAccountInsightReportItem9", "ComputerAccountInsightReportItem10", _
+                 "ComputerAccountInsightReportItem11", "ComputerAccountInsightReportItem12", "ComputerAccountInsightReportItem13", "ComputerAccountInsightReportItem14", "ComputerAccountInsightReportItem15", _
+                 "ComputerAccountInsightReportItem16"
+                strSQL = "Select [Property Name], [Property ValueText] from " & TableName
+        End Select
+
+        If ReportDatabaseUtilities.ISEmpty(strSQL) = False Then
+            strWhereClause = "where [DomainName] = " & ReportDatabaseUtilities.Quotes(DomainName) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(ComputerName) & " and [Report ID] = " & ReportDatabaseUtilities.Quotes(ReportID)
+            strQuery = strSQL & Strings.Space(1) & strWhereClause & Strings.Space(1) & strOrderClause
+        End If
+
+        BuildReportQuery = strQuery
+    End Function
+
+    ''' <summary>
+    ''' Does nothing when theItem is Nothing. An unknown ReportID still sets the ID, name and
+    ''' parameters, but with an empty source database, report type 0 and no parameterization.
+    ''' </summary>
+    Private Sub SetReportProperties(ByVal ReportName As String, ByVal ReportID As String, ByVal ComputerName As String, ByRef theItem As Object)
+        Dim objParamValue As Object
+        Dim objParamPrompt As Object
+        Dim strSourceDBName As String
+        Dim intReportType As Short
+        Dim blnSetGridSortOrder As Boolean
+        Dim blnIsParameterized As Boolean
+        Dim intReportItemParamType As Short
+
+        strSourceDBName = ""
+        objParamValue = Nothing
+        objParamPrompt = Nothing
+
+        If Not theItem Is Nothing Then
+            Select Case ReportID
+                Case "ComputerAccountInsightReportItem1"
+                    ' Item 1 reads from EVRENOEnum.ark under _appPath2. Every other item uses the
+                    ' database from GetDbName.
+                    strSourceDBName = System.IO.Path.Combine(_appPath2, "EVRENOEnum.ark")
+                    intReportType = 1
+                    blnIsParameterized = False
+                Case "ComputerAccountInsightReportItem2", "ComputerAccountInsightReportItem3", "ComputerAccountInsightReportItem13"
+                    strSourceDBName = GetDbName()
+                    intReportType = 2
+                    blnSetGridSortOrder = False
+                    blnIsParameterized = True
+                    ' Only items 2, 3 and 13 are parameterized, with parameter type 1. Grid sort
+                    ' order stays False for all items.
+                    intReportItemParamType = 1
+                Case "ComputerAccountInsightReportItem4", "ComputerAccountInsightReportItem5", "ComputerAccountInsightReportItem6", "ComputerAccountInsightReportItem7", "ComputerAccountInsightReportItem8", _
+                     "ComputerAccountInsightReportItem9", "ComputerAccountInsightReportItem10", "ComputerAccountInsightReportItem11", "ComputerAccountInsightReportItem12", "ComputerAccountInsightReportItem14", _
+                     "ComputerAccountInsightReportItem15", "ComputerAccountInsightReportItem16"
+                    strSourceDBName = GetDbName()
+                    intReportType = 2
+                    blnIsParameterized = False
+            End Select
+
+            ' The value goes to ParameterName and the prompt to ParameterType below.
+            RequiresDateParameters(ReportID, objParamValue, objParamPrompt)
+
+            With theItem
+                .ReportID = ReportID
+                .ReportName = ReportName
+                .SourceDBName = strSourceDBName
+                ' Cleared here; CollectPrimaryReports skips any item whose PrimaryReportID is
+                ' Nothing.
+                .PrimaryReportID = Nothing
+                .ReportType = intReportType
+                .SetGridSortOrder = blnSetGridSortOrder
+                .IsParameterized = blnIsParameterized
+                .ReportItemParameterType = intReportItemParamType
+                .ParameterName = objParamValue
+                .ParameterType = objParamPrompt
+            End With
+        End If
+    End Sub
+
+    'with SQL query for Insight report item
+    Private Sub ApplyReportOptions(ByRef objParam As Object, ByVal ItemCount As Short, ByVal ComputerFQDN As String, ByVal ComputerName As String)
+        ' ItemCount is a bit mask, and each set bit runs one step in fixed order. For example, 33
+        ' loads the report items (1) and sets display queries (32). Bits 1 and 32 read
+        ' strTableNames(0), so GetTableName must return at least one name for them.
+        Dim strTableNames() As String
+        Dim strEnumDBName As String
+
+        'Table name
+        strTableNames = GetTableName(Me("Insight Summary"))
+
+        strEnumDBName = GetDbName()
+
+        'Params for Computer Account Insight 
+        If (ItemCount And 1) = 1 Then
+            LoadInsightReportItems(objParam, strTableNames(0))
+        End If
+
+        If (ItemCount And 2) = 2 Then
+            ' Parameter values are filled only when tblInsightParameters has no rows for this
+            ' domain, so existing rows are not replaced here.
+            If Not ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(ComputerFQDN), strEnumDBName) Then
+                FillReportParameterValues(ComputerFQDN, objParam, strEnumDBName)
+            End If
+        End If
+
+        If (ItemCount And 4) = 4 Then
+            ApplyDateParameterInfo(objParam, strEnumDBName, ComputerFQDN)
+        End If
+
+        If (ItemCount And 8) = 8 Then
+            UpdateReportSources(objParam, ComputerFQDN, ComputerName)
+        End If
+
+        If (ItemCount And 16) = 16 Then
+            SetSourceSqlQueries(objParam, ComputerFQDN, ComputerName, ClassName)
+        End If
+
+        If (ItemCount And 32) = 32 Then
+            SetReportDisplaySqlQueries(objParam, ComputerFQDN, ComputerName, strTableNames(0))
+        End If
+
+        If (ItemCount And 64) = 64 Then
+            SetDetailReportDisplaySqlQueries(objParam, ComputerFQDN, ComputerName)
+        End If
+
+        If Not IsNothing(strTableNames) Then
+            strTableNames = Nothing
+        End If
+    End Sub
+
+    'set the primary report collection status for the insight report items for a computer
+    Private Function CollectPrimaryReports(ByRef objInsightParam As Object, ByRef ComputerFQDN As String, ByRef ComputerName As String, ByRef intCollectionStatus As Integer, ByRef hasDataModeling As Boolean, ByVal blnIsReportItemPrimaryForAllParent As Boolean) As Boolean
+        ' Walks every insight item's primary report IDs and collects data that is not yet
+        ' available. It asks the user before a long collection starts.
+        Dim blnIsPrimaryReportCollectionRequired As Boolean
+        Dim blnItemCollectionStatus As Boolean
+        Dim intInsightReportIndex As Short
+        Dim intPrimaryReportsCount As Short
+        Dim intPrimaryReportsIndex As Short
+        Dim strReportID As String
+        Dim strEnumDBName As String
+        Dim strComputerAccountName As String
+        Dim strReportCollectionStatus As String
+        Dim objPrimaryReportIDs As Object
+        Dim objSummaryReportIDs As Object
+        Dim intMbResponse As DialogResult
+
+        Dim bLogContinueDataCollection As Boolean
+
+        On Error GoTo PROC_ERR
+        strComputerAccountName = ""
+
+        If Not IsNothing(objInsightParam) Then
+            strEnumDBName = GetDbName()
+            ' Takes the file name after the last backslash, e.g. "C:\Data\Site.db" gives
+            ' "Site.db". With no backslash the whole string is kept.
+            strComputerAccountName = Strings.Mid(strEnumDBName, InStrRev(strEnumDBName, "\") + 1)
+
+            intPrimaryReportsCount = 0
+            bLogContinueDataCollection = False
+
+            For intInsightReportIndex = 0 To UBound(objInsightParam)
+                objPrimaryReportIDs = objInsightParam(intInsightReportIndex).PrimaryReportID
+                If Not IsNothing(objPrimaryReportIDs) Then
+                    For intPrimaryReportsIndex = 0 To UBound(objPrimaryReportIDs)
+                        blnItemCollectionStatus = False
+                        strReportID = CStr(objPrimaryReportIDs(intPrimaryReportsIndex))
+
+                        strReportCollectionStatus = ReportDatabaseUtilities.GetReportStatus(strReportID, strEnumDBName, ComputerFQDN, ComputerName)
+
+                        ' objSummaryReportIDs starts as Nothing on every call. Only the first
+                        ' occurrence of a primary report ID within this call is collected. Later
+                        ' items that share the ID skip collection but still get a status recorded.
+                        If Not IsNothing(objSummaryReportIDs) Then
+                            If ReportDatabaseUtilities.IsReportIDPresentInArray(strReportID, objSummaryReportIDs) Then
+                                blnIsPrimaryReportCollectionRequired = False
+                            Else
+                                Call ReportDatabaseUtilities.AddReportIDToArray(strReportID, objSummaryReportIDs)
+                                blnIsPrimaryReportCollectionRequired = True
+                            End If
+                        Else
+                            Call ReportDatabaseUtilities.AddReportIDToArray(strReportID, objSummaryReportIDs)
+                            blnIsPrimaryReportCollectionRequired = True    'Primary report ID is not found. So need to collect this.
+                        End If
+
+                        If blnIsPrimaryReportCollectionRequired = True Then
+                            'Report info is not available in the ADInfo
+                            If strReportCollectionStatus = "Not collected" Then
+                                ' When intCollectionStatus is 0, collection runs without asking.
+                                If intCollectionStatus <> 0 Then
+                                    ' The prompt is shown at most once per call. After the first
+                                    ' answer, intMbResponse keeps that answer for every later
+                                    ' primary report that needs collection.
+                                    If bLogContinueDataCollection = False Then
+                                        ' Object-based built-in reports never show the dialog.
+                                        ' They proceed only when data modeling is available;
+                                        ' otherwise the loop for this item stops.
+                                        If ReportType = Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
+                                            If hasDataModeling = False Then
+                                                intMbResponse = DialogResult.No
+                                            Else
+                                                bLogContinueDataCollection = True
+                                                intMbResponse = DialogResult.Yes
+                                            End If
+                                        Else
+                                            bLogContinueDataCollection = True
+                                            intMbResponse = MessageBox.Show("Data for some of the Insight report(s) has not been collected yet. Data Collection will now start. This may take several minutes to complete depending on number of objects in the directory. " & vbNewLine & vbNewLine & "Do you wish to proceed?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                                        End If
+
+                                    End If
+                                Else
+                                    intMbResponse = DialogResult.Yes
+                                End If
+                                If intMbResponse = DialogResult.Yes Then
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, False, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                Else
+                                    ' Exit For leaves only this item's primary-report loop. The
+                                    ' outer loop still moves on to the next insight item.
+                                    Exit For
+                                End If
+                                'Report collection is canceled by the user in EVRENO
+                            ElseIf strReportCollectionStatus = "Canceled" Then
+                                If intCollectionStatus <> 0 Then
+                                    If bLogContinueDataCollection = False Then
+                                        bLogContinueDataCollection = True
+                                        intMbResponse = MessageBox.Show("Data for some of the Insight report(s) has not been collected yet. Data Collection will now start. This may take several minutes to complete depending on number of objects in the directory. " & vbNewLine & vbNewLine & "Do you wish to proceed?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                                    End If
+                                Else
+                                    intMbResponse = DialogResult.Yes
+                                End If
+                                If intMbResponse = DialogResult.Yes Then
+                                    ' The sixth Collect argument depends on the status: True after
+                                    ' a cancel, False for reports not yet collected, and
+                                    ' hasDataModeling for "Done".
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, True, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                Else
+                                    Exit For
+                                End If
+                            ElseIf strReportCollectionStatus = "Done" Then
+                                If intCollectionStatus <> 0 Then
+                                    If bLogContinueDataCollection = False Then
+                                        bLogContinueDataCollection = True
+                                        If hasDataModeling = True Then
+                                            If ReportType = Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
+                                                intMbResponse = DialogResult.Yes
+                                            Else
+                                                intMbResponse = MessageBox.Show("Data for some of the Insight report(s) has not been collected yet. Data Collection will now start. This may take several minutes to complete depending on number of objects in the directory. " & vbNewLine & vbNewLine & "Do you wish to proceed?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                                            End If
+                                        Else
+                                            intMbResponse = DialogResult.No
+                                        End If
+                                    End If
+                                End If
+                                If intMbResponse = DialogResult.Yes Then
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, hasDataModeling, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                Else
+                                    Exit For
+                                End If
+                            End If
+                        End If
+
+                        ' This status is stored for skipped duplicate IDs as well as for collected
+                        ' ones.
+                        objInsightParam(intInsightReportIndex).SetPrimaryReportCollectionStatus(intPrimaryReportsIndex, strReportCollectionStatus)
+
+                        ' The function returns True when at least one Collect call succeeded. With
+                        ' no items or no primary IDs it returns False.
+                        If blnItemCollectionStatus = True Then
+                            intPrimaryReportsCount = intPrimaryReportsCount + 1
+                        End If
+
+                        ' A "Canceled" status stops the primary loop even when the collection for
+                        ' that report succeeded.
+                        If strReportCollectionStatus = "Canceled" Then Exit For
+                    Next
+                End If
+
+                ' strReportCollectionStatus holds the status of the last primary report checked.
+                ' The remaining items are skipped only when that status was "Canceled".
+                If strReportCollectionStatus = "Canceled" Then Exit For
+            Next
+
+        End If
+
+PROC_EXIT:
+        If intPrimaryReportsCount > 0 Then
+            CollectPrimaryReports = True
+        Else
+            CollectPrimaryReports = False
+        End If
+
+        Exit Function
+
+PROC_ERR:
+        Call ReportDatabaseUtilities.WriteToLog(Err.Number, Err.Description, ClassName, "CollectPrimaryReportForInsightReportItems")
+        ' Any error is logged, and the function still returns a result based on the collections
+        ' counted so far.
+        Resume PROC_EXIT
+
+    End Function
+
+    'Set the primary report detail info for a insight report item
+    Private Sub SetPrimaryReportInfo(ByRef strReportID As String, ByRef strDomainName As String, ByRef strHostName As String, ByRef strEnumDBName As String, ByRef objChildReportItem As Object)
+        ' Leaves the child item unchanged unless SetInsightItemCategory returns True. Primary IDs,
+        ' full names and collection statuses are set in that order, and the names and statuses are
+        ' both derived from the primary IDs.
+        Dim objParentReportID As Object
+        Dim objPrimaryReportID As Object
+        Dim strPrimaryReportFullName As Object
+        Dim strCollectionStatus As Object
+
+        objParentReportID = Nothing
+        objPrimaryReportID = Nothing
+        strPrimaryReportFullName = Nothing
+        strCollectionStatus = Nothing
+
+        If SetInsightItemCategory(strReportID, objParentReportID) Then
+            CopyIndexedValues(objParentReportID, objPrimaryReportID)
+            objChildReportItem.PrimaryReportID = objPrimaryReportID
+
+            CopyTransformedValues(objPrimaryReportID, strPrimaryReportFullName)
+            objChildReportItem.PrimaryReportFullName = strPrimaryReportFullName
+
+            FillReportStatuses(objPrimaryReportID, strEnumDBName, strDomainName, strHostName, strCollectionStatus)
+            objChildReportItem.PrimaryReportCollectionStatus = strCollectionStatus
+        End If
+    End Sub
+End Class

@@ -1,0 +1,26 @@
+#If _MyType <> "Empty" Then
+
+Namespace My
+   
+    Partial Friend Class MyApplication
+
+            Inherits Global.Microsoft.VisualBasic.ApplicationServices.WindowsFormsApplicationBase
+
+            <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+            Public Sub New()
+                MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
+                Me.IsSingleInstance = false
+                Me.EnableVisualStyles = true
+                Me.SaveMySettingsOnExit = true
+                Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
+            End Sub
+
+            <Global.System.Diagnostics.DebuggerStepThroughAttribute()> _
+            Protected Overrides Sub OnCreateMainForm()
+                Me.MainForm = Global.ReportGrid.ReportExportForm
+            End Sub
+    End Class
+    
+End Namespace
+
+#End If
