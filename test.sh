@@ -1,0 +1,15 @@
+#!/usr/bin/env bash
+# Builds the program and runs its tests under Mono, with the services that the tests need.
+set -euo pipefail
+cd "$(dirname "$0")"
+export MONO_IOMAP=all
+export DISPLAY="${DISPLAY:-:97}"
+pids=()
+cleanup() { for p in "${pids[@]}"; do kill "$p" 2>/dev/null || true; done; }
+trap cleanup EXIT
+if [ ! -e "/tmp/.X11-unix/X${DISPLAY#:}" ]; then
+    Xvfb "$DISPLAY" -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 & pids+=($!)
+    sleep 1
+fi
+dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
+dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" "$@"
