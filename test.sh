@@ -12,4 +12,11 @@ if [ ! -e "/tmp/.X11-unix/X${DISPLAY#:}" ]; then
     sleep 1
 fi
 dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
-dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" "$@"
+log=$(mktemp)
+rc=0
+dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" "$@" | tee "$log" || rc=$?
+passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | tail -1)
+failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | tail -1)
+echo "${passed:-0} passed, ${failed:-0} failed"
+rm -f "$log"
+exit $rc
