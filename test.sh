@@ -5,16 +5,21 @@ cd "$(dirname "$0")"
 export MONO_IOMAP=all
 export DISPLAY="${DISPLAY:-:97}"
 pids=()
-cleanup() { for p in "${pids[@]}"; do kill "$p" 2>/dev/null || true; done; }
+cleanup() { for p in "${pids[@]}"; do kill "$p" 2>/dev/null || true; done; bash stubs/ldap/start-slapd.sh stop; }
 trap cleanup EXIT
 if [ ! -e "/tmp/.X11-unix/X${DISPLAY#:}" ]; then
     Xvfb "$DISPLAY" -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 & pids+=($!)
-    sleep 1
+    for _ in $(seq 50); do [ -e "/tmp/.X11-unix/X${DISPLAY#:}" ] && break; sleep 0.2; done
 fi
+# Without a window manager Mono never raises a form's Activated event, which starts the collectors.
+# (Where the display has one already, this one exits at once.)
+matchbox-window-manager -use_titlebar no >/dev/null 2>&1 & pids+=($!)
+# The AD stand-in (slapd with the test domain corp.test); the tests connect to the server name it prints.
+EVR_LDAP_SERVER="$(bash stubs/ldap/start-slapd.sh)"; export EVR_LDAP_SERVER
 dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
 log=$(mktemp)
 rc=0
-dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" "$@" | tee "$log" || rc=$?
+dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" --blame-hang-timeout 10m "$@" | tee "$log" || rc=$?
 passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | tail -1)
 failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | tail -1)
 echo "${passed:-0} passed, ${failed:-0} failed"

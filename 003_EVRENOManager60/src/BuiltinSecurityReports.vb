@@ -441,37 +441,37 @@ CreateFieldListErr:
             Select Case LCase(strADEnumeration)
 
                 Case LCase("Domain")
-                    objFilterClassObject = New EvreVik.Domain
+                    objFilterClassObject = New EVRENOManager60.Domain
 
                 Case LCase("OrganizationalUnit")
-                    objFilterClassObject = New EvreVik.OrganizationalUnit
+                    objFilterClassObject = New EVRENOManager60.OrganizationalUnit
 
                 Case LCase("ComputerAccount")
-                    objFilterClassObject = New EvreVik.ComputerAccount
+                    objFilterClassObject = New EVRENOManager60.ComputerAccount
 
                 Case LCase("Site")
-                    objFilterClassObject = New EvreVik.Site
+                    objFilterClassObject = New EVRENOManager60.Site
 
                 Case LCase("User")
-                    objFilterClassObject = New EvreVik.User
+                    objFilterClassObject = New EVRENOManager60.User
 
                 Case LCase("Group")
-                    objFilterClassObject = New EvreVik.Group(False)
+                    objFilterClassObject = New EVRENOManager60.Group(False)
 
                 Case LCase("Contact")
-                    objFilterClassObject = New EvreVik.Contact
+                    objFilterClassObject = New EVRENOManager60.Contact
 
                 Case LCase("GroupPolicyObject")
-                    objFilterClassObject = New EvreVik.GroupPolicyObject
+                    objFilterClassObject = New EVRENOManager60.GroupPolicyObject
 
                 Case LCase("WMIFilter")
-                    objFilterClassObject = New EvreVik.WMIFilter
+                    objFilterClassObject = New EVRENOManager60.WMIFilter
 
                 Case LCase("PasswordSettingsObject")
-                    objFilterClassObject = New EvreVik.PasswordSettingsObject
+                    objFilterClassObject = New EVRENOManager60.PasswordSettingsObject
 
                 Case LCase("ForeignSecurityPrincipal")
-                    objFilterClassObject = New EvreVik.ForeignSecurityPrincipal
+                    objFilterClassObject = New EVRENOManager60.ForeignSecurityPrincipal
 
             End Select
         End If

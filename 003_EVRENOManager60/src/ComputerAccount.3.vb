@@ -106,7 +106,7 @@ Partial Public Class ComputerAccount
         Dim strEnumDBName As String
 
         'Table name
-        strTableNames = GetTableName(Me("Insight Summary"))
+        strTableNames = GetTableName(ReportIdByTabName("Insight Summary"))
 
         strEnumDBName = GetDbName()
 

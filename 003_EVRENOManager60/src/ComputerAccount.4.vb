@@ -292,8 +292,8 @@ Partial Public Class ComputerAccount
     End Function
 
     ''' <summary>
-    ''' Fills targetItems with one value per key in sourceItems, each taken from this class's
-    ''' default indexer. Both arrays share the same bounds.
+    ''' Fills targetItems with one value per key in sourceItems, each taken from
+    ''' ReportIdByTabName. Both arrays share the same bounds.
     ''' </summary>
     Private Sub CopyIndexedValues( _
         ByRef sourceItems As Object, _
@@ -315,7 +315,7 @@ Partial Public Class ComputerAccount
             ' index is a Short, so more than 32767 items overflows.
             For index = 0 To UBound(sourceItems)
                 itemKey = sourceItems(index)
-                itemValue = Me(sourceItems(index))
+                itemValue = ReportIdByTabName(sourceItems(index))
                 targetItems(index) = itemValue
             Next
         End If

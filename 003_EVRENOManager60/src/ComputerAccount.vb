@@ -691,11 +691,11 @@ Partial Public Class ComputerAccount
                 Dim objectType As Short
 
                 If IsNothing(varInsightReportItemObjects) Then
-                    ' With no item objects the whole computer class is targeted. When items are
-                    ' supplied they are treated as computer groups.
-                    objectType = clsProfessionalServicesDB.DBObjectType.ObjComputer
+                    ' With no item objects every step runs. When items are supplied only the
+                    ' parameter steps run.
+                    objectType = EvrenoConstants.INSIGHT_INIT_ALL
                 Else
-                    objectType = clsProfessionalServicesDB.DBObjectType.ObjComputerGroup
+                    objectType = EvrenoConstants.INSIGHT_INIT_PARAM_INFO
                 End If
 
                 ApplyReportOptions(varInsightReportItemObjects, objectType, _domainName, _currentHostName)

@@ -45,7 +45,7 @@ Partial Public Class ComputerAccount
 					If Not (varParamName Is Nothing) And Not (varParamType Is Nothing) Then
 
 						Select Case ParamTypeValue
-							Case tReportItemParameterType.tRIPT_FROM_TO_DATE
+							Case InsightParamType.ParamTypeDateRangePeriod
 								Select Case strCurrentReportID
 									Case "BRComputerAccountReportItem1", _
 										 "BRComputerAccountReportItem2", _
@@ -58,8 +58,8 @@ Partial Public Class ComputerAccount
 										lngRelativeDateFromValue = Now
 										datetoCompareTo = Now
 								End Select
-							Case tReportItemParameterType.tRIPT_TIME_SPAN
-							Case tReportItemParameterType.tRIPT_CONTAINER_SELECTION
+							Case InsightParamType.ParamTypeNumericSingleValued
+							Case InsightParamType.ParamTypeStringContainerSelection
 								Select Case strCurrentReportID
 									Case "BRComputerAccountReportItem15"
 										' Report 15 stores an empty container name, which
@@ -334,7 +334,7 @@ Partial Public Class ComputerAccount
 				ReportItemParameterType = BRItemObject.ReportItemParameterType
 
 				Select Case ReportItemParameterType
-					Case tReportItemParameterType.tRIPT_FROM_TO_DATE
+					Case InsightParamType.ParamTypeDateRangePeriod
 						Call GetBRItemParamValueFromDB(BuildReportPath("ARKADBRRpt.ark"), strCurrentReportID, "From", nParamType, varParamValue)
 
 						' "To" is read only when "From" was found. If "To" is missing, only the
@@ -357,8 +357,8 @@ Partial Public Class ComputerAccount
 							End If
 						End If
 
-					Case tReportItemParameterType.tRIPT_TIME_SPAN
-					Case tReportItemParameterType.tRIPT_CONTAINER_SELECTION
+					Case InsightParamType.ParamTypeNumericSingleValued
+					Case InsightParamType.ParamTypeStringContainerSelection
 						Call GetBRItemParamValueFromDB(BuildReportPath("ARKADBRRpt.ark"), strCurrentReportID, "Container Name", nParamType, varParamValue)
 						' An empty stored container name is shown as "Not Specified".
 						If Not (ISEmpty(varParamValue)) Then

@@ -100,7 +100,7 @@ Partial Public Class Group
                                      ByVal DomainName As String, _
                                      ByVal DateTime As String)
         'Get Table Name
-        Dim strTableName() As String = GetTableName(Me.Item("Insight Summary"))
+        Dim strTableName() As String = GetTableName(GroupData("Insight Summary"))
         Dim strSourceDatabaseName As String
 
 

@@ -189,7 +189,7 @@ Partial Public Class Group
 			ReDim vParamDescriptions(UBound(vParamNames))
 
 			For i = 0 To UBound(vParamNames)
-				vParamDescriptions(i) = GetParamDescription(vParamNames(i))
+				vParamDescriptions(i) = GroupData(vParamNames(i))
 			Next 
 		End If
 	End Sub

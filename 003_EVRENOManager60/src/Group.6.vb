@@ -16,7 +16,7 @@ Partial Public Class Group
     '   szBRItemID          -   The BR item ID for which name to be returned
     ' Return value:
     '   BR Item Name
-    Private Function GetReportDescription(ByVal szBRItemID As String) As String
+    Private Function GetBuiltinReportNameFromID(ByVal szBRItemID As String) As String
         Dim szBRItemName As String
 
         ' Matching is exact and case-sensitive. Any ID not listed here gets an empty name.
@@ -57,7 +57,7 @@ Partial Public Class Group
                 szBRItemName = ""
         End Select
 
-        GetReportDescription = szBRItemName
+        GetBuiltinReportNameFromID = szBRItemName
 
     End Function
 

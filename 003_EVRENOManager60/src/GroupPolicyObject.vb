@@ -9,7 +9,6 @@ Imports EvrenoReporting
 Imports EvrenoReporting.ReportDatabaseUtilities
 Imports EvrenoReporting.EvrenoConstants
 Imports EVRENOManager60.Support
-Imports EVRENOManager60.Support.Common
 
 <System.Runtime.InteropServices.ProgId("GroupPolicyObject_NET.GroupPolicyObject")> Public Class GroupPolicyObject
 
@@ -48,7 +47,7 @@ Imports EVRENOManager60.Support.Common
     Private m_strConnectAsPassword As String
     Private m_strHostName As String
     Private m_strconfigDBName As String
-    Private m_enumReportType As ReportTypeEnum
+    Private m_enumReportType As Common.ReportTypeEnum
     Private m_blnIsParameterizedReport As Boolean
     Private m_strTargetHostName As String
     Private m_strAppInstallFolderPath As String
@@ -379,11 +378,11 @@ Imports EVRENOManager60.Support.Common
         End Get
     End Property
 
-    Private Property gReportType() As ReportTypeEnum
+    Private Property gReportType() As Common.ReportTypeEnum
         Get
             gReportType = m_enumReportType
         End Get
-        Set(ByVal Value As ReportTypeEnum)
+        Set(ByVal Value As Common.ReportTypeEnum)
             m_enumReportType = Value
         End Set
     End Property
@@ -675,8 +674,8 @@ RefreshData_Err:
 
         ' The report type is likewise fixed by the first call after construction, since New sets
         ' it to unknown.
-        If m_enumReportType = ReportTypeEnum.ReportTypeUnknown Then
-            gReportType = CType(iReportType, ReportTypeEnum)
+        If m_enumReportType = Common.ReportTypeEnum.ReportTypeUnknown Then
+            gReportType = CType(iReportType, Common.ReportTypeEnum)
         End If
 
         ' CheckDB creates the database and its tables when the file is missing; if that fails
@@ -923,7 +922,7 @@ CheckDB_Err:
     Public Sub New()
         m_strconfigDBName = String.Empty
         ' The unknown report type lets the first Collect call set it.
-        gReportType = ReportTypeEnum.ReportTypeUnknown
+        gReportType = Common.ReportTypeEnum.ReportTypeUnknown
     End Sub
 
     ''' <summary>

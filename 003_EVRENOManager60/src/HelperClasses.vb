@@ -203,7 +203,7 @@
     ''' never created or resized here, so it must be assigned through
     ''' PrimaryReportCollectionStatus first.
     ''' </summary>
-    Public Function SetPrimaryReportCollectionStatus(ByRef iIndex As Short, ByVal strReportStatus) As Boolean
+    Public Function SetPrimaryReportCollectionStatus(ByRef iIndex As Short, ByVal strReportStatus As Object) As Boolean
         Dim blnReportStatusSet As Boolean = False
         ' AndAlso keeps UBound from running on Nothing. UBound is late-bound on an Object, so
         ' a non-array value throws rather than returning False.
@@ -218,7 +218,7 @@
     ''' Returns False with strReportStatus set to Nothing when no array is set or the index is
     ''' out of range.
     ''' </summary>
-    Public Function GetPrimaryReportCollectionStatus(ByRef iIndex As Short, ByRef strReportStatus) As Boolean
+    Public Function GetPrimaryReportCollectionStatus(ByRef iIndex As Short, ByRef strReportStatus As Object) As Boolean
         Dim blnReportStatusSet As Boolean = False
         ' Cleared first so callers never see a stale value from an earlier call when the
         ' lookup fails.
@@ -230,7 +230,7 @@
         GetPrimaryReportCollectionStatus = blnReportStatusSet
     End Function
 
-    Public Function GetPrimaryReportFullName(ByRef iIndex As Short, ByRef strReportFullName) As Boolean
+    Public Function GetPrimaryReportFullName(ByRef iIndex As Short, ByRef strReportFullName As Object) As Boolean
         Dim blnReportStatusSet As Boolean = False
         ' Cleared first so a failed lookup always leaves the output as Nothing.
         strReportFullName = Nothing

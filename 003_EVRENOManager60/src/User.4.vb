@@ -100,7 +100,7 @@ Partial Public Class User
         Dim vDBName As String
 
         ' Only the first table name of "Insight Summary" is used below.
-        vTableName = Me.SchemaAttributes("Insight Summary").TableName
+        vTableName = GetTableName(ReportIdFromCaption("Insight Summary"))
         vDBName = GetDbName()
 
         If (pLevel And 1) = 1 Then LoadInsightReportItems(pColl, vTableName(0))

@@ -268,7 +268,7 @@ Partial Public Class User
 
     ''' <summary>
     ''' Replaces strReportItemFields with an array the same size as rvntQueryDefn, each entry read
-    ''' through this object's default indexer by item name. A Nothing input leaves the output
+    ''' through ReportIdFromCaption by item name. A Nothing input leaves the output
     ''' Nothing.
     ''' </summary>
     Private Sub TranslateItems(ByRef rvntQueryDefn As Object, ByRef strReportItemFields As Object)
@@ -281,7 +281,7 @@ Partial Public Class User
         If Not IsNothing(rvntQueryDefn) Then
             ReDim strReportItemFields(UBound(rvntQueryDefn))
             For intLoopCounter = 0 To UBound(rvntQueryDefn)
-                strValue = Me(CStr(rvntQueryDefn(intLoopCounter)))
+                strValue = ReportIdFromCaption(CStr(rvntQueryDefn(intLoopCounter)))
                 strReportItemFields(intLoopCounter) = strValue
             Next
         End If

@@ -485,7 +485,7 @@ Partial Public Class User
         Catch ex As Exception
             ' Any failure is logged under this class's source name and not rethrown. Deletes
             ' after the failing one are skipped, and those already run are not undone.
-            WriteToLog(Err.Number,
+            ReportDatabaseUtilities.WriteToLog(Err.Number,
                         Err.Description,
                         LogSourceName,
                         "RefreshData")

@@ -1541,7 +1541,7 @@ ErrOut:
     ''' Maps an object class name to its collector class. Surrounding spaces are ignored, and an
     ''' unknown name returns Nothing.
     ''' </summary>
-    Public Function CreateAppropriteClassObject(ByRef strReportIDClassName As String) As Object
+    Public Function CreateAppropriteClassObject(ByVal strReportIDClassName As String) As Object
         Select Case Trim(strReportIDClassName)
             Case "OrganizationalUnit"
                 CreateAppropriteClassObject = New EVRENOManager60.OrganizationalUnit
@@ -1728,7 +1728,7 @@ ErrOut:
                             ByVal ReportSource As String)
 
         '----------- step 1 - defining local variables
-        Dim objExportUtility As ScheduleExporter = Nothing
+        Dim objExportUtility As Pelvera.ReportServices.Main = Nothing
         Dim strFormat As String = ""
         Dim strctsettings As Object = Nothing
         Dim strctSource As Dictionary(Of String, String) = Nothing
@@ -1769,7 +1769,7 @@ ErrOut:
                     ' only if it is no longer Nothing after this call. The time stamp uses the
                     ' invariant culture, so its text does not depend on the machine's regional
                     ' settings.
-                    objExportUtility = New ScheduleExporter("Admin Report Kit for Active Directory", "EVRENO", "8.5", ExportPath, CurrentPath("EVRENOErrorLog.Log", True), gblnIsEvalVersion, ReportName, DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture), strFormat, strctsettings, strctSource, 10)
+                    objExportUtility = New Pelvera.ReportServices.Main("Admin Report Kit for Active Directory", "EVRENO", "8.5", ExportPath, CurrentPath("EVRENOErrorLog.Log", True), gblnIsEvalVersion, ReportName, DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture), strFormat, strctsettings, strctSource, 10)
 
                     ' An export failure is logged here so that the e-mail step below still runs.
                     Try
@@ -1833,7 +1833,7 @@ ErrOut:
                             ByVal ReportSource As String)
 
         '----------- step 1 - defining local variables
-        Dim objExportUtility As ScheduleExporter = Nothing
+        Dim objExportUtility As Pelvera.ReportServices.Main = Nothing
         Dim strFormat As String = ""
         Dim strctsettings As Object = Nothing
         Dim strctSource As Dictionary(Of String, String) = Nothing
@@ -1863,7 +1863,7 @@ ErrOut:
                 ReportName = ReportName.Replace("=", "-")
                 If objTaskInfo.ExportReports Then
 
-                    objExportUtility = New ScheduleExporter("Admin Report Kit for Active Directory", "EVRENO", _
+                    objExportUtility = New Pelvera.ReportServices.Main("Admin Report Kit for Active Directory", "EVRENO", _
                                                             "8.5", ExportPath, CurrentPath("EVRENOErrorLog.Log", True), _
                                                             gblnIsEvalVersion, ReportName, _
                                                             DateTime.Now.ToString(System.Globalization.CultureInfo.InvariantCulture), _

@@ -75,6 +75,8 @@ Partial Module ScheduleHelpers
    ''' </summary>
    Public Const adExecuteNoRecords As Short = 128
 
+   Public Const adStateOpen As Short = 1
+
    Public Enum CursorLocation            'CursorLocation values
       adUseServer = 2
       adUseClient = 3
@@ -165,7 +167,7 @@ Partial Module ScheduleHelpers
          Exit Sub
       End If
 
-      My.Forms.frmExporter.Show()
+      My.Forms.ReportExportForm.Show()
 
    End Sub
 
@@ -568,7 +570,7 @@ L1:
 
       ' Each entry is month-day-year and hour:minute:second, then three spaces, then
       ' Module-Function, host, error number and message separated by tabs.
-      Print(iFile, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
+      Print(iFile, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(DateAndTime.Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
 
       Print(iFile, " " & VB6.Format(Hour(Now), "0#") & ":" & VB6.Format(Minute(Now), "0#") & ":" & VB6.Format(Second(Now), "0#"))
 
@@ -1121,7 +1123,7 @@ L1:
          objMailer.AddReportHeader("Report Name", ReportName)
          objMailer.AddReportHeader("Source", HeaderServerName)
 
-         enmStatus = objMailer.SendMailInScheduleModeUsingMDB(recipients, subject, body, attachmentFormat, IsZipNeeded, strExportQuery, strMDBFullPath, MailDeliveryStatus, False, Nothing, "", Nothing, Nothing, Nothing)
+         enmStatus = objMailer.SendMailInScheduleMode(GetReportDataTable(strExportQuery, New List(Of String)(New String() {strMDBFullPath})), recipients, subject, body, attachmentFormat, IsZipNeeded)
 
          If enmStatus = EMailStaus.Failure Then
             WriteToLog(Err.Number, String.Format("Error occured while sending mail from {0} to {1}", sender, recipients), MODULE_NAME, "SendEmailReportDetails")
@@ -1156,7 +1158,7 @@ L1:
 
          ' This overload attaches the data of several Jet files at once. Otherwise it matches
          ' SendEmailReportDetails.
-         enmStatus = objMailer.SendMailInScheduleModeUsingMDB(recipients, subject, body, attachmentFormat, IsZipNeeded, strExportQuery, LstMDBFiles, MailDeliveryStatus, False, Nothing, "", Nothing, Nothing, Nothing)
+         enmStatus = objMailer.SendMailInScheduleMode(GetReportDataTable(strExportQuery, LstMDBFiles), recipients, subject, body, attachmentFormat, IsZipNeeded)
 
          If enmStatus = EMailStaus.Failure Then
             WriteToLog(Err.Number, String.Format("Error occured while sending mail from {0} to {1}", sender, recipients), MODULE_NAME, "SendEmailReportDetails")

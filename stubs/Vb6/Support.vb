@@ -49,6 +49,17 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
             Return list.GetItemText(list.Items(index))
         End Function
 
+        ' Sets the text of an item, keeping the number beside it.
+        Public Sub SetItemString(ByVal list As Object, ByVal index As Integer, ByVal itemString As String)
+            Dim item = TryCast(list.Items(index), ListBoxItem)
+            If item Is Nothing Then
+                list.Items(index) = itemString
+            Else
+                item.ItemString = itemString
+                list.Items(index) = item
+            End If
+        End Sub
+
         Public Function FontChangeBold(ByVal font As Font, ByVal bold As Boolean) As Font
             Return FontChangeStyle(font, FontStyle.Bold, bold)
         End Function

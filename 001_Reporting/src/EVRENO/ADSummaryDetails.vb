@@ -80,8 +80,8 @@ Public Class ADSummaryDetails
         InitializingComponent = True
         InitializeComponent()
         InitializingComponent = False
-        MdiParent = MyServices.Forms.mdiEVRENO
-        MyServices.Forms.mdiEVRENO.Show()
+        MdiParent = MyServices.Forms.MainForm
+        MyServices.Forms.MainForm.Show()
     End Sub
 #End Region
 
@@ -311,13 +311,13 @@ Public Class ADSummaryDetails
     Private Sub ADSummaryDetails_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Try
             Cursor.Current = Cursors.WaitCursor
-            MyServices.Forms.mdiEVRENO.sbrMain.Items("msg").Text = "Performing cleanup..."
+            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
             ' Pairs with the increment in Load. InvalidateMDIToolBar then disables the shared menu
             ' items when the count reaches zero.
             ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount - 1
             Me.InvalidateMDIToolBar(False)
 
-            MyServices.Forms.mdiEVRENO.sbrMain.Items("msg").Text = String.Empty
+            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
 
             Cursor.Current = Cursors.Default
         Catch ex As Exception
@@ -338,11 +338,11 @@ Public Class ADSummaryDetails
         Me.Size = New System.Drawing.Size(750, 365)
         ' The grid uses the MDI's shared context menu. ShowPopupMenu hides the items that do not
         ' apply here.
-        grdReportData.ContextMenuStrip = MyServices.Forms.mdiEVRENO.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
 
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
 
-        ReportFunctions.SetToolBarButtonsImage(tbrReport, MyServices.Forms.mdiEVRENO.img16by16)
+        ReportFunctions.SetToolBarButtonsImage(tbrReport, MyServices.Forms.MainForm.img16by16)
         ReportNameBox.Text = CurrentReportName
         txtServerName.Text = CurrentHostName
 
@@ -456,9 +456,9 @@ Public Class ADSummaryDetails
                             ' LoginCanceled is cleared before the dialog so a cancel from an
                             ' earlier attempt does not abort this one.
                             objCon.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                            MyServices.Forms.frmConnectAs.gUserContextInfoEx = objCon
-                            MyServices.Forms.frmConnectAs.ShowDialog()
-                            MyServices.Forms.frmConnectAs = Nothing
+                            MyServices.Forms.ConnectAsForm.gUserContextInfoEx = objCon
+                            MyServices.Forms.ConnectAsForm.ShowDialog()
+                            MyServices.Forms.ConnectAsForm = Nothing
                             Me.Refresh()
                             ' Cancelling the login ends the refresh before the grid is cleared, so
                             ' the previous results stay on screen.
@@ -1144,7 +1144,7 @@ Public Class ADSummaryDetails
         Dim blnCanRefresh As Boolean
         Dim blnHasRows As Boolean
 
-        With MyServices.Forms.mdiEVRENO
+        With MyServices.Forms.MainForm
             ' Zero active windows means the last report window has closed, so the shared menu
             ' items are disabled.
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons Then
@@ -1215,7 +1215,7 @@ Public Class ADSummaryDetails
                 ' ProcessStatusStart is queued with BeginInvoke, not called, so it runs when the
                 ' form's thread next handles messages. CollectADSummary runs directly inside this
                 ' handler.
-                Me.BeginInvoke(New VoidHandler(AddressOf ProcessStatusStart))
+                Me.BeginInvoke(New MethodInvoker(AddressOf ProcessStatusStart))
                 CollectADSummary()
         End Select
     End Sub
@@ -1294,17 +1294,17 @@ Public Class ADSummaryDetails
     Private Sub ShowPopupMenu(ByRef SourceControl As Common.enumSourceControl, Optional ByRef objNode As System.Windows.Forms.TreeNode = Nothing, Optional ByRef X As Single = 0, Optional ByRef Y As Single = 0)
         Dim ptMenu As System.Drawing.Point
 
-        If SourceControl = Common.enumSourceControl.None Then Exit Sub
+        If SourceControl = Common.enumSourceControl.SourceControlTreeView Then Exit Sub
 
-        If SourceControl = Common.enumSourceControl.DataGrid Then
-            MyServices.Forms.mdiEVRENO.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator2.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator1.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.mdiEVRENO.ViewSeparator.Visible = False
-            MyServices.Forms.mdiEVRENO.ToolsMenuItem2.Visible = False
+        If SourceControl = Common.enumSourceControl.SourceControlGrid Then
+            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
+            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
+            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            MyServices.Forms.MainForm.ViewSeparator.Visible = False
+            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = False
             grdReportData.Focus()
             ptMenu = New System.Drawing.Point(CInt(X), CInt(Y))
             grdReportData.ContextMenuStrip.Show(grdReportData, ptMenu)
@@ -1314,13 +1314,13 @@ Public Class ADSummaryDetails
     Private Sub grdReportData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         ' The context-menu key opens the menu at the grid's top-left corner.
         If e.KeyCode = Keys.Apps Then
-            Me.ShowPopupMenu(Common.enumSourceControl.DataGrid, Nothing, 0, 0)
+            Me.ShowPopupMenu(Common.enumSourceControl.SourceControlGrid, Nothing, 0, 0)
         End If
     End Sub
 
     Private Sub grdReportData_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If e.Button = MouseButtons.Right Then
-            Me.ShowPopupMenu(Common.enumSourceControl.DataGrid, Nothing, e.X, e.Y)
+            Me.ShowPopupMenu(Common.enumSourceControl.SourceControlGrid, Nothing, e.X, e.Y)
         End If
     End Sub
 #End Region

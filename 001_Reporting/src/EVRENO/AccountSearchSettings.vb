@@ -24,10 +24,7 @@ Public Class AccountSearchSettings
     ''' <remarks></remarks>
     Public Property CloseReason As Integer
 
-    ''' <summary>
-    ''' Read-only, so only code inside this class can assign it.
-    ''' </summary>
-    Public ReadOnly Property SelectedAccount() As AccountType
+    Public Property SelectedAccount() As AccountType
     ''' <summary>
     ''' No list is created here, so this is Nothing until a caller assigns one.
     ''' </summary>

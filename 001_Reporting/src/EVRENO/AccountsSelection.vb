@@ -183,7 +183,7 @@ Public Partial Class AccountsSelection
         If AllAccountsRadio.Checked = True Then
             strSelAccountsType = AccountsSelectionEnum.AllAccounts
         ElseIf BspRadio.Checked = True Then
-            strSelAccountsType = AccountsSelectionEnum.BuiltInSecurityPrincipal
+            strSelAccountsType = AccountsSelectionEnum.BuiltinSecurityPrincipals
         ElseIf SpecificAccountsRadio.Checked = True Then
             strSelAccountsType = AccountsSelectionEnum.SpecificAccounts
         End If
@@ -333,19 +333,19 @@ Public Partial Class AccountsSelection
             End If
         ElseIf SelectionTypeData = EVRENOManager60.Support.Common.AccountsSelectionEnum.AllAccounts Then
             AllAccountsRadio.Checked = True
-        ElseIf SelectionTypeData = EVRENOManager60.Support.Common.AccountsSelectionEnum.BuiltInSecurityPrincipal Then
+        ElseIf SelectionTypeData = EVRENOManager60.Support.Common.AccountsSelectionEnum.BuiltinSecurityPrincipals Then
             BspRadio.Checked = True
         End If
         FillAccountsstatusOptionsview(CInt(PSSettings.AccountsStatusFilters))
         ' For built-in principals the threshold is always reset to 30 days. Otherwise a stored
         ' duration of 0 leaves the link text and the settings untouched.
-        If Not SelectionTypeData = EVRENOManager60.Support.Common.AccountsSelectionEnum.BuiltInSecurityPrincipal Then
+        If Not SelectionTypeData = EVRENOManager60.Support.Common.AccountsSelectionEnum.BuiltinSecurityPrincipals Then
 
             If Not PSSettings.InactiveDuration = 0 Then
                 SetCriteria(PSSettings.InactiveDuration, PSSettings.InactiveDenomination)
             End If
         Else
-            SetCriteria(30, EVRENOManager60.Support.Common.DurationEnum.Day)
+            SetCriteria(30, EVRENOManager60.Support.Common.DurationEnum.Days)
         End If
 
     End Sub
@@ -404,7 +404,7 @@ Public Partial Class AccountsSelection
         End With
 
         If Not PSSettings.IsEditMode Then
-            SetCriteria(30, EVRENOManager60.Support.Common.DurationEnum.Day)
+            SetCriteria(30, EVRENOManager60.Support.Common.DurationEnum.Days)
         End If
 
     End Sub
@@ -434,7 +434,7 @@ Public Partial Class AccountsSelection
         Dim boolDialogStatus As Boolean
         Dim ObjAccountsInfo As Collection(Of Pelvera.DirectoryServices.RecipientSelectionInfo)
         Dim frmBrowse As frmSelectObjects = Nothing
-        Dim ADObj As ActiveDirectory
+        Dim ADObj As Pelvera.DirectoryServices.ActiveDirectory
         Dim UserContextObj As UserContext
         Dim AdditionalAdsPath As String
         Dim AdditionalAdsPathFilter As String
@@ -452,9 +452,9 @@ Public Partial Class AccountsSelection
             ' An empty user name means the current Windows identity is used. Any other value uses
             ' the stored credentials.
             If String.IsNullOrEmpty(strUserName) Then
-                UserContextObj.ConnectionOption = ConnectionOption.ImpersonatedUser
+                UserContextObj.ConnectionOption = Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser
             Else
-                UserContextObj.ConnectionOption = ConnectionOption.AlternateCredentials
+                UserContextObj.ConnectionOption = Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser
             End If
             frmBrowse.UserInfo = UserContextObj
             frmBrowse.ShowDialog()
@@ -465,7 +465,7 @@ Public Partial Class AccountsSelection
             ' The picker opens only when the object-selection form left the context connected. Its
             ' user, password, DC and custom filter are read back from the context, not from the
             ' page fields.
-            If UserContextObj.ConnectStatus = ConnectionState.Connected Then
+            If UserContextObj.ConnectStatus = Reporting.ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected Then
                 With UserContextObj
                     strUsrName = .UserName
                     strPassW = .Password
@@ -475,7 +475,7 @@ Public Partial Class AccountsSelection
                 End With
                 UserContextObj = Nothing
 
-                ADObj = New ActiveDirectory("ARK for Active Directory", "EVRENO", CurrentPath("EVRENOErrorLog.Log"))
+                ADObj = New Pelvera.DirectoryServices.ActiveDirectory("ARK for Active Directory", "EVRENO", CurrentPath("EVRENOErrorLog.Log"))
                 ObjAccountsInfo = New Collection(Of Pelvera.DirectoryServices.RecipientSelectionInfo)
 
 
@@ -641,13 +641,13 @@ Public Partial Class AccountsSelection
     Private Function GetDurationdisplaytext(ByVal Duration As EVRENOManager60.Support.Common.DurationEnum) As Object
         Dim DurationText As Object = Nothing
         Select Case Duration
-            Case EVRENOManager60.Support.Common.DurationEnum.Day
+            Case EVRENOManager60.Support.Common.DurationEnum.Days
                 DurationText = "day(s)"
-            Case EVRENOManager60.Support.Common.DurationEnum.Month
+            Case EVRENOManager60.Support.Common.DurationEnum.Months
                 DurationText = "month(s)"
-            Case EVRENOManager60.Support.Common.DurationEnum.Week
+            Case EVRENOManager60.Support.Common.DurationEnum.Weeks
                 DurationText = "week(s)"
-            Case EVRENOManager60.Support.Common.DurationEnum.Year
+            Case EVRENOManager60.Support.Common.DurationEnum.Years
                 DurationText = "year(s)"
         End Select
         Return DurationText

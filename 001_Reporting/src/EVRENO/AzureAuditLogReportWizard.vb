@@ -459,6 +459,26 @@ Public Class AzureAuditLogReportWizard
     End Sub
 #End Region
 
+#Region "Reading the saved report in edit mode"
+    ''' <summary>
+    ''' Reads the row of EditReportName from the saved tblAuditLogSettings table into the fields that
+    ''' the edit branch of Form Load applies.
+    ''' </summary>
+    Private Sub AuditLog(ByVal SettingsTable As DataTable)
+        For Each row As DataRow In SettingsTable.Rows
+            If row("Report Name").ToString() = EditReportName Then
+                SplitIntoList(row("Selected Events").ToString(), EditEventList)
+                SplitIntoList(row("Selected Users").ToString(), SelectedAzureUsers)
+                DayrangeType = row("DateRange FilterName").ToString()
+                ReportFromDate = ConvertoDateTime(row("From Date").ToString())
+                ReportToDate = ConvertoDateTime(row("To Date").ToString())
+                OnlyallUserFlag = (row("User FilterName").ToString() = Boolean.TrueString)
+                Exit For
+            End If
+        Next
+    End Sub
+#End Region
+
 #Region "Function to convert Date from string"
     ''' <summary>
     ''' Empty or Nothing input returns Date.MinValue. Other text is parsed in the current culture
@@ -481,16 +501,16 @@ Public Class AzureAuditLogReportWizard
             ' is still empty afterwards, no user list is shown.
             If (String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True) Or (String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True) Then
                 'Showing the Domain Manager Window to let User First Configure Connection
-                Dim ObjDMWindow As DomainSelection = New DomainSelection
-                Dim MyDomainManager As DomainManager = New DomainManager
-                MyDomainManager.lbl_help.Text = String.Empty
-                MyDomainManager.lbl_help.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+                Dim ObjDMWindow As DomainSelectionInfo = New DomainSelectionInfo
+                Dim MyDomainManager As frmConnectionManager = New frmConnectionManager
+                MyDomainManager.lblDescription.Text = String.Empty
+                MyDomainManager.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
                 MyDomainManager.DomainSelectionObject = ObjDMWindow
-                MyDomainManager.TreeConfig.Nodes.Remove(MyDomainManager.TreeConfig.Nodes("ADReport"))
-                MyDomainManager.TreeConfig.Nodes.Remove(MyDomainManager.TreeConfig.Nodes("EMailSettings"))
-                MyDomainManager.TreeConfig.Nodes.Remove(MyDomainManager.TreeConfig.Nodes("ProfileManager"))
+                MyDomainManager.TvwADReportConfiguration.Nodes.Remove(MyDomainManager.TvwADReportConfiguration.Nodes("ADReport"))
+                MyDomainManager.TvwADReportConfiguration.Nodes.Remove(MyDomainManager.TvwADReportConfiguration.Nodes("EMailSettings"))
+                MyDomainManager.TvwADReportConfiguration.Nodes.Remove(MyDomainManager.TvwADReportConfiguration.Nodes("ProfileManager"))
                 MyDomainManager.SelectedNode = "AzureADReport"
-                MyDomainManager.TreeConfig.Select()
+                MyDomainManager.TvwADReportConfiguration.Select()
                 MyDomainManager.ShowDialog()
                 If (String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True) Or (String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True) Then
                     Exit Sub

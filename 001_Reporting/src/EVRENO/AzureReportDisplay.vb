@@ -120,7 +120,7 @@ Public Class AzureReportDisplay
         If Me.ReportFilter Is Nothing Then
             Me.ReportFilter = New FilterForm()
         End If
-        Me.ReportFilter.AppPath = EVRENOManager60.Support.Common.CurrentPath()
+        Me.ReportFilter.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
         Me.ReportFilter.TenantName = ReportFunctions.AzureTenantName
         Me.ReportFilter.UserName = ReportFunctions.AzureUserName
         Me.ReportFilter.TableName = Me.SelectedReportTablename
@@ -150,7 +150,7 @@ Public Class AzureReportDisplay
 
         QueryStr = "Select * from [" + Me.SelectedReportTablename + "] where" + strQuery
 
-        azCollection.AppPath = EVRENOManager60.Support.Common.CurrentPath()
+        azCollection.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
         azCollection.TenantName = Me.TenantName
         azCollection.UserName = Me.UserName
         azCollection.GetTableUsingQuery(Me.SelectedReportTablename, QueryStr, dtReportData)
@@ -509,7 +509,7 @@ Public Class AzureReportDisplay
         End If
         Dim collection As MelteRio.AzureReportCollection = New MelteRio.AzureReportCollection
         Try
-            collection.AppPath = EVRENOManager60.Support.Common.CurrentPath
+            collection.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
             collection.TenantName = Me.TenantName
             collection.UserName = Me.UserName
             collection.GetTableUsingQuery(Me.SelectedReportTablename, strQuery, CustomAzureReportData)
@@ -550,7 +550,7 @@ Public Class AzureReportDisplay
     Public Sub FillGridfromdataBase(ByRef temptable As System.Data.DataTable)
         Dim azureReportCollection As MelteRio.AzureReportCollection = New MelteRio.AzureReportCollection
         Try
-            azureReportCollection.AppPath = EVRENOManager60.Support.Common.CurrentPath
+            azureReportCollection.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
             azureReportCollection.TenantName = Me.TenantName
             azureReportCollection.UserName = Me.UserName
             azureReportCollection.GetResultedTable(Me.SelectedReportTablename, temptable)
@@ -565,7 +565,7 @@ Public Class AzureReportDisplay
 
         Dim AppPath As String = Nothing
         If String.IsNullOrEmpty(Trim(AppPath)) Then
-            AppPath = CMN.CurrentPath()
+            AppPath = CMN.CurrentPath("")
         End If
 
         ' The store file is the tenant name with .ark appended to the current application path,
@@ -645,7 +645,7 @@ Public Class AzureReportDisplay
             Dim DataBaseLocation As String = Nothing
             Dim TempTable As System.Data.DataTable = New System.Data.DataTable
             Dim azurerepcoll As MelteRio.AzureReportCollection = New MelteRio.AzureReportCollection
-            azurerepcoll.AppPath = CMN.CurrentPath
+            azurerepcoll.AppPath = CMN.CurrentPath("")
             azurerepcoll.SettingsPath = CMN.CurrentPath("ServerSettings.XML")
             azurerepcoll.SelectedReportTableName = Me.SelectedReportTablename
             azurerepcoll.SelectedReportParentTableName = Me.SelectedReportTableParent
@@ -797,7 +797,7 @@ Public Class AzureReportDisplay
                 Dim strEndDate As String = Nothing
                 Dim selectedColumnName As String = ColumnCombo.SelectedItem.ToString()
                 Dim collection As MelteRio.AzureReportCollection = New MelteRio.AzureReportCollection()
-                collection.AppPath = EVRENOManager60.Support.Common.CurrentPath
+                collection.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
                 collection.TenantName = Me.TenantName
                 If selectedColumnName = "Created Date" Or selectedColumnName = "Modified Date" Then
                     Modified_Date = ValuesCombo.SelectedItem
@@ -909,5 +909,35 @@ Public Class AzureReportDisplay
 
 
     End Sub
+    ' Turns a period of the days list into its start and end, for example "Last Week" into the
+    ' Sunday before last and the last Sunday, both at midnight.
+    Friend Shared Sub GetFromDateandToDate(ByVal strPeriod As String, ByRef FromDateTime As DateTime, ByRef ToDateTime As DateTime)
+        Dim dtWeekStart As DateTime = DateTime.Today.AddDays(-CInt(DateTime.Today.DayOfWeek))
+        Dim dtMonthStart As DateTime = New DateTime(DateTime.Today.Year, DateTime.Today.Month, 1)
+
+        ToDateTime = DateTime.Now
+        Select Case strPeriod
+            Case "Today"
+                FromDateTime = DateTime.Today
+            Case "Yesterday"
+                FromDateTime = DateTime.Today.AddDays(-1)
+                ToDateTime = DateTime.Today
+            Case "Last 7 Days"
+                FromDateTime = DateTime.Now.AddDays(-7)
+            Case "This Week"
+                FromDateTime = dtWeekStart
+            Case "Last Week"
+                FromDateTime = dtWeekStart.AddDays(-7)
+                ToDateTime = dtWeekStart
+            Case "This Month"
+                FromDateTime = dtMonthStart
+            Case "Last Month"
+                FromDateTime = dtMonthStart.AddMonths(-1)
+                ToDateTime = dtMonthStart
+            Case Else
+                FromDateTime = DateTime.Now.AddDays(-90)
+        End Select
+    End Sub
+
 End Class
 End Namespace

@@ -160,7 +160,7 @@ Public Class CustomQueryWizard
             ' report name. If the object is Nothing, nothing is assigned.
             Call SetReportCriteriaObjectInfo(mobjReportCriteriaInfo, mobjReportCriteriaInfo.IsDirty, mobjReportCriteriaInfo.ReportCriteria, _
                                               stRFilterCriteriaName, mobjReportCriteriaInfo.FieldList, mobjReportCriteriaInfo.FieldDataTypeList, strReportName, strReportName, _
-                                              EVRENOManager60.Support.Common.ReportTypeEnum.CustomReports)
+                                              EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport)
 
             ' This is the only place the class name is filled in before it goes to the save calls
             ' and the event.
@@ -180,7 +180,7 @@ Public Class CustomQueryWizard
 
                         ' This links the report to its criteria name. An empty name leaves it with
                         ' no filter.
-                        Call Reporting.ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, CInt(CustomReportsNodeType.CustomReportNode), stRFilterCriteriaName)
+                        Call Reporting.ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, CInt(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomQuery), stRFilterCriteriaName)
 
                         MsgBox("Custom query created successfully.", MsgBoxStyle.Information, "EVRENO")
                         RaiseEvent OnCustomReportSave(strObjectClassName, strObjectDisplayName, strReportName)
@@ -204,7 +204,7 @@ Public Class CustomQueryWizard
 
                         stRFilterCriteriaName = String.Empty
                     End If
-                    Call Reporting.ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, CInt(CustomReportsNodeType.CustomReportNode), stRFilterCriteriaName)
+                    Call Reporting.ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, CInt(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomQuery), stRFilterCriteriaName)
 
                     MsgBox(Reporting.ReportFunctions.Quotes(strReportName) + " has been updated.", MsgBoxStyle.Information, "EVRENO")
                     RaiseEvent OnCustomReportSave(strObjectClassName, strObjectDisplayName, strReportName)

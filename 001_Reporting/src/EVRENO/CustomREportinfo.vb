@@ -15,7 +15,7 @@ Public Class BuiltinReportSelInfo
             m_ReportItemObject = Value
         End Set
     End Property
-    Private m_OUSeledtedInfo As Reporting.OUSelectionInfo
+    Private m_OUSeledtedInfo As Reporting.DomainSelectionInfo
     ''' <summary>
     ''' Although typed As Object, the backing field is an OUSelectionInfo, so the setter converts
     ''' implicitly. Only an OUSelectionInfo or Nothing can be stored; any other value throws
@@ -148,7 +148,7 @@ Class ReportPropertyStore
     Private m_UserNameAndDomain As String = String.Empty
     Private m_ConnectionInstanceID As String = String.Empty
     Private m_ConStringValue As String = String.Empty
-    Private m_IsConnected As Boolean = False
+    Private m_LoginCanceled As Boolean = False
     Private m_ServerName As String = String.Empty
     ''' <summary>
     ''' Until set, a new store reports the current-user option, the not-connected status and the
@@ -156,21 +156,21 @@ Class ReportPropertyStore
     ''' </summary>
     Private m_ConnectionOption As ConnectionManager.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser
     Private m_ConnectionStatus As ConnectionManager.ConnectionStatus = ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected
-    Private m_NameInputOption As OUSelectionInfo.DcNameInputOption = OUSelectionInfo.DcNameInputOption.DCNameInputOptionUnknown
-    Private Property ConnectionNameInputOption() As OUSelectionInfo.DcNameInputOption
+    Private m_NameInputOption As DomainSelectionInfo.DcNameInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionUnknown
+    Private Property ConnectionNameInputOption() As DomainSelectionInfo.DcNameInputOption
         Get
             ConnectionNameInputOption = m_NameInputOption
         End Get
-        Set(ByVal Value As OUSelectionInfo.DcNameInputOption)
+        Set(ByVal Value As DomainSelectionInfo.DcNameInputOption)
             m_NameInputOption = Value
         End Set
     End Property
-    Private Property IsConnected() As Boolean
+    Private Property LoginCanceled() As Boolean
         Get
-            IsConnected = m_IsConnected
+            LoginCanceled = m_LoginCanceled
         End Get
         Set(ByVal Value As Boolean)
-            m_IsConnected = Value
+            m_LoginCanceled = Value
         End Set
     End Property
     Private Property ConnectionName() As String
@@ -253,27 +253,27 @@ Class ReportPropertyStore
     Public Function GetInfo(ByRef PropertyName As ConnectionManager.ConnectionProperty) As Object
 
         Select Case PropertyName
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionName
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName
                 GetInfo = ConnectionName
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionInstanceName
+            Case ConnectionManager.ConnectionProperty.ConMgrPropertyDNSDCName
                 GetInfo = ConnectionInstanceName
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionInstanceID
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionID
                 GetInfo = ConnectionInstanceID
-            Case ConnectionManager.ConnectionProperty.ConMGRConStringValue
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyPassword
                 GetInfo = ConStringValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionOption
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption
                 GetInfo = ConnectionOption
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionStatus
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus
                 GetInfo = ConnectionStatus
-            Case ConnectionManager.ConnectionProperty.ConMGRIsConnected
-                GetInfo = IsConnected
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionValue
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled
+                GetInfo = LoginCanceled
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName
                 GetInfo = ConnectionValue
-            Case ConnectionManager.ConnectionProperty.ConMGRUserNameAndDomain
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyUserName
                 GetInfo = UserNameAndDomain
-            Case ConnectionManager.ConnectionProperty.ConMGRServerName
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDCName
                 GetInfo = ServerName
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionNameInputOption
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption
                 GetInfo = ConnectionNameInputOption
         End Select
 
@@ -286,27 +286,27 @@ Class ReportPropertyStore
     ''' </summary>
     Public Sub SetInfo(ByRef PropertyName As ConnectionManager.ConnectionProperty, ByRef varPropValue As Object)
         Select Case PropertyName
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionName
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName
                 ConnectionName = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionInstanceName
+            Case ConnectionManager.ConnectionProperty.ConMgrPropertyDNSDCName
                 ConnectionInstanceName = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionInstanceID
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionID
                 ConnectionInstanceID = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConStringValue
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyPassword
                 ConStringValue = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionOption
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption
                 ConnectionOption = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionStatus
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus
                 ConnectionStatus = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRIsConnected
-                IsConnected = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionValue
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled
+                LoginCanceled = varPropValue
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName
                 ConnectionValue = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRUserNameAndDomain
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyUserName
                 UserNameAndDomain = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRServerName
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDCName
                 ServerName = varPropValue
-            Case ConnectionManager.ConnectionProperty.ConMGRConnectionNameInputOption
+            Case ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption
                 ConnectionNameInputOption = varPropValue
         End Select
     End Sub

@@ -19,7 +19,7 @@ Public Class DomainSelection
     Dim strDomainControllerUserpassword As String
     Dim DomainController As String
     Dim DomainName As String
-    Dim DCInput As DcNameInputOption
+    Dim DCInput As DomainSelectionInfo.DcNameInputOption
 #End Region
 
 
@@ -147,6 +147,32 @@ Public Class DomainSelection
         SearchSettings.DCInputOption = DCInput
     End Sub
 
+#End Region
+
+#Region "Select Domain"
+    ' Lets the user pick the domain controller to search from the connection settings; the
+    ' domain is validated and its NetBIOS name read before it is taken.
+    Private Sub SelectButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim objDomainSelectionInfo As New DomainSelectionInfo
+        Dim frmConnection As New frmConnectionManager
+
+        objDomainSelectionInfo.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+        objDomainSelectionInfo.ResetActionType = False
+        frmConnection.DomainSelectionObject = objDomainSelectionInfo
+        frmConnection.TvwADReportConfiguration.Nodes.Remove(frmConnection.TvwADReportConfiguration.Nodes("AzureADReport"))
+        frmConnection.TvwADReportConfiguration.Nodes.Remove(frmConnection.TvwADReportConfiguration.Nodes("EMailSettings"))
+        frmConnection.TvwADReportConfiguration.Nodes.Remove(frmConnection.TvwADReportConfiguration.Nodes("ProfileManager"))
+        frmConnection.ShowDialog()
+        frmConnection.Dispose()
+        If Not objDomainSelectionInfo.IsDialogCanceled And objDomainSelectionInfo.IsDomainSelectionValid Then
+            DomainController = objDomainSelectionInfo.DCName
+            DomainName = objDomainSelectionInfo.DomainName
+            strDomainControllerUserName = objDomainSelectionInfo.UserName
+            strDomainControllerUserpassword = objDomainSelectionInfo.AuthInfo
+            DCInput = objDomainSelectionInfo.DCInputOption
+            DomainTextBox.Text = DomainName
+        End If
+    End Sub
 #End Region
 
 #Region "Edit Population Destination"

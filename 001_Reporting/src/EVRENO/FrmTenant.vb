@@ -229,7 +229,7 @@ Public Class FrmTenant
 
                         ' The saved values are trimmed, while the connection used the untrimmed
                         ' text.
-                        App.Hosting.MyServices.Forms.frmDomainSelection.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
+                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
 
                     Else
 
@@ -238,7 +238,7 @@ Public Class FrmTenant
 
                         Process = Nothing
                         _Success = True
-                        App.Hosting.MyServices.Forms.frmDomainSelection.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
+                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
 
                     End If
                 End If

@@ -400,7 +400,7 @@ Public Class Rightsselection
         ' held before.
         If Not String.IsNullOrEmpty(vstrDCName) Then
             'sets the databasename for the selected dc based on the dc
-            Reporting.ReportFunctions.GetReportDatabaseName(vstrDCName, EVRENOManager60.Support.Common.ReportTypeEnum.PasswordNeverExpirePwd, "schema", String.Empty, vstrDbName)
+            Reporting.ReportFunctions.GetReportDatabaseName(vstrDCName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, "schema", String.Empty, vstrDbName)
         End If
     End Sub
     Private Sub rbExtended_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExtendedRadioButton.CheckedChanged
@@ -528,7 +528,7 @@ Public Class Rightsselection
         AddCategories("Create, delete, and manage WMI filters (For Windows Server 2008 and its successive versions only)", CommonTasksTree, "Common Tasks", , dctCommonTasks)
         Try
             If dctCommonTasks.Count > 0 Then
-                pobjTable = dctCommonTasks.ToDatatable("tblCommonDesc", New String() {"Task name", "Respective Permissions"})
+                pobjTable = EVRENOManager60.Support.mIDictionaryExtensions.ToDatatable(dctCommonTasks, "tblCommonDesc", New String() {"Task name", "Respective Permissions"})
             End If
         Catch ex As Exception
             If Not pobjTable Is Nothing Then
@@ -667,7 +667,7 @@ Public Class Rightsselection
                 'Selects the saved permission assignment type
                 RenderEdittimeAceSettings(PermissionAssignmentType.ToString)
                 'Sets the Database name to display the permissions for edit time
-                Reporting.ReportFunctions.GetReportDatabaseName(vstrDCName, EVRENOManager60.Support.Common.ReportTypeEnum.PasswordNeverExpirePwd, "schema", String.Empty, vstrDbName)
+                Reporting.ReportFunctions.GetReportDatabaseName(vstrDCName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, "schema", String.Empty, vstrDbName)
                 ' The category is selected last because its CheckedChanged handler loads the tree
                 ' from vstrDbName, which must already point at the saved DC's database.
                 RenderEdittimeAceSettings(PermissionType)
@@ -721,7 +721,7 @@ Public Class Rightsselection
                 AllowCheckBox.Checked = True
             Case "Deny"
                 DenyCheckBox.Checked = True
-            Case EVRENOManager60.Support.Common.PermissionAssignmentEnum.Existing.ToString
+            Case EVRENOManager60.Support.Common.PermissionAssignmentEnum.Explicit.ToString
                 ExplicitRadioButton.Checked = True
             Case EVRENOManager60.Support.Common.PermissionAssignmentEnum.Inherited.ToString
                 InheritedRadioButton.Checked = True
@@ -922,7 +922,7 @@ Public Class Rightsselection
                     mDictionary.Add(pNode.Text, getContainsPermission(pNode.Text))
                 Next
                 If Not mDictionary Is Nothing Then
-                    pobjTable = mDictionary.ToDatatable("", New String() {"Task name", "Permissions"})
+                    pobjTable = EVRENOManager60.Support.mIDictionaryExtensions.ToDatatable(mDictionary, "", New String() {"Task name", "Permissions"})
                 End If
                 With pobjFrmTaskdetails
                     .IsForDisplay = True

@@ -60,7 +60,7 @@ Public Class SaveSearch
         ' name and description boxes.
         If mSearchInput.IsEditMode Then
             FillView()
-        ElseIf mSearchInput.WizardMode = EVRENOManager60.Support.WizardMode.powerSearch Then
+        ElseIf mSearchInput.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate Then
             SaveCheckBox.Checked = True
             SaveCheckBox.Enabled = False
         Else

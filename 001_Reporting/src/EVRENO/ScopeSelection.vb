@@ -419,10 +419,10 @@ ErrorHandler:
                         ' The options dialog opens only when the profile holds this distinguished
                         ' name.
                         If objUserProfile.GetContainerInfoObject(strDistinguishedName, objContainerInfo) Then
-                            frmContainerOptions.ContainerInfoObject = objContainerInfo
-                            frmContainerOptions.ShowDialog()
+                            ContainerOptionsForm.ContainerInfoObject = objContainerInfo
+                            ContainerOptionsForm.ShowDialog()
 
-                            frmContainerOptions = Nothing
+                            ContainerOptionsForm = Nothing
                             ' The list row is refreshed from the edited settings so that it
                             ' matches the profile.
                             UpdateContainerSettings(objContainerInfo)
@@ -577,6 +577,31 @@ ErrorHandler:
         End With
     End Sub
 
+
+    ' Stores the objects to find, the scope and the selected containers in the search settings;
+    ' FillView reads them back.
+    Private Sub StoreFinalSettings()
+        Dim objSelectedContainerInfo As New Collection(Of ContainerInfo)
+        Dim objContainerInfo As ContainerInfo = Nothing
+
+        With _PowerSearchSettings.SearchInfoItems
+            .ObjTOSearch.Clear()
+            For Each chkObject As CheckBox In New CheckBox() {ComputersCheckBox, ContactsCheckBox, DomainControllersCheckBox, UsersCheckBox, OrganizationalUnitsCheckBox, GroupsCheckBox}
+                If chkObject.Checked Then .ObjTOSearch.Add(CStr(chkObject.Tag))
+            Next
+            If SelectedContainersOnly.Checked Then
+                .SearchScope = "Selected container"
+                For Each lstListItem As ListViewItem In ContainerListView.Items
+                    If objUserProfile.GetContainerInfoObject(lstListItem.Name, objContainerInfo) Then
+                        objSelectedContainerInfo.Add(objContainerInfo)
+                    End If
+                Next
+            Else
+                .SearchScope = "Entire domain"
+            End If
+            .SelectedContainerInfo = objSelectedContainerInfo
+        End With
+    End Sub
 
     Private Sub EnableSearchObject(ByVal p_strObjectstr As String)
         ' These strings match the Tag values of the check boxes. Unknown names are ignored.

@@ -275,12 +275,12 @@ Public Class frmADSummary
     ''' </summary>
     Private Sub SelectDomainButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SelectDomainButton.Click
 
-        Dim objConnectionDialog As ConnectionSettingsDialog
+        Dim objConnectionDialog As frmConnectionManager
         Dim objCurrentConnectionObject As ReportPropertyStore
         Dim blnConnectionDetailsModified As Boolean
 
         Dim enumCurrentDomainConnectOption As ConnectionManager.ConnectionOption
-        Dim enumCurrentDCNameInputOption As DomainSelection.DcNameInputOption
+        Dim enumCurrentDCNameInputOption As DomainSelectionInfo.DcNameInputOption
 
         Dim strConnectionObjectID As String
         Dim strCurrentDomainName As String
@@ -288,7 +288,7 @@ Public Class frmADSummary
         Dim strCurrentUserName As String
 
         Try
-            objConnectionDialog = New ConnectionSettingsDialog()
+            objConnectionDialog = New frmConnectionManager()
 
             'Initialize Connection properties and set default values
             strCurrentDomainName = String.Empty
@@ -315,10 +315,10 @@ Public Class frmADSummary
 
 
             'Initialize the domain controller selection
-            Dim objDomainSelection As New DomainSelection
+            Dim objDomainSelection As New DomainSelectionInfo
 
             If Not objDomainSelection Is Nothing Then
-                objDomainSelection.ActionToPerform = DomainSelection.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+                objDomainSelection.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
                 objDomainSelection.ResetActionType = False
                 objConnectionDialog.DomainSelectionObject = objDomainSelection
 
@@ -330,9 +330,9 @@ Public Class frmADSummary
                 objConnectionDialog.SelectDCrowInGrid = strCurrentDCName
 
                 'Hide the entries that do not apply while selecting the DC for the AD Summary report.
-                objConnectionDialog.SettingsTreeView.Nodes.Remove(objConnectionDialog.SettingsTreeView.Nodes.Item("AzureADReport"))
-                objConnectionDialog.SettingsTreeView.Nodes.Remove(objConnectionDialog.SettingsTreeView.Nodes.Item("EMailSettings"))
-                objConnectionDialog.SettingsTreeView.Nodes.Remove(objConnectionDialog.SettingsTreeView.Nodes.Item("ProfileManager"))
+                objConnectionDialog.TvwADReportConfiguration.Nodes.Remove(objConnectionDialog.TvwADReportConfiguration.Nodes.Item("AzureADReport"))
+                objConnectionDialog.TvwADReportConfiguration.Nodes.Remove(objConnectionDialog.TvwADReportConfiguration.Nodes.Item("EMailSettings"))
+                objConnectionDialog.TvwADReportConfiguration.Nodes.Remove(objConnectionDialog.TvwADReportConfiguration.Nodes.Item("ProfileManager"))
 
                 objConnectionDialog.ShowDialog()
                 ' The result is read from objDomainSelection, not from the dialog.
@@ -355,7 +355,7 @@ Public Class frmADSummary
                             blnConnectionDetailsModified = True
                         ElseIf enumCurrentDomainConnectOption <> objDomainSelection.ConnectionOption Then
                             blnConnectionDetailsModified = True
-                        ElseIf enumCurrentDCNameInputOption <> objDomainSelection.DCNameInputOption Then
+                        ElseIf enumCurrentDCNameInputOption <> objDomainSelection.DCInputOption Then
                             blnConnectionDetailsModified = True
                         End If
 
@@ -1213,10 +1213,10 @@ Public Class frmADSummary
 
     Private Sub ShowContextMenuGrid(ByRef enmSourceControl As enumSourceControl, Optional ByRef objNodeData As TreeNode = Nothing, _
                                Optional ByRef X As Single = 0, Optional ByRef Y As Single = 0)
-        If enmSourceControl = enumSourceControl.QueryBrowser Then
+        If enmSourceControl = enumSourceControl.SourceControlTreeView Then
             'Do Nothing
 
-        ElseIf enmSourceControl = enumSourceControl.GridView Then
+        ElseIf enmSourceControl = enumSourceControl.SourceControlGrid Then
 
             ' These changes apply to MainForm's shared menu items and stay in effect after this
             ' menu closes.
@@ -1238,13 +1238,13 @@ Public Class frmADSummary
     End Sub
     Private Sub grdReportData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         If e.KeyCode = Keys.Apps Then
-            ShowContextMenuGrid(enumSourceControl.GridView)
+            ShowContextMenuGrid(enumSourceControl.SourceControlGrid)
         End If
     End Sub
 
     Private Sub grdReportData_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            ShowContextMenuGrid(enumSourceControl.GridView, , e.X, e.Y)
+            ShowContextMenuGrid(enumSourceControl.SourceControlGrid, , e.X, e.Y)
         End If
     End Sub
 

@@ -124,7 +124,7 @@ Public Class frmAccountSearchReports
     Private mstrOtherCondition As String = String.Empty
     Private mstrGridFieldNames As String
     Private mblnIsCustomized As Boolean
-    Private mReportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch
+    Private mReportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch
     Private mstrDefaultQueryToGetSelectedField As String = ""
     Private mstrSelectedFields As String
 
@@ -199,7 +199,7 @@ Public Class frmAccountSearchReports
 
         ' Lite hides the E-mail button entirely. Other license types rely on InvalidateToolBar to
         ' enable or disable it.
-        If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.Lite Then
+        If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.LicenseTypeStandard Then
             Me.Email.Visible = False
         Else
             Me.Email.Visible = True
@@ -294,7 +294,7 @@ Public Class frmAccountSearchReports
             Me.customize.Enabled = bEnabled
             Me.Preview.Enabled = bEnabled
             Me.Export.Enabled = bEnabled
-            If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.Licensed Then
+            If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.LicenseTypeAdvanced Then
                 Me.Email.Enabled = bEnabled
             Else
                 Me.Email.Enabled = False
@@ -386,7 +386,7 @@ Public Class frmAccountSearchReports
         ' table name in later queries. A nonzero error count shows the error dialog once, right
         ' after collection.
         lngErrorRecordCount = ReportFunctions.GetReportCollectionErrorRecordCount("tblError", EVRENOManager60.Support.Common.CurrentPath(mstrFullReportPath), mstrDCName, mstrDomainName, mstrCustomReportSQLs)
-        ReportFunctions.UpdateReportInfoObject(DCName, DomainName, mstrCustomReportSQLs, EVRENOManager60.Support.Common.CurrentPath(mstrFullReportPath), strTableName, CInt(lngErrorRecordCount), CInt(lngErrorRecordCount), mstrCustomReportSQLs, EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch, Nothing)
+        ReportFunctions.UpdateReportInfoObject(DCName, DomainName, mstrCustomReportSQLs, EVRENOManager60.Support.Common.CurrentPath(mstrFullReportPath), strTableName, CInt(lngErrorRecordCount), CInt(lngErrorRecordCount), mstrCustomReportSQLs, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch, Nothing)
         If Not lngErrorRecordCount = 0 Then
             If ReportConstants.gobjReportInfoMGR.GetReportInfoObject(mstrCustomReportSQLs, oRInfo) Then
                 ReportFunctions.ShowErrorDialog(oRInfo)
@@ -397,10 +397,10 @@ Public Class frmAccountSearchReports
         ' For example, "Select a,b from T" with saved fields "[Name],[Mail]" becomes "Select
         ' [Name],[Mail] from T". The search is case-sensitive (Binary), so only a lowercase "from"
         ' matches.
-        If ReportFunctions.ISCustomized(GetReportTypeCustomizeSuffix(), EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch) Then
+        If ReportFunctions.ISCustomized(GetReportTypeCustomizeSuffix(), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch) Then
             Me.Tag = "C"
             strQueryFieldPart = Mid(strDefaultQuery, InStr(strDefaultQuery, "from", CompareMethod.Binary))
-            If ReportFunctions.GetCustomViewSelectedFields(GetReportTypeCustomizeSuffix(), EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch, strSelectedItems) Then
+            If ReportFunctions.GetCustomViewSelectedFields(GetReportTypeCustomizeSuffix(), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch, strSelectedItems) Then
                 strDefaultQuery = "Select " & strSelectedItems & Space(1) & strQueryFieldPart
             End If
         Else
@@ -424,7 +424,7 @@ Public Class frmAccountSearchReports
         InvalidateToolBar(False)
         ' CollectData is True at this point, so an error status is always underlined and clickable
         ' after a collect.
-        UpdateReportRecord(mstrCustomReportSQLs, CollectData, EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch)
+        UpdateReportRecord(mstrCustomReportSQLs, CollectData, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch)
         System.Windows.Forms.Cursor.Current = Cursors.Default
         Exit Function
     End Function
@@ -522,7 +522,7 @@ Public Class frmAccountSearchReports
             End If
             oCustomViewSelectionInfo.IsDirty = False
             oCustomViewSelectionInfo.ReportID = GetReportTypeCustomizeSuffix()
-            oCustomViewSelectionInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch
+            oCustomViewSelectionInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch
             frmCustomizeView = New frmCustomView
             frmCustomizeView.CustomViewSelectionInfo = oCustomViewSelectionInfo
             frmCustomizeView.ShowDialog(My.Forms.MainForm)
@@ -535,7 +535,7 @@ Public Class frmAccountSearchReports
                 If (Not String.IsNullOrEmpty(mstrOtherCondition)) Then
                     strReportID = strReportID & " " & mstrOtherCondition
                 End If
-                ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.AccountSearch, grdReportData)
+                ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeAccountSearch, grdReportData)
                 ReportFunctions.FillDGridEx(grdReportData, strReportID, CurrentReportPath, "AccountSearch", DataGridViewColumnSortMode.Automatic, False)
                 If grdReportData.RowCount > 0 Then
                     Me.mstrGridFieldNames = Me.GetSelectedFieldNames(grdReportData)
@@ -677,9 +677,9 @@ Public Class frmAccountSearchReports
     ''' the main form's shared menu and stay hidden after this menu closes.
     ''' </summary>
     Private Sub OpenContextMenu(ByRef eSourceType As EVRENOManager60.Support.Common.enumSourceControl, Optional ByRef objNode As System.Windows.Forms.TreeNode = Nothing, Optional ByRef X As Single = 0, Optional ByRef Y As Single = 0)
-        If eSourceType = EVRENOManager60.Support.Common.enumSourceControl.MGraph Then
+        If eSourceType = EVRENOManager60.Support.Common.enumSourceControl.SourceControlTreeView Then
             Exit Sub
-        ElseIf eSourceType = EVRENOManager60.Support.Common.enumSourceControl.ReportData Then
+        ElseIf eSourceType = EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid Then
             My.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
             My.Forms.MainForm.PopupGridSeparator2.Visible = False
             My.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
@@ -746,13 +746,13 @@ Public Class frmAccountSearchReports
 
     Private Sub grdReportData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         If e.KeyCode = Keys.Apps Then
-            OpenContextMenu(EVRENOManager60.Support.Common.enumSourceControl.ReportData)
+            OpenContextMenu(EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid)
         End If
     End Sub
 
     Private Sub grdReportData_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If (e.Button = System.Windows.Forms.MouseButtons.Right) Then
-            OpenContextMenu(EVRENOManager60.Support.Common.enumSourceControl.ReportData, Nothing, e.X, e.Y)
+            OpenContextMenu(EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid, Nothing, e.X, e.Y)
         End If
     End Sub
 

@@ -107,13 +107,13 @@ Public Class frmCompareReports
         grdReportData.ColumnCount = 0
         ' The grid shares the MDI form's context menu. ShowPopUpMenu changes which items are
         ' visible each time it opens the menu for this grid.
-        grdReportData.ContextMenuStrip = MyServices.Forms.mdiEVRENO.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
         grdReportData.Visible = False
 
 
         ' InvalidateMDIToolBar disables the MDI menu items while this count is 0.
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
-        Me.ReportToolStrip.ImageList = MyServices.Forms.mdiEVRENO.img16by16
+        Me.ReportToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
         Refreshdata.ImageKey = "Refreshdata"
         Export.ImageKey = "export"
         Email.ImageKey = "email"
@@ -197,7 +197,7 @@ SetErrorHandler:
             ' Locks redraw of the whole form while the tabs are rebuilt. The Finally passes 0 to
             ' release the lock even when building fails.
             LockWindowUpdate(tabReportTabs1.FindForm.Handle.ToInt32) ' So that the Update do not occur till the grid property is set
-            tabReportTabs1.ImageList = MyServices.Forms.mdiEVRENO.img16by16
+            tabReportTabs1.ImageList = MyServices.Forms.MainForm.img16by16
             With tabReportTabs1
                 .TabPages.Clear()
                 .TabPages.Add("all", Space(1) & "Show All Changes")
@@ -208,7 +208,7 @@ SetErrorHandler:
 
 
         Catch ex As Exception
-            WriteToLog(THIS_FORM, "AddTabsToTabControl", ex.Message, 0, "", "")
+            StartupHelpers.WriteToLog(THIS_FORM, "AddTabsToTabControl", ex.Message, 0, "", "")
         Finally
             LockWindowUpdate(0)
         End Try
@@ -252,7 +252,7 @@ SetErrorHandler:
         On Error Resume Next
         Dim returnVal As Boolean
         Dim enableToolbarButtons As Boolean
-        With MyServices.Forms.mdiEVRENO
+        With MyServices.Forms.MainForm
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons = True Then
                 .mnuFileConnectAs.Enabled = False
                 .mnuFileNewWindow.Enabled = False
@@ -334,7 +334,7 @@ SetErrorHandler:
     End Sub
 
     Private Sub CollectReportData()
-        Dim objCompare As main = Nothing
+        Dim objCompare As Pelvera.CompareReports.ReportComparer = Nothing
         Dim errorInfo As Object = Nothing
         Try
             Dim ColumnNames As New System.Collections.Generic.List(Of String)
@@ -343,7 +343,7 @@ SetErrorHandler:
                 .Add("Source")
                 .Add("Description")
             End With
-            objCompare = New main("ARK for Active Directory", "EVRENO", "9.0", Support.Common.CurrentPath(""), Support.Common.CurrentPath("EVRENOErrorLog.Log"), BaseFile, CompareFile, ColumnNames, errorInfo)
+            objCompare = New Pelvera.CompareReports.ReportComparer("ARK for Active Directory", "EVRENO", "9.0", Support.Common.CurrentPath(""), Support.Common.CurrentPath("EVRENOErrorLog.Log"), BaseFile, CompareFile, ColumnNames, errorInfo)
 
             If Not errorInfo Is Nothing Then
                 objCompare.CompareReportsUsingMDB(errorInfo, ReportDBName)
@@ -413,14 +413,14 @@ SetErrorHandler:
 
     Private Sub grdReportData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         If e.KeyCode = Keys.Apps Then
-            ShowPopUpMenu(enumSourceControl.NavigationPaneControls)
+            ShowPopUpMenu(enumSourceControl.SourceControlGrid)
 
         End If
 
     End Sub
     Private Sub grdReportData_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If e.Button = Windows.Forms.MouseButtons.Right Then
-            ShowPopUpMenu(enumSourceControl.NavigationPaneControls, , e.X, e.Y)
+            ShowPopUpMenu(enumSourceControl.SourceControlGrid, , e.X, e.Y)
         End If
     End Sub
 
@@ -440,26 +440,26 @@ SetErrorHandler:
     Private Sub ShowPopUpMenu(ByRef nControlId As enumSourceControl, Optional ByRef ParentNode As TreeNode = Nothing _
                               , Optional ByRef mouseposX As Single = 0, Optional ByRef mouseposY As Single = 0)
 
-        If nControlId = enumSourceControl.Home Then
+        If nControlId = enumSourceControl.SourceControlTreeView Then
             Exit Sub
 
-        ElseIf nControlId = enumSourceControl.NavigationPaneControls Then
-            MyServices.Forms.mdiEVRENO.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator2.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator1.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridRefreshItem.Enabled = True
+        ElseIf nControlId = enumSourceControl.SourceControlGrid Then
+            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
+            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
+            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
             ' The View and Reports items are offered only when rows exist.
             If grdReportData.RowCount = 0 Then
-                MyServices.Forms.mdiEVRENO.ViewMenuItem2.Visible = False
-                MyServices.Forms.mdiEVRENO.ReportsMenuItem2.Visible = False
+                MyServices.Forms.MainForm.ViewMenuItem2.Visible = False
+                MyServices.Forms.MainForm.ReportsMenuItem2.Visible = False
             Else
-                MyServices.Forms.mdiEVRENO.ViewMenuItem2.Visible = True
-                MyServices.Forms.mdiEVRENO.ReportsMenuItem2.Visible = True
+                MyServices.Forms.MainForm.ViewMenuItem2.Visible = True
+                MyServices.Forms.MainForm.ReportsMenuItem2.Visible = True
             End If
-            MyServices.Forms.mdiEVRENO.ViewSeparator.Visible = False
-            MyServices.Forms.mdiEVRENO.ToolsMenuItem2.Visible = False
+            MyServices.Forms.MainForm.ViewSeparator.Visible = False
+            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = False
             grdReportData.Focus()
             grdReportData.ContextMenuStrip.Show(grdReportData, New Point(mouseposX, mouseposY))
         End If
@@ -561,7 +561,7 @@ SetErrorHandler:
             ' matches "email".
             If String.Compare(strAction, "Export", True) = 0 Then
                 ' The title names both files as "(base file name - compare file name)".
-                ShowExportViewer(reportQuery, ExportOrViewAction.TabularReport, reportDBpath, "Compare Reports", "(" & Path.GetFileName(BaseFile) & " - " & Path.GetFileName(CompareFile) & ")", "", showODBc)
+                ShowExportViewer(reportQuery, ExportOrViewAction.ShowReportViewWindow, reportDBpath, "Compare Reports", "(" & Path.GetFileName(BaseFile) & " - " & Path.GetFileName(CompareFile) & ")", "", showODBc)
 
             ElseIf String.Compare(strAction, "email", True) = 0 Then
                 ' The row count passed is that of the current tab's grid only.
@@ -571,7 +571,7 @@ SetErrorHandler:
 
         Else
             ' An empty query is only logged; the user sees no message.
-            WriteToLog(THIS_FORM, "ExportOrEmailCurrentReport", "Unable to Export/E-mail Report. ExportQuery is empty for RS", 0, "", "")
+            StartupHelpers.WriteToLog(THIS_FORM, "ExportOrEmailCurrentReport", "Unable to Export/E-mail Report. ExportQuery is empty for RS", 0, "", "")
 
         End If
 
@@ -759,7 +759,7 @@ SetErrorHandler:
             ' new window loads.
             Application.DoEvents()
             If objCompareReportSettings.CloseReason = -1 Then
-                compareform.MdiParent = MyServices.Forms.mdiEVRENO
+                compareform.MdiParent = MyServices.Forms.MainForm
                 compareform.BaseFile = objCompareReportSettings.BaseFile
                 compareform.CompareFile = objCompareReportSettings.CompareFile
                 compareform.ReportDBName = objCompareReportSettings.ReportDBName
@@ -768,7 +768,7 @@ SetErrorHandler:
 
 
         Catch ex As Exception
-            WriteToLog(THIS_FORM, "btnNewCompare_Click", ex.Message, 0, "", "")
+            StartupHelpers.WriteToLog(THIS_FORM, "btnNewCompare_Click", ex.Message, 0, "", "")
         Finally
             If Not objCompareReportSettings Is Nothing Then
                 objCompareReportSettings = Nothing

@@ -98,7 +98,7 @@ Public Class frmCompareRptSelection
                 .ReportDBName = "EVRENOCompareReports.ark"
                 ' Wizard marks a completed selection, and Cancel sets UserCancelled. Closing from
                 ' the title bar sets neither, so CloseReason keeps its earlier value.
-                .CloseReason = MyCloseReason.Wizard
+                .CloseReason = EVRENOManager60.Support.Common.CloseReason.PlannedClosing
             End With
             ' Close runs only after all four settings are written.
             Me.Close()
@@ -113,7 +113,7 @@ Public Class frmCompareRptSelection
     Private Sub Cancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CancelButton.Click
         ' The file paths are left as they were, and only the close reason records the
         ' cancellation.
-        CompareSettings.CloseReason = MyCloseReason.UserCancelled
+        CompareSettings.CloseReason = EVRENOManager60.Support.Common.CloseReason.ClosedByUser
         Me.Close()
     End Sub
 

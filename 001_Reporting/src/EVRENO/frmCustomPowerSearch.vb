@@ -59,15 +59,15 @@ Public Class frmCustomPowerSearch
 
             If lstItem IsNot Nothing Then
                 If lstItem.ImageKey = "report" Then
-                    frmCustomReportDetails.CustomReportDescription = lstItem.SubItems(2).Text
-                    frmCustomReportDetails.CustomReportName = lstItem.Text
-                    frmCustomReportDetails.ReportType = 9
+                    CustomReportDetailsForm.CustomReportDescription = lstItem.SubItems(2).Text
+                    CustomReportDetailsForm.CustomReportName = lstItem.Text
+                    CustomReportDetailsForm.ReportType = 9
                     ' Passed as a bare file name, whereas the lookups in this form go through
                     ' CurrentPath.
-                    frmCustomReportDetails.CustomDBName = "EVRENOSettings.src"
-                    frmCustomReportDetails.ShowDialog()
+                    CustomReportDetailsForm.CustomDBName = "EVRENOSettings.src"
+                    CustomReportDetailsForm.ShowDialog()
                     'Close the form
-                    frmCustomReportDetails.Dispose()
+                    CustomReportDetailsForm.Dispose()
                     If lvwCustomPSReports.Enabled Then lvwCustomPSReports.Focus()
                 End If
             End If
@@ -80,11 +80,11 @@ Public Class frmCustomPowerSearch
             lstItem = Nothing
             ' Checks the My.Forms backing field rather than frmCustomReportDetails. Reading the
             ' default instance would create a new form only to dispose it.
-            If My.Forms.m_frmCustomReportDetails IsNot Nothing Then
-                frmCustomReportDetails.Dispose()
+            If My.Forms.m_CustomReportDetailsForm IsNot Nothing Then
+                CustomReportDetailsForm.Dispose()
                 ' Setting the default instance to Nothing makes the next View Details open a fresh
                 ' form.
-                frmCustomReportDetails = Nothing
+                CustomReportDetailsForm = Nothing
             End If
 
         End Try
@@ -102,7 +102,7 @@ Public Class frmCustomPowerSearch
         Dim strCurrentDomainName As String = String.Empty
         Dim strConnectionID As String
         Dim strconPassword As String
-        Dim ObjAuthMode As DomainConnection.DcNameInputOption
+        Dim ObjAuthMode As DomainSelectionInfo.DcNameInputOption
         Dim enm As ConnectionManager.ConnectionOption
         Try
             If SavedSearchTabs.SelectedTab Is SavedReportsTab Then
@@ -180,7 +180,7 @@ Public Class frmCustomPowerSearch
     Private Sub RunUserSavedReports()
         Dim lstItem As ListViewItem = Nothing
         Dim strDCName As String
-        Dim ObjAuthMode As DomainConnection.DcNameInputOption
+        Dim ObjAuthMode As DomainSelectionInfo.DcNameInputOption
         Dim strDescription As String
         Dim strUserName As String
         Dim strReportName As String
@@ -273,8 +273,8 @@ Public Class frmCustomPowerSearch
             .View = View.Details
             .FullRowSelect = True
             .HideSelection = False
-            .LargeImageList = mdiEVRENO.img16by16
-            .SmallImageList = mdiEVRENO.img16by16
+            .LargeImageList = MainForm.img16by16
+            .SmallImageList = MainForm.img16by16
 
             If lvwLVw Is lvwCustomPSReports Then
                 ' Column widths 110 + 115 + 210 + 157 = 592 fit inside the 616-pixel list. The
@@ -301,8 +301,8 @@ Public Class frmCustomPowerSearch
             .View = View.Details
             .FullRowSelect = True
             .HideSelection = False
-            .LargeImageList = mdiEVRENO.img16by16
-            .SmallImageList = mdiEVRENO.img16by16
+            .LargeImageList = MainForm.img16by16
+            .SmallImageList = MainForm.img16by16
 
             ' The first column is widened to 435 so the placeholder sentence fits. Without a
             ' header the other columns are never seen.
@@ -725,7 +725,7 @@ Public Class frmCustomPowerSearch
         Dim objCustomPS As PowerSearchSettings = Nothing
         Dim current_item As ListViewItem = Nothing
         Dim strDCName As String
-        Dim ObjAuthMode As DomainConnection.DcNameInputOption
+        Dim ObjAuthMode As DomainSelectionInfo.DcNameInputOption
         Dim strDescription As String
         Dim strUserName As String
         Dim strReportName As String
@@ -1040,7 +1040,7 @@ Public Class frmCustomPowerSearch
                 strReportKey = lstItem.Name
                 ' Built-in templates are tied to no saved DC, so credentials always come from the
                 ' connection dialog.
-                Dim objConnection As DomainConnection = ReportFunctions.ShowConnectionManagerDialog()
+                Dim objConnection As DomainSelectionInfo = ReportFunctions.ShowConnectionManagerDialog()
                 If objConnection.IsDomainSelectionValid Then
                     With objConnection
                         m_newStrDCName = .DCName

@@ -31,7 +31,7 @@ Public Class frmLastLogonThresh
     End Property
 
     'DENOMINATION section
-    Private _myDurationDenomination As Common.DurationEnum = Common.DurationEnum.DayDenomination
+    Private _myDurationDenomination As Common.DurationEnum = Common.DurationEnum.Days
     Public Property DurationDenomination() As Common.DurationEnum
         Get
             Return _myDurationDenomination
@@ -133,15 +133,15 @@ Public Class frmLastLogonThresh
             Dim tempDate As DateTime
 
             Select Case DurationDenomination
-                Case Common.DurationEnum.DayDenomination
+                Case Common.DurationEnum.Days
                     tempDate = Today.AddDays(-DurationNumber)
-                Case Common.DurationEnum.WeekDenomination
+                Case Common.DurationEnum.Weeks
                     ' Weeks become days before subtracting, so 4 weeks goes back 28 days. Six
                     ' digits times 7 stays well inside Integer.
                     tempDate = Today.AddDays(-(DurationNumber * 7))
-                Case Common.DurationEnum.MonthDenomination
+                Case Common.DurationEnum.Months
                     tempDate = Today.AddMonths(-DurationNumber)
-                Case Common.DurationEnum.YearDenomination
+                Case Common.DurationEnum.Years
                     tempDate = Today.AddYears(-DurationNumber)
             End Select
 
@@ -199,8 +199,8 @@ Public Class frmLastLogonThresh
         DefaultComboBox.Items.AddRange(comboboxValues)
         ' A count of zero or less, or the default unit, selects nothing, so no preset is chosen
         ' and the panel stays hidden.
-        If DurationNumber > 0 AndAlso DurationDenomination <> Common.DurationEnum.DefaultDenomination Then
-            If DurationDenomination = Common.DurationEnum.DayDenomination Then
+        If DurationNumber > 0 AndAlso DurationDenomination <> Common.DurationEnum.None Then
+            If DurationDenomination = Common.DurationEnum.Days Then
                 ' Only day counts equal to a preset map to that preset. For example, 30 weeks
                 ' shows as Custom with 30 and week(s).
                 If lstThresholdValues.Contains(DurationNumber) Then
@@ -231,7 +231,7 @@ Public Class frmLastLogonThresh
     End Sub
 
     Private Sub PopulateDurationValue(ByRef DurationNumber As Integer, ByRef DurationDenomination As Common.DurationEnum)
-        DurationDenomination = Common.DurationEnum.DayDenomination
+        DurationDenomination = Common.DurationEnum.Days
         If DefaultComboBox.SelectedItem = Thirty_Days Then
             DurationNumber = 30
         ElseIf DefaultComboBox.SelectedItem = Sixty_Days Then

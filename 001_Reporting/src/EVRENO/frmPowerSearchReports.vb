@@ -41,7 +41,7 @@ Public Class frmPowerSearchReports
     Private m_objReportDataSource As ReportDataSource
     Private m_strFieldNames As String
     Private m_colReportInfoItems As Collection 'Collection of report information objects
-    Private m_enumReportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch
+    Private m_enumReportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch
     Private m_blnIsCustomized As Boolean
     Private m_strNewSelectedFields As String
 
@@ -65,7 +65,7 @@ Public Class frmPowerSearchReports
 #Region "Class Initialization And Termination"
     Public Sub New()
         InitializeComponent()
-        Me.MdiParent = MyServices.Forms.mdiEVRENO
+        Me.MdiParent = MyServices.Forms.MainForm
 
     End Sub
 #End Region
@@ -290,7 +290,7 @@ Public Class frmPowerSearchReports
             m_objReportDataSource = Nothing
 
             Cursor.Current = Cursors.WaitCursor
-            MyServices.Forms.mdiEVRENO.sbrMain.Items.Item("msg").Text = "Performing cleanup..."
+            MyServices.Forms.MainForm.sbrMain.Items.Item("msg").Text = "Performing cleanup..."
 
             'REMOVE CONNECTION OBJECTS FROM MEMORY
             ReportConstants.gobjConnectionMGR.RemoveConnection(Me.CurrentConnectionID)
@@ -302,7 +302,7 @@ Public Class frmPowerSearchReports
             Call Me.InvalidateMDIToolBar(False)
 
             'Clear sbrStatusBar messages
-            MyServices.Forms.mdiEVRENO.sbrMain.Items.Item("msg").Text = String.Empty
+            MyServices.Forms.MainForm.sbrMain.Items.Item("msg").Text = String.Empty
             Cursor.Current = Cursors.Default
         Catch ex As Exception
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "frmPowerSearchReports", "FormClosed", "")
@@ -316,9 +316,9 @@ Public Class frmPowerSearchReports
         Dim strProviderPropertyValue As String
         m_blnIsReportsLoaded = False
         Me.Size = New Size(750, 365)
-        Reportpicture = CType(MyServices.Forms.mdiEVRENO.img16by16.Images.Item("reportwindow"), Bitmap)
+        Reportpicture = CType(MyServices.Forms.MainForm.img16by16.Images.Item("reportwindow"), Bitmap)
         Me.Icon = System.Drawing.Icon.FromHandle(Reportpicture.GetHicon)
-        grdReportData.ContextMenuStrip = MyServices.Forms.mdiEVRENO.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
 
         ReportNameBox.Text = CurrentReportName
         Me.Text = "Power Search" & " - " & m_strDomainName
@@ -327,7 +327,7 @@ Public Class frmPowerSearchReports
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
 
         'Set toolbar images
-        ReportToolStrip.ImageList = MyServices.Forms.mdiEVRENO.img16by16
+        ReportToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
 
         Me.Refreshdata.ImageKey = "Refreshdata"
         Me.Export.ImageKey = "export"
@@ -336,7 +336,7 @@ Public Class frmPowerSearchReports
 
 
         'Use Image List to display corresponding images to each Toolbar.
-        tbrAdvFilter.ImageList = MyServices.Forms.mdiEVRENO.ImgFilter
+        tbrAdvFilter.ImageList = MyServices.Forms.MainForm.ImgFilter
 
         Me.newfilter.ImageKey = "newfilter"
         Me.editfilter.ImageKey = "editfilter"
@@ -363,7 +363,7 @@ Public Class frmPowerSearchReports
         lblReportStatus.Cursor = Cursors.Default
 
         'Set a ImageList object to the Toolbar 
-        Call ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.mdiEVRENO.ImgFilter)
+        Call ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.MainForm.ImgFilter)
 
         'TAKE CARE OF THE GRID 
         'MAKE SURE THAT THE GRID DOESN'T HAVE ANY COLUMNS AND RECORDS ASSIGNED 
@@ -387,7 +387,7 @@ Public Class frmPowerSearchReports
         If m_colReportInfoItems Is Nothing Then m_colReportInfoItems = New Collection
 
         strProviderPropertyValue = ReportConstants.gobjConnectionMGR.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName, m_strCurrentConnectionID)
-        If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.eLicenseTypeFree Then
+        If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.LicenseTypeStandard Then
             Me.Email.Visible = False
         Else
             Me.Email.Visible = True
@@ -532,7 +532,7 @@ Public Class frmPowerSearchReports
         ' The same error count is passed for both error counters of the report info object.
         Call ReportFunctions.UpdateReportInfoObject(DCName, DomainName, m_strReportTableName, _
                                                    EVRENOManager60.Support.Common.CurrentPath(m_strReportDataBasePath), strReportTitle, _
-                                                   CInt(lngErrorCount), CInt(lngErrorCount), m_strReportTableName, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, Nothing)
+                                                   CInt(lngErrorCount), CInt(lngErrorCount), m_strReportTableName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, Nothing)
 
         'Check the Error Tables if any errors have taken place during the power search for many items
         If lngErrorCount <> 0 Then
@@ -540,13 +540,13 @@ Public Class frmPowerSearchReports
             If ReportConstants.gobjReportInfoMGR.GetReportInfoObject(m_strReportTableName, ltmErrorItem) Then Call ReportFunctions.ShowErrorDialog(ltmErrorItem)
         End If
 
-        If ReportFunctions.ISCustomized(GetCurrentReportID(), EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch) Then
+        If ReportFunctions.ISCustomized(GetCurrentReportID(), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch) Then
             Me.Tag = "C"
             ' Keeps the query from "from" onward so that only the column list is swapped for the
             ' custom view. For example, "Select a, b from T where x" keeps "from T where x" and
             ' becomes "Select distinct c, d from T where x".
             strCustomizedFields = Mid(strDefaultQuery, InStr(strDefaultQuery, "from"))
-            If ReportFunctions.GetCustomViewSelectedFields(GetCurrentReportID(), EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, strCustomViewList) Then
+            If ReportFunctions.GetCustomViewSelectedFields(GetCurrentReportID(), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, strCustomViewList) Then
                 strDefaultQuery = "Select distinct " & strCustomViewList & Space(1) & strCustomizedFields
             End If
         Else
@@ -635,7 +635,7 @@ Public Class frmPowerSearchReports
 
         ' Must come after the combos and the saved filter list are loaded, because it ends by
         ' restoring the quick or saved filter into them.
-        Call SetCaptions(m_strReportTableName, blnIsport, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch)
+        Call SetCaptions(m_strReportTableName, blnIsport, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch)
         'CHANGE CURSOR BACK TO DEFAULT
         Cursor.Current = Cursors.Default
         ' Shown after the grid and captions are drawn, so the message appears over a complete
@@ -710,7 +710,7 @@ Public Class frmPowerSearchReports
         Dim strQuickFilterCondition As String
         Dim strSavedFilterName As String
 
-        If eReportType = EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch Then
+        If eReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch Then
             If FindReportInfoObject(colReportInfoItems, strReportID, objReportInfo) Then
                 strSavedFilterName = objReportInfo.SavedFilterName
                 Call UpdateReportFilterStatus(objReportInfo)
@@ -794,21 +794,21 @@ Public Class frmPowerSearchReports
 
         'THIS SCENARIO OCCURS IF THE SHORTCUT MENU GETS CALLED FROM A 
         'KEYSTROKE AND NOT THROUGH A MOUSECLICK
-        If eSource = EVRENOManager60.Support.Common.enumSourceControl.ieCONTROL_NONE Then Exit Sub
+        If eSource = EVRENOManager60.Support.Common.enumSourceControl.SourceControlTreeView Then Exit Sub
 
-        If eSource = EVRENOManager60.Support.Common.enumSourceControl.ieCONTROL_LISTVIEW Then
+        If eSource = EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid Then
 
-            MyServices.Forms.mdiEVRENO.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator2.Visible = False
+            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
 
-            MyServices.Forms.mdiEVRENO.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridNewWindowItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
 
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator1.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
 
-            MyServices.Forms.mdiEVRENO.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.mdiEVRENO.ViewSeparator.Visible = True
-            MyServices.Forms.mdiEVRENO.ToolsMenuItem2.Visible = True
+            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            MyServices.Forms.MainForm.ViewSeparator.Visible = True
+            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = True
 
             grdReportData.Focus() 'Move focus
 
@@ -945,7 +945,7 @@ Public Class frmPowerSearchReports
             End If
 
             'TAKE CARE OF THE GRID
-            Call ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, grdReportData)
+            Call ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, grdReportData)
             Call ReportFunctions.FillDGridEx(grdReportData, strSQLQuery, ReportDataBasePath, "PowerSearch", DataGridViewColumnSortMode.Automatic, False)
             m_strExportReportTableName = ""
             m_strExportReportTableName = strSQLQuery
@@ -1061,7 +1061,7 @@ Public Class frmPowerSearchReports
 
                         txtValue.Text = String.Empty
 
-                        Call ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, grdReportData)
+                        Call ReportFunctions.SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, grdReportData)
 
                         ' A column choice made in this session through the customize dialog
                         ' overrides the custom view stored for the report ID.
@@ -1076,10 +1076,10 @@ Public Class frmPowerSearchReports
 
                         Else
 
-                            If ReportFunctions.ISCustomized(CurrentReportIDWithSearchCriteria, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch) Then
+                            If ReportFunctions.ISCustomized(CurrentReportIDWithSearchCriteria, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch) Then
                                 Me.Tag = "C"
                                 strCustomizedFields = Mid(strQuery, InStr(strQuery, "from"))
-                                If ReportFunctions.GetCustomViewSelectedFields(CurrentReportIDWithSearchCriteria, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, strCustomViewList) Then
+                                If ReportFunctions.GetCustomViewSelectedFields(CurrentReportIDWithSearchCriteria, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, strCustomViewList) Then
                                     strQuery = "Select distinct " & strCustomViewList & Space(1) & strCustomizedFields
                                 End If
                             Else
@@ -1217,7 +1217,7 @@ Public Class frmPowerSearchReports
             arrFilterparam.DomainName = strDomainName
             arrFilterparam.HostName = strDCName
             arrFilterparam.ReportID = CurrentReportIDWithSearchCriteria
-            arrFilterparam.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch
+            arrFilterparam.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch
 
             objPowerSearch = New EVRENOManager60.PowerSearch
             objPowerSearch.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
@@ -1279,7 +1279,7 @@ Public Class frmPowerSearchReports
                             Call savedfilterInfo.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
 
                             'Calling the GetSavedFilterType function to get the type of the filter
-                            Call savedfilterInfo.GetSavedFilterType(cboAdvancedFilters.Text, arrFilterparam.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, strSavedFilterType)
+                            Call savedfilterInfo.GetSavedFilterType(cboAdvancedFilters.Text, arrFilterparam.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, strSavedFilterType)
 
                             'OPEN THE SAVED FILTER FOR EDITING
                             If Not strSavedFilterType = SavedFilterManager.FilterCategory.FilterTypeUnknown Then
@@ -1324,7 +1324,7 @@ Public Class frmPowerSearchReports
                 If VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     savedfilterInfo = New SavedFilterManager
                     Call savedfilterInfo.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
-                    Call savedfilterInfo.GetSavedFilterType(cboAdvancedFilters.Text, arrFilterparam.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, strSavedFilterType)
+                    Call savedfilterInfo.GetSavedFilterType(cboAdvancedFilters.Text, arrFilterparam.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, strSavedFilterType)
 
 
                     ' Only user-defined filters can be deleted; built-in filters are refused with
@@ -1555,7 +1555,7 @@ Public Class frmPowerSearchReports
         Dim blnCan As Boolean
         Dim blnCanExport As Boolean
 
-        With MyServices.Forms.mdiEVRENO
+        With MyServices.Forms.MainForm
             'THESE ARE THE MAIN MENU BUTTONS THAT ARE NOT RELATED TO OBJECTS 
             'IMPORTED FROM ACTIVE DIRECTORY
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons Then
@@ -1622,7 +1622,7 @@ Public Class frmPowerSearchReports
 
             Me.Export.Enabled = blnCan
 
-            If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.eLicenseTypeInstall Then
+            If StartupHelpers.gLicenseTypeValue = EVRENOManager60.Support.Common.LicenseTypeEnum.LicenseTypeAdvanced Then
                 Me.Email.Enabled = blnCan
             Else
                 Me.Email.Enabled = False
@@ -1684,7 +1684,7 @@ Public Class frmPowerSearchReports
             'FETCH ALL THE FILTERS DEFINED FOR THIS REPORT FROM INSIDE THE CACHE
             Call savedfiltInf.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
 
-            If savedfiltInf.GetSavedFilters(CurrentReportIDWithSearchCriteria, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch, arrFilters) Then
+            If savedfiltInf.GetSavedFilters(CurrentReportIDWithSearchCriteria, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch, arrFilters) Then
 
                 If Not IsNothing(arrFilters) Then
 
@@ -1899,12 +1899,12 @@ Public Class frmPowerSearchReports
 
             lNewGrpSelectedFieldsInfo.IsDirty = False
             lNewGrpSelectedFieldsInfo.ReportID = GetCurrentReportID()
-            lNewGrpSelectedFieldsInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch
+            lNewGrpSelectedFieldsInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch
 
             lFormFieldPickFromList = New frmCustomView
 
             lFormFieldPickFromList.CustomViewSelectionInfo = lNewGrpSelectedFieldsInfo
-            Call lFormFieldPickFromList.ShowDialog(MyServices.Forms.mdiEVRENO)
+            Call lFormFieldPickFromList.ShowDialog(MyServices.Forms.MainForm)
 
             'UPDATE THE REPORTVIEW IF THE COLUMN ORDER IS CHANGED OR THE COLUMNS
             'HAVE BEEN ADDED OR DELETED
@@ -1919,7 +1919,7 @@ Public Class frmPowerSearchReports
                     strQuery = strQuery & " " & m_strCurrentFilterClause 'Check the Filter clause
                 End If
 
-                enumTabType = EVRENOManager60.Support.Common.ReportTypeEnum.erptPowerSearch
+                enumTabType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch
                 Call ReportFunctions.SetGridPropertiesForTabType(enumTabType, grdReportData)
 
                 'ACTUALLY READ FROM THE REPORT FILE AND REPOPULATE
@@ -2032,7 +2032,7 @@ Public Class frmPowerSearchReports
 
     Private Sub grdReportData_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         If eventArgs.KeyCode = System.Windows.Forms.Keys.Apps Then
-            ShowShortcutMenu(EVRENOManager60.Support.Common.enumSourceControl.ieCONTROL_LISTVIEW, Nothing, 0, 0)
+            ShowShortcutMenu(EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid, Nothing, 0, 0)
 
         End If
     End Sub
@@ -2042,7 +2042,7 @@ Public Class frmPowerSearchReports
         'WHEN A ROW IS CLICKED ON WITH THE RIGHT MOUSE BUTTON THEN
         'BRING UP THE SHORTCUT MENU COMMANDS
         If eventArgs.Button = System.Windows.Forms.MouseButtons.Right Then
-            ShowShortcutMenu(EVRENOManager60.Support.Common.enumSourceControl.ieCONTROL_LISTVIEW, Nothing, eventArgs.X, eventArgs.Y)
+            ShowShortcutMenu(EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid, Nothing, eventArgs.X, eventArgs.Y)
 
         End If
 

@@ -51,7 +51,7 @@ Partial Public Class frmQuickReports
         End If
         objCustomViewInfo.IsDirty = False
         objCustomViewInfo.ReportID = CurrentReportID
-        objCustomViewInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.CustomReportTypeConst
+        objCustomViewInfo.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport
         objForm = New frmCustomView
         objForm.CustomViewSelectionInfo = objCustomViewInfo
         objForm.ShowDialog(My.Forms.MainForm)
@@ -242,7 +242,7 @@ Partial Public Class frmQuickReports
 
     End Sub
 
-    Private Sub HandleHelpClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles HelpMenuItem.Click
+    Private Sub HandleHelpClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExpandAllMenuItem.Click
         ' Any error while launching help is ignored.
         On Error Resume Next
         Dim strCHMPath As String
@@ -333,7 +333,7 @@ Partial Public Class frmQuickReports
         SelectedQueryNode.BeginEdit()
     End Sub
 
-    Private Sub HandleNodeActivated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshMenuItem.Click
+    Private Sub HandleNodeActivated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ResetLayoutMenuItem.Click
         If SelectedQueryNode IsNot Nothing Then
             ' Folder nodes are refilled from the settings database, and query nodes are rerun
             ' through the after-select handler.

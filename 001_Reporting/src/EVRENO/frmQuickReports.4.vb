@@ -12,28 +12,16 @@ Partial Class frmQuickReports
     '==================================================
     Private Sub ShowContextMenu(ByRef eSourceControl As enumSourceControl, Optional ByRef oTreeNode As TreeNode = Nothing, Optional ByRef iX As Single = 0, Optional ByRef iY As Single = 0)
         Select Case eSourceControl
-            Case enumSourceControl.enumFromKeyboard
+            Case enumSourceControl.SourceControlTreeView
                     ' No menu is shown for this source.
                     Exit Sub
-            Case enumSourceControl.enumFromListView
-                ' The items belong to the shared main-window menu, so their visibility is set here
-                ' on every call, before showing it.
-                With mdiEVRENO
-                    .mnuContExchExpRecip.Visible = False
-                    .mnuContExchRoomRecip.Visible = False
-                    .mnuContExchDLMem.Visible = False
-                    .mnuContExchRoomAdmMem.Visible = False
-                    .mnuContExchAdmMem.Visible = False
-                    .mnuQuickReports.Enabled = True
-                    .mnuCntSRP.Visible = True
-                    .mnuCntSQR.Visible = True
+            Case enumSourceControl.SourceControlGrid
                     grdReportData.Focus()
                     ' The point is taken in the grid's own client coordinates, so mouse positions
                     ' pass through unchanged and the keyboard path's 0,0 opens the menu at the
                     ' grid's top-left corner.
                     grdReportData.ContextMenuStrip.Show(grdReportData, New System.Drawing.Point(CInt(iX), CInt(iY)))
 
-                End With
         End Select
     End Sub
 
@@ -46,13 +34,13 @@ Partial Class frmQuickReports
             Case System.Windows.Forms.Keys.Apps
                 ' Runs on KeyUp and passes no position, so the menu opens at the grid's top-left
                 ' corner.
-                ShowContextMenu(enumSourceControl.enumFromListView)
+                ShowContextMenu(enumSourceControl.SourceControlGrid)
         End Select
     End Sub
 
     Private Sub HandleContextMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
-            ShowContextMenu(enumSourceControl.enumFromListView, iX:=e.X, iY:=e.Y)
+            ShowContextMenu(enumSourceControl.SourceControlGrid, iX:=e.X, iY:=e.Y)
         End If
     End Sub
 

@@ -74,15 +74,15 @@ Partial Public Class frmQuickReports
         Dim strDNSDomainName As String
         ''***** SET TOOLBAR BUTTON ATTRIBUTES AND OBJECT VISIBILITY
         If ShowCustomQueriesOnly Then
-            Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(mdiEVRENO.img16by16.Images("Custom")).GetHicon)
+            Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("Custom")).GetHicon)
         Else
-            Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(mdiEVRENO.img16by16.Images("quickreport")).GetHicon)
+            Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("quickreport")).GetHicon)
         End If
         ' Link the grid's right-click menu  to the grid control.
-        Me.grdReportData.ContextMenuStrip = mdiEVRENO.mnuContextMenuGrid
+        Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
 
         ' add the image list.
-        ReportToolStrip.ImageList = mdiEVRENO.img16by16
+        ReportToolStrip.ImageList = MainForm.img16by16
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
         Me.Refreshdata.ImageKey = "Refreshdata"
 
@@ -90,7 +90,7 @@ Partial Public Class frmQuickReports
         Me.Preview.ImageKey = "preview"
         Me.email.ImageKey = "email"
 
-        tbrAdvFilter.ImageList = mdiEVRENO.ImgFilter
+        tbrAdvFilter.ImageList = MainForm.ImgFilter
         Me.newfilter.ImageKey = "newfilter"
         Me.editfilter.ImageKey = "editfilter"
         Me.deletefilter.ImageKey = "deletefilter"
@@ -124,8 +124,8 @@ Partial Public Class frmQuickReports
         Else
             ' Under a Personal license, custom-query mode adds no nodes, so the tree stays empty
             ' and nothing is selected.
-            If Not StartupHelpers.gLicenseTypeValue = LicenseTypeEnum.Personal Then
-                tvwEnterprise.ImageList = mdiEVRENO.img16by16
+            If Not StartupHelpers.gLicenseTypeValue = LicenseTypeEnum.LicenseTypeStandard Then
+                tvwEnterprise.ImageList = MainForm.img16by16
                 Dim objNode As TreeNode
                 objNode = tvwEnterprise.Nodes.Add("customqueries", DefaultDomain, "folder", "folder")
                 If Not String.IsNullOrEmpty(strDNSDomainName) Then
@@ -391,7 +391,7 @@ Partial Public Class frmQuickReports
         MyBase.New()
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        MdiParent = mdiEVRENO
+        MdiParent = MainForm
     End Sub
 #End Region
 
@@ -650,7 +650,7 @@ Partial Public Class frmQuickReports
             Preview.Enabled = blnEnableFilterOption
             Export.Enabled = blnEnableFilterOption
             ' E-mail is offered only under an Enterprise license.
-            If StartupHelpers.gLicenseTypeValue = LicenseTypeEnum.Enterprise Then
+            If StartupHelpers.gLicenseTypeValue = LicenseTypeEnum.LicenseTypeAdvanced Then
                 email.Enabled = blnEnableFilterOption
             Else
                 email.Enabled = False

@@ -82,12 +82,12 @@ Public Class frmSelectObjects
 		Me.PasswordBox.Text = m_Password
 
 		' Any other option value leaves the check box and text boxes as the designer set them.
-		If m_ConnectionOption = Data.WindowsImpersonateOption.LogonAsDefaultUser Then
+		If m_ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
 			Me.UserNameBox.Text = My.User.Name
 			Me.chkConnectAs.CheckState = CheckState.Checked
 			Me.UserNameBox.Enabled = False
 			Me.PasswordBox.Enabled = False
-		ElseIf m_ConnectionOption = Data.WindowsImpersonateOption.LogonAsCurrentUser Then
+		ElseIf m_ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser Then
 			Me.chkConnectAs.CheckState = CheckState.Unchecked
             Me.UserNameBox.Enabled = True
             Me.PasswordBox.Enabled = True
@@ -151,10 +151,10 @@ Public Class frmSelectObjects
 
         If blnIsValid = True Then
             CopyToContext()
-			Me.UserInfo.ConnectStatus = enumConnectStatus.Success
+			Me.UserInfo.ConnectStatus = ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected
 			Me.Close()
 		Else
-			Me.UserInfo.ConnectStatus = enumConnectStatus.Failed
+			Me.UserInfo.ConnectStatus = ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected
 		End If
 
         Cursor.Current = Cursors.Default
@@ -246,7 +246,7 @@ Public Class frmSelectObjects
 	''' The button's DialogResult closes the form, so this only has to record the failed status.
 	''' </summary>
 	Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-		Me.UserInfo.ConnectStatus = enumConnectStatus.Failed
+		Me.UserInfo.ConnectStatus = ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected
 	End Sub
     ''' <summary>
     ''' OK is enabled only while at least one object type is checked.

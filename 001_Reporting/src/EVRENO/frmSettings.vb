@@ -50,7 +50,7 @@ Public Class frmSettings
             End If
         Catch ex As Exception
             ' On error the dialog stays open and the settings may not have been saved.
-            ErrorLog.WriteToLog(Module_Name, "OK_Button_Click", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "OK_Button_Click", ex.Message, 0, "", "")
         End Try
     End Sub
     Private Sub ProcessStart(ByVal sender As Object, ByVal e As Pelvera.Windows.Application.UI.ProcessStartEventArgs) Handles ProcessStatus.ProcessStart
@@ -64,7 +64,7 @@ Public Class frmSettings
                         Me.BeginInvoke(New StartProgress(AddressOf WriteEMAILSETTINGSTXT))
                         ' Settings are written only when an SMTP server is entered. The From
                         ' address is saved together with it.
-                        HelpValidations.WriteSMTPServerSettingstoXML(Common.ApplicationSettingsPath("ServerSettings.XML"), SMTPValue.Text, FromAddressValue.Text)
+                        Reporting.ReportFunctions.WriteSMTPServerSettingstoXML(Common.ApplicationSettingsPath("ServerSettings.XML"), SMTPValue.Text, FromAddressValue.Text)
                     End If
                 Case "Move Data to SQL"
                     ProcessStatus.MarqueeStyle = True
@@ -77,7 +77,7 @@ Public Class frmSettings
                     RemoveProfiles()
             End Select
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "Process start(EVRENO Settings)", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "Process start(EVRENO Settings)", ex.Message, 0, "", "")
         End Try
     End Sub
     Private Function ValidateInputs() As Boolean
@@ -99,7 +99,7 @@ Public Class frmSettings
                 Else
                     EmailSettingsPanel.Visible = True
                     ' The format check runs only after both fields are known to be non-empty.
-                    If Not HelpValidations.IsValidMailAddress(FromAddressValue.Text) Then
+                    If Not Reporting.ReportFunctions.IsValidMailAddress(FromAddressValue.Text) Then
                         ShowToolTip("Enter a valid From address in someone@example.com format.", FromAddressValue, "Invalid", ToolTipIcon.Warning)
                         ShowToolTip("Enter a valid From address in someone@example.com format.", FromAddressValue, "Invalid", ToolTipIcon.Warning)
                         Return False
@@ -109,7 +109,7 @@ Public Class frmSettings
             End If
             Return True
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "ValidateInputs()", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "ValidateInputs()", ex.Message, 0, "", "")
         End Try
     End Function
     ''' <summary>
@@ -146,7 +146,7 @@ Public Class frmSettings
                     EmailSettingsPanel.Visible = True
                     ' Reloads from the file on every selection, so edits typed but not saved are
                     ' replaced when the file read succeeds.
-                    If HelpValidations.GetSMTPServerSettingsFromXML(Common.ApplicationSettingsPath("ServerSettings.XML"), SMTP, FROMAddress) Then
+                    If Reporting.ReportFunctions.GetSMTPServerSettingsFromXML(Common.ApplicationSettingsPath("ServerSettings.XML"), SMTP, FROMAddress) Then
                         FromAddressValue.Text = FROMAddress
                         SMTPValue.Text = SMTP
                     End If
@@ -161,7 +161,7 @@ Public Class frmSettings
                         ProcessStatus.StartProcess(Me, "Load Profiles", Nothing)
                         Me.Invalidate()
                     Catch ex As Exception
-                        ErrorLog.WriteToLog(Module_Name, "ProfileManagerDialog - Load Profiles", ex.Message, 0, "", "")
+                        Reporting.StartupHelpers.WriteToLog(Module_Name, "ProfileManagerDialog - Load Profiles", ex.Message, 0, "", "")
                     End Try
                 Case Else
                     DescriptionTitle.Text = "Welcome to EVRENO configuration settings"
@@ -182,7 +182,7 @@ Public Class frmSettings
             sfilename = "ServerSettings.XML"
             ' The first out argument receives the SMTP server and the second the From address,
             ' matching the "email" case in AfterSelect.
-            If HelpValidations.GetSMTPServerSettingsFromXML(Common.ApplicationSettingsPath(sfilename), mstrStoredUsername, mstrDBServer) Then
+            If Reporting.ReportFunctions.GetSMTPServerSettingsFromXML(Common.ApplicationSettingsPath(sfilename), mstrStoredUsername, mstrDBServer) Then
                 FromAddressValue.Text = mstrDBServer
                 SMTPValue.Text = mstrStoredUsername
             End If
@@ -217,8 +217,8 @@ Public Class frmSettings
                 Dim itmStoredCred As ListViewItem
                 ' "user" is an image key defined in ImageList1.
                 itmStoredCred = lvwProfiles.Items.Add(dlgAuthInfo.UserName, "user")
-                itmStoredCred.SubItems.Add(dlgAuthInfo.txtDescription.Text)
-                SaveProfileDescriptionSettings(dlgAuthInfo.UserName, dlgAuthInfo.txtDescription.Text)
+                itmStoredCred.SubItems.Add(dlgAuthInfo.DescriptionBox.Text)
+                SaveProfileDescriptionSettings(dlgAuthInfo.UserName, dlgAuthInfo.DescriptionBox.Text)
                 itmStoredCred = Nothing
             Catch ex As Exception
                 MessageBox.Show("Unable to load stored user profiles.", "Add profile", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -250,7 +250,7 @@ Public Class frmSettings
         Try
             ClearList()
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "OnClosed", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "OnClosed", ex.Message, 0, "", "")
         Finally
             MyBase.OnClosed(e)
         End Try
@@ -282,7 +282,7 @@ Public Class frmSettings
                 Me.BeginInvoke(DirectCast(Sub() lvwProfiles.Items.Add(itmProfiles), frmSettings.StartProgress))
             Next indx
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "ProfileManagerDialog - LoadProfiles", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "ProfileManagerDialog - LoadProfiles", ex.Message, 0, "", "")
         Finally
             Me.BeginInvoke(New StartProgress(AddressOf RemoveProfilesForEnd))
         End Try
@@ -332,7 +332,7 @@ Public Class frmSettings
                                                          ' removal reports CInt(2 / 3 * 100) = 67.
                                                          ProcessStatus.OnProcessStatusUpdate("Removing profiles...", CInt((I / iCount) * 100))
                                                      Catch ex As Exception
-                                                         ErrorLog.WriteToLog(Module_Name, "ProfileManagerDialog -RemoveProfiles loop", ex.Message, 0, "", "")
+                                                         Reporting.StartupHelpers.WriteToLog(Module_Name, "ProfileManagerDialog -RemoveProfiles loop", ex.Message, 0, "", "")
                                                          ' A failure on one profile is logged and the loop
                                                          ' moves on to the remaining ones.
                                                          RemoveSUCCESS = False
@@ -340,7 +340,7 @@ Public Class frmSettings
                                                  Next
                                              End Sub))
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "ProfileManagerDialog -Remove", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "ProfileManagerDialog -Remove", ex.Message, 0, "", "")
             RemoveSUCCESS = False
         Finally
             Me.BeginInvoke(New StartProgress(AddressOf RemoveProfilesFinally))
@@ -356,7 +356,7 @@ Public Class frmSettings
             Me.lvwProfiles.Items.Clear()
 
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "ProfileManagerDialog - ClearList", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "ProfileManagerDialog - ClearList", ex.Message, 0, "", "")
         End Try
 
     End Sub
@@ -401,7 +401,7 @@ Public Class frmSettings
             dsConfig.WriteXml(sFileName)
             bFlag = True
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "SaveProfileDescriptionSettings", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "SaveProfileDescriptionSettings", ex.Message, 0, "", "")
             bFlag = False
         Finally
             ' The result is set in Finally, so any exception above returns False.
@@ -432,7 +432,7 @@ Public Class frmSettings
                 End If
             End If
         Catch ex As Exception
-            ErrorLog.WriteToLog(Module_Name, "GetProfilesDescriptionFromXML", ex.Message, 0, "", "")
+            Reporting.StartupHelpers.WriteToLog(Module_Name, "GetProfilesDescriptionFromXML", ex.Message, 0, "", "")
             drCollection = Nothing
         Finally
             If Not dtProfilesDescription Is Nothing Then

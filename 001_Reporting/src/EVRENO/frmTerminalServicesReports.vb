@@ -36,7 +36,7 @@ Public Class frmTerminalServicesReports
             ' The database name is resolved once and cached in m_strAppPath. While the result is
             ' still empty, the lookup repeats on every read.
             If String.IsNullOrEmpty(m_strAppPath) Then
-                ReportFunctions.GetReportDatabaseName(m_strHostName, Common.ReportTypeEnum.rtTerminalServices, "tsreports", "tsreports", m_strAppPath)
+                ReportFunctions.GetReportDatabaseName(m_strHostName, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, "tsreports", "tsreports", m_strAppPath)
                 m_strAppPath = Common.CurrentPath(m_strAppPath)
             End If
             Return m_strAppPath
@@ -69,20 +69,20 @@ Public Class frmTerminalServicesReports
         MyBase.OnLoad(e)
         m_blnWindowMaximized = False
         Me.Size = New Size(750, 365)
-        Dim bm As Bitmap = CType(MyServices.Forms.mdiEVRENO.img16by16.Images("reportwindow"), Bitmap)
+        Dim bm As Bitmap = CType(MyServices.Forms.MainForm.img16by16.Images("reportwindow"), Bitmap)
         Me.Icon = System.Drawing.Icon.FromHandle(bm.GetHicon())
-        grdReportData.ContextMenuStrip = MyServices.Forms.mdiEVRENO.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
         ' DomainName must not be Nothing, or ToUpper throws.
         Me.Text = c_WindowCaption & " - " & m_strDomainName.ToUpper
         ' Paired with the decrement in FormClosed. InvalidateMDIToolBar disables the MDI menu
         ' items when this count is zero.
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
-        MainToolStrip.ImageList = MyServices.Forms.mdiEVRENO.img16by16
+        MainToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
         Refreshdata.ImageKey = "Refreshdata"
         Export.ImageKey = "export"
         Preview.ImageKey = "preview"
         Email.ImageKey = "email"
-        tbrAdvFilter.ImageList = MyServices.Forms.mdiEVRENO.ImgFilter
+        tbrAdvFilter.ImageList = MyServices.Forms.MainForm.ImgFilter
         newfilter.ImageKey = "newfilter"
         editfilter.ImageKey = "editfilter"
         deletefilter.ImageKey = "deletefilter"
@@ -100,7 +100,7 @@ Public Class frmTerminalServicesReports
         lblReportStatus.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000018)
         lblReportFilterStatus.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000018)
         lblReportStatus.Cursor = System.Windows.Forms.Cursors.Default
-        ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.mdiEVRENO.ImgFilter)
+        ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.MainForm.ImgFilter)
         grdReportData.Columns.Clear()
         grdReportData.ColumnCount = 0
         HelpToolTip.SetToolTip(txtValue, "Example 1: *Servers Example 2: AD?User*")
@@ -114,7 +114,7 @@ Public Class frmTerminalServicesReports
         If m_colCurrentAdvancedFiltersList Is Nothing Then m_colCurrentAdvancedFiltersList = New Collection
         ' Email is shown only for non-free licenses. EnableControls additionally enables it only
         ' for licensed ones.
-        If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.ltFree Then
+        If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard Then
             Me.Email.Visible = False
         Else
             Me.Email.Visible = True
@@ -184,21 +184,21 @@ Public Class frmTerminalServicesReports
             ' domain. CType to Integer throws OverflowException above Integer.MaxValue.
             Dim ErrorCount As Long = ReportFunctions.GetReportCollectionErrorRecordCount("tblError", Me.ReportDatabaseName, m_strHostName, m_strDomainName, "tsreports")
 
-            ReportFunctions.UpdateReportInfoObject(m_strHostName, m_strDomainName, "tsreports", Me.ReportDatabaseName, strErrorMessage, CType(ErrorCount, Integer), CType(ErrorCount, Integer), "tsreports", Common.ReportTypeEnum.rtTerminalServices, Nothing)
+            ReportFunctions.UpdateReportInfoObject(m_strHostName, m_strDomainName, "tsreports", Me.ReportDatabaseName, strErrorMessage, CType(ErrorCount, Integer), CType(ErrorCount, Integer), "tsreports", Common.ReportTypeEnum.ReportTypeTerminalServicesReport, Nothing)
             If ErrorCount <> 0 Then
                 If ReportConstants.gobjReportInfoMGR.GetReportInfoObject("tsreports", objReportErrorRecord) Then
                     ReportFunctions.ShowErrorDialog(objReportErrorRecord)
                 End If
             End If
 
-            If ReportFunctions.ISCustomized("tsreports", Common.ReportTypeEnum.rtTerminalServices) = True Then
+            If ReportFunctions.ISCustomized("tsreports", Common.ReportTypeEnum.ReportTypeTerminalServicesReport) = True Then
                 Me.Tag = "C"
                 ' The FROM part is taken from the first occurrence of "from" to the end. For
                 ' "Select a, b from T where x" it yields "from T where x". A field name containing
                 ' that text earlier in the query would move the cut. If "from" is absent, InStr
                 ' returns 0 and Mid raises an ArgumentException.
                 strFromClause = Mid(strReportQuery, InStr(strReportQuery, "from"))
-                If ReportFunctions.GetCustomViewSelectedFields("tsreports", Common.ReportTypeEnum.rtTerminalServices, strCommaSeperatedFields) Then
+                If ReportFunctions.GetCustomViewSelectedFields("tsreports", Common.ReportTypeEnum.ReportTypeTerminalServicesReport, strCommaSeperatedFields) Then
                     strReportQuery = "Select distinct " & strCommaSeperatedFields & Space(1) & strFromClause
                 End If
             Else
@@ -255,7 +255,7 @@ Public Class frmTerminalServicesReports
             If LoadSavedFilterInfoFromCollection(m_colCurrentAdvancedFiltersList, "tsreports", objAdvancedFilter) Then
                 strAppliedFilterName = objAdvancedFilter.SavedFilterName
                 If Not String.IsNullOrEmpty(strAppliedFilterName) Then
-                    blnSavedFilterValid = ReportFunctions.IsSavedFilterValid(strAppliedFilterName, Common.ReportTypeEnum.rtTerminalServices, Me.ReportDatabaseName, Me.m_strCurrentTerminalServicesReportSelectQuery, Me.m_strDomainName, Me.m_CurrentConnectionID, "tsreports")
+                    blnSavedFilterValid = ReportFunctions.IsSavedFilterValid(strAppliedFilterName, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, Me.ReportDatabaseName, Me.m_strCurrentTerminalServicesReportSelectQuery, Me.m_strDomainName, Me.m_CurrentConnectionID, "tsreports")
                     If Not blnSavedFilterValid Then objAdvancedFilter.SavedFilterName = String.Empty
                 Else
                     strQuickFilterCondition = objAdvancedFilter.QuickFilterCondition
@@ -273,7 +273,7 @@ Public Class frmTerminalServicesReports
             End If
             ' This runs after the validation above, so cleared filters are not reapplied.
             ' Reapplying happens only when a report info object exists for "tsreports".
-            Me.SetReportProperty("tsreports", blnSavedFilterApplied, Common.ReportTypeEnum.rtTerminalServices)
+            Me.SetReportProperty("tsreports", blnSavedFilterApplied, Common.ReportTypeEnum.ReportTypeTerminalServicesReport)
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             If Not String.IsNullOrEmpty(strAppliedFilterName) Then
                 If Not blnSavedFilterValid Then
@@ -311,7 +311,7 @@ Public Class frmTerminalServicesReports
         On Error Resume Next
         Dim blnRefreshData As Boolean
         Dim blnEnable As Boolean
-        Dim objMDIForm As MainForm = MyServices.Forms.mdiEVRENO
+        Dim objMDIForm As MainForm = MyServices.Forms.MainForm
         If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons = True Then
             With objMDIForm
                 .mnuFileConnectAs.Enabled = False
@@ -391,7 +391,7 @@ Public Class frmTerminalServicesReports
             ' The placeholder is added only when GetSavedFilters succeeds and returns an array.
             ' Otherwise the combo stays empty, and EnableAdvancedFilterButtons keeps edit, delete
             ' and apply disabled.
-            If objAdvancedFilterControl.GetSavedFilters("tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.rtTerminalServices, arrAdvancedFiltersList) Then
+            If objAdvancedFilterControl.GetSavedFilters("tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, arrAdvancedFiltersList) Then
                 If Not IsNothing(arrAdvancedFiltersList) Then
                     i = cboAdvancedFilters.Items.Add("--No Filter Applied--")
                     VB6.SetItemData(cboAdvancedFilters, 0, -1)
@@ -457,7 +457,7 @@ Public Class frmTerminalServicesReports
         Dim objAdvancedFilter As ReportFilter = Nothing
         Dim strQuickFilterCondition As String
         Dim strSavedFilterName As String
-        If enmReportType = Common.ReportTypeEnum.rtTerminalServices Then
+        If enmReportType = Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
             If LoadSavedFilterInfoFromCollection(colAdvancedFilters, strReportID, objAdvancedFilter) Then
                 strSavedFilterName = objAdvancedFilter.SavedFilterName
                 UpdateFilterStatusCaption(objAdvancedFilter)
@@ -594,7 +594,7 @@ Public Class frmTerminalServicesReports
             customize.Enabled = blnAllowEmailAndExport
             Preview.Enabled = blnAllowEmailAndExport
             Export.Enabled = blnAllowEmailAndExport
-            If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.ltLicensed Then Email.Enabled = blnAllowEmailAndExport Else Me.Email.Enabled = False
+            If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeAdvanced Then Email.Enabled = blnAllowEmailAndExport Else Me.Email.Enabled = False
             Me.FindTextBox.Enabled = blnAllowEmailAndExport
             FindDataButton.Enabled = blnAllowEmailAndExport
             Me.FindLabel.Enabled = blnAllowEmailAndExport
@@ -610,14 +610,14 @@ Public Class frmTerminalServicesReports
         Try
             Me.m_clsReportFilters = Nothing
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-            MyServices.Forms.mdiEVRENO.sbrMain.Items("msg").Text = "Performing cleanup..."
+            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
             ReportConstants.gobjConnectionMGR.RemoveConnection(Me.m_CurrentConnectionID)
             ReleaseGroupsAdvancedFilters(m_colCurrentAdvancedFiltersList)
             ' The count is decremented before InvalidateMDIToolBar, so that the last window
             ' closing reaches the zero branch and disables the MDI menu items.
             ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount - 1
             InvalidateMDIToolBar(False)
-            MyServices.Forms.mdiEVRENO.sbrMain.Items("msg").Text = String.Empty
+            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         Catch ex As Exception
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "frmTerminalServiceReports", "FormClosed", "")
@@ -681,7 +681,7 @@ Public Class frmTerminalServicesReports
                 m_strCustomizedFromClause = " where" & "(" & strFilter & ")"
             End If
 
-            ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.rtTerminalServices, grdReportData)
+            ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.ReportTypeTerminalServicesReport, grdReportData)
             ReportFunctions.FillDGridEx(grdReportData, strSelect, ReportDatabaseName, Nothing, DataGridViewColumnSortMode.Automatic, False)
 
             'Export and Email
@@ -723,7 +723,7 @@ Public Class frmTerminalServicesReports
                 ' host, because the report table can hold data from other connections.
                 strApplieFilterCriteria = " where [DomainName]=" & ReportFunctions.Quotes(strDomainName) & " And [HostName]=" & ReportFunctions.Quotes(strHostName)
                 objAdvancedFilterHandler.SetInfo(SavedFilterManager.FilterProperty.FilterPropertySQLWhereClause, strApplieFilterCriteria)
-                If objAdvancedFilterHandler.GetSQLQueryOfFilter(cboAdvancedFilters.Text, "tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.rtTerminalServices, strFilterSQLQuery, True) Then
+                If objAdvancedFilterHandler.GetSQLQueryOfFilter(cboAdvancedFilters.Text, "tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, strFilterSQLQuery, True) Then
                     m_strCustomizedFromClause = Mid(strFilterSQLQuery, InStr(strFilterSQLQuery, "where"))
                     ' The appended "AND 1=2" lets the query compile and run against the report
                     ' table while returning no rows, so success only proves the filter's fields
@@ -744,7 +744,7 @@ Public Class frmTerminalServicesReports
                         If cboField.Items.Count > 0 Then cboField.SelectedIndex = 0
                         If cboOperator.Items.Count > 0 Then cboOperator.SelectedIndex = 0
                         txtValue.Text = String.Empty
-                        ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.rtTerminalServices, grdReportData)
+                        ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.ReportTypeTerminalServicesReport, grdReportData)
                         ' Columns chosen in this session through the column dialog take precedence
                         ' over the stored custom view.
                         If m_blnIsCustomized = True Then
@@ -752,10 +752,10 @@ Public Class frmTerminalServicesReports
                             strFilterClause = Mid(strFilterSQLQuery, InStr(strFilterSQLQuery, "from"))
                             If Not String.IsNullOrEmpty(m_strCustomizedSelectedFields) Then strFilterSQLQuery = "Select distinct " & m_strCustomizedSelectedFields & Space(1) & strFilterClause
                         Else
-                            If ReportFunctions.ISCustomized("tsreports", Common.ReportTypeEnum.rtTerminalServices) = True Then
+                            If ReportFunctions.ISCustomized("tsreports", Common.ReportTypeEnum.ReportTypeTerminalServicesReport) = True Then
                                 Me.Tag = "C"
                                 strFilterClause = Mid(strFilterSQLQuery, InStr(strFilterSQLQuery, "from"))
-                                If ReportFunctions.GetCustomViewSelectedFields("tsreports", Common.ReportTypeEnum.rtTerminalServices, strFields) = True Then
+                                If ReportFunctions.GetCustomViewSelectedFields("tsreports", Common.ReportTypeEnum.ReportTypeTerminalServicesReport, strFields) = True Then
                                     strFilterSQLQuery = "Select distinct " & strFields & Space(1) & strFilterClause
                                 End If
                             Else
@@ -882,16 +882,16 @@ Public Class frmTerminalServicesReports
             End If
             objCustomizeDialog.IsDirty = False
             objCustomizeDialog.ReportID = "tsreports"
-            objCustomizeDialog.ReportType = Common.ReportTypeEnum.rtTerminalServices
+            objCustomizeDialog.ReportType = Common.ReportTypeEnum.ReportTypeTerminalServicesReport
             Cstmizefrm = New frmCustomView
             Cstmizefrm.CustomViewSelectionInfo = objCustomizeDialog
-            Cstmizefrm.ShowDialog(MyServices.Forms.mdiEVRENO)
+            Cstmizefrm.ShowDialog(MyServices.Forms.MainForm)
             If objCustomizeDialog.IsDirty = True Then
                 If Not String.IsNullOrEmpty(objCustomizeDialog.CommaSeperatedSelectedFieldList) Then strNewView = "Select distinct " & objCustomizeDialog.CommaSeperatedSelectedFieldList & " from " & m_strCurrentTerminalServicesReportSelectQuery
                 ' The current WHERE clause from a quick or saved filter is appended, so changing
                 ' columns keeps the filter.
                 If Not String.IsNullOrEmpty(m_strCustomizedFromClause) Then strNewView = strNewView & " " & m_strCustomizedFromClause
-                ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.rtTerminalServices, grdReportData)
+                ReportFunctions.SetGridPropertiesForTabType(Common.ReportTypeEnum.ReportTypeTerminalServicesReport, grdReportData)
                 ReportFunctions.FillDGridEx(grdReportData, strNewView, ReportDatabaseName, Nothing, DataGridViewColumnSortMode.Automatic, False)
                 'Retain the quick filter selection
                 Dim strSavedFilterField, strSavedFilterfilter, strSavedFiltervalue As String
@@ -996,30 +996,30 @@ Public Class frmTerminalServicesReports
     Private Sub grdReportData_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         ' The Apps key opens the context menu at the grid's top-left corner.
         If e.KeyCode = Keys.Apps Then
-            ShowContextMenuForControl(Common.enumSourceControl.cCONTROL, Nothing, 0, 0)
+            ShowContextMenuForControl(Common.enumSourceControl.SourceControlGrid, Nothing, 0, 0)
         End If
     End Sub
 
     Private Sub MSHGrid1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles grdReportData.MouseDown
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
-            ShowContextMenuForControl(Common.enumSourceControl.cCONTROL, Nothing, e.X, e.Y)
+            ShowContextMenuForControl(Common.enumSourceControl.SourceControlGrid, Nothing, e.X, e.Y)
         End If
     End Sub
 
     Private Sub ShowContextMenuForControl(ByRef objControlType As Common.enumSourceControl, Optional ByRef trNode As System.Windows.Forms.TreeNode = Nothing, Optional ByRef i As Single = 0, Optional ByRef j As Single = 0)
         Dim pt As System.Drawing.Point
-        If objControlType = Common.enumSourceControl.cTREE Then
-        ElseIf objControlType = Common.enumSourceControl.cCONTROL Then
+        If objControlType = Common.enumSourceControl.SourceControlTreeView Then
+        ElseIf objControlType = Common.enumSourceControl.SourceControlGrid Then
             ' These changes are made on the MDI form's shared menu, so they stay in effect for
             ' other windows that show it.
-            MyServices.Forms.mdiEVRENO.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator2.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridSeparator1.Visible = False
-            MyServices.Forms.mdiEVRENO.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.mdiEVRENO.ViewSeparator.Visible = True
-            MyServices.Forms.mdiEVRENO.ToolsMenuItem2.Visible = True
+            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
+            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
+            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            MyServices.Forms.MainForm.ViewSeparator.Visible = True
+            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = True
             grdReportData.Focus()
             pt = New System.Drawing.Point(CInt(i), CInt(j))
             Me.grdReportData.ContextMenuStrip.Show(Me.grdReportData, pt)
@@ -1050,7 +1050,7 @@ Public Class frmTerminalServicesReports
                             ' those attributes. An empty result means the database file is
                             ' missing, and neither edit nor new proceeds.
                             If Not Len(Dir(ReportDatabaseName, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) = 0 Then
-                                If ReportFunctions.IsSavedFilterValid(cboAdvancedFilters.Text, Common.ReportTypeEnum.rtTerminalServices, Me.ReportDatabaseName, Me.m_strCurrentTerminalServicesReportSelectQuery, Me.m_strDomainName, Me.m_CurrentConnectionID, "tsreports") Then
+                                If ReportFunctions.IsSavedFilterValid(cboAdvancedFilters.Text, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, Me.ReportDatabaseName, Me.m_strCurrentTerminalServicesReportSelectQuery, Me.m_strDomainName, Me.m_CurrentConnectionID, "tsreports") Then
                                     blnActiveFilterValid = True
                                 Else
                                     MsgBox("The filter " & ReportFunctions.Quotes(cboAdvancedFilters.Text) & " is no longer valid for this report. The filter cannot be edited. Delete this filter and create a new filter.", MsgBoxStyle.Exclamation, "EVRENO")
@@ -1073,7 +1073,7 @@ Public Class frmTerminalServicesReports
             objAdvancedFilterInfo.DomainName = strDomainName
             objAdvancedFilterInfo.HostName = strHostName
             objAdvancedFilterInfo.ReportID = "tsreports"
-            objAdvancedFilterInfo.ReportType = Common.ReportTypeEnum.rtTerminalServices
+            objAdvancedFilterInfo.ReportType = Common.ReportTypeEnum.ReportTypeTerminalServicesReport
             objUserTerminalServicesADReport = New TerminalServices(m_strHostName, m_strDomainName, m_UserName, m_Password)
             objAdvancedFilterInfo.ReportDatabaseName = ReportDatabaseName
             objAdvancedFilterInfo.ReportID = "tsreports"
@@ -1114,7 +1114,7 @@ Public Class frmTerminalServicesReports
                             objAdvancedFilterInfo.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit
                             objAdvancedFilterControl = New SavedFilterManager
                             objAdvancedFilterControl.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, Common.CurrentPath(""))
-                            objAdvancedFilterControl.GetSavedFilterType(cboAdvancedFilters.Text, objAdvancedFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.rtTerminalServices, enmFilterType)
+                            objAdvancedFilterControl.GetSavedFilterType(cboAdvancedFilters.Text, objAdvancedFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, enmFilterType)
                             If Not enmFilterType = SavedFilterManager.FilterCategory.FilterTypeUnknown Then
                                 objAdvancedFilterInfo.FilterType = enmFilterType
                                 objAdvancedFilterControl = Nothing
@@ -1145,14 +1145,14 @@ Public Class frmTerminalServicesReports
                 If VB6.GetItemData(Me.cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objAdvancedFilterControl = New SavedFilterManager
                     objAdvancedFilterControl.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, Common.CurrentPath(""))
-                    objAdvancedFilterControl.GetSavedFilterType(cboAdvancedFilters.Text, objAdvancedFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.rtTerminalServices, enmFilterType)
+                    objAdvancedFilterControl.GetSavedFilterType(cboAdvancedFilters.Text, objAdvancedFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, enmFilterType)
                     ' Only user-defined filters can be deleted. Built-in and unknown types get a
                     ' message. After a deletion, the stored saved name is cleared and the whole
                     ' report is re-collected.
                     If enmFilterType = SavedFilterManager.FilterCategory.FilterTypeUserDefinedObjectReportFilter Then
                         If MsgBox("Do you want to delete the filter " & ReportFunctions.Quotes(cboAdvancedFilters.Text) & "?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
                             objAdvancedFilterControl.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, Common.CurrentPath(""))
-                            If objAdvancedFilterControl.DeleteFilter(cboAdvancedFilters.Text, "tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.rtTerminalServices) Then
+                            If objAdvancedFilterControl.DeleteFilter(cboAdvancedFilters.Text, "tsreports", SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport) Then
                                 LoadCurrentAdvancedFiltersList(cboAdvancedFilters)
                                 m_strCustomizedFromClause = String.Empty
                             End If

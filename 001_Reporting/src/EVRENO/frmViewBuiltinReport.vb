@@ -106,7 +106,7 @@ Public Class frmViewBuiltinReport
 
         mblnIsFormActivation = False
         mblnDCWasSelected = False
-        _tvwReports.ImageList = My.Forms.mdiEVRENO.img16by16
+        _tvwReports.ImageList = My.Forms.MainForm.img16by16
         mblnViewResultsAtStepOne = False
         mblnDCWasTested = False
         ' ###############################################################################################
@@ -259,7 +259,7 @@ Public Class frmViewBuiltinReport
         Dim strReportDescription As String
 
         Try
-            objTreeView.ImageList = My.Forms.mdiEVRENO.img16by16
+            objTreeView.ImageList = My.Forms.MainForm.img16by16
             objTreeView.Nodes.Clear()
             objADProbeSecurity = New EVRENOManager60.ADObjectInfoBase
 
@@ -1479,7 +1479,7 @@ GoToBrowseContainerClickError:
         Catch exp As System.ExecutionEngineException
         Finally
 
-            My.Forms.frmDomainSelection = Nothing
+            My.Forms.DomainSelectionForm = Nothing
             objDomainSelectionInfo = Nothing
             If Not IsNothing(varBaseDN) Then
                 varBaseDN = Nothing
@@ -1504,9 +1504,9 @@ GoToBrowseContainerClickError:
 
                 If Not (mobjColContainerInfoList Is Nothing) Then
                     If mobjColContainerInfoList.GetContainerInfoObject(strContainerDN, objContainerInfo) Then
-                        My.Forms.frmContainerOptions.ContainerInfoObject = objContainerInfo
-                        My.Forms.frmContainerOptions.ShowDialog()
-                        My.Forms.frmContainerOptions = Nothing
+                        My.Forms.ContainerOptionsForm.ContainerInfoObject = objContainerInfo
+                        My.Forms.ContainerOptionsForm.ShowDialog()
+                        My.Forms.ContainerOptionsForm = Nothing
                         UpdateContainerSettings(objContainerInfo)
                     End If
 

@@ -69,7 +69,7 @@ Partial Public Class frmQuickReports
             udUserDefinedFilterInfoClass.DomainName = strDomainName
             udUserDefinedFilterInfoClass.HostName = strLoggedOnHostName
             udUserDefinedFilterInfoClass.ReportID = strReportID
-            udUserDefinedFilterInfoClass.ReportType = ReportTypeEnum.DataBrowsing
+            udUserDefinedFilterInfoClass.ReportType = ReportTypeEnum.ReportTypeObjectQuickReports
             strProgID = ReportFunctions.GetProgIDClassNameForTab(tvwEnterprise.SelectedNode.Parent.Text)
             objReportsClass = New EVRENOManager60.QuickReports
             objReportsClass.AppPath = CurrentPath("")
@@ -139,7 +139,7 @@ Partial Public Class frmQuickReports
                             udUserDefinedFilterInfoClass.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit
                             objSavedFilter = New SavedFilterManager
                             objSavedFilter.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
-                            objSavedFilter.GetSavedFilterType(cboAdvancedFilters.Text, udUserDefinedFilterInfoClass.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.DataBrowsing, udObjectFilterType)
+                            objSavedFilter.GetSavedFilterType(cboAdvancedFilters.Text, udUserDefinedFilterInfoClass.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectQuickReports, udObjectFilterType)
                             If udObjectFilterType <> SavedFilterManager.FilterCategory.FilterTypeUnknown Then
                                 udUserDefinedFilterInfoClass.FilterType = udObjectFilterType
                                 objSavedFilter = Nothing
@@ -168,7 +168,7 @@ Partial Public Class frmQuickReports
                 If GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objSavedFilter = New SavedFilterManager
                     objSavedFilter.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
-                    objSavedFilter.GetSavedFilterType(cboAdvancedFilters.Text, udUserDefinedFilterInfoClass.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.DataBrowsing, udObjectFilterType)
+                    objSavedFilter.GetSavedFilterType(cboAdvancedFilters.Text, udUserDefinedFilterInfoClass.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectQuickReports, udObjectFilterType)
                     If udObjectFilterType = SavedFilterManager.FilterCategory.FilterTypeUserDefinedObjectReportFilter Then
                         If MsgBox("Do you want to delete the filter " & ReportFunctions.Quotes(cboAdvancedFilters.Text) & "?", vbYesNo Or vbQuestion) = vbYes Then
                             objSavedFilter.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
@@ -266,7 +266,7 @@ Partial Public Class frmQuickReports
                 strQuery = strQuery & " And (" & strQuickReportQuery & ")"
             End If
 
-            ReportFunctions.SetGridPropertiesForTabType(ReportTypeEnum.DataBrowsing, grdReportData)
+            ReportFunctions.SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectQuickReports, grdReportData)
             ReportFunctions.FillDGridEx(grdReportData, strQuery, GridSortKey, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
 
             ShowDataOrNoDataMessage()

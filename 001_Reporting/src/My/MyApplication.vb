@@ -12,7 +12,7 @@ Partial Friend Class MyApplication
     End Sub
 
     Protected Overrides Sub OnCreateMainForm()
-        Me.MainForm = My.Forms.mdiEVRENO
+        Me.MainForm = My.Forms.MainForm
     End Sub
 
     Private Sub MyApplication_Startup(ByVal sender As Object, ByVal e As Microsoft.VisualBasic.ApplicationServices.StartupEventArgs) Handles Me.Startup

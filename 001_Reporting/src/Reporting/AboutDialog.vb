@@ -28,7 +28,7 @@ Friend Class AboutDialog
     End Sub
 
     Private Sub cmdLicAgreement_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdLicAgreement.Click
-        My.Forms.frmLicense.ShowDialog()
+        My.Forms.LicenseForm.ShowDialog()
     End Sub
 
     Private Sub cmdLicActivate_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdActivate.Click
@@ -55,7 +55,7 @@ Friend Class AboutDialog
 
     Private Sub frmAbout_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
-        Icon = My.Forms.mdiEVRENO.Icon
+        Icon = My.Forms.MainForm.Icon
 
         ' Set the RichTextBox background to the form's background
         txtLicenseInfo.BackColor = Me.BackColor

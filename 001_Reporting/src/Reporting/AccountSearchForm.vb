@@ -115,7 +115,7 @@ Friend Class AccountSearchForm
         If UsersOption.Checked Then
             FiltersGroup.Enabled = True
             OkButton.Enabled = True
-            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.USERS
+            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.User
             FillUserAttributesToTheCombobox()
             ' Index 0 is the "--Select--" placeholder. If attributesCollection is Nothing the
             ' combo stays empty and this index is out of range.
@@ -130,7 +130,7 @@ Friend Class AccountSearchForm
         If ComputersOption.Checked Then
             FiltersGroup.Enabled = True
             OkButton.Enabled = True
-            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.COMPUTERS
+            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.Computer
             FillComputerAttributesToTheCombobox()
             AttributesComboBox.SelectedIndex = 0
         End If
@@ -143,7 +143,7 @@ Friend Class AccountSearchForm
         If GroupsOption.Checked Then
             FiltersGroup.Enabled = True
             OkButton.Enabled = True
-            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.GROUPS
+            _selectedAcctType = EVRENOManager60.Support.Common.AccountType.Group
             FillGroupAttributesToTheCombobox()
             AttributesComboBox.SelectedIndex = 0
         End If

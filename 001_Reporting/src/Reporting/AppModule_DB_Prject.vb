@@ -7,7 +7,7 @@ Friend Class ReportProgressController
     Private mblnDialogShown As Boolean 'shows or hides the progress
     Public Event onReportCollectionCanceled As ReportCollectionCanceledHandler 'Event called when cancel is clicked
     'Object of the progress form
-    Private WithEvents objProgressDlg As ProgressForm
+    Private WithEvents objProgressDlg As frmFindProgressDialog
     Private mblnShowCancel As Boolean 'To show or hide cancel button
     Private mblnCancelButtonEnabled As Boolean 'To enable or disable the cancel button
     Private mblnCancelButtonVisible As Boolean

@@ -35,7 +35,7 @@ Friend Class BuiltinFilterLoader
         AllBuiltinFilters = VB6.CopyArray(oADobjectinfo.GetListofBuiltinFilters())
         If IsNothing(AllBuiltinFilters) = False Then
             oFilterObj = New SavedFilterManager
-            oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath())
+            oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
             ' Path and edit mode are set once for all saves; the per-report properties are set
             ' again before every save.
             oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyEditMode, SavedFilterManager.FilterEditMode.SavedFilterModeNew)
@@ -64,7 +64,7 @@ Friend Class BuiltinFilterLoader
 
                     oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyReportID, ReportID)
                     oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyReportTableName, FilterReportTableName)
-                    oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyReportType, EVRENOManager60.Support.Common.ReportTypeEnum.EVRENOSchemaReports)
+                    oFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyReportType, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport)
 
                     oFilterObj.SaveFilterFromArray(FilterName, AllFilters, strAppDefObjectReportFilter, SavedFilterManager.FilterCategory.FilterTypeAppDefinedObjectReportFilter)
                 Next

@@ -401,9 +401,9 @@ Partial Friend Class BuiltinReportForm
             Me.preview.Enabled = False
             Me.export.Enabled = False
             Me.email.Enabled = False
-            Me.Save.Enabled = False
-            Me.copy.Enabled = False
-            Me.findit.Enabled = False
+            Me.tbrFindValue.Enabled = False
+            Me.tbrFindLabel.Enabled = False
+            Me.FindData.Enabled = False
         Else
             'Set flags in one go for subsequent use
             blnRowCountGreaterThanOne = IsReportNodeSelected
@@ -419,15 +419,15 @@ Partial Friend Class BuiltinReportForm
             Me.preview.Enabled = blnEnableButton
             Me.export.Enabled = blnEnableButton
             Me.email.Enabled = blnEnableButton
-            Me.Save.Enabled = blnEnableButton
-            Me.copy.Enabled = blnEnableButton
-            Me.findit.Enabled = blnEnableButton
+            Me.tbrFindValue.Enabled = blnEnableButton
+            Me.tbrFindLabel.Enabled = blnEnableButton
+            Me.FindData.Enabled = blnEnableButton
         End If
         'Set the background color to match the enabled state
-        If Save.Enabled Then
-            Save.BackColor = SystemColors.Window
+        If tbrFindValue.Enabled Then
+            tbrFindValue.BackColor = SystemColors.Window
         Else
-            Save.BackColor = SystemColors.Control
+            tbrFindValue.BackColor = SystemColors.Control
         End If
 
     End Sub
@@ -507,7 +507,7 @@ Partial Friend Class BuiltinReportForm
         objFilterMGR.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
         If objFilterMGR.GetSavedFilters(CurrentReportID,
                                         SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID,
-                                        ReportTypeEnum.CUSTOMREPORT_TYPE,
+                                        ReportTypeEnum.ReportTypeObjectBasedCustomReport,
                                         strSavedFilterItems) Then
             If Not IsNothing(strSavedFilterItems) Then
                 ' Index 0 is the no-filter entry with item data -1. Saved filters follow with item
@@ -652,7 +652,7 @@ ErrHandler:
                     ' The filter name is set as combo text and the apply handler is called
                     ' directly, as a click would.
                     cboAdvancedFilters.Text = strSeqFilterValue
-                    cmdApplyAdvFilter_Click(cmdApplyAdvFilter, New System.EventArgs())
+                    cboAdvancedFilters_SelectedIndexChanged(cmdApplyAdvFilter, New System.EventArgs())
                 Else
                     strQuickFilter = objFilter.QuickFilterCondition
                     If Not String.IsNullOrEmpty(strQuickFilter) Then
@@ -750,7 +750,7 @@ ErrHandler:
             InvalidateMDIToolBar(False)
 
             ' Clear the Message in the main status bar
-            My.Forms.mdiEVRENO.sbrMain.Items("msg").Text = String.Empty
+            My.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
 
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 

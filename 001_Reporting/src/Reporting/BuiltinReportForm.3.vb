@@ -3,7 +3,7 @@ Imports Microsoft.VisualBasic.Compatibility
 Namespace Reporting
 Partial Friend Class BuiltinReportForm
     Inherits System.Windows.Forms.Form
-    Dim _reportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.SecurityReport_EXCEPTIONS
+    Dim _reportType As EVRENOManager60.Support.Common.ReportTypeEnum = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport
 
     Public WithEvents txtObjectName As System.Windows.Forms.TextBox
     Public WithEvents txtServerName As System.Windows.Forms.TextBox

@@ -116,8 +116,8 @@ Partial Friend Class BuiltinReportForm
                 report = New EVRENOManager60.BuiltinSecurityReports()
             End If
 
-            report.AppPath = EVRENOManager60.Support.Common.CurrentPath()
-            report.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath()
+            report.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+            report.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
             report.HostName = hostName
             report.TargetHostName = hostName
             report.DomainName = domainName
@@ -189,7 +189,7 @@ Partial Friend Class BuiltinReportForm
 
                         ' Reapplies the current filter through the apply button handler so the
                         ' report reflects the editor's changes.
-                        cmdApplyAdvFilter_Click(cmdApplyAdvFilter, New System.EventArgs())
+                        cboAdvancedFilters_SelectedIndexChanged(cmdApplyAdvFilter, New System.EventArgs())
                         UpdateAdvFilterControls(True)
                     End If
 
@@ -205,7 +205,7 @@ Partial Friend Class BuiltinReportForm
                             filterSettings.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit
 
                             Dim filterManager As New SavedFilterManager()
-                            filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath())
+                            filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
 
                             ' FilterTypeUnknown afterwards means no filter with this name was
                             ' found for the report, and the editor is not opened.
@@ -230,7 +230,7 @@ Partial Friend Class BuiltinReportForm
                                         cboAdvancedFilters.Text = filterSettings.FilterName
                                     End If
 
-                                    cmdApplyAdvFilter_Click(cmdApplyAdvFilter, New System.EventArgs())
+                                    cboAdvancedFilters_SelectedIndexChanged(cmdApplyAdvFilter, New System.EventArgs())
                                 End If
                             Else
                                 MsgBox("Unable to find the filter " + ReportFunctions.Quotes(cboAdvancedFilters.Text) + ".", MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "EVRENO")
@@ -249,7 +249,7 @@ Partial Friend Class BuiltinReportForm
                 Dim filterManager As SavedFilterManager
                 If (Compatibility.VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0) Then
                     filterManager = New SavedFilterManager()
-                    filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath())
+                    filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
 
                     filterManager.GetSavedFilterType(cboAdvancedFilters.Text, filterSettings.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, _reportType, filterCategory)
                     ' Only user-defined filters can be deleted; app-defined filters get an
@@ -257,7 +257,7 @@ Partial Friend Class BuiltinReportForm
                     If filterCategory = SavedFilterManager.FilterCategory.FilterTypeUserDefinedBuiltInReportFilter Then
                         If MsgBox("Do you want to delete the filter " + ReportFunctions.Quotes(cboAdvancedFilters.Text) + "?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) = MsgBoxResult.Yes Then
 
-                            filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath())
+                            filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
                             ' The list is reloaded only when the delete succeeds; the state reset
                             ' below runs after any confirmed delete.
                             If filterManager.DeleteFilter(cboAdvancedFilters.Text, CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, _reportType) Then

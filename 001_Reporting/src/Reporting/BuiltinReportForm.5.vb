@@ -123,7 +123,7 @@ Partial Friend Class BuiltinReportForm
                         cboOperator.SelectedIndex = 0
                     End If
                     txtValue.Text = String.Empty
-                    SetGridPropertiesForTabType(ReportTypeEnum.TabTypeUser, grdReportData)
+                    SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectBasedBuiltinReport, grdReportData)
 
                     ' Tag "C" marks the grid as showing a customized field list. It is cleared
                     ' below when the report is not customized.
@@ -322,7 +322,7 @@ Partial Friend Class BuiltinReportForm
                     End If
                 End If
             End If
-            SetGridPropertiesForTabType(ReportTypeEnum.TabTypeUser, grdReportData)
+            SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectBasedBuiltinReport, grdReportData)
             If _reportTypeKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
                 FillDGridEx(grdReportData, strSQL, _builtinFilterPath, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
             Else
@@ -379,8 +379,8 @@ Partial Friend Class BuiltinReportForm
         ' Enter runs the search, and focus then returns to the find box.
         If KeyAscii = 13 Then
             grdReportData.Focus()
-            FindCmd_Click(SearchCommand, New System.EventArgs())
-            txtFind.Focus()
+            FindCmd_Click(FindData, New System.EventArgs())
+            tbrFindValue.Focus()
         End If
         eventArgs.KeyChar = Chr(KeyAscii)
         If KeyAscii = 0 Then
@@ -397,11 +397,11 @@ Partial Friend Class BuiltinReportForm
             ' Earlier highlights are always reset, so an empty search just clears them.
             .DefaultCellStyle.BackColor = CELL_DEFAULT_BACK_COLOR
             ClearGridDefaultBackColor(objTableView, CELL_DEFAULT_BACK_COLOR)
-            If Len(Trim(txtFind.Text)) = 0 Then
+            If Len(Trim(tbrFindValue.Text)) = 0 Then
             Else
                 ' The search runs only with non-blank text and at least one row.
                 If .RowCount >= 1 Then
-                    Dim strFindText As String = Trim(txtFind.Text)
+                    Dim strFindText As String = Trim(tbrFindValue.Text)
                     Dim objSearcher As ReportSearcher = New ReportSearcher()
                     objSearcher.FindDataInReport(objTableView, strFindText)
                     objSearcher = Nothing
@@ -492,7 +492,7 @@ Partial Friend Class BuiltinReportForm
 
         If eventArgs.Button = System.Windows.Forms.MouseButtons.Right Then
             ' Only the right button opens the grid context menu.
-            Me.ShowGridContextMenu(enumSourceControl.secgrdActiveDirectorygrid, Nothing, eventArgs.X, eventArgs.Y)
+            Me.ShowGridContextMenu(enumSourceControl.SourceControlGrid, Nothing, eventArgs.X, eventArgs.Y)
         End If
 
     End Sub

@@ -12,8 +12,8 @@ Partial Friend Class BuiltinReportForm
     Private Sub ShowGridContextMenu(ByRef sourceControl As Support.Common.enumSourceControl, Optional ByRef node As TreeNode = Nothing, Optional ByRef x As Single = 0.0F, Optional ByRef y As Single = 0.0F)
         ' A grid source changes nothing. A tree source hides the insight and new-window items
         ' before showing the menu.
-        If sourceControl = Support.Common.enumSourceControl.GridSourceControl Then
-        ElseIf sourceControl = Support.Common.enumSourceControl.TreeSourceControl Then
+        If sourceControl = Support.Common.enumSourceControl.SourceControlGrid Then
+        ElseIf sourceControl = Support.Common.enumSourceControl.SourceControlTreeView Then
             MainForm.PopupGridInsightDetailsItem.Visible = False
             MainForm.PopupGridSeparator2.Visible = False
             MainForm.PopupGridInsightOptionsItem.Visible = False
@@ -114,7 +114,7 @@ Partial Friend Class BuiltinReportForm
                         End If
                     End If
                 End If
-                ReportFunctions.SetGridPropertiesForTabType(Support.Common.ReportTypeEnum.BuiltinReportType, grdReportData)
+                ReportFunctions.SetGridPropertiesForTabType(Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport, grdReportData)
                 If _reportTypeKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
                     ReportFunctions.FillDGridEx(grdReportData, SelectQuery, _builtinFilterPath, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
                 Else

@@ -46,7 +46,7 @@ Friend Class ConnectAsForm
         If String.Compare(sTemp, sCurUserName, True) = 0 Then
             sTemp = String.Empty
         End If
-        bRetVal = ReportFunctions.ADsOpenObject(sDomainName, sDCName, sTemp, sPassword, ReportConstants.MonikerType2.ADS_FAST_BIND, True, False, Nothing)
+        bRetVal = ReportFunctions.ADsOpenObject(sDomainName, sDCName, sTemp, sPassword, ReportConstants.MonikerType2.MonikerTypeLDAP, True, False, Nothing)
         ' If the bind fails, the dialog stays open and nothing is written to the shared settings.
         If Not bRetVal Then
             Exit Sub
@@ -108,7 +108,7 @@ Friend Class ConnectAsForm
     Private Sub Form_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         mbLoading = False
         mbFormLoaded = False
-		Dim bm As Bitmap = mdiEVRENO.img16by16.Images("password")
+		Dim bm As Bitmap = MainForm.img16by16.Images("password")
 		Me.Icon = Icon.FromHandle(bm.GetHicon)
 		txtUserName.Text = Environ("USERDOMAIN") & "\" & Environ("USERNAME")
     End Sub
@@ -205,12 +205,12 @@ Friend Class ConnectAsForm
         sTempDCName = ""
         cboPDC.Items.Clear()
 
-        mdiEVRENO.sbrMain.Items("msg").Text = "Enumerating domain controllers in " + ReportFunctions.Quotes(sDomainName) & "..."
+        MainForm.sbrMain.Items("msg").Text = "Enumerating domain controllers in " + ReportFunctions.Quotes(sDomainName) & "..."
         ReportFunctions.Zap("tblDCList", sServiceFilePath, "[Domain Name] = " + ReportFunctions.Quotes(sDomainName))
         ReportFunctions.Zap("tblError", sServiceFilePath, "")
         ReportFunctions.GetAllDomainControllersInDomain(sDomainName)
         lCount = ReportFunctions.GetRecordCount("tblError", sServiceFilePath, "")
-        mdiEVRENO.sbrMain.Items("msg").Text = String.Empty
+        MainForm.sbrMain.Items("msg").Text = String.Empty
 
         If lCount = 0 Then
 

@@ -11,7 +11,7 @@ Friend Class ConnectionDetails
     Public IsConnected As Boolean
     Public IsProfileSaved As Boolean
     Public IsServerInAccessible As Boolean
-    Public IDCInputOption As DcNameInputOption
+    Public IDCInputOption As DomainSelectionInfo.DcNameInputOption
     Public ConnectAs As Boolean
 End Class
 End Namespace

@@ -491,7 +491,7 @@ Friend Class ConnectionManager
             Dim intStatus As ConnectionStatus
             Dim intOption As ConnectionOption
             Dim strDC As String
-            Dim intDCInputOption As DcNameInputOption
+            Dim intDCInputOption As DomainSelectionInfo.DcNameInputOption
             Dim strDNSDCName As String
             Dim strDNSDomain As String
             Dim strDomainName As String

@@ -5,7 +5,7 @@ Friend Class ConnectionPropertiesForm
     Private Const mstrSource As String = "Connection Manager Properties"
     Private Const mcstrProperties As String = "Properties"
     Private Const mcstrValues As String = "Value"
-    Private mobjConInfo As clsThreadData
+    Private mobjConInfo As DomainSelectionInfo
 #Region "Form Events"
     Private Sub ConnectionPropertiesForm_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Call LoadProperties()
@@ -24,7 +24,7 @@ Friend Class ConnectionPropertiesForm
         Dim strCredential As String = String.Empty
         Dim strPassword As String = String.Empty
 
-        Dim objConInfo As New clsConnectionManager()
+        Dim objConInfo As New ConnectionManager()
         'To add columns
         If Not PropertiesGrid.Columns.Contains(mcstrProperties) Then
             PropertiesGrid.Columns.Add(mcstrProperties, mcstrProperties)
@@ -82,7 +82,7 @@ Friend Class ConnectionPropertiesForm
 #Region "To set the Object"
     Public WriteOnly Property DomainSelectionObject() As Object
         Set(ByVal Value As Object)
-            mobjConInfo = CType(Value, clsThreadData)
+            mobjConInfo = CType(Value, DomainSelectionInfo)
         End Set
     End Property
 #End Region
@@ -93,11 +93,11 @@ Friend Class ConnectionPropertiesForm
         Dim strDomainName As String = String.Empty
         Dim lpConnectionID As String = String.Empty
         Dim objProfileMember As ReportPropertyStore = Nothing
-        Dim objConnectionInfo As New clsThreadData()
+        Dim objConnectionInfo As New DomainSelectionInfo()
 
         Try
 
-            strConnectionID = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, piszDomainName, ServerName, piszUserName, piszCredential, CType(pintChoosedOption, ConnectionManager.ConnectionOption), clsThreadData.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+            strConnectionID = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, piszDomainName, ServerName, piszUserName, piszCredential, CType(pintChoosedOption, ConnectionManager.ConnectionOption), DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
             'Assign the output value to connection object id property of class connection
             objConnectionInfo.ConnectionObjectID = strConnectionID
 

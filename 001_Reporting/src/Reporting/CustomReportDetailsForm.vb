@@ -99,6 +99,40 @@ ErrorHandler:
         SetListViewStructure()
     End Sub
 
+    ' Lists the settings of a saved power search, one row per stored setting, from the table of
+    ' saved power searches in m_CustomDBName.
+    Private Sub LoadPowerSearchReportDetails(ByVal PowerSearchName As String, ByVal ReportType As ReportTypeEnum)
+        Dim Conn As Object = Nothing
+        Dim oCmd As Object
+        Dim resultSet As Object
+        Dim lstViewItem As System.Windows.Forms.ListViewItem
+
+        lvwCustomReportFields.Items.Clear()
+        If String.IsNullOrEmpty(PowerSearchName) Then Exit Sub
+        Try
+            If ReportFunctions.OpenConnection(Conn, CurrentPath(m_CustomDBName)) Then
+                oCmd = CreateObject("ADODB.Command")
+                oCmd.ActiveConnection = Conn
+                oCmd.CommandText = "SELECT * FROM [tblPowerSearchMain] WHERE [Power Search Name] = ?"
+                oCmd.Parameters.Append(oCmd.CreateParameter("p0", 202, 1, 255, PowerSearchName))
+                resultSet = oCmd.Execute()
+                If Not resultSet.EOF Then
+                    For Each objField As Object In resultSet.Fields
+                        If objField.Name <> "Power Search Name" And objField.Name <> "Description" Then
+                            lstViewItem = lvwCustomReportFields.Items.Add(objField.Name)
+                            lstViewItem.SubItems.Add(CStr(IIf(IsDBNull(objField.Value), String.Empty, objField.Value)))
+                        End If
+                    Next
+                End If
+                resultSet.Close()
+                ReportFunctions.CloseConnection(Conn)
+            End If
+        Catch ex As Exception
+            StartupHelpers.WriteToLog(Err.Number, ex.Message, "frmCustomReportDetails", "LoadPowerSearchReportDetails", "")
+            If Not Conn Is Nothing Then ReportFunctions.CloseConnection(Conn)
+        End Try
+    End Sub
+
     Private Sub LoadCustomReportDetails(ByRef CustomReportName As String)
         On Error GoTo ErrorHandler
 

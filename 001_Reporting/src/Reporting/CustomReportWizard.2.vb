@@ -239,7 +239,7 @@ Partial Friend Class CustomReportWizard
         objReportCriteriaCopy = _connectionSettings.ReportCriteria
 
         Select Case True
-            Case WizardMode = WizardEditModeEnum.CustomReportWisardModeForNewReport
+            Case WizardMode = WizardEditModeEnum.ModeCreate
                 ' A new report has no saved name yet, so the filter dialog gets this fixed name
                 ' instead of the text box.
                 strCustomReportName = "__@EVRENOVolatileFilter@__"
@@ -252,9 +252,9 @@ Partial Friend Class CustomReportWizard
         ' with empty criteria leaves the enum at its zero value.
         If String.IsNullOrEmpty(txtReportCriteria.Text) Then
             Select Case WizardMode
-                Case WizardEditModeEnum.CustomReportWisardModeForNewReport
+                Case WizardEditModeEnum.ModeCreate
                     eFilterOptions = ReportConstants.RfcDisposition.rfcDispositionCreateNew
-                Case WizardEditModeEnum.CustomReportWisardModeForModify
+                Case WizardEditModeEnum.ModeEdit
 
                     If String.IsNullOrEmpty(Trim$(strFilterCriteriaName)) Then
                         eFilterOptions = ReportConstants.RfcDisposition.rfcDispositionCreateNew

@@ -66,7 +66,7 @@ Partial Friend Class CustomReportWizard
             End If
             ' Duplicate and reserved-name checks apply only to new reports. In edit mode the name
             ' goes straight to the save calls.
-            If WizardMode = WizardEditModeEnum.WIZARD_NEWREPORT Then
+            If WizardMode = WizardEditModeEnum.ModeCreate Then
                 If ReportFunctions.IsCustomReportExists(CurrentPath("EVRENOCustom.src"), sReportName) Then
                     MsgBox("A custom report called " & ReportFunctions.Quotes(sReportName) & " already exists.", 48, "EVRENO")
                     If txtCustomReportName.Enabled Then txtCustomReportName.Focus()
@@ -92,12 +92,12 @@ Partial Friend Class CustomReportWizard
             ' The report name is passed as both the report ID and the display name.
             PopulateCriteria(_connectionSettings, _connectionSettings.IsDirty, _connectionSettings.ReportCriteria, _
                      sFilterCriteriaName, _connectionSettings.FieldList, _
-                     _connectionSettings.FieldDataTypeList, sReportName, sReportName, ReportTypeEnum.msCustomReports)
+                     _connectionSettings.FieldDataTypeList, sReportName, sReportName, ReportTypeEnum.ReportTypeObjectBasedCustomReport)
             ReportConstants.LockWindowUpdate(Me.Handle.ToInt32())
             Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
 
             asFields = GetSelectedAttributes()
-            If WizardMode = WizardEditModeEnum.WIZARD_NEWREPORT Then
+            If WizardMode = WizardEditModeEnum.ModeCreate Then
                 If Me.SaveCustomReport(sReportName, sDescription, _objectClassName, "9.0.00", CurrentPath("EVRENOCustom.src"), ReportConstants.CustomReportSource.CustomReportUserDefined) Then
                     If Me.SaveCustomReportDetails(sReportName, _objectClassName, lvwSelectedFields, _reportFields, asFields) Then
                         'Save the filters selected
@@ -143,7 +143,7 @@ Partial Friend Class CustomReportWizard
                 If Not _isInitialized Then
                     _isInitialized = True
                     LoadADObjectsToTree(tvwADObjects)
-                    If Me.WizardMode = WizardEditModeEnum.WIZARD_NEWREPORT Then
+                    If Me.WizardMode = WizardEditModeEnum.ModeCreate Then
                         If tvwADObjects.Nodes.Count > 0 Then
                             Me.tvwADObjects.SelectedNode = Me.tvwADObjects.Nodes(0)
                             ' The selection handler is invoked directly so the first object's
@@ -200,7 +200,7 @@ Partial Friend Class CustomReportWizard
                     LoadReportsForADObject(_adObjectDisplayName)
                     ' Saved fields are loaded after the available tabs, so the tab nodes they
                     ' belong to are already in the tree.
-                    If Me.WizardMode = WizardEditModeEnum.WIZARD_EDITREPORT Then
+                    If Me.WizardMode = WizardEditModeEnum.ModeEdit Then
                         LoadReportFields(Me.CustomReportName, CurrentPath("EVRENOCustom.src"))
                         LoadDynamicAttributes(Me.CustomReportName, CurrentPath("EVRENOCustom.src"), _attributeCount)
                     End If
@@ -231,7 +231,7 @@ Partial Friend Class CustomReportWizard
                         End If
                     End If
                 End If
-                If WizardMode = WizardEditModeEnum.WIZARD_EDITREPORT Then
+                If WizardMode = WizardEditModeEnum.ModeEdit Then
                     ' The saved filter is read only on the first visit to step 3. Later visits
                     ' keep the user's edits.
                     If Not _criteriaLoaded Then
@@ -249,7 +249,7 @@ Partial Friend Class CustomReportWizard
                 End If
                 fraReportCriteria.Visible = True
             Case 4
-                If Me.WizardMode = WizardEditModeEnum.WIZARD_NEWREPORT Then
+                If Me.WizardMode = WizardEditModeEnum.ModeCreate Then
                     If txtCustomReportName.Enabled Then txtCustomReportName.Focus()
                 Else
                     If txtCustomReportDesc.Enabled Then txtCustomReportDesc.Focus()

@@ -146,10 +146,10 @@ ErrHere:
         cmdBack.Text = "<&Back"
         cmdBack.Visible = True
         cmdClose.Text = "C&lose"
-        tvwADObjects.ImageList = My.Forms.mdiEVRENO.img16by16
-        tvwAvailableFields.ImageList = My.Forms.mdiEVRENO.img16by16
-        tvwAllAttributes.ImageList = My.Forms.mdiEVRENO.img16by16
-        cmdRemoveField.ImageList = My.Forms.mdiEVRENO.img16by16
+        tvwADObjects.ImageList = My.Forms.MainForm.img16by16
+        tvwAvailableFields.ImageList = My.Forms.MainForm.img16by16
+        tvwAllAttributes.ImageList = My.Forms.MainForm.img16by16
+        cmdRemoveField.ImageList = My.Forms.MainForm.img16by16
         _isEditMode = False
         LastStep = 4
         lblInfo.Text = "Step " & CurrentStep & " of " & LastStep
@@ -165,7 +165,7 @@ ErrHere:
         ''Set Form Caption
         Me.Text = "Custom Reports Wizard"
 
-        If _editMode = WizardEditModeEnum.EditMode Then
+        If _editMode = WizardEditModeEnum.ModeEdit Then
 
             tvwADObjects.Enabled = False
             txtCustomReportName.ReadOnly = True
@@ -202,7 +202,7 @@ ErrHere:
         ' Only steps 1 to 4 set the text; any other step leaves the previous description in place.
         If CurrentStep = 1 Then
 
-            If Me.WizardMode = WizardEditModeEnum.CreateMode Then
+            If Me.WizardMode = WizardEditModeEnum.ModeCreate Then
 
                 lblDescription.Text = "Select the object for which you want to create a custom report."
 
@@ -227,7 +227,7 @@ ErrHere:
 
         ElseIf CurrentStep = 4 Then
 
-            If Me.WizardMode = WizardEditModeEnum.CreateMode Then
+            If Me.WizardMode = WizardEditModeEnum.ModeCreate Then
 
                 lblDescription.Text = SaveReportHint
 

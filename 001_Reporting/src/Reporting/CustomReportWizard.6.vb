@@ -47,7 +47,7 @@ Partial Friend Class CustomReportWizard
     ''' <remarks></remarks>
     Private Sub OnEditModeLoaded(sender As Object, e As EventArgs) Handles lvwSelectedFields.SelectedIndexChanged
         ' The remove button's look changes only in edit mode.
-        If Me.WizardMode = Common.WizardEditModeEnum.EditMode Then
+        If Me.WizardMode = Common.WizardEditModeEnum.ModeEdit Then
             UpdateRemoveButtonImage()
         End If
     End Sub
@@ -123,7 +123,7 @@ Partial Friend Class CustomReportWizard
     ''' </summary>
     ''' <remarks></remarks>    
     Private Sub ShowDomainSelectionDialog()
-        Dim frmDomainSelection As New DomainSelectionForm
+        Dim frmDomainSelection As New frmConnectionManager
         Dim ctlDomain As New DomainSelectionInfo
 
         Cursor.Current = Cursors.WaitCursor
@@ -133,10 +133,10 @@ Partial Friend Class CustomReportWizard
         frmDomainSelection.DomainSelectionObject = ctlDomain
 
         'Code implemented for Remove Azure AD reports nodes for Attribute Setting Wizard
-        frmDomainSelection.OptionsTreeView.Nodes.Remove(frmDomainSelection.OptionsTreeView.Nodes("AzureADReport"))
+        frmDomainSelection.TvwADReportConfiguration.Nodes.Remove(frmDomainSelection.TvwADReportConfiguration.Nodes("AzureADReport"))
         ' These option nodes are removed before the dialog is shown, so they do not appear in it.
-        frmDomainSelection.OptionsTreeView.Nodes.Remove(frmDomainSelection.OptionsTreeView.Nodes("EMailSettings"))
-        frmDomainSelection.OptionsTreeView.Nodes.Remove(frmDomainSelection.OptionsTreeView.Nodes("ProfileManager"))
+        frmDomainSelection.TvwADReportConfiguration.Nodes.Remove(frmDomainSelection.TvwADReportConfiguration.Nodes("EMailSettings"))
+        frmDomainSelection.TvwADReportConfiguration.Nodes.Remove(frmDomainSelection.TvwADReportConfiguration.Nodes("ProfileManager"))
 
         frmDomainSelection.ShowDialog()
 
@@ -205,7 +205,7 @@ Partial Friend Class CustomReportWizard
 
                 'Let us update the ReportObject for the ADEnumerationErrorsCount
                 UpdateReportInfoObject(strDcName, strDomainName, strReportID, Common.CurrentPath(strDataBasePath),
-                                       "Error", 0, intADEnumError, strReportID, Common.ReportTypeEnum.ADSchemaAttributesEnumeration, Nothing)
+                                       "Error", 0, intADEnumError, strReportID, Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport, Nothing)
 
             End If
         Catch ex As Exception
@@ -227,7 +227,7 @@ Partial Friend Class CustomReportWizard
         Dim dt As DataTable
 
         Try
-            dt = mdiEVRENO.ConnectionMGRFromXMLtoDataTable
+            dt = MainForm.ConnectionMGRFromXMLtoDataTable
             ' Callers must handle Nothing, which is returned here and on any unexpected error.
             If dt Is Nothing Then Return Nothing
 

@@ -107,7 +107,7 @@ Partial Friend Class CustomReportWizard
     Private _fieldsReady As Boolean
     Private _isBusy As Boolean
     Private _fieldCollections As Collection
-    Private _availableReportFields As Collection
+    Private _attributesInformation As Collection
     Private _customReportName As String
     Private _customReportDescription As String
     Private _adObjectDisplayName As String
@@ -115,6 +115,7 @@ Partial Friend Class CustomReportWizard
     Private _editMode As WizardEditModeEnum
     Private _isDirty As Boolean
     Private _reportFieldsText As String
+    Private _selectedObjectKey As String
     Private _criteriaPending As Boolean
     Private _criteriaDirty As Boolean
     Private _isConnected As Boolean

@@ -65,7 +65,7 @@ Friend Class CustomReportsWizardForm
 		End If
 		If Not String.IsNullOrEmpty(reportName) Then
 			If MsgBox("Are you sure you want to delete the report " & ReportFunctions.Quotes(reportName) & "?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "EVRENO") = MsgBoxResult.Yes Then
-				gotState = ReportConstants.gobjReportInfoMGR.GetReportState(reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustom, reportState)
+				gotState = ReportConstants.gobjReportInfoMGR.GetReportState(reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport, reportState)
 				' Deletion goes ahead only when the state lookup fails or returns Unknown. Any
 				' known state is treated as the report being open in a window.
 				If gotState = False Or reportState = ReportInfo.ReportStatus.ReportStateUnknown Or reportState = ReportInfo.ReportStatus.ReportStateUnknown Then
@@ -76,15 +76,15 @@ Friend Class CustomReportsWizardForm
 					Call ReportFunctions.Zap("tblCustomReportDetails", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"), "[Custom Report Name] = " & ReportFunctions.Quotes(reportName))
 					Call ReportFunctions.Zap("tblCustomReportFieldsList", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"), "[Custom Report Name] = " & ReportFunctions.Quotes(reportName))
 					Call ReportFunctions.Zap("tblCustomReportDynamicAttributesInfo", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"), "[Custom Report Name] = " & ReportFunctions.Quotes(reportName))
-					Call ReportFunctions.Zap("tblCustomView", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[ReportID] = " & ReportFunctions.Quotes(reportName) & " AND [ReportType] = " & CStr(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustom))
+					Call ReportFunctions.Zap("tblCustomView", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[ReportID] = " & ReportFunctions.Quotes(reportName) & " AND [ReportType] = " & CStr(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport))
 					filterManager = New SavedFilterManager
 					Call filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
-					Call filterManager.DeleteFilterForReport(reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustom)
-					Call ReportFunctions.Zap("tblScheduledReports", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(reportName) & " AND [Report Type] = " & CStr(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustom))
+					Call filterManager.DeleteFilterForReport(reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport)
+					Call ReportFunctions.Zap("tblScheduledReports", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(reportName) & " AND [Report Type] = " & CStr(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport))
 					' The criteria info is read before its rows are removed.
 					' DeleteReportFilterCriteria works from that info, and the Zap that follows
 					' removes the rows that held it.
-					If ReportFunctions.GetReportCriteriaInfo(String.Empty, reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustom, criteriaInfo) = True Then
+					If ReportFunctions.GetReportCriteriaInfo(String.Empty, reportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport, criteriaInfo) = True Then
 						Call ReportFunctions.DeleteReportFilterCriteria(criteriaInfo)
 						Call ReportFunctions.Zap("[tblReportFilterCriteria]", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(reportName))
 					End If
@@ -152,7 +152,7 @@ ErrorHandler:
 				objfrmNewCRWizard.CustomReportDescription = description
 				objfrmNewCRWizard.ADObjectClassName = className
 				objfrmNewCRWizard.ADObjectDisplayName = displayName
-				objfrmNewCRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.EditCustomReportWizard
+				objfrmNewCRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit
 				objfrmNewCRWizard.ShowDialog()
 				objfrmNewCRWizard = Nothing
 				Me.Refresh()
@@ -192,7 +192,7 @@ ErrorHandler:
 		Me.m_savedClassName = String.Empty
 		Me.m_savedDisplayName = String.Empty
 		Me.objfrmNewCRWizard = New CustomReportWizard
-		objfrmNewCRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.NewCustomReportWizard
+		objfrmNewCRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
 		objfrmNewCRWizard.ShowDialog()
 		objfrmNewCRWizard = Nothing
 		Me.Refresh()
@@ -331,7 +331,7 @@ ErrorHandler:
 		Dim settingsChanged As Boolean
 		Dim oldConnectOption As ConnectionManager.ConnectionOption
 		Dim oldDcNameInputOption As DomainSelectionInfo.DcNameInputOption
-		Dim selectionDialog As New DomainSelectionForm
+		Dim selectionDialog As New frmConnectionManager
 		Dim domainSelection As DomainSelectionInfo
 		Dim oldDomainName As String = String.Empty
 		Dim oldDcName As String = String.Empty
@@ -371,9 +371,9 @@ ErrorHandler:
 			selectionDialog.SelectDCrowInGrid = oldDcName
 			' These settings pages are removed from the selection dialog before it is shown, so
 			' they are not offered from this wizard.
-			selectionDialog.tvwSettings.Nodes.Remove(selectionDialog.tvwSettings.Nodes("AzureADReport"))
-			selectionDialog.tvwSettings.Nodes.Remove(selectionDialog.tvwSettings.Nodes("EMailSettings"))
-			selectionDialog.tvwSettings.Nodes.Remove(selectionDialog.tvwSettings.Nodes("ProfileManager"))
+			selectionDialog.TvwADReportConfiguration.Nodes.Remove(selectionDialog.TvwADReportConfiguration.Nodes("AzureADReport"))
+			selectionDialog.TvwADReportConfiguration.Nodes.Remove(selectionDialog.TvwADReportConfiguration.Nodes("EMailSettings"))
+			selectionDialog.TvwADReportConfiguration.Nodes.Remove(selectionDialog.TvwADReportConfiguration.Nodes("ProfileManager"))
 			selectionDialog.ShowDialog()
 			selectionDialog = Nothing
 			settingsChanged = False
@@ -397,7 +397,7 @@ ErrorHandler:
 							settingsChanged = True
 						ElseIf oldConnectOption <> domainSelection.ConnectionOption Then
 							settingsChanged = True
-						ElseIf oldDcNameInputOption <> domainSelection.DCNameInputOption Then
+						ElseIf oldDcNameInputOption <> domainSelection.DCInputOption Then
 							settingsChanged = True
 						End If
 					End If
@@ -442,10 +442,10 @@ ErrorHandler:
 		selectedItem = lvwCustomReports.SelectedItems.Item(0)
 		If Not selectedItem Is Nothing Then
 			If selectedItem.ImageKey = "report" Then
-				frmCustomReportDetails.CustomReportDescription = selectedItem.SubItems.Item(2).Text
-				frmCustomReportDetails.CustomReportName = selectedItem.Text
-				frmCustomReportDetails._DynamicAttributeTableName = "tblCustomReportDynamicAttributesInfo"
-				Call frmCustomReportDetails.ShowDialog()
+				CustomReportDetailsForm.CustomReportDescription = selectedItem.SubItems.Item(2).Text
+				CustomReportDetailsForm.CustomReportName = selectedItem.Text
+				CustomReportDetailsForm._DynamicAttributeTableName = "tblCustomReportDynamicAttributesInfo"
+				Call CustomReportDetailsForm.ShowDialog()
 				If lvwCustomReports.Enabled = True Then lvwCustomReports.Focus()
 			End If
 		End If

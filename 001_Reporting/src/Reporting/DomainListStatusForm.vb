@@ -299,7 +299,7 @@ ErrHandler:
             Call SetDefConnMgrUserContextForDomain(madtDomainSelectionParameters.DomainName, EVRENOManager60.Support.Common.CurrentPath("EVRENOMain.lst"))
             ' strConnectionObjectID stays empty when there are no selection parameters. The
             ' returned ID is stored on the parameters for the caller.
-            strConnectionObjectID = AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, madtDomainSelectionParameters.DomainName, madtDomainSelectionParameters.DCName, madtDomainSelectionParameters.UserName, madtDomainSelectionParameters.AuthInfo, madtDomainSelectionParameters.ConnectionOption, madtDomainSelectionParameters.DCNameInputOption)
+            strConnectionObjectID = AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, madtDomainSelectionParameters.DomainName, madtDomainSelectionParameters.DCName, madtDomainSelectionParameters.UserName, madtDomainSelectionParameters.AuthInfo, madtDomainSelectionParameters.ConnectionOption, madtDomainSelectionParameters.DCInputOption)
         End If
 
         madtDomainSelectionParameters.ConnectionObjectID = strConnectionObjectID

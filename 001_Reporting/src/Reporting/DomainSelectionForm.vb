@@ -207,8 +207,8 @@ handler:
                         domainSelection.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeCollectDCList
                         ' ShowDialog is modal, so LoadDCList below runs only after the status form
                         ' has finished collecting the DC list for this domain.
-                        frmDomainListStatus.DomainSelectionObject = domainSelection
-                        frmDomainListStatus.ShowDialog()
+                        DomainListStatusForm.DomainSelectionObject = domainSelection
+                        DomainListStatusForm.ShowDialog()
                         domainSelection = Nothing
                         ' Need to populate the subordinate combo box
                         Call LoadDCList(cboDomain.Text)
@@ -318,12 +318,12 @@ handler:
             domainName = String.Empty
             actionType = 5
 
-            selectionObject.DCNameInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC
+            selectionObject.DCInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC
         ElseIf optBindOption2.Checked Then
             domainName = cboDomain.Text
             dcName = cboDomainController.Text
             actionType = DomainSelectionInfo.DomainSelectionAction.ActionTypeCollectDCList
-            selectionObject.DCNameInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSelectedDC
+            selectionObject.DCInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSelectedDC
         End If
 
         If chkConnectAs.CheckState = CheckState.Unchecked Then
@@ -360,8 +360,8 @@ handler:
 
         ' The modal status form runs the selection with this object, and IsDomainSelectionValid is
         ' read only after it closes.
-        frmDomainListStatus.DomainSelectionObject = selectionObject
-        frmDomainListStatus.ShowDialog()
+        DomainListStatusForm.DomainSelectionObject = selectionObject
+        DomainListStatusForm.ShowDialog()
 
         Me.Refresh()
 
@@ -397,8 +397,8 @@ ErrorHandler:
         Cursor.Current = Cursors.WaitCursor
         domainSelection = New DomainSelectionInfo
         domainSelection.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeCollectDomainList
-        frmDomainListStatus.DomainSelectionObject = domainSelection
-        frmDomainListStatus.ShowDialog()
+        DomainListStatusForm.DomainSelectionObject = domainSelection
+        DomainListStatusForm.ShowDialog()
         domainSelection = Nothing
         ' Refresh the combo boxes.
         Call LoadDomainList()
@@ -453,7 +453,7 @@ ErrorHandler:
                 If Not String.IsNullOrEmpty(selectionObject.SelectedDomainName) And _
                     Not String.IsNullOrEmpty(selectionObject.SelectedHostName) Then
                     ' The domain and DC are restored only when both names are known.
-                    Call SelectDomainController(selectionObject.SelectedDomainName, selectionObject.SelectedHostName, selectionObject.DCNameInputOption, selectionObject.UserName)
+                    Call SelectDomainController(selectionObject.SelectedDomainName, selectionObject.SelectedHostName, selectionObject.DCInputOption, selectionObject.UserName)
                 End If
             End If
 
@@ -525,7 +525,7 @@ ErrorHandler:
 
 
     Private Sub frmDomainSelection_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim UsrFrmIcon As System.Drawing.Bitmap = mdiEVRENO.img16by16.Images("computers")
+        Dim UsrFrmIcon As System.Drawing.Bitmap = MainForm.img16by16.Images("computers")
         Me.Icon = System.Drawing.Icon.FromHandle(UsrFrmIcon.GetHicon)
 
         ' Initialize 
@@ -878,7 +878,7 @@ ErrorHandler:
 
         If Not String.IsNullOrEmpty(Trim(domainName)) And _
             Not String.IsNullOrEmpty(Trim(hostName)) Then
-            inputOption = selectionObject.DCNameInputOption
+            inputOption = selectionObject.DCInputOption
 
             ' An unknown input option is handled like a specified DC, and the host name goes into
             ' the text box.

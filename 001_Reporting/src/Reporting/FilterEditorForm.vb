@@ -205,7 +205,7 @@ LocalError:
         Dim p As Bitmap
         ' The icon is taken from the "filter" image of the main MDI form, so that form's image
         ' list must already exist.
-        p = CType(My.Forms.mdiEVRENO.img16by16.Images.Item("filter"), Bitmap)
+        p = CType(My.Forms.MainForm.img16by16.Images.Item("filter"), Bitmap)
         Me.Icon = System.Drawing.Icon.FromHandle(p.GetHicon())
         lblBanner.Text = BannerText
         mLoaded = False
@@ -230,8 +230,8 @@ LocalError:
         ' dialog changed gAdvFilterInfo.SelectedFieldsList.
         gAdvFilterInfo.IsDirty = False
 
-        My.Forms.frmFieldListSelection.gAdvFilterInfo = gAdvFilterInfo
-        My.Forms.frmFieldListSelection.ShowDialog()
+        My.Forms.FieldListForm.gAdvFilterInfo = gAdvFilterInfo
+        My.Forms.FieldListForm.ShowDialog()
 
         Me.Refresh()
 
@@ -300,7 +300,7 @@ LocalError:
     Private Sub Form_FormClosing(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
         Dim Cancel As Boolean = eventArgs.Cancel
         Dim UnloadMode As System.Windows.Forms.CloseReason = eventArgs.CloseReason
-        If UnloadMode = CloseReason.None Then   'The form is unloading due to a call to the Close method or Exit Sub in code.
+        If UnloadMode = System.Windows.Forms.CloseReason.None Then   'The form is unloading due to a call to the Close method or Exit Sub in code.
             gAdvFilterInfo.IsDirty = False
         End If
         eventArgs.Cancel = Cancel

@@ -188,7 +188,7 @@ Partial Friend Class FilterForm
             AzureRepSetting.UserName = Me.UserName
             AzureRepSetting.GetResultedTable(Me.TableName, temptable)
         Catch ex As Exception
-            StartupHelpers.WriteToLog(MessageLogger.errorrepresult.Error, ex.Message, "Azure Report Display", "Fill Grid From Database", "")
+            StartupHelpers.WriteToLog(Err.Number, ex.Message, "Azure Report Display", "Fill Grid From Database", "")
         Finally
             AzureRepSetting = Nothing
         End Try

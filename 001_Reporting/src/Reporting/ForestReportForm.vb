@@ -349,13 +349,13 @@ Inherits System.Windows.Forms.Form
             'If an advanced filter is selected then...
             If VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                 advFilterobj = New SavedFilterManager
-                advFilterobj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath())
+                advFilterobj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
                 advFilterobj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyReportTableName, ReportTableName)
 
                 SQLWhereClause = " where [HostName]=" & Quotes(strHostName)
                 advFilterobj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertySQLWhereClause, SQLWhereClause)
 
-                If advFilterobj.GetSQLQueryOfFilter(cboAdvancedFilters.Text, CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeADForest, strFilterClause, False) Then
+                If advFilterobj.GetSQLQueryOfFilter(cboAdvancedFilters.Text, CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectBasedForestReport, strFilterClause, False) Then
 
                     ' Adding 1=2 makes the query return no rows, so the statement is only checked
                     ' against the report table. If the filter names fields the table lacks,
@@ -382,7 +382,7 @@ Inherits System.Windows.Forms.Form
                         End If
                         txtValue.Text = String.Empty
 
-                        SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeADForest, grdReportData)
+                        SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectBasedForestReport, grdReportData)
 
                         If mblnIsCustomReport Then
                             Me.Tag = "C"
@@ -549,7 +549,7 @@ Inherits System.Windows.Forms.Form
                 strFilterClause = strFilterClause & " And (" & strSQLQuery & ")" 'requery with filter only if there is a valid filter condition
             End If
             'Set the properties for the grid
-            SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeADForest, grdReportData)
+            SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectBasedForestReport, grdReportData)
 
             'Fill the grid
             FillDGridEx(grdReportData, strFilterClause, mstrReportDBName, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
@@ -710,7 +710,7 @@ Inherits System.Windows.Forms.Form
                             ' missing. The attribute flags make read-only, hidden and system files
                             ' count as present.
                             If Not Len(Dir(mstrReportDBName, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) = 0 Then
-                                If IsSavedFilterValid(cboAdvancedFilters.Text, ReportTypeEnum.ReportTypeADForest, ReportDBName, CStr(ReportTableName), GetSelectedDomainName, CurrentConnectionObjectID, CurrentReportID) Then
+                                If IsSavedFilterValid(cboAdvancedFilters.Text, ReportTypeEnum.ReportTypeObjectBasedForestReport, ReportDBName, CStr(ReportTableName), GetSelectedDomainName, CurrentConnectionObjectID, CurrentReportID) Then
                                     blnProceed = True
                                 Else
                                     MsgBox("The filter " & Quotes(cboAdvancedFilters.Text) & " is no longer valid for this report. The filter cannot be edited. Delete this filter and create a new filter.", MsgBoxStyle.Exclamation, "EVRENO")
@@ -739,12 +739,12 @@ Inherits System.Windows.Forms.Form
             objAdvFilterInfo.DomainName = strDomainName
             objAdvFilterInfo.HostName = strHostName
             objAdvFilterInfo.ReportID = strReportID
-            objAdvFilterInfo.ReportType = ReportTypeEnum.ReportTypeADForest
+            objAdvFilterInfo.ReportType = ReportTypeEnum.ReportTypeObjectBasedForestReport
             strProgIDClassName = ReportProgIDClassName
 
             objForestReport = New EVRENOManager60.ForestReport()
-            objForestReport.AppPath = CurrentPath()
-            objForestReport.AppInstallFolderPath = CurrentPath()
+            objForestReport.AppPath = CurrentPath("")
+            objForestReport.AppInstallFolderPath = CurrentPath("")
             objForestReport.HostName = strHostName
             objForestReport.TargetHostName = strHostName
             objForestReport.DomainName = strDomainName
@@ -800,8 +800,8 @@ Inherits System.Windows.Forms.Form
                             objAdvFilterInfo.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit
 
                             objFilterHelper = New SavedFilterManager
-                            objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath())
-                            objFilterHelper.GetSavedFilterType(cboAdvancedFilters.Text, objAdvFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeADForest, enumFilterType)
+                            objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
+                            objFilterHelper.GetSavedFilterType(cboAdvancedFilters.Text, objAdvFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectBasedForestReport, enumFilterType)
 
                             If enumFilterType <> SavedFilterManager.FilterCategory.FilterTypeUnknown Then
                                 objAdvFilterInfo.FilterType = enumFilterType
@@ -835,20 +835,20 @@ Inherits System.Windows.Forms.Form
                 System.Windows.Forms.Cursor.Current = Cursors.Default
                 If VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objFilterHelper = New SavedFilterManager
-                    objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath())
+                    objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
                     ' objAdvFilterInfo exists here only because blnProceed was set. For delete,
                     ' that needs the same item data 0 check as 1536, which prepares
                     ' objAdvFilterInfo earlier.
-                    objFilterHelper.GetSavedFilterType(cboAdvancedFilters.Text, objAdvFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeADForest, enumFilterType)
+                    objFilterHelper.GetSavedFilterType(cboAdvancedFilters.Text, objAdvFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectBasedForestReport, enumFilterType)
 
                     ' Only user-defined forest filters can be deleted. Built-in filters and names
                     ' that cannot be found are reported instead.
                     If enumFilterType = SavedFilterManager.FilterCategory.FilterTypeUserDefinedObjectBasedForestReportFilter Then
                         If MsgBox("Do you want to delete the filter " & Quotes(cboAdvancedFilters.Text) & "?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question) = MsgBoxResult.Yes Then
-                            objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath())
+                            objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
                             ' The list is reloaded only when the delete succeeds. The tab's stored
                             ' filter and the data are reset in either case once the user confirms.
-                            If objFilterHelper.DeleteFilter(cboAdvancedFilters.Text, CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeADForest) Then
+                            If objFilterHelper.DeleteFilter(cboAdvancedFilters.Text, CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectBasedForestReport) Then
                                 LoadSavedFilters(cboAdvancedFilters)
                             End If
 
@@ -1048,8 +1048,8 @@ ErrorHandler:
         System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
         cboFilters.Items.Clear()
         clsFilterObj = New SavedFilterManager
-        Call clsFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath())
-        If clsFilterObj.GetSavedFilters(CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeADForest, varFilters) Then
+        Call clsFilterObj.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
+        If clsFilterObj.GetSavedFilters(CurrentReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectBasedForestReport, varFilters) Then
             ' If no filters are returned, the combo is left empty, and that disables the
             ' saved-filter controls. An empty array adds only the "--No Filter Applied--" entry.
             If Not IsNothing(varFilters) Then
@@ -1173,7 +1173,7 @@ ErrorHandler:
 
     Private Sub gridContextMenuAction(ByRef eblnContextMenuInvokedFrom As enumSourceControl, Optional ByRef MenuNode As System.Windows.Forms.TreeNode = Nothing, Optional ByRef X As Single = 0, Optional ByRef Y As Single = 0)
 
-        If eblnContextMenuInvokedFrom = enumSourceControl.enumContextMenuRequestGrid Then
+        If eblnContextMenuInvokedFrom = enumSourceControl.SourceControlGrid Then
             ' Hides items of the shared main form menu that do not apply to this window. The
             ' menu's state persists for any other user of it.
             MainForm.PopupGridInsightDetailsItem.Visible = False
@@ -1454,9 +1454,9 @@ CleanUp:
         clsSelectionInfo.ConnectionObjectID = CurrentConnectionObjectID
         clsSelectionInfo.ReportID = CurrentReportID
 
-        frmViewForestReportsWizard.ReportSelectionInfoObject = clsSelectionInfo
-        frmViewForestReportsWizard.ShowDialog()
-        frmViewForestReportsWizard = Nothing
+        ForestReportsWizard.ReportSelectionInfoObject = clsSelectionInfo
+        ForestReportsWizard.ShowDialog()
+        ForestReportsWizard = Nothing
         'The ADObject may have been changed to a previously deleted ADObject.
         'So, the grid should be refreshed and the form caption changed.
         Me.Refresh()
@@ -1700,7 +1700,7 @@ ErrorHandler:
         Dim clickedButton As System.Windows.Forms.MouseButtons = eventArgs.Button
 
         If (clickedButton = System.Windows.Forms.MouseButtons.Right) Then
-            Call gridContextMenuAction(enumSourceControl.enumContextMenuRequestGrid, , eventArgs.X, eventArgs.Y)
+            Call gridContextMenuAction(enumSourceControl.SourceControlGrid, , eventArgs.X, eventArgs.Y)
         End If
     End Sub
 
@@ -1708,7 +1708,7 @@ ErrorHandler:
     Private Sub grdReportData_KeyUp(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles grdReportData.KeyUp
         If eventArgs.KeyCode = System.Windows.Forms.Keys.Apps Then
             ' With no coordinates, the menu opens at the grid's top-left corner.
-            Call gridContextMenuAction(enumSourceControl.enumContextMenuRequestGrid)
+            Call gridContextMenuAction(enumSourceControl.SourceControlGrid)
         End If
     End Sub
 
@@ -1830,7 +1830,7 @@ ErrorHandler:
                         ' An invalid saved filter has its name cleared before SetReportInfo runs,
                         ' so it is not re-applied. The message about it is shown at the end of
                         ' this method.
-                        blnValidAdvFilterExists = IsSavedFilterValid(strFilterResultText, ReportTypeEnum.ReportTypeADForest, ReportDBName, CStr(ReportTableName), GetSelectedDomainName, CurrentConnectionObjectID, CurrentReportID)
+                        blnValidAdvFilterExists = IsSavedFilterValid(strFilterResultText, ReportTypeEnum.ReportTypeObjectBasedForestReport, ReportDBName, CStr(ReportTableName), GetSelectedDomainName, CurrentConnectionObjectID, CurrentReportID)
 
                         'If a saved filter exists but is not valid, filter should not be applied. 
                         'but we'll still be showing the old filter name in drop downs and user can retry and delete the filter
@@ -2023,8 +2023,8 @@ ErrorHandler:
         Dim varAllFields, varSelectedFields As Object
 
         objReportClass = CreateAppropriteClassObject(ReportProgIDClassName)
-        objReportClass.AppPath = CurrentPath()
-        objReportClass.AppInstallFolderPath = CurrentPath()
+        objReportClass.AppPath = CurrentPath("")
+        objReportClass.AppInstallFolderPath = CurrentPath("")
         varAllFields = objReportClass.GetAllFields(CurrentReportID, ReportType)
 
         objCustomInfo = New EVRENO.CustomSelectionInfo()
@@ -2068,7 +2068,7 @@ ErrorHandler:
                 End If
             End If
 
-            SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeNone, grdReportData)
+            SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeUnknown, grdReportData)
 
             FillDGridEx(grdReportData, strNewSQL, mstrReportDBName, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
 

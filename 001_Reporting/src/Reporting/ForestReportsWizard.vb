@@ -71,7 +71,7 @@ Friend Class ForestReportsWizard
         Dim strReportID As String
         Dim intIDStartPos As Short
 
-        ctlTreeView.ImageList = My.Forms.mdiEVRENO.img16by16
+        ctlTreeView.ImageList = My.Forms.MainForm.img16by16
         ctlTreeView.Nodes.Clear()
         objADObjBase = New EVRENOManager60.ADObjectInfoBase
         strReportsList = objADObjBase.GetActiveDirectoryObjectNames(dwFilterBy)
@@ -349,14 +349,14 @@ ErrorHandler:
     End Sub
 
     Private Sub cmdConnecttoServer_Click(sender As Object, e As System.EventArgs) Handles cmdConnecttoServer.Click
-        Dim objDomainSelection As clsDomainSelection
+        Dim objDomainSelection As DomainSelectionInfo
         Dim strNewServerName As String
         Dim strOldServerName As String
         Dim strOldUserName As String
         Dim eCnxOptionOld As ConnectionManager.ConnectionOption
         Dim blnDetailsChanged As Boolean
-        Dim ediDCNameInputOptionOld As clsDomainSelection.DcNameInputOption
-        Dim objSelDomForm As New frmSelectDomainForPicker
+        Dim ediDCNameInputOptionOld As DomainSelectionInfo.DcNameInputOption
+        Dim objSelDomForm As New frmConnectionManager
         Dim strCnxObjID As String
 
         strOldServerName = ""
@@ -376,17 +376,17 @@ ErrorHandler:
                 strNewServerName = CStr(objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName))
                 strOldUserName = CStr(objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
                 eCnxOptionOld = CType(objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption), ConnectionManager.ConnectionOption)
-                ediDCNameInputOptionOld = CType(objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption), clsDomainSelection.DcNameInputOption)
+                ediDCNameInputOptionOld = CType(objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption), DomainSelectionInfo.DcNameInputOption)
 
                 objConnectionObject = Nothing
             End If
         End If
 
-        objDomainSelection = New clsDomainSelection()
+        objDomainSelection = New DomainSelectionInfo()
 
         If Not objDomainSelection Is Nothing Then
             'Create Domain Selection Object
-            objDomainSelection.ActionToPerform = clsDomainSelection.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+            objDomainSelection.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
             objDomainSelection.ResetActionType = False
             objDomainSelection.MonikerType = ReportConstants.MonikerType2.MonikerTypeGC
 
@@ -401,9 +401,9 @@ ErrorHandler:
             ' The current DC row is preselected in the picker.
             objSelDomForm.SelectDCrowInGrid = strNewServerName
 
-            objSelDomForm.NetBIOSObjectTree.Nodes.Remove(objSelDomForm.NetBIOSObjectTree.Nodes("AzureADReport"))
-            objSelDomForm.NetBIOSObjectTree.Nodes.Remove(objSelDomForm.NetBIOSObjectTree.Nodes("EMailSettings"))
-            objSelDomForm.NetBIOSObjectTree.Nodes.Remove(objSelDomForm.NetBIOSObjectTree.Nodes("ProfileManager"))
+            objSelDomForm.TvwADReportConfiguration.Nodes.Remove(objSelDomForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+            objSelDomForm.TvwADReportConfiguration.Nodes.Remove(objSelDomForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+            objSelDomForm.TvwADReportConfiguration.Nodes.Remove(objSelDomForm.TvwADReportConfiguration.Nodes("ProfileManager"))
 
             objSelDomForm.ShowDialog()
             'Explicitly unload
@@ -437,7 +437,7 @@ ErrorHandler:
                             blnDetailsChanged = True
                         ElseIf eCnxOptionOld <> objDomainSelection.ConnectionOption Then
                             blnDetailsChanged = True
-                        ElseIf ediDCNameInputOptionOld <> objDomainSelection.DCNameInputOption Then
+                        ElseIf ediDCNameInputOptionOld <> objDomainSelection.DCInputOption Then
                             blnDetailsChanged = True
                         End If
                     End If
@@ -517,7 +517,7 @@ ErrorHandler:
 
         mintMaxNoOfSteps = MAXSTEPS
 
-        tvwReports.ImageList = My.Forms.mdiEVRENO.img16by16
+        tvwReports.ImageList = My.Forms.MainForm.img16by16
 
         CreateListView(ReportConstants.ReportListFilter.ListForObjectBasedForestReports, Me.tvwReports, "report")
 

@@ -75,21 +75,21 @@ Partial Friend Class MainForm
     ''' the cleanup block, so the handler always reaches the same exit.
     ''' </summary>
     Public Sub mnuFileNewInsightReport_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles mnuFileNewInsightReport.Click
-        Dim frmDomainSelectionObjforInsightReport As DomainSelectionForm
+        Dim frmDomainSelectionObjforInsightReport As frmConnectionManager
         Dim DomainSelectionObject As DomainSelectionInfo
         Dim frmInsightReportObj As InsightReportForm
 
         On Error GoTo ErrorHandler
-        frmDomainSelectionObjforInsightReport = New DomainSelectionForm
+        frmDomainSelectionObjforInsightReport = New frmConnectionManager
         DomainSelectionObject = New DomainSelectionInfo
 
         ' The LDAP moniker is set on the selection object before that object is handed to the
         ' dialog.
         DomainSelectionObject.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
         frmDomainSelectionObjforInsightReport.DomainSelectionObject = DomainSelectionObject
-        frmDomainSelectionObjforInsightReport.trvReports.Nodes.Remove(frmDomainSelectionObjforInsightReport.trvReports.Nodes("AzureADReport"))
-        frmDomainSelectionObjforInsightReport.trvReports.Nodes.Remove(frmDomainSelectionObjforInsightReport.trvReports.Nodes("EMailSettings"))
-        frmDomainSelectionObjforInsightReport.trvReports.Nodes.Remove(frmDomainSelectionObjforInsightReport.trvReports.Nodes("ProfileManager"))
+        frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes("AzureADReport"))
+        frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes("EMailSettings"))
+        frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObjforInsightReport.TvwADReportConfiguration.Nodes("ProfileManager"))
         frmDomainSelectionObjforInsightReport.ShowDialog()
 
         ' A cancelled dialog and an invalid selection both end with no window opened.
@@ -112,7 +112,7 @@ Partial Friend Class MainForm
 ' a key set for one window from carrying over to the next window opened.
 ErrorHandlerBreak:
 
-        MyServices.Forms.frmDomainSelection = Nothing
+        MyServices.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         _actionPaneNodeKey = String.Empty
 
@@ -143,11 +143,11 @@ ErrorHandler:
 
         frmPermissionReportsDetailsObj = New PermissionsReportOptions
         'Displaying form for PermisisionReportDetails
-        MyServices.Forms.frmViewPermissionsReportsWizard.ReportSelectionInfoObject = frmPermissionReportsDetailsObj
-        MyServices.Forms.frmViewPermissionsReportsWizard.ShowDialog()
+        MyServices.Forms.ViewPermissionsReportsWizard.ReportSelectionInfoObject = frmPermissionReportsDetailsObj
+        MyServices.Forms.ViewPermissionsReportsWizard.ShowDialog()
         ' The wizard is cleared as soon as the dialog returns. The results read below come from
         ' the options object, not from the wizard.
-        MyServices.Forms.frmViewPermissionsReportsWizard = Nothing
+        MyServices.Forms.ViewPermissionsReportsWizard = Nothing
 
         If frmPermissionReportsDetailsObj.IsDialogCanceled = False Then
             DomainSelectionObject = frmPermissionReportsDetailsObj.DomainSelectionInfoObject
@@ -224,7 +224,7 @@ ErrorHandler:
 
 ErrorHandlerBreak:
 
-        MyServices.Forms.frmDomainSelection = Nothing
+        MyServices.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         frmPermissionReportsDetailsObj = Nothing
         Exit Sub
@@ -289,14 +289,14 @@ ErrorHandler:
         'Check the existence of the readme file. If available then display it
 
         If Len(Dir(ProgramFilePath("readme.txt", True), FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) Then
-            MyServices.Forms.frmReadMe.ShowDialog()
+            MyServices.Forms.ReadMeForm.ShowDialog()
         End If
 
     End Sub
 
     Public Sub mnuHelpTips_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles mnuHelpTips.Click
-        MyServices.Forms.frmTipsWindow.ShowDialog()
-        MyServices.Forms.frmTipsWindow = Nothing
+        MyServices.Forms.StartupTipsForm.ShowDialog()
+        MyServices.Forms.StartupTipsForm = Nothing
     End Sub
 
     ''' <summary>
@@ -450,7 +450,7 @@ ErrorHandler:
 
     End Sub
     'Email...
-    Private Sub EmailActiveReport(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFileEmail.Click
+    Private Sub EmailActiveReport(ByVal sender As Object, ByVal e As EventArgs) Handles PasteMenuItem.Click
         Dim strChildFormName As String
         If ActiveMdiChild Is Nothing Then
         Else
@@ -494,13 +494,13 @@ ErrorHandler:
         'Display UI to create inventory on a domain. and create a new ADReports Window
         Dim objNewADReportsWindow As ADReportsForm
         Dim DomainSelectionObject As DomainSelectionInfo
-        Dim frmDomainSelectionObj As DomainSelectionForm
+        Dim frmDomainSelectionObj As frmConnectionManager
         On Error GoTo ErrorHandler
         DomainSelectionObject = New DomainSelectionInfo
-        frmDomainSelectionObj = New DomainSelectionForm
-        frmDomainSelectionObj.trvReports.Nodes.Remove(frmDomainSelectionObj.trvReports.Nodes("AzureADReport"))
-        frmDomainSelectionObj.trvReports.Nodes.Remove(frmDomainSelectionObj.trvReports.Nodes("EMailSettings"))
-        frmDomainSelectionObj.trvReports.Nodes.Remove(frmDomainSelectionObj.trvReports.Nodes("ProfileManager"))
+        frmDomainSelectionObj = New frmConnectionManager
+        frmDomainSelectionObj.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObj.TvwADReportConfiguration.Nodes("AzureADReport"))
+        frmDomainSelectionObj.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObj.TvwADReportConfiguration.Nodes("EMailSettings"))
+        frmDomainSelectionObj.TvwADReportConfiguration.Nodes.Remove(frmDomainSelectionObj.TvwADReportConfiguration.Nodes("ProfileManager"))
 
         'Displaying form for Domain Selection
         DomainSelectionObject.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
@@ -535,7 +535,7 @@ ErrorHandler:
         End If
 ErrorHandlerBreak:
 
-        MyServices.Forms.frmDomainSelection = Nothing
+        MyServices.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         _actionPaneNodeKey = String.Empty
 
@@ -551,7 +551,7 @@ ErrorHandler:
     ''' This list has no insight, AD summary, summary details or compare entries, so Customize does
     ''' nothing while one of those windows is active.
     ''' </summary>
-    Private Sub OpenActiveReportCustomize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuViewCustomize.Click
+    Private Sub OpenActiveReportCustomize(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ExitMenuItem.Click
 
         Dim strChildFormName As String
         If ActiveMdiChild Is Nothing Then
@@ -642,7 +642,7 @@ ErrorHandler:
     ''' Delegates to File &gt; New Window, so the popup follows the same rules about which windows
     ''' can be duplicated.
     ''' </summary>
-    Public Sub mnuPopupGridNewWindow_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles mnuPopupGridNewWindow.Click
+    Public Sub mnuPopupGridNewWindow_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles PopupGridNewWindowItem.Click
         mnuFileNewWindow_Click(mnuFileNewWindow, New EventArgs)
     End Sub
 End Class

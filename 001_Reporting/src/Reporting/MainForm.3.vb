@@ -5,16 +5,15 @@ Namespace Reporting
 Partial Friend Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents custom As System.Windows.Forms.ToolStripStatusLabel
 
 #Region "Menu"
-    Public Sub mnuPopupGridRefreshData_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridRefreshData.Click
+    Public Sub mnuPopupGridRefreshData_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupGridRefreshItem.Click
         ' Refresh forces an immediate repaint, so the area under the closed popup is redrawn
         ' before the delegated handler runs.
         Me.Refresh()
         Call mnuViewRefreshData_Click(mnuViewRefreshData, New System.EventArgs())
     End Sub
-    Public Sub mnuPopupGridViewInsightItemDetails_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridViewInsightItemDetails.Click
+    Public Sub mnuPopupGridViewInsightItemDetails_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupGridInsightDetailsItem.Click
         If Not ActiveMdiChild Is Nothing Then
             ' The Name check guards the cast: CType to InsightReportForm would throw for any other
             ' child.
@@ -23,7 +22,7 @@ Partial Friend Class MainForm
             End If
         End If
     End Sub
-    Public Sub mnuPopupGridViewInsightItemOptions_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridViewInsightItemOptions.Click
+    Public Sub mnuPopupGridViewInsightItemOptions_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupGridInsightOptionsItem.Click
         If Not ActiveMdiChild Is Nothing Then
             ' The Name check guards the cast: CType to InsightReportForm would throw for any other
             ' child.
@@ -32,7 +31,7 @@ Partial Friend Class MainForm
             End If
         End If
     End Sub
-    Public Sub mnuPopupNewWindow_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupNewWindow.Click
+    Public Sub mnuPopupNewWindow_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupNewWindowItem.Click
         Me.Refresh()
         Call mnuFileNewWindow_Click(mnuFileNewWindow, New System.EventArgs())
     End Sub
@@ -86,7 +85,7 @@ Partial Friend Class MainForm
         '' Fill in the TaskSettings Structure     
         gTaskSettings = New ReportTaskState
         gTaskSettings.Mode = "Create"
-        gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ObjectReports
+        gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport
         gTaskSettings.IsAzureReport = "False"
         '' Move the Temp. report data from repositiory before executing the task.
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, gTaskSettings)
@@ -94,9 +93,9 @@ Partial Friend Class MainForm
         SetPowerExportSelection()
         ' The task settings must be assigned before ShowDialog, because the modal dialog reads
         ' them while it is open.
-        MyServices.Forms.frmPowerExport.gTaskSettings = gTaskSettings
-        MyServices.Forms.frmPowerExport.ShowDialog()
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        MyServices.Forms.PowerExportForm.ShowDialog()
+        MyServices.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportForestReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportForestReports.Click
         Dim gTaskSettings As ReportTaskState
@@ -104,16 +103,16 @@ Partial Friend Class MainForm
         '' Fill in the TaskSettings Structure.
         gTaskSettings = New ReportTaskState
         gTaskSettings.Mode = "Create"
-        gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ForestReports
+        gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport
         gTaskSettings.IsAzureReport = "False"
         '' Move the Temp report data from repositiory before executing the task.
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, gTaskSettings)
 
         'Code to open Power Export page
         SetPowerExportSelection()
-        MyServices.Forms.frmPowerExport.gTaskSettings = gTaskSettings
-        MyServices.Forms.frmPowerExport.ShowDialog()
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        MyServices.Forms.PowerExportForm.ShowDialog()
+        MyServices.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportPermissionsReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportPermissionsReports.Click
         Me.Refresh()
@@ -141,7 +140,7 @@ Partial Friend Class MainForm
         Dim gPermissionRptTaskSettings As ReportTaskState
         gPermissionRptTaskSettings = New ReportTaskState
         gPermissionRptTaskSettings.Mode = "Create"
-        gPermissionRptTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReports
+        gPermissionRptTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport
         gPermissionRptTaskSettings.IsAzureReport = "False"
         '' Move the Temp. report data from repositiory before executing the task.
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, gPermissionRptTaskSettings)
@@ -167,13 +166,13 @@ Partial Friend Class MainForm
         objReportSelectionInfo.ConnectionObjectID = strHostName
         objReportSelectionInfo.TargetServerName = strTargetserverName
 
-        MyServices.Forms.frmPowerExport.ReportSelectionInfoObject = objReportSelectionInfo
-        MyServices.Forms.frmPowerExport.gTaskSettings = gPermissionRptTaskSettings
-        MyServices.Forms.frmPowerExport.ShowDialog()
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm.ReportSelectionInfoObject = objReportSelectionInfo
+        MyServices.Forms.PowerExportForm.gTaskSettings = gPermissionRptTaskSettings
+        MyServices.Forms.PowerExportForm.ShowDialog()
+        MyServices.Forms.PowerExportForm = Nothing
 
     End Sub
-    Private Sub ShowCustomReportsWizard(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuCustomReportsWizard.Click
+    Private Sub ShowCustomReportsWizard(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ReportTypeMenuItem.Click
         Dim objFrmPowerExport As PowerExportForm
         Dim gTaskSettings As ReportTaskState
         objFrmPowerExport = New PowerExportForm
@@ -189,9 +188,9 @@ Partial Friend Class MainForm
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, gTaskSettings)
         'Code to open Power Export page
         SetPowerExportSelection()
-        MyServices.Forms.frmPowerExport.gTaskSettings = gTaskSettings
-        MyServices.Forms.frmPowerExport.ShowDialog()
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        MyServices.Forms.PowerExportForm.ShowDialog()
+        MyServices.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportScheduledTasks_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportScheduledTasks.Click
         Me.Refresh()
@@ -413,15 +412,15 @@ Partial Friend Class MainForm
         objReportSelectionInfo.ConnectionObjectID = strConnectionIDAdded
         objReportSelectionInfo.TargetServerName = strTargetServerName
 
-        MyServices.Forms.frmViewForestReportsWizard.ReportSelectionInfoObject = objReportSelectionInfo
+        MyServices.Forms.ForestReportsWizard.ReportSelectionInfoObject = objReportSelectionInfo
         ' A Nothing key is normalised to String.Empty before it reaches the wizard.
         If String.IsNullOrEmpty(_actionPaneNodeKey) = False Then
-            MyServices.Forms.frmViewForestReportsWizard.ActionPaneNodeKey = _actionPaneNodeKey
+            MyServices.Forms.ForestReportsWizard.ActionPaneNodeKey = _actionPaneNodeKey
         Else
-            MyServices.Forms.frmViewForestReportsWizard.ActionPaneNodeKey = String.Empty
+            MyServices.Forms.ForestReportsWizard.ActionPaneNodeKey = String.Empty
         End If
-        MyServices.Forms.frmViewForestReportsWizard.ShowDialog()
-        MyServices.Forms.frmViewForestReportsWizard = Nothing
+        MyServices.Forms.ForestReportsWizard.ShowDialog()
+        MyServices.Forms.ForestReportsWizard = Nothing
         ' The key is cleared after one use so that a later launch from the menu does not inherit
         ' the action-pane node.
         _actionPaneNodeKey = String.Empty
@@ -527,10 +526,10 @@ NewForestReport_Error:
     Private Sub HandleNewInsightReportClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles insightreports.Click
         Call mnuFileNewInsightReport_Click(mnuFileNewInsightReport, New System.EventArgs())
     End Sub
-    Private Sub HandleNewCustomReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewCustomReport.Click
+    Private Sub HandleNewCustomReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DaosMenuItem.Click
         Call OpenADSummaryReport(CopyMenuItem, New System.EventArgs())
     End Sub
-    Private Sub HandleEditCustomReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditCustomReport.Click
+    Private Sub HandleEditCustomReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ViewMenuItem.Click
         Call OpenQuickReports(CopyMenuItem, New System.EventArgs())
     End Sub
     Private Sub HandleNewForestReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles forestreports.Click
@@ -544,22 +543,22 @@ NewForestReport_Error:
     Private Sub HandleEditCustomReportFromMenu(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Quickreport.Click
         Call OpenQuickReports(CopyMenuItem, New System.EventArgs())
     End Sub
-    Private Sub HandleExportObjectReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnObjectReportsWizard.Click
+    Private Sub HandleExportObjectReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ZoomMenuItem.Click
         Call mnuPowerExportObjectReports_Click(mnuPowerExportObjectReports, New System.EventArgs())
     End Sub
-    Private Sub HandleNewReportWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnNewReportWizard.Click
+    Private Sub HandleNewReportWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UserMenuItem.Click
         Call ShowNewReportDialog(RedoMenuItem, New System.EventArgs())
     End Sub
-    Private Sub HandleOpenReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOpenReport.Click
+    Private Sub HandleOpenReportClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LogMenuItem.Click
         Call OpenPowerExport(RedoMenuItem, New System.EventArgs())
     End Sub
-    Private Sub HandleExportForestReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnForestReportsWizard.Click
+    Private Sub HandleExportForestReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LayoutMenuItem.Click
         Call mnuPowerExportForestReports_Click(mnuPowerExportForestReports, New System.EventArgs())
     End Sub
-    Private Sub HandleExportPermissionsReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnPermissionsReportsWizard.Click
+    Private Sub HandleExportPermissionsReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportPdfMenuItem.Click
         Call mnuPowerExportPermissionsReports_Click(mnuPowerExportPermissionsReports, New System.EventArgs())
     End Sub
-    Private Sub HandleExportCustomReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCustomReportsWizard.Click
+    Private Sub HandleExportCustomReportsClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DebugMenuItem.Click
         Call ShowCustomReportsWizard(sender, e)
     End Sub
     Private Sub HandleExportScheduledTasksClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScheduledTasks.Click
@@ -567,7 +566,7 @@ NewForestReport_Error:
     End Sub
 #End Region
 #Region "Connect As"
-    Private Sub ConnectActiveReportAs(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPopupConnectAs.Click
+    Private Sub ConnectActiveReportAs(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PopupGridExtraItem.Click
         Dim objUserContextInfoEx As ReportPropertyStore = Nothing
         Dim strConnectionObjectID As String = ""
         Me.Refresh()
@@ -600,8 +599,8 @@ NewForestReport_Error:
             ' The Connect As dialog opens only when the connection manager finds this ID, and it
             ' works on the same property store the report window uses.
             If ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionObjectID, objUserContextInfoEx) Then
-                MyServices.Forms.frmConnectAs.gUserContextInfoEx = objUserContextInfoEx
-                MyServices.Forms.frmConnectAs.ShowDialog()
+                MyServices.Forms.ConnectAsForm.gUserContextInfoEx = objUserContextInfoEx
+                MyServices.Forms.ConnectAsForm.ShowDialog()
             End If
             ' With Option Strict Off, the login-canceled property is converted to Boolean at run
             ' time. The DNS name is pushed to the window only when this flag is false and the name
@@ -662,7 +661,7 @@ NewForestReport_Error:
             If ReportFunctions.ApplicationSettingsValue("AutoHideMode") = True Then
                 ' In auto-hide mode the tab handler runs first, and then the pane and toolbar are
                 ' forced hidden regardless of what it set.
-                ActionPaneTab_Click(Me.PreviewPictureBox, New System.EventArgs())
+                mnuAutoHideActionPane_Click(Me.PreviewPictureBox, New System.EventArgs())
                 ReportToolBar.Visible = False
                 fraActionPane.Visible = False
                 _actionPaneShown = False

@@ -9,7 +9,6 @@ Partial Class MainForm
 
 #Region "Private Declarations :"
 
-    Public WithEvents custom As System.Windows.Forms.ToolStripStatusLabel
 #End Region
 
 #Region "MDIMain Form Load - LoadSettingsTables()"
@@ -62,7 +61,7 @@ Partial Class MainForm
     ''' Create new instance of the Object related builtin report
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub OpenBuiltinObjectReport(sender As System.Object, e As System.EventArgs) Handles ObjectReportsMenuItem.Click
+    Private Sub OpenBuiltinObjectReport(sender As System.Object, e As System.EventArgs) Handles NewMenuItem.Click
 
         Dim lblnIsError As Boolean
         Dim last_added_connection_GUID As String
@@ -219,8 +218,8 @@ Partial Class MainForm
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "mdiEVRENO", "mnuFileNewCustomReport_Click", "")
         Finally
             ' Setting the default instance to Nothing makes the next use of
-            ' My.Forms.frmDomainSelection create a new form instead of reusing this one.
-            My.Forms.frmDomainSelection = Nothing
+            ' My.Forms.DomainSelectionForm create a new form instead of reusing this one.
+            My.Forms.DomainSelectionForm = Nothing
 
             activeDirReportObj = Nothing
             builtinReportSelInfoObj = Nothing
@@ -250,7 +249,7 @@ Partial Class MainForm
     ''' 1. Built-in security report dialog box should be present thr.
     ''' 2. Based on user selection build-in security report should be invoked.
     ''' </summary>
-    Private Sub OpenBuiltinSecurityReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecurityReportsMenuItem.Click
+    Private Sub OpenBuiltinSecurityReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OpenMenuItem.Click
 
         Dim lblnIsError As Boolean
         Dim vConnectionObjectId As String = String.Empty
@@ -362,7 +361,7 @@ Partial Class MainForm
         Catch ex As Exception
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "mdiEVRENO", "mnuFileNewCustomReport_Click", "")
         Finally
-            My.Forms.frmDomainSelection = Nothing
+            My.Forms.DomainSelectionForm = Nothing
 
             activeDirReportObj = Nothing
             secReportSelInfoObj = Nothing
@@ -371,12 +370,12 @@ Partial Class MainForm
 
     End Sub
 
-    Private Sub OnBuiltinSecurityReportButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecurityReportsButton.Click
+    Private Sub OnBuiltinSecurityReportButtonClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ManageMenuItem.Click
         TempPanelToAvoidFlicker.Visible = False
         OpenBuiltinSecurityReport(RefreshMenuItem2, New System.EventArgs())
     End Sub
 
-    Private Sub OnBuiltinSecurityReportMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecurityReportsMenuItem2.Click
+    Private Sub OnBuiltinSecurityReportMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles FilterMenuItem.Click
         TempPanelToAvoidFlicker.Visible = False
         OpenBuiltinSecurityReport(RefreshMenuItem2, New System.EventArgs())
     End Sub
@@ -386,7 +385,7 @@ Partial Class MainForm
     Private Sub OnShowActionPaneChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuActionPane.Click
         ReportFunctions.WriteApplicationStartUpSettingsValueToTable("ShowActionPane", True, ReportConstants.gdtStartUpTable)
     End Sub
-    Private Sub OnActionPaneToggleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ActionPaneButton.Click
+    Private Sub OnActionPaneToggleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ActionToolbarButton.Click
         ' Clicks only take effect while the pane is in auto-hide mode. The click flips the target
         ' state and lets the timer move the width on later ticks.
         If _actionPaneActive Then
@@ -648,10 +647,10 @@ Partial Class MainForm
         ADSelInfo.ShowDialog()
         ADSelInfo = Nothing
     End Sub
-    Private Sub OnBuiltinObjectWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ObjectReportWizardMenuItem.Click
+    Private Sub OnBuiltinObjectWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
         OpenBuiltinReportWizard(PrintSetupMenuItem, New System.EventArgs())
     End Sub
-    Private Sub OnBuiltinSecurityWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SecurityReportWizardMenuItem.Click
+    Private Sub OnBuiltinSecurityWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintMenuItem.Click
         OpenBuiltinReportWizard(PrintPreviewMenuItem, New System.EventArgs())
     End Sub
     ''' <summary>
@@ -699,13 +698,13 @@ Partial Class MainForm
         On Error GoTo ErrorHandler
         Dim objQuickReports As EVRENO.frmQuickReports
         Dim objADSelectionObject As New DomainSelectionInfo
-        Dim objFrmDomainSelection As New DomainSelectionForm
+        Dim objFrmDomainSelection As New frmConnectionManager
 
         ' These three nodes are removed from the selection tree before it is shown, so they cannot
         ' be chosen from this dialog.
-        objFrmDomainSelection.NavigationTreeView.Nodes.Remove(objFrmDomainSelection.NavigationTreeView.Nodes.Item("AzureADReport"))
-        objFrmDomainSelection.NavigationTreeView.Nodes.Remove(objFrmDomainSelection.NavigationTreeView.Nodes.Item("EMailSettings"))
-        objFrmDomainSelection.NavigationTreeView.Nodes.Remove(objFrmDomainSelection.NavigationTreeView.Nodes.Item("ProfileManager"))
+        objFrmDomainSelection.TvwADReportConfiguration.Nodes.Remove(objFrmDomainSelection.TvwADReportConfiguration.Nodes.Item("AzureADReport"))
+        objFrmDomainSelection.TvwADReportConfiguration.Nodes.Remove(objFrmDomainSelection.TvwADReportConfiguration.Nodes.Item("EMailSettings"))
+        objFrmDomainSelection.TvwADReportConfiguration.Nodes.Remove(objFrmDomainSelection.TvwADReportConfiguration.Nodes.Item("ProfileManager"))
         objADSelectionObject.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
         objFrmDomainSelection.DomainSelectionObject = objADSelectionObject
         objFrmDomainSelection.ShowDialog()
@@ -727,7 +726,7 @@ Partial Class MainForm
         End If
 
 CleanUp:
-        My.Forms.frmDomainSelection = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         objADSelectionObject = Nothing
         objFrmDomainSelection = Nothing
         _actionPaneNodeKey = String.Empty
@@ -741,7 +740,7 @@ ErrorHandler:
         Resume CleanUp
 
     End Sub
-    Private Sub OpenPowerExport(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PowerExportMenuItem.Click
+    Private Sub OpenPowerExport(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpMenuItem2.Click
 
         Dim TmpPack As ReportTaskState
         Dim ADInfo As PowerExportForm
@@ -763,12 +762,12 @@ ErrorHandler:
         ' instance that is shown at 715.
         SetPowerExportSelection()
 
-        My.Forms.frmPowerExport.gTaskSettings = TmpPack
-        My.Forms.frmPowerExport.ShowDialog()
+        My.Forms.PowerExportForm.gTaskSettings = TmpPack
+        My.Forms.PowerExportForm.ShowDialog()
 
         ' Clearing the default instance makes the next export open a new form with fresh task
         ' settings.
-        My.Forms.frmPowerExport = Nothing
+        My.Forms.PowerExportForm = Nothing
 
     End Sub
     Private Sub OnADSummaryMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
@@ -796,11 +795,11 @@ ErrorHandler:
         Dim dlgSel As New ReportSelectionInfo
         dlgSel.ConnectionObjectID = vConnectionObjectID
         dlgSel.TargetServerName = hostName
-        My.Forms.frmPowerExport.ReportSelectionInfoObject = dlgSel
+        My.Forms.PowerExportForm.ReportSelectionInfoObject = dlgSel
 
     End Sub
 
-    Private Sub OpenDomainSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles DomainSelectionMenuItem.Click
+    Private Sub OpenDomainSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutMenuItem.Click
         Dim dlgSel As DomainSelectionForm
         Dim activeDirObj As DomainSelectionInfo = New DomainSelectionInfo
         dlgSel = New DomainSelectionForm

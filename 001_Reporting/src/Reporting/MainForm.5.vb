@@ -20,7 +20,7 @@ Partial Friend Class MainForm
         Dim blnpowersearchvisibility As Boolean = True
 
 
-        If (e = Common.LicenseTypeEnum.StandardEdition) Then
+        If (e = Common.LicenseTypeEnum.LicenseTypeStandard) Then
 
             blnpowersearchvisibility = False
         End If
@@ -98,7 +98,7 @@ Partial Friend Class MainForm
     Private Sub AddTreeNodesToReportPane(ByVal e As EVRENOManager60.Support.Common.LicenseTypeEnum)
 
         Dim bIsStandardANdadvanced As Boolean = True
-        If (e = Common.LicenseTypeEnum.StandardEdition) Then
+        If (e = Common.LicenseTypeEnum.LicenseTypeStandard) Then
 
             bIsStandardANdadvanced = False
         End If
@@ -118,7 +118,7 @@ Partial Friend Class MainForm
     ''' </summary>
     Private Sub UpdateActiveChildMenuVisibility(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.MdiChildActivate
         Dim bIsStandardANdadvanced As Boolean = True
-        If (gLicenseTypeValue = Common.LicenseTypeEnum.StandardEdition) Then
+        If (gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard) Then
             bIsStandardANdadvanced = False
         End If
         Dim activechldform As String
@@ -154,7 +154,7 @@ Partial Friend Class MainForm
 
         ' The Tag holds the edition that the next click selects: "2" for Advanced and "1" for
         ' Standard. ToggleEditionClick reads it.
-        If (gLicenseTypeValue = Common.LicenseTypeEnum.StandardEdition) Then
+        If (gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard) Then
             strLicenseType = "Standard Edition"
             HoverMenuItem.Text = "Switch to Advanced Edition"
             HoverMenuItem.Tag = "2"
@@ -173,7 +173,7 @@ Partial Friend Class MainForm
             Me.Text = "ARK for Active Directory (EVRENO) v9.0 (Evaluation Version)"
             HoverMenuItem.Visible = False
         Else
-            If gLicenseTypeValue = Common.LicenseTypeEnum.StandardEdition Then
+            If gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard Then
                 Me.Text = "ARK for Active Directory (EVRENO) v9.0"
             Else
                 Me.Text = "ARK for Active Directory (EVRENO) v9.0"
@@ -262,11 +262,11 @@ Partial Friend Class MainForm
 
             If (String.Compare(VLicName, "Standard Edition", True) = 0) Then
 
-                StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.AdvancedEdition
+                StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard
 
             ElseIf Not gFennodexEvalType = ReportConstants.FennodexEvalType.FennodexEvalTypeEval Then
 
-                StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.AdvancedEdition
+                StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeAdvanced
 
             End If
 
@@ -282,7 +282,7 @@ Partial Friend Class MainForm
                 ApplyLicenseVisibility(StartupHelpers.gLicenseTypeValue)
 
 
-                If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.StandardEdition Then
+                If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard Then
                     CleanScheduledTasks()
                     HoverMenuItem.Text = "Shift to Advanced Edition"
                 Else
@@ -511,11 +511,11 @@ Partial Friend Class MainForm
 
         ' The comparison ignores case. Any Tag other than "1" switches to Advanced Edition.
         If (String.Compare(HoverMenuItem.Tag, "1", True) = 0) Then
-            gLicenseTypeValue = Common.LicenseTypeEnum.StandardEdition
+            gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeStandard
             HoverMenuItem.Text = "Switch to Advanced Edition"
             HoverMenuItem.Tag = "2"
         Else
-            gLicenseTypeValue = Common.LicenseTypeEnum.AdvancedEdition
+            gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeAdvanced
             HoverMenuItem.Text = "Switch to Standard Edition"
             HoverMenuItem.Tag = "1"
         End If
@@ -548,7 +548,7 @@ Partial Friend Class MainForm
             .IsBalloon = False
             .ToolTipIcon = ToolTipIcon.Info
             .ToolTipTitle = "Change Edition"
-            If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.AdvancedEdition Then
+            If StartupHelpers.gLicenseTypeValue = Common.LicenseTypeEnum.LicenseTypeAdvanced Then
 
                 .SetToolTip(Me.MainMenu1, "Click here to switch to Standard Edition view.")
             Else

@@ -12,14 +12,13 @@ Namespace Reporting
 Partial Friend Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Public WithEvents custom As System.Windows.Forms.ToolStripStatusLabel
 
 #Region " Declarations: Popup Menu handle for Grid Click "
 
     ''' <summary>
     ''' Only refreshes when an MDI child is active. It starts no other action.
     ''' </summary>
-    Public Sub mnuPopupGridPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridPreview.Click
+    Public Sub mnuPopupGridPreview_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles PopupGridPreviewItem.Click, mnuFilePreview.Click
 
         If Not (ActiveMdiChild Is Nothing) Then
             Me.Refresh()
@@ -28,7 +27,7 @@ Partial Friend Class MainForm
     End Sub
 
     'UPGRADE_WARNING: Event mnuPopupGridExportXLS.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub RefreshAndExportActiveChild(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridExportXLS.Click
+    Private Sub RefreshAndExportActiveChild(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ReportsMenuItem2.Click
 
         ' The popup actions run only while an MDI child is active, after a repaint of this window.
         If Not (ActiveMdiChild Is Nothing) Then
@@ -38,7 +37,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub RefreshAndRunActiveChildAction(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridEmail.Click
+    Private Sub RefreshAndRunActiveChildAction(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ViewMenuItem2.Click
 
         If Not (ActiveMdiChild Is Nothing) Then
             Me.Refresh()
@@ -47,7 +46,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub RefreshAndRunSecondaryAction(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPopupGridCustomize.Click
+    Private Sub RefreshAndRunSecondaryAction(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ToolsMenuItem2.Click
 
         If Not (ActiveMdiChild Is Nothing) Then
             Me.Refresh()
@@ -61,12 +60,12 @@ Partial Friend Class MainForm
 
 #Region " Declarations: Menubar Items click Savings & Etc "
 
-    Private Sub RefreshAndNewPowerSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuPopupNewPowerSearch.Click
+    Private Sub RefreshAndNewPowerSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PrintMenuItem2.Click
         Me.Refresh()
         mnuFileNewPowersearch_Click(sender, e)
     End Sub
 
-    Private Sub SavePowerSearchHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileSavePowerSearch.Click
+    Private Sub SavePowerSearchHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportMenuItem.Click
         SavePowerSearchReport(sender, e)
     End Sub
 
@@ -74,7 +73,7 @@ Partial Friend Class MainForm
     ''' New power search. It prefills the wizard from the last connection and, when the wizard
     ''' succeeds, opens a results child and collects data.
     ''' </summary>
-    Public Sub mnuFileNewPowersearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemPowerSearch.Click
+    Public Sub mnuFileNewPowersearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NewPowersearchMenuItem.Click
 
         Dim lstrDomainName As String = String.Empty
         Dim lstrDCName As String = String.Empty
@@ -119,21 +118,21 @@ Partial Friend Class MainForm
             End If
 
             objWizardSettings = New PowerSearchSettings
-            objWizardSettings.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.wmeAdd
+            objWizardSettings.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
 
-            MyServices.Forms.frmPowerSearch.CurrentConnectionObjectID = lstrConnectionObjectID
-            MyServices.Forms.frmPowerSearch.IsPreviousConnectionPresent = blnIsPreviousConnectionPresent
-            MyServices.Forms.frmPowerSearch.DCInputOPtion = DCNameOPtion
-            MyServices.Forms.frmPowerSearch.UserName = lstrUserName
-            MyServices.Forms.frmPowerSearch.Password = lstrPassword
-            MyServices.Forms.frmPowerSearch.CurrentHostName = lstrDCName
-            MyServices.Forms.frmPowerSearch.CurrentDomainName = lstrDomainName
-            MyServices.Forms.frmPowerSearch.WizardSettings = objWizardSettings
-            MyServices.Forms.frmPowerSearch.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.wmeAdd
+            MyServices.Forms.PowerSearchForm.CurrentConnectionObjectID = lstrConnectionObjectID
+            MyServices.Forms.PowerSearchForm.IsPreviousConnectionPresent = blnIsPreviousConnectionPresent
+            MyServices.Forms.PowerSearchForm.DCInputOPtion = DCNameOPtion
+            MyServices.Forms.PowerSearchForm.UserName = lstrUserName
+            MyServices.Forms.PowerSearchForm.Password = lstrPassword
+            MyServices.Forms.PowerSearchForm.CurrentHostName = lstrDCName
+            MyServices.Forms.PowerSearchForm.CurrentDomainName = lstrDomainName
+            MyServices.Forms.PowerSearchForm.WizardSettings = objWizardSettings
+            MyServices.Forms.PowerSearchForm.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
             ' The wizard is modal, so the code below runs only after it closes, and the shared
             ' form reference is then cleared.
-            MyServices.Forms.frmPowerSearch.ShowDialog()
-            MyServices.Forms.frmPowerSearch = Nothing
+            MyServices.Forms.PowerSearchForm.ShowDialog()
+            MyServices.Forms.PowerSearchForm = Nothing
 
             ' Only CloseReason -1 opens a results window. Every other value ends the handler with
             ' nothing shown, and the same rule holds in the other wizards below.
@@ -171,7 +170,7 @@ Partial Friend Class MainForm
     ''' Saved power search. It runs the custom power search dialog and shows the chosen saved search
     ''' in a results child. Errors are logged without telling the user.
     ''' </summary>
-    Private Sub SavePowerSearchReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreferencesPowerSearchCustom.Click
+    Private Sub SavePowerSearchReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpMenuItem.Click
 
         Dim objWizardSettings As PowerSearchSettings = Nothing
         Dim objfrmPowerSearchReports As frmPowerSearchReports = Nothing
@@ -214,7 +213,7 @@ Partial Friend Class MainForm
 
     End Sub
 
-    Private Sub SavePowerSearchMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemSavePowerSearch.Click
+    Private Sub SavePowerSearchMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PreviewMenuItem.Click
         SavePowerSearchReport(sender, e)
     End Sub
 
@@ -222,7 +221,7 @@ Partial Friend Class MainForm
         mnuFileNewPowersearch_Click(sender, e)
     End Sub
 
-    Private Sub NewCustomReportMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemNewCustomReport.Click
+    Private Sub NewCustomReportMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScheduleMenuItem2.Click
         NewCustomReportWizard(sender, e)
     End Sub
 
@@ -230,7 +229,7 @@ Partial Friend Class MainForm
     ''' Custom report wizard, seeded with the last connection. On success it opens a custom report
     ''' child and collects its data.
     ''' </summary>
-    Private Sub NewCustomReportWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemCustomReports.Click
+    Private Sub NewCustomReportWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ImportMenuItem.Click
 
         ' lblnReturn works as a skip flag. Any required value found empty sets it True, and the
         ' report form is then never shown. When the wizard returns no domain selection, or one
@@ -259,9 +258,9 @@ Partial Friend Class MainForm
         lobjViewCustomReportsWizard.ConnectionObjectID = lstrConnectionObjectID
         lobjViewCustomReportsWizard.TargetServerName = lstrPrevHostName
 
-        MyServices.Forms.frmViewCustomReportsWizard.ReportSelectionInfoObject = lobjViewCustomReportsWizard
-        MyServices.Forms.frmViewCustomReportsWizard.ShowDialog()
-        MyServices.Forms.frmViewCustomReportsWizard = Nothing
+        MyServices.Forms.CustomReportsWizardForm.ReportSelectionInfoObject = lobjViewCustomReportsWizard
+        MyServices.Forms.CustomReportsWizardForm.ShowDialog()
+        MyServices.Forms.CustomReportsWizardForm = Nothing
 
         If lobjViewCustomReportsWizard.IsDialogCanceled = False Then
 
@@ -368,7 +367,7 @@ Partial Friend Class MainForm
         End If
 
 ExitHandler:
-        MyServices.Forms.frmDomainSelection = Nothing
+        MyServices.Forms.DomainSelectionForm = Nothing
         lobjDomainSelectionObject = Nothing
         lobjViewCustomReportsWizard = Nothing
 
@@ -386,18 +385,18 @@ ErrHandler:
     ''' LDAP quick report. A domain selection with three navigation pages removed leads to a quick
     ''' report child limited to custom queries.
     ''' </summary>
-    Private Sub NewQuickReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemCustomLDAPQueries.Click
+    Private Sub NewQuickReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SettingsMenuItem.Click
 
         On Error GoTo ErrHandler
         Dim lobjForm As frmQuickReports
         Dim lobjDomainSelectionObject As DomainSelectionInfo = New DomainSelectionInfo
-        Dim lobjDomainSelectionForm As DomainSelectionForm = New DomainSelectionForm
+        Dim lobjDomainSelectionForm As frmConnectionManager = New frmConnectionManager
 
         ' All three keys must exist in the navigation tree. Nodes(key) gives Nothing for a missing
         ' key and Remove then throws, which here jumps to ErrHandler.
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("AzureADReport"))
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("EMailSettings"))
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("ProfileManager"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("ProfileManager"))
         ' Only this wizard sets the LDAP moniker type. It is set before the object is handed to
         ' the form and the dialog opens.
         lobjDomainSelectionObject.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
@@ -420,7 +419,7 @@ ErrHandler:
 
 
 ExitHandler:
-        MyServices.Forms.frmDomainSelection = Nothing
+        MyServices.Forms.DomainSelectionForm = Nothing
         lobjDomainSelectionObject = Nothing
         lobjDomainSelectionForm = Nothing
 
@@ -438,19 +437,19 @@ ErrHandler:
 
     End Sub
 
-    Private Sub NewCustomReportShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemAuditEventLogReports.Click
+    Private Sub NewCustomReportShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ScheduleMenuItem.Click
         NewCustomReportWizard(sender, e)
     End Sub
 
-    Private Sub NewQuickReportMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemQuickReports.Click
+    Private Sub NewQuickReportMenuHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ReportsMenuItem.Click
         NewQuickReport(sender, e)
     End Sub
 
-    Private Sub NewQuickReportShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuFileNewQuickReport.Click
+    Private Sub NewQuickReportShortcut(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EmailMenuItem.Click
         NewQuickReport(sender, e)
     End Sub
 
-    Public Sub mnuPowerExportCustomReports_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemPowerExportCustomReports.Click
+    Public Sub mnuPowerExportCustomReports_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExportCustomReportsMenuItem.Click
 
         Me.Refresh()
 
@@ -472,7 +471,7 @@ ErrHandler:
         lobjTaskSettings = New ReportTaskState
         lobjTaskSettings.Mode = "Create"
 
-        lobjTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.rteCustomReportExport
+        lobjTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport
         lobjTaskSettings.IsAzureReport = False
 
         ' The task data move to the temp database runs before the export wizard opens. The task is
@@ -480,19 +479,19 @@ ErrHandler:
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, lobjTaskSettings)
 
         SetPowerExportSelection()
-        MyServices.Forms.frmPowerExport.gTaskSettings = lobjTaskSettings
-        MyServices.Forms.frmPowerExport.ShowDialog()
+        MyServices.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
+        MyServices.Forms.PowerExportForm.ShowDialog()
 
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm = Nothing
 
     End Sub
 
-    Private Sub PowerExportCustomReportsHandler(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItemPowerExportCustom.Click
+    Private Sub PowerExportCustomReportsHandler(ByVal sender As Object, ByVal e As EventArgs) Handles ImportMenuItem2.Click
         ' The sender passed on is mnuPowerExportCustom, not the clicked item.
         mnuPowerExportCustomReports_Click(mnuPowerExportCustom, New System.EventArgs)
     End Sub
 
-    Private Sub PowerExportCustomQueries(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemPowerExportCustomLDAP.Click
+    Private Sub PowerExportCustomQueries(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RefreshMenuItem.Click
 
         Dim lngRecCount As Integer
         Dim lobjCustomLDAP As PowerExportForm = New PowerExportForm
@@ -516,36 +515,36 @@ ErrHandler:
 
         lobjTaskSettings = New ReportTaskState
         lobjTaskSettings.Mode = "Create"
-        lobjTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.rteLDAPReportExport
+        lobjTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustomLDAPQueries
         lobjTaskSettings.IsAzureReport = False
 
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, lobjTaskSettings)
 
         SetPowerExportSelection()
-        MyServices.Forms.frmPowerExport.gTaskSettings = lobjTaskSettings
+        MyServices.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
 
-        MyServices.Forms.frmPowerExport.ShowDialog()
-        MyServices.Forms.frmPowerExport = Nothing
+        MyServices.Forms.PowerExportForm.ShowDialog()
+        MyServices.Forms.PowerExportForm = Nothing
 
     End Sub
 
-    Private Sub RefreshAndAccountSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuRefreshAccountSearch.Click
+    Private Sub RefreshAndAccountSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutMenuItem2.Click
         Me.Refresh()
         RunAccountSearch(sender, e)
     End Sub
 
     'UPGRADE_WARNING: Event mnuAccountSearchReports.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub AccountSearchHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuAccountSearchReports.Click
+    Private Sub AccountSearchHandler(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveMenuItem2.Click
         RunAccountSearch(sender, e)
     End Sub
 
     'UPGRADE_WARNING: Event MenuItemAccountSearchReports.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub RunAccountSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItemAccountSearchReports.Click
+    Private Sub RunAccountSearch(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ServerMenuItem.Click
 
         Dim lobjConnectionObject As ReportPropertyStore = Nothing
 
         Dim lobjSearchSettings As AccountSearchSettings
-        Dim lobjDomainSelectionForm As DomainSelectionForm
+        Dim lobjDomainSelectionForm As frmConnectionManager
         Dim lobjDomainSelectionObject As DomainSelectionInfo
         Dim lobjfrmAccountSearchResults As frmAccountSearchReports
 
@@ -556,13 +555,13 @@ ErrHandler:
 
 
         lobjDomainSelectionObject = New DomainSelectionInfo
-        lobjDomainSelectionForm = New DomainSelectionForm
+        lobjDomainSelectionForm = New frmConnectionManager
 
         ' Same three keys are required. This method has no error handler, so a missing key throws
         ' out to the caller.
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("AzureADReport"))
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("EMailSettings"))
-        lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("ProfileManager"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+        lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("ProfileManager"))
 
 
         lobjDomainSelectionForm.DomainSelectionObject = lobjDomainSelectionObject
@@ -574,25 +573,25 @@ ErrHandler:
 
                 lobjSearchSettings = New AccountSearchSettings
 
-                MyServices.Forms.frmAccountSearch.CurrentConnectionObjectID = lobjDomainSelectionObject.ConnectionObjectID
-                MyServices.Forms.frmAccountSearch.CurrentDomainName = lobjDomainSelectionObject.DomainName
-                MyServices.Forms.frmAccountSearch.CurrentHostName = lobjDomainSelectionObject.DCName
-                MyServices.Forms.frmAccountSearch.DCInputOPtion = lobjDomainSelectionObject.DCNameInputOption
+                MyServices.Forms.AccountSearchForm.CurrentConnectionObjectID = lobjDomainSelectionObject.ConnectionObjectID
+                MyServices.Forms.AccountSearchForm.CurrentDomainName = lobjDomainSelectionObject.DomainName
+                MyServices.Forms.AccountSearchForm.CurrentHostName = lobjDomainSelectionObject.DCName
+                MyServices.Forms.AccountSearchForm.DCInputOPtion = lobjDomainSelectionObject.DCInputOption
 
                 ' Specified user passes the user name, with AuthInfo as the password. Current user
                 ' clears both. Any other connection option leaves these two properties unset by
                 ' this code.
                 If lobjDomainSelectionObject.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser Then
-                    MyServices.Forms.frmAccountSearch.UserName = lobjDomainSelectionObject.UserName
-                    MyServices.Forms.frmAccountSearch.Password = lobjDomainSelectionObject.AuthInfo
+                    MyServices.Forms.AccountSearchForm.UserName = lobjDomainSelectionObject.UserName
+                    MyServices.Forms.AccountSearchForm.Password = lobjDomainSelectionObject.AuthInfo
                 ElseIf lobjDomainSelectionObject.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
-                    MyServices.Forms.frmAccountSearch.UserName = String.Empty
-                    MyServices.Forms.frmAccountSearch.Password = String.Empty
+                    MyServices.Forms.AccountSearchForm.UserName = String.Empty
+                    MyServices.Forms.AccountSearchForm.Password = String.Empty
                 End If
 
-                MyServices.Forms.frmAccountSearch.SearchSettings = lobjSearchSettings
-                MyServices.Forms.frmAccountSearch.ShowDialog()
-                MyServices.Forms.frmAccountSearch = Nothing
+                MyServices.Forms.AccountSearchForm.SearchSettings = lobjSearchSettings
+                MyServices.Forms.AccountSearchForm.ShowDialog()
+                MyServices.Forms.AccountSearchForm = Nothing
 
                 If lobjSearchSettings.CloseReason = -1 Then
                     lobjfrmAccountSearchResults = New frmAccountSearchReports()
@@ -628,10 +627,10 @@ ErrHandler:
     ''' Terminal services report for the selected domain. Errors are logged and the user sees
     ''' nothing.
     ''' </summary>
-    Private Sub RunTerminalServicesReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuTerminalServicesReports.Click
+    Private Sub RunTerminalServicesReport(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LogMenuItem2.Click
 
         Dim lobjfrmTSReports As frmTerminalServicesReports = Nothing
-        Dim lobjDomainSelectionForm As DomainSelectionForm = Nothing
+        Dim lobjDomainSelectionForm As frmConnectionManager = Nothing
         Dim lobjDomainSelectionObject As DomainSelectionInfo
 
         Dim lstrUserName As String
@@ -641,15 +640,15 @@ ErrHandler:
         Try
 
             lobjDomainSelectionObject = New DomainSelectionInfo
-            lobjDomainSelectionForm = New DomainSelectionForm
+            lobjDomainSelectionForm = New frmConnectionManager
 
             lobjDomainSelectionForm.DomainSelectionObject = lobjDomainSelectionObject
 
             ' Same three keys are required; a missing one ends in the Catch below, which only
             ' logs.
-            lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("AzureADReport"))
-            lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("EMailSettings"))
-            lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("ProfileManager"))
+            lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+            lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+            lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("ProfileManager"))
 
             lobjDomainSelectionForm.ShowDialog()
             ' The form is disposed right after the dialog and the variable cleared. Finally
@@ -703,7 +702,7 @@ ErrHandler:
     End Sub
 
     'UPGRADE_WARNING: Event MenuItemTerminalServicesReports.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub TerminalServicesMenuHandler(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItemTerminalServicesReports.Click
+    Private Sub TerminalServicesMenuHandler(ByVal sender As Object, ByVal e As EventArgs) Handles OpenMenuItem2.Click
         RunTerminalServicesReport(sender, e)
     End Sub
 
@@ -711,7 +710,7 @@ ErrHandler:
     ''' Compare reports. The selected base and compare files open in a compare child without
     ''' collecting data here.
     ''' </summary>
-    Private Sub RunCompareReports(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsbCompareReports.Click
+    Private Sub RunCompareReports(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ExitButton.Click
 
         Dim lobjReportSettings As CompareReportSettings = Nothing
         ' The compare form is created before the Try, even when the selection dialog is cancelled
@@ -746,12 +745,12 @@ ErrHandler:
     End Sub
 
     'UPGRADE_WARNING: Event MenuItemCompareReports.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub CompareReportsHandler(ByVal sender As Object, ByVal e As EventArgs) Handles MenuItemCompareReports.Click
+    Private Sub CompareReportsHandler(ByVal sender As Object, ByVal e As EventArgs) Handles CloseMenuItem.Click
         RunCompareReports(sender, e)
     End Sub
 
     'UPGRADE_WARNING: Event mnuCompareReports.Click may fire when form is initialized. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="88B12AE1-6DE0-48A0-86F1-60C0686C026A"'
-    Private Sub CompareReportsMenuHandler(ByVal sender As Object, ByVal e As EventArgs) Handles mnuCompareReports.Click
+    Private Sub CompareReportsMenuHandler(ByVal sender As Object, ByVal e As EventArgs) Handles QuitMenuItem.Click
         RunCompareReports(sender, e)
     End Sub
 
@@ -761,7 +760,7 @@ ErrHandler:
     ''' </summary>
     Private Sub ShowActionPaneForConnection(ByVal sender As Object,
                                        ByVal e As EventArgs) _
-                                       Handles mnuShowActionPane.Click
+                                       Handles RunButton.Click
 
         Dim lobjDomainSelectionObject As DomainSelectionInfo = New DomainSelectionInfo
         Dim lstrDomainName As String
@@ -770,7 +769,7 @@ ErrHandler:
         lstrDomainName = String.Empty
         Dim lstrHostName As String = String.Empty
         lstrLastConnectionID = ReportConstants.gobjConnectionMGR.GetLastConnectionID
-        Dim lobjDomainSelectionForm As DomainSelectionForm
+        Dim lobjDomainSelectionForm As frmConnectionManager
         Dim lobjSearchSettings As AccountSearchSettings
 
         If ReportToolBar.Visible And fraActionPane.Visible And _actionPaneShown Then
@@ -799,12 +798,12 @@ ErrHandler:
                 'Using the Previously selected connection's Information
                 ReportFunctions.AddNewConnectionFromConnectionID(lstrLastConnectionID, lstrDomainName, lstrHostName, lstrFirstConnectionID)
             Else
-                lobjDomainSelectionForm = New DomainSelectionForm
+                lobjDomainSelectionForm = New frmConnectionManager
                 lobjSearchSettings = Nothing
                 ' Same three keys are required; this handler has no error handling around them.
-                lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("AzureADReport"))
-                lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("EMailSettings"))
-                lobjDomainSelectionForm.tvwNavigation.Nodes.Remove(lobjDomainSelectionForm.tvwNavigation.Nodes("ProfileManager"))
+                lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+                lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+                lobjDomainSelectionForm.TvwADReportConfiguration.Nodes.Remove(lobjDomainSelectionForm.TvwADReportConfiguration.Nodes("ProfileManager"))
                 lobjDomainSelectionForm.DomainSelectionObject = lobjDomainSelectionObject
                 lobjDomainSelectionForm.ShowDialog()
 

@@ -9,7 +9,7 @@ Namespace Reporting
 Partial Friend Class MainForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub OnAzureActionPaneClick(ByVal e As Object, ByVal o As System.EventArgs) Handles AzureActionPaneButton.Click
+    Private Sub OnAzureActionPaneClick(ByVal e As Object, ByVal o As System.EventArgs) Handles StopButton.Click
         ' If the pane is already visible and shown, only the Azure frame is raised. Otherwise the
         ' pane is made visible and toggled open if it was hidden.
         If ReportToolBar.Visible = True And fraActionPane.Visible = True And _actionPaneShown = True Then
@@ -28,20 +28,20 @@ Partial Friend Class MainForm
         ' Without a tenant and user the Azure pane cannot open reports, so the settings dialog is
         ' offered. The pane is shown again only if both are now set.
         If String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True Or String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True Then
-            Dim AzureDomainSelection As New AzureDomainSelection()
+            Dim AzureDomainSelection As New DomainSelectionInfo()
 
-            Dim SelectedAzureTenantProperty As New ARKADCFG
+            Dim SelectedAzureTenantProperty As New frmConnectionManager
 
-            SelectedAzureTenantProperty.lblSegment.Text = String.Empty
-            SelectedAzureTenantProperty.lblSegment.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+            SelectedAzureTenantProperty.lblDescription.Text = String.Empty
+            SelectedAzureTenantProperty.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
             SelectedAzureTenantProperty.DomainSelectionObject = AzureDomainSelection
             ' Only the Azure tenant settings stay in the dialog. The AD, e-mail and profile nodes
             ' are removed and the Azure node is preselected.
-            SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("ADReport"))
-            SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("EMailSettings"))
-            SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("ProfileManager"))
+            SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("ADReport"))
+            SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("EMailSettings"))
+            SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("ProfileManager"))
             SelectedAzureTenantProperty.SelectedNode = "AzureADReport"
-            SelectedAzureTenantProperty.TreeView1.Select()
+            SelectedAzureTenantProperty.TvwADReportConfiguration.Select()
             SelectedAzureTenantProperty.ShowDialog()
 
             If String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True Or String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True Then
@@ -142,18 +142,18 @@ Partial Friend Class MainForm
             ' With no tenant or user set, the tenant settings dialog is shown first. If either is
             ' still empty after it closes, nothing opens.
             If String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True Or String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True Then
-                Dim AzureDomainSelection As New AzureDomainSelection()
+                Dim AzureDomainSelection As New DomainSelectionInfo()
 
-                Dim SelectedAzureTenantProperty As New ARKADCFG
+                Dim SelectedAzureTenantProperty As New frmConnectionManager
 
-                SelectedAzureTenantProperty.lblSegment.Text = String.Empty
-                SelectedAzureTenantProperty.lblSegment.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+                SelectedAzureTenantProperty.lblDescription.Text = String.Empty
+                SelectedAzureTenantProperty.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
                 SelectedAzureTenantProperty.DomainSelectionObject = AzureDomainSelection
-                SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("ADReport"))
-                SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("EMailSettings"))
-                SelectedAzureTenantProperty.TreeView1.Nodes.Remove(SelectedAzureTenantProperty.TreeView1.Nodes("ProfileManager"))
+                SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("ADReport"))
+                SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("EMailSettings"))
+                SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes.Remove(SelectedAzureTenantProperty.TvwADReportConfiguration.Nodes("ProfileManager"))
                 SelectedAzureTenantProperty.SelectedNode = "AzureADReport"
-                SelectedAzureTenantProperty.TreeView1.Select()
+                SelectedAzureTenantProperty.TvwADReportConfiguration.Select()
                 SelectedAzureTenantProperty.ShowDialog()
 
                 If String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True Or String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True Then
@@ -244,7 +244,7 @@ Partial Friend Class MainForm
                     Call EVRENOManager60.ADObjectInfoBase.CreateDataBase(SelectedTenantName, path, AccessReportNode)
                 End If
             Else
-                EVRENOManager60.Support.Common.CreateDB(path)
+                ReportFunctions.CreateMDB(path)
                 Call EVRENOManager60.ADObjectInfoBase.CreateDataBase(SelectedTenantName, path, AccessReportNode)
             End If
         Catch ex As Exception
@@ -367,39 +367,39 @@ Partial Friend Class MainForm
 
 #Region "Scheduling Reports - Azure Reports"
 
-    Private Sub OnScheduleAzureUsersClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAzureUsersMenuItem.Click
-        Call ScheduleReportforAzureAD("AzureUsers", EVRENOManager60.Support.Common.ReportTypeEnum.AzureUsers)
+    Private Sub OnScheduleAzureUsersClick(ByVal e As Object, ByVal o As System.EventArgs) Handles StatusMenuItem.Click
+        Call ScheduleReportforAzureAD("AzureUsers", EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport)
     End Sub
-    Private Sub OnScheduleAzureGroupsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAzureGroupsMenuItem.Click
-        Call ScheduleReportforAzureAD("AzureGroups", EVRENOManager60.Support.Common.ReportTypeEnum.AzureGroups)
-    End Sub
-
-    Private Sub OnScheduleAzureContactsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAzureContactsMenuItem.Click
-        Call ScheduleReportforAzureAD("AzureContacts", EVRENOManager60.Support.Common.ReportTypeEnum.AzureContacts)
-    End Sub
-    Private Sub OnScheduleAzureDomainsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAzureDomainsMenuItem.Click
-        Call ScheduleReportforAzureAD("AzureDomains", EVRENOManager60.Support.Common.ReportTypeEnum.AzureDomains)
+    Private Sub OnScheduleAzureGroupsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles HistoryMenuItem.Click
+        Call ScheduleReportforAzureAD("AzureGroups", EVRENOManager60.Support.Common.ReportTypeEnum.AzureGroupReport)
     End Sub
 
-    Private Sub OnScheduleAzureRolesClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAzureRolesMenuItem.Click
-        Call ScheduleReportforAzureAD("AzureRoles", EVRENOManager60.Support.Common.ReportTypeEnum.AzureRoles)
+    Private Sub OnScheduleAzureContactsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles FavoritesMenuItem.Click
+        Call ScheduleReportforAzureAD("AzureContacts", EVRENOManager60.Support.Common.ReportTypeEnum.AzureContactReport)
     End Sub
-    Private Sub OnScheduleTenantInformationClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleTenantInformationMenuItem.Click
-        Call ScheduleReportforAzureAD("TenantInformation", EVRENOManager60.Support.Common.ReportTypeEnum.TenantInformation)
+    Private Sub OnScheduleAzureDomainsClick(ByVal e As Object, ByVal o As System.EventArgs) Handles NotificationsMenuItem.Click
+        Call ScheduleReportforAzureAD("AzureDomains", EVRENOManager60.Support.Common.ReportTypeEnum.AzureDomainReport)
+    End Sub
+
+    Private Sub OnScheduleAzureRolesClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ConfigMenuItem.Click
+        Call ScheduleReportforAzureAD("AzureRoles", EVRENOManager60.Support.Common.ReportTypeEnum.AzureRolesReport)
+    End Sub
+    Private Sub OnScheduleTenantInformationClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ThemeMenuItem.Click
+        Call ScheduleReportforAzureAD("TenantInformation", EVRENOManager60.Support.Common.ReportTypeEnum.AzureTenantInfoReport)
     End Sub
 
     ''' <summary>
     ''' Audit-log scheduling needs at least one stored report definition. Otherwise the user is told
     ''' how to create one.
     ''' </summary>
-    Private Sub OnScheduleAuditLogClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ScheduleAuditLogMenuItem.Click
+    Private Sub OnScheduleAuditLogClick(ByVal e As Object, ByVal o As System.EventArgs) Handles ReportMenuItem.Click
         Dim dtReportsTable As New DataTable
 
         Dim strXMLPath As String = "ServerSettings.XML"
         Call EVRENOManager60.Support.Common.GetDataFromXML(EVRENOManager60.Support.Common.CurrentPath(strXMLPath), dtReportsTable, "tblAuditLogSettings")
 
         If dtReportsTable.Rows.Count > 0 Then
-            Call ScheduleReportforAzureAD("AuditLog", EVRENOManager60.Support.Common.ReportTypeEnum.AuditLog)
+            Call ScheduleReportforAzureAD("AuditLog", EVRENOManager60.Support.Common.ReportTypeEnum.AzureAuditLogReport)
         Else
             MessageBox.Show("There are no reports stored under Audit Log. Use Audit Log Under Azure AD Reports to create a new Audit Log report.", "Audit Log Report", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
@@ -689,10 +689,10 @@ Partial Friend Class MainForm
         PowerExportCustomQueries(ReportOptionsMenuItem, New System.EventArgs)
     End Sub
 
-    Private Sub OnDomainSelectionClick(ByVal e As Object, ByVal o As System.EventArgs) Handles DomainSelectionMenuItem.Click
+    Private Sub OnDomainSelectionClick(ByVal e As Object, ByVal o As System.EventArgs) Handles UndoMenuItem.Click, WindowMenuItem3.Click
         ' Unlike the pane's own prompt, this shows the full settings dialog with all nodes kept.
-        Dim AzureDomainSelection As New AzureDomainSelection()
-        Dim SelectedAzureTenantProperty As New ARKADCFG
+        Dim AzureDomainSelection As New DomainSelectionInfo()
+        Dim SelectedAzureTenantProperty As New frmConnectionManager
         SelectedAzureTenantProperty.DomainSelectionObject = AzureDomainSelection
         SelectedAzureTenantProperty.ShowDialog()
     End Sub

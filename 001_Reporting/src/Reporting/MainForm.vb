@@ -49,7 +49,6 @@ Partial Friend Class MainForm
     Friend WithEvents mnuBuiltinSecurityReportsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPowerExportBRObjectReports As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuPowerExportBRScurityReports As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents custom As System.Windows.Forms.ToolStripStatusLabel
     Friend WithEvents mnuViewCustomize As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFileNewADSummary As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents mnuFileEmail As System.Windows.Forms.ToolStripMenuItem

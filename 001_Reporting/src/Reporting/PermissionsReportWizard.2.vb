@@ -8,7 +8,7 @@ Partial Friend Class PermissionsReportWizard
     Inherits System.Windows.Forms.Form
 
 
-    Public Event OnPermissionsReportSave As OnPermissionsReportSaveEventHandler
+    Public Event OnPermissionsReportSave As ReportSavedEventHandler
 
     Public WithEvents PictureBox1 As System.Windows.Forms.PictureBox
 
@@ -357,14 +357,14 @@ err_cmdBrowseContainer_Click:
         '-----------------------------------------------------------------------
         '
         Dim lblnIsValidSelection As Boolean
-        Dim objFrmConnection As frmConnect
-        Dim CSI As ConnectionSelectionInfo
+        Dim objFrmConnection As frmConnectionManager
+        Dim CSI As DomainSelectionInfo
         Dim lenuReportState As ReportInfo.ReportStatus
         Dim lvntSchemaNamingContext As Object = Nothing
 
 
-        objFrmConnection = New frmConnect
-        CSI = New ConnectionSelectionInfo
+        objFrmConnection = New frmConnectionManager
+        CSI = New DomainSelectionInfo
         objFrmConnection.DomainSelectionObject = CSI
 
         If Not String.IsNullOrEmpty(Trim(_connectionId)) Then
@@ -381,12 +381,12 @@ err_cmdBrowseContainer_Click:
         If Me.lvwContainerList.Items.Count > 0 Then
 
             CSI.CanChangeDomain = False
-            CSI.AlertType = ConnectionSelectionInfo.AlertKind.AlertTypeContainerSelectionDomainImmutable
+            CSI.AlertType = DomainSelectionInfo.AlertKind.AlertTypeContainerSelectionDomainImmutable
 
         Else
-            If Me.WizardMode = Common.WizardEditModeEnum.WizardEditExistingReport Then
+            If Me.WizardMode = Common.WizardEditModeEnum.ModeEdit Then
 
-                lblnIsValidSelection = ReportConstants.gobjReportInfoMGR.GetReportState(_permissionsReportName, Common.ReportTypeEnum.ACLSRRPT, lenuReportState)
+                lblnIsValidSelection = ReportConstants.gobjReportInfoMGR.GetReportState(_permissionsReportName, Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, lenuReportState)
 
                 ' Changing the domain is allowed when the report state cannot be read or is
                 ' ReportStateUnknown. Any other state locks the domain with the report-in-use
@@ -397,7 +397,7 @@ err_cmdBrowseContainer_Click:
 
                 Else
                     CSI.CanChangeDomain = False
-                    CSI.AlertType = ConnectionSelectionInfo.AlertKind.AlertTypeReportInUseDomainImmutable
+                    CSI.AlertType = DomainSelectionInfo.AlertKind.AlertTypeReportInUseDomainImmutable
 
                 End If
             End If
@@ -405,9 +405,9 @@ err_cmdBrowseContainer_Click:
 
         ' These nodes are removed so the connection dialog shows only the pages used for choosing
         ' a domain controller.
-        objFrmConnection.tvwTrees.Nodes.Remove(objFrmConnection.tvwTrees.Nodes("AzureADReport"))
-        objFrmConnection.tvwTrees.Nodes.Remove(objFrmConnection.tvwTrees.Nodes("EMailSettings"))
-        objFrmConnection.tvwTrees.Nodes.Remove(objFrmConnection.tvwTrees.Nodes("ProfileManager"))
+        objFrmConnection.TvwADReportConfiguration.Nodes.Remove(objFrmConnection.TvwADReportConfiguration.Nodes("AzureADReport"))
+        objFrmConnection.TvwADReportConfiguration.Nodes.Remove(objFrmConnection.TvwADReportConfiguration.Nodes("EMailSettings"))
+        objFrmConnection.TvwADReportConfiguration.Nodes.Remove(objFrmConnection.TvwADReportConfiguration.Nodes("ProfileManager"))
 
         objFrmConnection.ShowDialog()
 
@@ -462,11 +462,11 @@ err_cmdBrowseContainer_Click:
                 lstrContainerName = lvwContainerList.SelectedItems.Item(0).Name
                 If _containerInfoManager IsNot Nothing Then
                     If _containerInfoManager.GetContainerInfoObject(lstrContainerName, lobjContainerInfo) Then
-                        frmContainerOptions.ContainerInfoObject = lobjContainerInfo
-                        frmContainerOptions.ShowDialog()
+                        ContainerOptionsForm.ContainerInfoObject = lobjContainerInfo
+                        ContainerOptionsForm.ShowDialog()
                         ' Clearing the default instance makes the next access create a fresh
                         ' frmContainerOptions.
-                        frmContainerOptions = Nothing
+                        ContainerOptionsForm = Nothing
                         ' List settings are refreshed after the dialog closes, whatever button
                         ' closed it.
                         Call UpdateContainerSettings(lobjContainerInfo)
@@ -516,7 +516,7 @@ err_cmdEditContainerOptions_Click:
 
         lvntReportCriteria = _pageNavigator.ReportCriteria
 
-        If WizardMode = WizardEditModeEnum.WizardCreateNewReport Then
+        If WizardMode = WizardEditModeEnum.ModeCreate Then
             ' A new report has no saved name yet, so a fixed placeholder name is passed to the
             ' filter dialog.
             lstrReportName = "__@EVRENOVolatileFilter@__"
@@ -529,10 +529,10 @@ err_cmdEditContainerOptions_Click:
         ' modes menuResult keeps its default value.
         If String.IsNullOrEmpty(txtReportCriteria.Text) Then
 
-            If WizardMode = WizardEditModeEnum.WizardCreateNewReport Then
+            If WizardMode = WizardEditModeEnum.ModeCreate Then
                 menuResult = ReportConstants.RfcDisposition.rfcDispositionCreateNew
 
-            ElseIf WizardMode = WizardEditModeEnum.WizardEditExistingReport Then
+            ElseIf WizardMode = WizardEditModeEnum.ModeEdit Then
                 If String.IsNullOrEmpty(Trim(lstrFilterCriteriaName)) Then
                     menuResult = ReportConstants.RfcDisposition.rfcDispositionCreateNew
                 Else

@@ -14,7 +14,7 @@ Partial Friend Class PermissionsReportWizard
 
         ' The category nodes use the "report" image key, so that key must exist in this shared
         ' image list.
-        tvwReportCategory.ImageList = My.Forms.mdiEVRENO.img16by16
+        tvwReportCategory.ImageList = My.Forms.MainForm.img16by16
 
         Dim mybmp As Bitmap = Picture1.Image
         Me.Icon = System.Drawing.Icon.FromHandle(mybmp.GetHicon)
@@ -62,7 +62,7 @@ Partial Friend Class PermissionsReportWizard
 
         Me.Text = "Permissions Reports Wizard"
 
-        If _editMode = WizardEditModeEnum.WizardEditMode Then
+        If _editMode = WizardEditModeEnum.ModeEdit Then
 
             ' In edit mode the category cannot change and the name is fixed; only the description
             ' stays editable.
@@ -76,7 +76,7 @@ Partial Friend Class PermissionsReportWizard
             Me.Text = Me.Text & " - " & Me.txtPermissionsReportName.Text
 
             'Update previous criteria information.
-            _isDomainSelected = ReportFunctions.GetReportCriteriaInfo(String.Empty, Trim(txtPermissionsReportName.Text), EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReportType, strTemp)
+            _isDomainSelected = ReportFunctions.GetReportCriteriaInfo(String.Empty, Trim(txtPermissionsReportName.Text), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, strTemp)
             ' The criteria name is taken only when the lookup reports success; otherwise the
             ' report definition keeps its default filter name.
             If _isDomainSelected = True Then
@@ -178,7 +178,7 @@ Partial Friend Class PermissionsReportWizard
                 End If
 
                 ' Name checks apply only to new reports; in edit mode the name box is read-only.
-                If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                If WizardMode = WizardEditModeEnum.ModeCreate Then
                     'Checking for report name existance and valid characters are used.
 
                     If ReportFunctions.IsPermissionsReportExists(CurrentPath("EVRENOPermissionsRpt.src"), strReportName) Then
@@ -210,7 +210,7 @@ Partial Friend Class PermissionsReportWizard
                 End If
 
                 ' The report name is passed as both the report ID and the display name.
-                PopulateReportDefinition(_pageNavigator, _pageNavigator.IsDirty, _pageNavigator.ReportCriteria, strFilterCriteriaName, _pageNavigator.FieldList, _pageNavigator.FieldDataTypeList, strReportName, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReportType)
+                PopulateReportDefinition(_pageNavigator, _pageNavigator.IsDirty, _pageNavigator.ReportCriteria, strFilterCriteriaName, _pageNavigator.FieldList, _pageNavigator.FieldDataTypeList, strReportName, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport)
 
                 ReportConstants.LockWindowUpdate(Me.Handle.ToInt32) 'freeze control
 
@@ -243,7 +243,7 @@ Partial Friend Class PermissionsReportWizard
                     ' Each save runs only when the previous one returned True. At the first False,
                     ' the later saves, the criteria update, the message and the event are all
                     ' skipped.
-                    If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                    If WizardMode = WizardEditModeEnum.ModeCreate Then
                         'Saving selected objects
                         If (SaveReportObjectList(strReportName, mintCategoryIndex, tvwADObjects)) Then
                             'Adding selected fields to the database.
@@ -262,11 +262,11 @@ Partial Friend Class PermissionsReportWizard
                                                     ReportFunctions.SaveReportCriteria(_pageNavigator)
                                                 End If
 
-                                                ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReportType, strFilterCriteriaName)
+                                                ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, strFilterCriteriaName)
 
                                                 MsgBox("Permissions report created successfully.", MsgBoxStyle.Information, "EVRENO")
 
-                                                RaiseEvent PermissionsReportCreated(strReportName, mintCategoryIndex)
+                                                RaiseEvent OnPermissionsReportSave(strReportName, mintCategoryIndex)
                                             End If
                                         End If
                                     End If
@@ -296,11 +296,11 @@ Partial Friend Class PermissionsReportWizard
                                             If String.IsNullOrEmpty(txtReportCriteria.Text) Then
                                                 strFilterCriteriaName = String.Empty
                                             End If
-                                            ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReportType, strFilterCriteriaName)
+                                            ReportFunctions.SetReportCriteriaInfo(String.Empty, strReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, strFilterCriteriaName)
 
                                             MsgBox(ReportFunctions.Quotes(strReportName) & " has been updated.", MsgBoxStyle.Information, "EVRENO")
 
-                                            RaiseEvent PermissionsReportCreated(strReportName, mintCategoryIndex)
+                                            RaiseEvent OnPermissionsReportSave(strReportName, mintCategoryIndex)
                                         End If
                                     End If
                                 End If
@@ -324,7 +324,7 @@ Partial Friend Class PermissionsReportWizard
                     ' _isFieldSelected makes the categories load only once per form instance, so
                     ' going Back keeps the current selection.
                     Case 1 'Report Category Selection
-                        If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                        If WizardMode = WizardEditModeEnum.ModeCreate Then
                             If _isFieldSelected = False Then
                                 LoadReportCategories()
                                 _isFieldSelected = True
@@ -358,7 +358,7 @@ Partial Friend Class PermissionsReportWizard
                         fraReportCategorySelection.BringToFront()
 
                     Case 2 'Object Selection
-                        If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                        If WizardMode = WizardEditModeEnum.ModeCreate Then
                             ' _isCriteriaSet makes the object tree load only once, so checked
                             ' objects survive Back and Next.
                             If _isCriteriaSet = False Then
@@ -379,7 +379,7 @@ Partial Friend Class PermissionsReportWizard
                         fraObjectSelection.BringToFront()
 
                     Case 3 'Container Selection
-                        If WizardMode = WizardEditModeEnum.WizardEditMode Then
+                        If WizardMode = WizardEditModeEnum.ModeEdit Then
                             ' _isScanAll makes the saved containers and scan option load from the
                             ' database only on the first visit in edit mode.
                             If _isScanAll = False Then
@@ -440,7 +440,7 @@ Partial Friend Class PermissionsReportWizard
                         End If
 
                     Case 4 'Account Selection
-                        If WizardMode = WizardEditModeEnum.WizardEditMode Then
+                        If WizardMode = WizardEditModeEnum.ModeEdit Then
                             ' _isNameValid makes the saved accounts load only once.
                             If _isNameValid = False Then
                                 'Load the account information.
@@ -474,7 +474,7 @@ Partial Friend Class PermissionsReportWizard
                             Call LoadFieldItems(Me.lvwAvailableFields, _selectedFieldList)
                         End If
 
-                        If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                        If WizardMode = WizardEditModeEnum.ModeCreate Then
                             'Loads the field for the new report
                             If _isSearching = False Then
                                 SelectAndAddFields()
@@ -519,7 +519,7 @@ Partial Friend Class PermissionsReportWizard
                             End If
                         End If
 
-                        If WizardMode = WizardEditModeEnum.WizardEditMode Then
+                        If WizardMode = WizardEditModeEnum.ModeEdit Then
                             ' The saved filter conditions are read and displayed only on the first
                             ' visit in edit mode.
                             If _isPageInitialized = False Then
@@ -549,7 +549,7 @@ Partial Friend Class PermissionsReportWizard
                         fraReportCriteria.Visible = True
 
                     Case 7 'Save Form
-                        If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                        If WizardMode = WizardEditModeEnum.ModeCreate Then
                             If txtPermissionsReportName.Enabled Then txtPermissionsReportName.Focus()
                         Else
                             If txtPermissionsReportDesc.Enabled Then txtPermissionsReportDesc.Focus()
@@ -687,7 +687,7 @@ ErrHand:
     Private Sub UpdateDescriptionLabel()
         Select Case _currentStep
             Case 1 'Report Category Selection
-                If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                If WizardMode = WizardEditModeEnum.ModeCreate Then
                     lblDescription.Text = CategoryStepHelp
                 Else
                     lblDescription.Text = CategoryEditHelp
@@ -709,7 +709,7 @@ ErrHand:
                 lblDescription.Text = "You may specify a criteria for the report to filter data. Click Edit Criteria to specify a criteria."
 
             Case 7 'Save Form
-                If WizardMode = WizardEditModeEnum.WizardNewMode Then
+                If WizardMode = WizardEditModeEnum.ModeCreate Then
                     lblDescription.Text = SaveStepHelp
                 Else
                     lblDescription.Text = "You cannot modify the report name during edit operation. However, you can modify the description."
@@ -749,7 +749,7 @@ ErrHand:
         intCloseReason = e.CloseReason
 
         If Not _isNavigating Then
-            If WizardMode = WizardEditModeEnum.WizardNewMode Then
+            If WizardMode = WizardEditModeEnum.ModeCreate Then
                 ' A new report prompts before closing only from step 2 onward; an edit always
                 ' prompts.
                 If _currentStep >= 2 Then

@@ -126,7 +126,7 @@ Namespace Reporting
 		Private _permissionsReportDescription As String
 		Private _permissionsReportType As ReportConstants.PermissionsReportType2
 		Private _containerInfoManager As ContainerInfoCache
-		Private _stateFlag As Boolean
+		Private mFormActivated As Boolean
 		Private _isDirty As Boolean
 		Private _fieldsChanged As Boolean
 		Private _criteriaDirty As Boolean
@@ -168,6 +168,8 @@ Namespace Reporting
 		Private Const ContainerExclusionMessage As String = "Container selection does not apply to the following:" & vbCrLf & Indent & "Domain" & vbCrLf & Indent & "Sites" & vbCrLf & Indent & "Group Policy Objects" & vbCrLf & Indent & "WMI Filters" & vbCrLf & Indent & "Password Settings Objects" & vbCrLf & Indent & "Foreign Security Principals"
 
 		Private _pageState As PageState
+		Private Class PageState
+		End Class
 
 		''' <summary>
 		''' The designer's InitializeComponent must run before any control field is used, because

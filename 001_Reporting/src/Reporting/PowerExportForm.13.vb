@@ -247,23 +247,23 @@ Partial Friend Class PowerExportForm
         InitializeSummaryGrid()
         lblTaskName.Text = Trim(TxtTaskName.Text)
         lblRunAs.Text = Trim(UserNameTextBox.Text)
-        If eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ObjectReport Then
+        If eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Then
             lblReportType.Text = "Object Report"
         ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.CustomReport Then
             lblReportType.Text = "Custom Report"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ForestReport Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport Then
             lblReportType.Text = "Forest Report"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReport Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Then
             lblReportType.Text = "Permissions Report"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReport Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
             lblReportType.Text = "Built-in Report"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ADSummary Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedADSummary Then
             lblReportType.Text = "AD Summary Report"
         ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.QuickReport Then
             lblReportType.Text = "Quick Report"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.dsquery Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustomLDAPQueries Then
             lblReportType.Text = "Custom LDAP Queries"
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServices Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
             lblReportType.Text = "Terminal Services Report"
         ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then
             lblReportType.Text = "Azure User Report"
@@ -285,12 +285,12 @@ Partial Friend Class PowerExportForm
 
         ' Permissions and Terminal Services reports add only the selected node. Built-in reports
         ' of any kind other than Object or Security add no row.
-        If eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReport And eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReport And eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServices Then
+        If eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport And eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport And eRptType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
             ExportTreeNodes(Me.grdSummary, DomainControllerName, Me.tvwReports, eRptType)
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReport Or eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServices Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Or eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
             'If Report is a permission report or Terminal Service Report then the selected node is added.
             FillExportGrid(Me.grdSummary, DomainControllerName, (Me.tvwReports.SelectedNode))
-        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReport Then
+        ElseIf eRptType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
             'If Report is Built In Report then the report level decides how the
             'selected items in the treeview are added
 

@@ -11,7 +11,7 @@ Partial Friend Class PowerExportForm
         ' The task name becomes a subfolder. The backslash check avoids a doubled separator:
         ' "C:\Out" or "C:\Out\" with task "Nightly" both give "C:\Out\Nightly".
         If _exportSettings.ExportToTimeStampFolder Then
-            If Right(_exportSettings.ExportPath, 1) <> "\" Then
+            If Strings.Right(_exportSettings.ExportPath, 1) <> "\" Then
                 exportFolder = _exportSettings.ExportPath & "\" & Trim(TxtTaskName.Text)
             Else
                 exportFolder = _exportSettings.ExportPath & Trim(TxtTaskName.Text)

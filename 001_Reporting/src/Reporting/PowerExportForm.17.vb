@@ -123,7 +123,7 @@ L1:
                 tvwReports.ShowLines = False
                 tvwReports.ShowPlusMinus = False
                 tvwReports.CheckBoxes = False
-                tvwReports.ImageList = App.Hosting.MyServices.Forms.mdiEVRENO.img16by16
+                tvwReports.ImageList = MyServices.Forms.MainForm.img16by16
 
                 Do While Not recordset.EOF
                     Dim reportName As String
@@ -173,9 +173,9 @@ L1:
             ' append the single row.
             If ReportFunctions.OpenRecordSet(recordset, "SELECT * FROM tblScheduledReports WHERE 1=2", connection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockOptimistic, ReportConstants.CursorLocation.adUseServer, True) Then
                 ' Only these two report types set objectName; any other type leaves it Nothing.
-                If reportType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalService Then
+                If reportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
                     objectName = "TerminalService"
-                ElseIf reportType = EVRENOManager60.Support.Common.ReportTypeEnum.PermissionsReportType Then
+                ElseIf reportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Then
                     objectName = "PermissionsReport"
                 End If
 
@@ -281,14 +281,14 @@ L1:
         Dim reportEntries As String() = New String() {}
 
         Try
-            tree.ImageList = App.Hosting.MyServices.Forms.mdiEVRENO.img16by16
+            tree.ImageList = MyServices.Forms.MainForm.img16by16
             tree.Nodes.Clear()
 
             objectInfo = New EVRENOManager60.ADObjectInfoBase()
             categories = New String() {"Security Reports", "Auditing Reports"}
 
-            objectInfo.AppPath = EVRENOManager60.Support.Common.CurrentPath()
-            objectInfo.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath()
+            objectInfo.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+            objectInfo.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
 
             ' The database is checked after both paths are set.
             objectInfo.CheckDB("BuiltinReports")
@@ -352,8 +352,8 @@ L1:
 
             objectInfo = New EVRENOManager60.ADObjectInfoBase()
             objectNames = objectInfo.GetActiveDirectoryObjectNames(filter)
-            objectInfo.AppPath = EVRENOManager60.Support.Common.CurrentPath()
-            objectInfo.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath()
+            objectInfo.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+            objectInfo.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
             ' The database is checked only after both paths are set.
             objectInfo.CheckDB("BuiltinReports")
 

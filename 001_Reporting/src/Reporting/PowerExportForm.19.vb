@@ -319,7 +319,7 @@ EH:
         oSelObject.ContainerManagerObject = _containerManager
 
         ' Only the mode "Create" opens the wizard as new. Any other mode opens it for editing.
-        oSelObject.WizardMode = IIf(gTaskSettings.Mode = "Create", EVRENOManager60.Support.Common.WizardEditModeEnum.WizardModeNew, EVRENOManager60.Support.Common.WizardEditModeEnum.WizardModeEdit)
+        oSelObject.WizardMode = IIf(gTaskSettings.Mode = "Create", EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate, EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit)
 
 
         oSelObject.ShowDialog(Me)

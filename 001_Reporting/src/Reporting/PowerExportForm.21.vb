@@ -66,6 +66,13 @@ Partial Friend Class PowerExportForm
         CheckNames(eventSender, New System.EventArgs())
     End Sub
 
+    ' Resolves the names typed in the To box against the directory; the box keeps the resolved
+    ' names, and names that cannot be resolved stay marked.
+    Private Sub CheckNames(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CheckNameButton.Click
+        Dim objDirectory As New Pelvera.DirectoryServices.ActiveDirectory("ARK for Active Directory", "EVRENO", EVRENOManager60.Support.Common.CurrentPath("EVRENOErrorLog.Log"))
+        objDirectory.GetDisplayNames(NotesRichTextBox)
+    End Sub
+
     Private Sub ResetEmailSelectionFormat(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles NotesRichTextBox.TextChanged
 
         ' Once the box is empty, the caret formatting is reset, so the next typed text starts in
@@ -164,7 +171,7 @@ Partial Friend Class PowerExportForm
         Dim bConDetailsModified As Boolean
         Dim boolIsADdialoginitialized As Boolean
         Dim currentConnectOption As ConnectionManager.ConnectionOption
-        Dim currentDCNameInputOption As DomainSelectionDialog.DcNameInputOption
+        Dim currentDCNameInputOption As DomainSelectionInfo.DcNameInputOption
         Dim strcurrentdomainname As String = String.Empty
         Dim strcurrentdcname As String = String.Empty
         Dim strcurrentconnectionid As String = String.Empty
@@ -182,28 +189,28 @@ Partial Friend Class PowerExportForm
                 strcurrentdcname = pobjConnectionSetting.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName)
                 _connectedUserName = pobjConnectionSetting.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName)
                 currentConnectOption = CType(pobjConnectionSetting.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption), ConnectionManager.ConnectionOption)
-                currentDCNameInputOption = CType(pobjConnectionSetting.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption), DomainSelectionDialog.DcNameInputOption)
+                currentDCNameInputOption = CType(pobjConnectionSetting.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption), DomainSelectionInfo.DcNameInputOption)
                 pobjConnectionSetting = Nothing
             End If
         End If
 
-        Dim objDomainSelectionDlg As New DomainSelectionDialog
+        Dim objDomainSelectionDlg As New DomainSelectionInfo
         Dim frmConnectionManagerObject As New frmConnectionManager
 
         If objDomainSelectionDlg IsNot Nothing Then
             If CBool(gTaskSettings.IsAzureReport) = True Then
-                Dim objfrmDomainURLSelection As New DomainSelectionDialog
+                Dim objfrmDomainURLSelection As New DomainSelectionInfo
                 Dim frmConnectionManagerObjectForAzureAD As New frmConnectionManager
-                frmConnectionManagerObjectForAzureAD.lblNote.Text = String.Empty
-                frmConnectionManagerObjectForAzureAD.lblNote.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+                frmConnectionManagerObjectForAzureAD.lblDescription.Text = String.Empty
+                frmConnectionManagerObjectForAzureAD.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
                 frmConnectionManagerObjectForAzureAD.DomainSelectionObject = objfrmDomainURLSelection
                 ' Removing these tree nodes limits the connection manager to the tenant settings
                 ' page.
-                frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Item("ADReport"))
-                frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Item("EMailSettings"))
-                frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TreeView1.Nodes.Item("ProfileManager"))
+                frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Item("ADReport"))
+                frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Item("EMailSettings"))
+                frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Nodes.Item("ProfileManager"))
                 frmConnectionManagerObjectForAzureAD.SelectedNode = "AzureADReport"
-                frmConnectionManagerObjectForAzureAD.TreeView1.Select()
+                frmConnectionManagerObjectForAzureAD.TvwADReportConfiguration.Select()
                 frmConnectionManagerObjectForAzureAD.ShowDialog()
                 ' Closing the tenant dialog without connecting leaves the form as it was. In this
                 ' path the text box shows the connected user, not a server name.
@@ -216,7 +223,7 @@ Partial Friend Class PowerExportForm
                 boolIsADdialoginitialized = True
                 cmdNext.Enabled = True
             Else
-                objDomainSelectionDlg.ActionToPerform = DomainSelectionDialog.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+                objDomainSelectionDlg.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
                 objDomainSelectionDlg.ResetActionType = False
                 frmConnectionManagerObject.DomainSelectionObject = objDomainSelectionDlg
                 If String.IsNullOrEmpty(_reportSelection.ConnectionObjectID) = False Then
@@ -227,9 +234,9 @@ Partial Friend Class PowerExportForm
                 frmConnectionManagerObject.SelectDCrowInGrid = txtServerName.Text
                 ' Removing these tree nodes limits the connection manager to the domain connection
                 ' page.
-                frmConnectionManagerObject.TreeView1.Nodes.Remove(frmConnectionManagerObject.TreeView1.Nodes.Item("AzureADReport"))
-                frmConnectionManagerObject.TreeView1.Nodes.Remove(frmConnectionManagerObject.TreeView1.Nodes.Item("EMailSettings"))
-                frmConnectionManagerObject.TreeView1.Nodes.Remove(frmConnectionManagerObject.TreeView1.Nodes.Item("ProfileManager"))
+                frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Item("AzureADReport"))
+                frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Item("EMailSettings"))
+                frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Item("ProfileManager"))
                 frmConnectionManagerObject.ShowDialog()
                 My.Forms.frmConnectionManager = Nothing
                 bConDetailsModified = False
@@ -256,7 +263,7 @@ Partial Friend Class PowerExportForm
                                 bConDetailsModified = True
                             ElseIf (currentConnectOption <> objDomainSelectionDlg.ConnectionOption) Then
                                 bConDetailsModified = True
-                            ElseIf (currentDCNameInputOption <> objDomainSelectionDlg.DCNameInputOption) Then
+                            ElseIf (currentDCNameInputOption <> objDomainSelectionDlg.DCInputOption) Then
                                 bConDetailsModified = True
                             End If
                         End If
@@ -415,6 +422,25 @@ Partial Friend Class PowerExportForm
                 RecipientsGrid.Rows(i).Cells(0).Value = False
             Next
         End If
+    End Sub
+
+    ' Lists the mailbox users of the connected tenant in the recipients grid. The search runs on a
+    ' worker thread; AddUserRow adds each user and RefreshSearchResults ends the wait.
+    Private Sub DisplayDialog()
+        Dim objSearchThread As System.Threading.Thread
+
+        RecipientsGrid.Rows.Clear()
+        RecipientsGrid.Enabled = False
+        EnableScheduleCheckBox.Enabled = False
+        PowerProgress.Visible = True
+        CountLabel.Visible = True
+        cmdNext.Enabled = False
+        bkgSearch.User = ReportFunctions.AzureUserName
+        bkgSearch.IsEdit = (gTaskSettings.Mode <> "Create")
+        bkgSearch.ISThreadStoped = False
+        objSearchThread = New System.Threading.Thread(AddressOf bkgSearch.StartSearch)
+        objSearchThread.IsBackground = True
+        objSearchThread.Start()
     End Sub
 
     Private Sub ScheduleUiRefresh() Handles bkgSearch.SearchCompleted

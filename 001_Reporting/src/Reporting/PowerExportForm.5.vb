@@ -50,7 +50,7 @@ Partial Friend Class PowerExportForm
         Call UpdateSummaryLabel()
     End Sub
 
-    Private Sub HandleUpdateRequested(sender As Object, e As System.EventArgs) Handles cboWeek.SelectedIndexChanged
+    Private Sub HandleUpdateRequested(sender As Object, e As System.EventArgs) Handles WeekComboBox.SelectedIndexChanged
         Call UpdateSummaryLabel()
     End Sub
 
@@ -280,8 +280,8 @@ Partial Friend Class PowerExportForm
     End Sub
 
     Private Sub OpenMonthSelection(sender As Object, e As System.EventArgs) Handles cmdMonths.Click
-        My.Forms.frmMonths.gTaskMonthsSel = ProfileCredentials
-        My.Forms.frmMonths.ShowDialog()
+        My.Forms.MonthSelectionForm.gTaskMonthsSel = ProfileCredentials
+        My.Forms.MonthSelectionForm.ShowDialog()
 
         Call UpdateSummaryLabel()
     End Sub
@@ -407,45 +407,45 @@ Partial Friend Class PowerExportForm
 
         If gTaskSettings.IsAzureReport Then
 
-            If gTaskSettings.ReportType = ReportTypeEnum.AzureUser Then
+            If gTaskSettings.ReportType = ReportTypeEnum.AzureUserReport Then
                 Me.Text = "Power Export - User Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureGroup Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureGroupReport Then
                 Me.Text = "Power Export - Group reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureContact Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureContactReport Then
                 Me.Text = "Power Export - contact reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureDomain Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureDomainReport Then
                 Me.Text = "Power Export - Domain reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureRole Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureRolesReport Then
                 Me.Text = "Power Export - Role reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureTenant Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureTenantInfoReport Then
                 Me.Text = "Power Export - Tenant reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureAuditLogs Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.AzureAuditLogReport Then
                 Me.Text = "Power Export - Audit Log reports"
             End If
         Else
-            If gTaskSettings.ReportType = ReportTypeEnum.ObjectProperty Then
+            If gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectReport Then
                 Me.Text = "Power Export - Object Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.CustomQuery Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedCustomReport Then
                 Me.Text = "Power Export - Custom Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.Forest Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedForestReport Then
                 Me.Text = "Power Export - Forest Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.Permissions Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Then
                 Me.Text = "Power Export - Permissions Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ADSummary Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedADSummary Then
                 Me.Text = "Power Export - AD Summary Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.QuickReports Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectQuickReports Then
                 Me.Text = "Power Export - Quick Reports"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.LDAP Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeCustomLDAPQueries Then
                 Me.Text = "Power Export - Custom LDAP Queries"
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.TerminalServices Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeTerminalServicesReport Then
                 Me.Text = "Power Export - Terminal Services Reports"
                 tvwReports.ShowLines = False
                 tvwReports.ShowPlusMinus = False
                 tvwReports.CheckBoxes = False
-                tvwReports.ImageList = My.Forms.mdiEVRENO.img16by16
+                tvwReports.ImageList = My.Forms.MainForm.img16by16
                 lblReportType.AutoSize = False
                 lblReportType.Location = New System.Drawing.Point(462, 6)
-            ElseIf gTaskSettings.ReportType = ReportTypeEnum.BuiltinSecurity Then
+            ElseIf gTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                 If ReportObjectKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
                     Me.Text = "Power Export - Built-in Object Reports"
                 Else
@@ -493,11 +493,11 @@ Partial Friend Class PowerExportForm
 
         Call OnNextClicked(cmdNext, New System.EventArgs())
 
-        My.Forms.mdiEVRENO.sbrMain.Items("msg").Text = ""
+        My.Forms.MainForm.sbrMain.Items("msg").Text = ""
 
 
         ' ACT licenses hide the e-mail controls.
-        If gLicenseTypeValue = LicenseTypeEnum.ACT Then
+        If gLicenseTypeValue = LicenseTypeEnum.LicenseTypeStandard Then
             SetEmailControlsVisible(False)
         Else
             SetEmailControlsVisible(True)

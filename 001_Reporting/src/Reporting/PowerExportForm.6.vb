@@ -202,12 +202,12 @@ Partial Friend Class PowerExportForm
 				End If
 
 				iActionType = 4
-				Dim oDirSearchForm As New DirectorySearchForm()
+				Dim oDirSearchForm As New DomainSelectionInfo()
 				oDirSearchForm.DomainName = strDomainName
 				oDirSearchForm.DCName = strDCName
-				oDirSearchForm.ActionToPerform = CType(iActionType, DirectorySearchForm.DomainSelectionAction)
+				oDirSearchForm.ActionToPerform = CType(iActionType, DomainSelectionInfo.DomainSelectionAction)
 				' Domain reports are given the GC moniker, and all other reports the LDAP moniker.
-				If gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.DomainReportType Then
+				If gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport Then
 					oDirSearchForm.MonikerType = ReportConstants.MonikerType2.MonikerTypeGC
 				Else
 					oDirSearchForm.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
@@ -219,7 +219,7 @@ Partial Friend Class PowerExportForm
 				oDirSearchForm.SelectedDomainName = strDomainName
 				oDirSearchForm.SelectedHostName = strDCName
 				oDirSearchForm.CanChangeDomain = False
-				oDirSearchForm.AlertType = DirectorySearchForm.AlertKind.AlertTypeReportTargetDomainImmutable
+				oDirSearchForm.AlertType = DomainSelectionInfo.AlertKind.AlertTypeReportTargetDomainImmutable
 				' The domain name is read back from the search form. If it is empty or only
 				' whitespace, the wizard stays on step 3 and DomainName and DomainControllerName
 				' keep their earlier values.

@@ -107,7 +107,7 @@ Partial Class PowerExportForm
             ProfileCredentials.TaskName = Trim$(TxtTaskName.Text)
             ProfileCredentials.TaskParameters = ReportFunctions.DoubleQuotes(Trim$(TxtTaskName.Text))
 
-            mdiEVRENO.sbrMain.Items("msg").Text = "Saving task details..."
+            MainForm.sbrMain.Items("msg").Text = "Saving task details..."
 
             ' The report, host and export saves below run whether or not this save succeeded.
             ' blnStatus only controls the confirmation message and TaskError.
@@ -150,14 +150,14 @@ Partial Class PowerExportForm
                 ' Permissions and terminal services save one selected report. Builtin object
                 ' reports save every checked node. Builtin security reports save the selected
                 ' node's text and Name. All other types save the checked tree.
-                If gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.ActiveDirectoryPermissionsReports And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServicesReports Then
+                If gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
                     SaveSelectedReportsToDb(Trim$(TxtTaskName.Text), gTaskSettings.ReportType, tvwReports)
-                ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ActiveDirectoryPermissionsReports Or gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServicesReports Then
+                ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Or gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
                     If tvwReports.SelectedNode IsNot Nothing Then
                         ' Terminal services reports are always stored under the fixed name
                         ' "tsreports", whatever the node says. With no selected node, no report is
                         ' saved for these types.
-                        SaveScheduledReport(Trim$(TxtTaskName.Text), gTaskSettings.ReportType, If(gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServicesReports, "tsreports", tvwReports.SelectedNode.Text))
+                        SaveScheduledReport(Trim$(TxtTaskName.Text), gTaskSettings.ReportType, If(gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport, "tsreports", tvwReports.SelectedNode.Text))
                     End If
                 ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
                     If ReportObjectKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
@@ -195,7 +195,7 @@ Partial Class PowerExportForm
             ' wrote.
             ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToSettingsDatabase, gTaskSettings)
 
-            mdiEVRENO.sbrMain.Items("msg").Text = ""
+            MainForm.sbrMain.Items("msg").Text = ""
 
             If blnStatus = True Then
                 If gTaskSettings.Mode = "Create" Then
@@ -387,25 +387,25 @@ Partial Class PowerExportForm
                     Case 1
                         If _reportsLoaded = False Then
                             tvwReports.CheckBoxes = True
-                            If gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ActiveDirectoryObjectsReports Then
+                            If gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Then
                                 LoadAllObjectReports(ReportConstants.ReportListFilter.ListAll)
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.CustomReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport Then
                                 LoadAdObjectsToTree(tvwReports)
                                 LoadCustomReports(EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"))
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ForestReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport Then
                                 LoadAllObjectReports(ReportConstants.ReportListFilter.ListForObjectBasedForestReports)
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ADSummaryReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedADSummary Then
                                 LoadAllObjectReports(ReportConstants.ReportListFilter.ListForObjectADSummary)
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.QuickReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectQuickReports Then
                                 LoadAllObjectReports(ReportConstants.ReportListFilter.ListForObjectQuickReports)
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.CustomLDAPReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeCustomLDAPQueries Then
                                 Dim objadRoot As TreeNode = tvwReports.Nodes.Add("Custom Queries", "Custom LDAP Queries", "folder", "folder")
 
                                 objadRoot.Tag = _selectedDomainName
 
                                 ' Try-and-buy licenses load no custom queries, so the empty root
                                 ' is removed just below.
-                                If StartupHelpers.gLicenseTypeValue <> EVRENOManager60.Support.Common.LicenseTypeEnum.TryandBuy Then
+                                If StartupHelpers.gLicenseTypeValue <> EVRENOManager60.Support.Common.LicenseTypeEnum.LicenseTypeStandard Then
 
                                     LoadCustomQueries(objadRoot, EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"))
 
@@ -414,7 +414,7 @@ Partial Class PowerExportForm
                                 If objadRoot.GetNodeCount(True) <= 0 Then
                                     tvwReports.Nodes.Remove(objadRoot)
                                 End If
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ActiveDirectoryPermissionsReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Then
                                 LoadPermissionsReports(EVRENOManager60.Support.Common.CurrentPath("EVRENOPermissionsRpt.src"))
                             ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
                                 If ReportObjectKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
@@ -423,7 +423,7 @@ Partial Class PowerExportForm
                                     LoadBuiltinSecurityReports(tvwReports)
                                 End If
                                 UpdateDescriptionLabel()
-                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.TerminalServicesReports Then
+                            ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
                                 tvwReports.Nodes.Add("Terminal Services Reports", "Terminal Services Reports", "report", "report")
                                 ' The only report node is preselected, so the single-report save
                                 ' on Finish has a node to use.
@@ -433,7 +433,7 @@ Partial Class PowerExportForm
 
                             ' "checked" marks multi-select types. Permissions and builtin security
                             ' reports use "report", meaning one selected report.
-                            If gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.ActiveDirectoryPermissionsReports And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
+                            If gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport And gTaskSettings.ReportType <> EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
                                 strSelectionMode = "checked"
                             ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
                                 If ReportObjectKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
@@ -459,7 +459,7 @@ Partial Class PowerExportForm
                             ' _isDirty is set. Otherwise the earlier edits on this page are kept.
                             If _parametersTreeLoaded = False OrElse _isDirty = True Then
                                 If gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
-                                    Me.FolderTree.ImageList = mdiEVRENO.img16by16
+                                    Me.FolderTree.ImageList = MainForm.img16by16
                                     LoadSelectedReportsIntoParametersTree()
                                     _parametersTreeLoaded = True
                                 End If

@@ -73,8 +73,8 @@ Partial Friend Class PowerExportForm
         End If
     End Sub
     Public Sub CollectForUserPermissionReport()
-        Dim DS As CollectDomain
-        Dim PL As ConfigurationSettingsForm
+        Dim DS As DomainSelectionInfo
+        Dim PL As frmConnectionManager
         Dim Str As String
         Dim arr As String()
         Dim objDatatable As DataTable
@@ -99,18 +99,18 @@ Partial Friend Class PowerExportForm
             ' tenant, so the next call opens the settings dialog again.
             If ReportFunctions.AzureUserName Is Nothing Then
                 If String.IsNullOrEmpty(ReportFunctions.AzureUserName) Then
-                    DS = New CollectDomain()
-                    PL = New ConfigurationSettingsForm
-                    PL.lblProjectpath.Text = String.Empty
-                    PL.lblProjectpath.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+                    DS = New DomainSelectionInfo()
+                    PL = New frmConnectionManager
+                    PL.lblDescription.Text = String.Empty
+                    PL.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
                     PL.DomainSelectionObject = DS
                     ' Removing these nodes leaves only the Azure AD branch in the settings tree,
                     ' which is then preselected.
-                    PL.m_TreeView.Nodes.Remove(PL.m_TreeView.Nodes("ADReport"))
-                    PL.m_TreeView.Nodes.Remove(PL.m_TreeView.Nodes("EMailSettings"))
-                    PL.m_TreeView.Nodes.Remove(PL.m_TreeView.Nodes("ProfileManager"))
+                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("ADReport"))
+                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("EMailSettings"))
+                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("ProfileManager"))
                     PL.SelectedNode = "AzureADReport"
-                    PL.m_TreeView.Select()
+                    PL.TvwADReportConfiguration.Select()
                     PL.ShowDialog()
                     'check that a user and a tenant were connected
                     If String.IsNullOrEmpty(PL.AzureConnectedUser) Or String.IsNullOrEmpty(PL.AzureConnectedTenant) Then

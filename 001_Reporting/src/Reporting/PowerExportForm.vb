@@ -182,6 +182,18 @@ Namespace Reporting
         ''' </summary>
         Private _parameterCache As Microsoft.VisualBasic.Collection
         Private _optionsChanged As Boolean
+        Private _criteriaChanged As Boolean
+        Private _scheduleChanged As Boolean
+        Private _exportChanged As Boolean
+        Private _emailChanged As Boolean
+        Private _isActivated As Boolean
+        Private _isProcessing As Boolean
+        Private _azureMode As Boolean
+        Private _reportsLoaded As Boolean
+        Private _exportSettingsLoaded As Boolean
+        Private _adObjectsLoaded As Boolean
+        Private _parametersTreeLoaded As Boolean
+        Private _exportFormat As String
         'Option Form's object
         Private WithEvents objfrmOptions As ReportOptionsForm
         Private _reportDbName As String

@@ -31,7 +31,7 @@ Friend Class PowerSearchForm
         End Get
         Set(ByVal value As EVRENOManager60.Support.Common.WizardEditModeEnum)
             WizardEditMode = value
-            If (WizardEditMode = EVRENOManager60.Support.Common.WizardEditModeEnum.EditWizard) Then
+            If (WizardEditMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit) Then
                 IsEdit = True
             End If
         End Set
@@ -252,7 +252,7 @@ Friend Class PowerSearchForm
                 ' copy must come before any of them.
                 ReadWizardSettings()
                 Dim tblName As List(Of String)
-                If WizardEditMode <> EVRENOManager60.Support.Common.WizardEditModeEnum.EditWizard Then
+                If WizardEditMode <> EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit Then
                     ' IsForActiveDirectory comes from the settings' IsSave flag. When it is False,
                     ' none of the table writes in this path run.
                     If (IsForActiveDirectory = True) Then
@@ -298,7 +298,7 @@ Friend Class PowerSearchForm
                     ' replaces an existing definition. OnCustomReportSave is raised only after
                     ' every table write succeeded.
                     If CheckReportName(strPowerSearchname) Then
-                        If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.EditWizard Then
+                        If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit Then
                             blnClosePowerSearchWizard = True
                         End If
                         RaiseEvent OnCustomReportSave(strPowerSearchname, EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"))
@@ -374,7 +374,7 @@ Friend Class PowerSearchForm
                         objRecordsetPowerSearchMain("IsIncludeGroupMemberShip") = IsIncludeGroupMemberShip
                         objRecordsetPowerSearchMain("IsExcludeBSP") = IsBuiltIn
                         'Save the duration and the time denomination
-                        If Not AccountTypeSelection = EVRENOManager60.Support.Common.AccountsSelectionEnum.ALL Then
+                        If Not AccountTypeSelection = EVRENOManager60.Support.Common.AccountsSelectionEnum.AllAccounts Then
                             objRecordsetPowerSearchMain("Duration") = InactiveDuration
                             objRecordsetPowerSearchMain("Denomination") = DurationUnit
                         End If

@@ -343,6 +343,18 @@ Friend Module ReportConstants
     Public Const ERROR_LOG_BACKUP_FILE_NAME = "EVRENO Backup ErrorLog.Log"
 
 
+    ' The schedule types of a scheduled task, as TaskSchedule.ScheduleType and the task scheduler
+    ' number them.
+    Public Enum ScheduledTaskType
+        Daily = 0
+        Weekly = 1
+        Monthly = 2
+        MonthWeekDay = 3
+        Once = 4
+        OnStartUp = 5
+        OnLogOn = 6
+        WhenIdle = 7
+    End Enum
     'Task data handling enumeration
     Public Enum TaskDataMoveTarget
         MoveTaskDataToSettingsDatabase = 0  'When a task is deleted

@@ -537,7 +537,7 @@ Friend Class ReportCriteriaForm
     Private Sub cmdConnecttocontainerDC_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdConnecttocontainerDC.Click
         Dim blnRetVal As Boolean
         Dim objConnectionStore As ReportPropertyStore
-        Dim objDomainInfo As csVAIZ
+        Dim objDomainInfo As DomainSelectionInfo
         Dim strDomainName As String = ""
         Dim strServerName As String = ""
         Dim strHostName As String = ""
@@ -545,11 +545,11 @@ Friend Class ReportCriteriaForm
 
         objConnectionStore = Nothing
         Dim objStringCollection As Object = Nothing
-        objDomainInfo = New csVAIZ
+        objDomainInfo = New DomainSelectionInfo
 
         If Not objDomainInfo Is Nothing Then
 
-            objDomainInfo.ActionToPerform = csVAIZ.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+            objDomainInfo.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
             objDomainInfo.ResetActionType = False
             objDomainInfo.MonikerType = ReportConstants.MonikerType2.MonikerTypeGC
 
@@ -1088,17 +1088,17 @@ Friend Class ReportCriteriaForm
     Private Sub cmdConnecttoServer_Click(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles cmdConnecttoServer.Click
         Dim blnRetVal As Boolean
         Dim objConnectionStore As ReportPropertyStore
-        Dim objDomainInfo As csVAIZ
+        Dim objDomainInfo As DomainSelectionInfo
         Dim strConnectionObjectID As String = ""
         Dim objStringCollection As Object = Nothing
         objConnectionStore = Nothing
 
         Try
-            objDomainInfo = New csVAIZ
+            objDomainInfo = New DomainSelectionInfo
 
             If Not objDomainInfo Is Nothing Then
 
-                objDomainInfo.ActionToPerform = csVAIZ.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
+                objDomainInfo.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameAndValidateDC
                 objDomainInfo.ResetActionType = False
                 objDomainInfo.MonikerType = ReportConstants.MonikerType2.MonikerTypeGC
 
@@ -1129,7 +1129,7 @@ Friend Class ReportCriteriaForm
 
         Catch ex As System.ExecutionEngineException
         Finally
-            My.Forms.frmDomainSelection = Nothing
+            My.Forms.DomainSelectionForm = Nothing
             objDomainInfo = Nothing
             If Not IsNothing(objStringCollection) Then
                 objStringCollection = Nothing
@@ -1354,9 +1354,9 @@ ErrTrap:
                     strContainerDN = lvwContainerList.SelectedItems.Item(0).Name
                     If Not m_objCMOBject Is Nothing Then
                         If m_objCMOBject.GetContainerInfoObject(strContainerDN, objContainerInfo) Then
-                            My.Forms.frmContainerOptions.ContainerInfoObject = objContainerInfo
-                            My.Forms.frmContainerOptions.ShowDialog()
-                            My.Forms.frmContainerOptions = Nothing
+                            My.Forms.ContainerOptionsForm.ContainerInfoObject = objContainerInfo
+                            My.Forms.ContainerOptionsForm.ShowDialog()
+                            My.Forms.ContainerOptionsForm = Nothing
                             ' The row is refreshed from the object whichever way the options
                             ' dialog was closed.
                             UpdateContainerSettings(objContainerInfo)

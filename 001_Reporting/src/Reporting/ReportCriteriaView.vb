@@ -395,18 +395,18 @@ Namespace Reporting
                 pvntFieldDataTypes = mReportCriteriaInfo.FieldDataTypeList
                 objFilterCriteria = mReportCriteriaInfo.ReportCriteria
 
-                If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.AddMode Then
+                If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate Then
                     strselObjectsqlcls = "__@EVRENOVolatileFilter@__"
                 End If
 
 
                 'Show filter criteria(LDAP) dialog
                 If ConditionsListBox.Items.Count = 0 Then
-                    If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.AddMode Then
+                    If WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate Then
 
                         enmDisposition = ReportConstants.RfcDisposition.rfcDispositionCreateNew
 
-                    ElseIf WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.EditMode Then
+                    ElseIf WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit Then
 
                         If String.IsNullOrEmpty(Trim(pstrFilterCriteriaName)) Then
 

@@ -48,9 +48,9 @@ Friend Class ReportExportSettings
     ''' size and name unset, and it keeps its values across later Initialize calls.
     ''' </summary>
     Public Structure PagesSetup
-        Friend _pageSetupFlag As Boolean
-        Friend _margins As Margins
-        Friend dPaperSize As PaperSize
+        Friend IsLandscape As Boolean
+        Friend Margins As Margins
+        Friend PaperSize As PaperSize
         Friend _pageSetupName As String
     End Structure
     Public PagesSetupInfo As PagesSetup

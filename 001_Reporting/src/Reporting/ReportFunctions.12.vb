@@ -317,9 +317,9 @@ Err_Proc:
                                     ByVal strDatabaseName As String, _
                                     ByVal strInsightReportItemID As String, _
                                     ByVal strDomainName As String, _
-                                    ByRef strParameterName, _
-                                    ByRef iParameterType, _
-                                    ByRef varParameterValue)
+                                    ByRef strParameterName As Object, _
+                                    ByRef iParameterType As Object, _
+                                    ByRef varParameterValue As Object)
             Dim connTarget As Object = Nothing
             Dim rsReportParameters As Object = Nothing
 
@@ -371,7 +371,7 @@ Err_Proc:
                                         ByVal strDomainName As String, _
                                         ByVal strParameterName As String, _
                                         ByRef iParameterType As Short, _
-                                        ByRef varParameterValue)
+                                        ByRef varParameterValue As Object)
             Dim connTarget As Object = Nothing
             Dim rsReportParameters As Object = Nothing
 

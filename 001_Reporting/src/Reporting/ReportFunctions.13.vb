@@ -91,16 +91,16 @@ PROC_ERR:
 
                 ' Domain level and domain local reports share the "evreno" prefix, and the group
                 ' policy report uses "arkadfr".
-                If ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.DomainLevelSecurityReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.DomainLocalSecurityReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.GPDomainLevelSecurityReport Then
+                If ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeInsightReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport Then
 
-                    If ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.DomainLevelSecurityReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.DomainLocalSecurityReport Then
+                    If ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeInsightReport Then
                         strTempReportName = LCase("EVRENO")
-                    ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.GPDomainLevelSecurityReport Then
+                    ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport Then
                         strTempReportName = LCase("ARKADfr")
                     End If
                     GetReportDatabaseName = BuildCriteriaFileName(strHostName, strProgIDClassNameOfObject, strTempReportName, strTempReportDatabaseName)
 
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltInReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                     If String.IsNullOrEmpty(strReportID) Then ' if report id empty, means that report is for  Report Title Report Caption:Users and Groups Report - ADUsers-CA.ark, report id is empty in this case
                         ' Domain and Site objects use "arkadfr", and every other class uses
                         ' "evreno".
@@ -137,7 +137,7 @@ PROC_ERR:
                         WriteToLog(-1, "custom report name is empty", "mFunctions", "GetReportDatabaseName", "")
                     End If
 
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.PermissionReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport Then
                     strTempReportName = "arkadpr"
                     If String.IsNullOrEmpty(Trim(strProgIDClassNameOfObject)) Then
                         If Not String.IsNullOrEmpty(Trim(strReportID)) Then
@@ -150,12 +150,12 @@ PROC_ERR:
                         GetReportDatabaseName = BuildCriteriaFileName(strHostName, strProgIDClassNameOfObject, strTempReportName, strTempReportDatabaseName)
                     End If
 
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportSummaryReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedADSummary Then
                     ' There is one summary file per host, e.g. "DC1-summary.ark". The report ID
                     ' and class name are not used.
                     strTempReportDatabaseName = strHostName & "-" & "summary" + ".ark"
                     GetReportDatabaseName = True
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.QuickSecurityReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectQuickReports Then
                     ' "Custom Queries" skips BuildCriteriaFileName and names the file from host
                     ' and ID only, e.g. "DC1-R7.ark".
                     If strProgIDClassNameOfObject <> "Custom Queries" Then
@@ -165,10 +165,10 @@ PROC_ERR:
                         strTempReportDatabaseName = strHostName & "-" & strReportID & ".ark"
                         GetReportDatabaseName = True
                     End If
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.PassSecurityReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypePowerSearch Then
                     strTempReportName = "arkadps"
                     GetReportDatabaseName = BuildCriteriaFileName(strHostName, strProgIDClassNameOfObject, strTempReportName, strTempReportDatabaseName)
-                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.CommonReport Then
+                ElseIf ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeTerminalServicesReport Then
                     strTempReportName = "arkadts"
                     GetReportDatabaseName = BuildCriteriaFileName(strHostName, strProgIDClassNameOfObject, strTempReportName, strTempReportDatabaseName)
                 End If
@@ -296,11 +296,11 @@ PROC_ERR:
                         ' earlier prompt isn't read as a new one.
                         Call objCompConMgr.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
 
-                        frmConnectAs.gUserContextInfoEx = objCompConMgr
-                        frmConnectAs.ShowDialog()
+                        ConnectAsForm.gUserContextInfoEx = objCompConMgr
+                        ConnectAsForm.ShowDialog()
                         ' Assigning Nothing to the default form instance means the next prompt
                         ' gets a fresh form.
-                        frmConnectAs = Nothing
+                        ConnectAsForm = Nothing
 
                         objFrm.Refresh()
 
@@ -498,14 +498,14 @@ PROC_ERR:
     ''' <summary>
     ''' Registers the domain's user context with the global connection manager.
     ''' </summary>
-    Public Function InitializeConnectionObjectForCustomReport(ByRef objDomainSelInfo As DomainSelectInfo) As Boolean
+    Public Function InitializeConnectionObjectForCustomReport(ByRef objDomainSelInfo As DomainSelectionInfo) As Boolean
         On Error GoTo PROC_ERR
 
         Dim strConnectionID As String
 
         With objDomainSelInfo
             strConnectionID = AddUserContextInfoOfDomainToConnMGR(gobjConnectionMGR, .DomainName, .DCName _
-                   , .UserName, .AuthInfo, .ConnectionOption, .DCNameInputOption)
+                   , .UserName, .AuthInfo, .ConnectionOption, .DCInputOption)
             ' The new ID is written back only when one is returned. On failure the caller's
             ' existing ID is left as it was.
             If Not String.IsNullOrEmpty(strConnectionID) Then

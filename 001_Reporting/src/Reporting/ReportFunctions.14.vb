@@ -62,9 +62,9 @@ Namespace Reporting
                         blnCheckOK = TestConnection(objConnection)
                         If Not blnCheckOK Then
                             objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                            frmConnectAs.gUserContextInfoEx = objConnection
-                            frmConnectAs.ShowDialog()
-                            frmConnectAs = Nothing
+                            ConnectAsForm.gUserContextInfoEx = objConnection
+                            ConnectAsForm.ShowDialog()
+                            ConnectAsForm = Nothing
                             'Force refresh of main form to open "CONNECT AS" dialog repeatedly in case of error.
                             objFrm.Refresh()
                             ' The dialog sets the canceled flag. It was reset to False first, so
@@ -362,13 +362,13 @@ ShowFilterCriteriaDialogErr:
                     ' The first matching check wins: date, then numeric, then list box, then
                     ' attribute syntax.
                     If IsDateField(strField) Then
-                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.Date
+                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeDate
                     ElseIf IsNumericField(strField) Then
-                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.Numeric
+                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeNumeric
                     ElseIf IsEqualsORNotEqualField(strField) Then
                         'If it has ctxEquals or ctxNotequals in reportField, set the data type of these field as List box
 
-                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.ListBox
+                        varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeEqualsOrNotEqualsType
                     Else
                         SetFieldDataTypeFromSyntax(varDynamicAttributeSyntaxList, intIndex, varFieldDataTypeList)
                     End If
@@ -394,12 +394,12 @@ PrepareFieldDataTypeListErr:
                 End If
 
                 If intDynamicAttributeSyntaxList <> 0 Then
-                    varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.Unknown
+                    varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeUnknown
                 Else
                     varFieldDataTypeList(intIndex) = EVRENOManager60.Support.AttributeInfo.GetDataBaseFieldType(arrDynamicAttributeSyntaxList(intIndex), False)
                 End If
             Catch ex As System.ArgumentOutOfRangeException
-                varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.Unknown
+                varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeUnknown
             End Try
         End Sub
 

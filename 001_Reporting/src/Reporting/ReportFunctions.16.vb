@@ -45,7 +45,7 @@ Partial Module ReportFunctions
         objFrm.grdReportData.DataSource = Nothing
         objFrm.grdReportData.RowCount = 0
 
-        intReportType = ReportTypeEnum.PermissionsReport
+        intReportType = ReportTypeEnum.ReportTypeObjectBasedPermissionsReport
 
         'Initialize the db name and report table name variable in the Form to be used for sorting
         objFrm.ReportDBName = Nothing
@@ -104,13 +104,13 @@ Partial Module ReportFunctions
                         objConnectionObject.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
 
                         'Assign the reference of object to be used inside the form
-                        frmConnectAs.gUserContextInfoEx = objConnectionObject
+                        ConnectAsForm.gUserContextInfoEx = objConnectionObject
 
                         'Show the connection dialog
-                        frmConnectAs.ShowDialog()
+                        ConnectAsForm.ShowDialog()
 
                         'remove the reference to the form
-                        frmConnectAs = Nothing
+                        ConnectAsForm = Nothing
 
                         'Set the focus to the main window
                         objFrm.Refresh()
@@ -149,7 +149,7 @@ Partial Module ReportFunctions
                 objPermissionsReport.TargetHostName = strReportHostName
 
                 'Get DB Name
-                Call GetReportDatabaseName(strReportHostName, ReportTypeEnum.PermissionsReport, String.Empty, strReportID, strReportDatabaseName)
+                Call GetReportDatabaseName(strReportHostName, ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, String.Empty, strReportID, strReportDatabaseName)
 
                 strDNSDomainName = objConnectionObject.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName)
                 ' Look up the DNS name only when the connection has none. Store it on the
@@ -222,7 +222,7 @@ Partial Module ReportFunctions
                     End If
                 End If
 
-                blnResult = objPermissionsReport.Collect(strCollectSQLStatement, strReportID, ReportTypeEnum.PermissionsReport, strReportDatabaseName, lngControlHwnd, blnRefreshData, False)
+                blnResult = objPermissionsReport.Collect(strCollectSQLStatement, strReportID, ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, strReportDatabaseName, lngControlHwnd, blnRefreshData, False)
 
                 'move the label to keep it centered on the FraDescription frame which bleeds the tabstrip control.
                 objFrm.lblDescription.Top = (objFrm.tabReportTabs1.DisplayRectangle.Height - objFrm.lblDescription.Height) / 2
@@ -431,8 +431,8 @@ ErrorHandler:
         objListView.FullRowSelect = True
         objListView.HideSelection = False
         objListView.MultiSelect = False
-        objListView.LargeImageList = mdiEVRENO.img16by16
-        objListView.SmallImageList = mdiEVRENO.img16by16
+        objListView.LargeImageList = MainForm.img16by16
+        objListView.SmallImageList = MainForm.img16by16
         objListView.Columns.Add("Report Name")
         objListView.Columns.Add("Report Category")
         objListView.Columns.Add("Description")
@@ -467,9 +467,9 @@ ErrorHandler:
                     lngTemplateId = 0
                     lngTemplateId = adoRS("Report Template ID").Value
                     Select Case lngTemplateId
-                        Case ReportConstants.PermissionsReportType.SecurityPermissions
+                        Case ReportConstants.PermissionsReportType2.PermissionsReportTypeSecurity
                             strReportCategoryName = "Security Permissions"
-                        Case ReportConstants.PermissionsReportType.AuditingPermissions
+                        Case ReportConstants.PermissionsReportType2.PermissionsReportTypeAuditing
                             strReportCategoryName = "Auditing Permissions"
                         Case Else
                             strReportCategoryName = String.Empty
@@ -543,10 +543,10 @@ ErrorHandler:
         If Not String.IsNullOrEmpty(Trim(strCategoryName)) Then
             Select Case LCase(strCategoryName)
                 Case LCase("Security Permissions")
-                    iPermissionsReportType = ReportConstants.PermissionsReportType.SecurityPermissions
+                    iPermissionsReportType = ReportConstants.PermissionsReportType2.PermissionsReportTypeSecurity
                     GetPermissionsReportTypeFromCategoryName = True
                 Case LCase("Auditing Permissions")
-                    iPermissionsReportType = ReportConstants.PermissionsReportType.AuditingPermissions
+                    iPermissionsReportType = ReportConstants.PermissionsReportType2.PermissionsReportTypeAuditing
                     GetPermissionsReportTypeFromCategoryName = True
                 Case Else
                     iPermissionsReportType = 0
@@ -561,10 +561,10 @@ ErrorHandler:
     ''' </summary>
     Public Function GetPermissionsReportCategoryNameFromType(ByVal iPermissionsReportType As Short, ByRef strCategoryName As String) As Boolean
         Select Case iPermissionsReportType
-            Case ReportConstants.PermissionsReportType.SecurityPermissions
+            Case ReportConstants.PermissionsReportType2.PermissionsReportTypeSecurity
                 strCategoryName = "Security Permissions"
                 GetPermissionsReportCategoryNameFromType = True
-            Case ReportConstants.PermissionsReportType.AuditingPermissions
+            Case ReportConstants.PermissionsReportType2.PermissionsReportTypeAuditing
                 strCategoryName = "Auditing Permissions"
                 GetPermissionsReportCategoryNameFromType = True
             Case Else

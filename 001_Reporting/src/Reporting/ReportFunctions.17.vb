@@ -1,14 +1,14 @@
 Namespace Reporting
 Partial Module ReportFunctions
 
-    Public Function InitializeConnectionObjectForPermissionsReport(ByRef objDomainSelInfo As clsDomainSelInfo) As Boolean
+    Public Function InitializeConnectionObjectForPermissionsReport(ByRef objDomainSelInfo As DomainSelectionInfo) As Boolean
         On Error GoTo ErrHandler
 
         Dim blnReturn As Boolean
         Dim strConnectionObjectId As String
 
         '//Add this user's info into the WLI Connection Manager
-        strConnectionObjectId = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, objDomainSelInfo.DomainName, objDomainSelInfo.DCName, objDomainSelInfo.UserName, objDomainSelInfo.AuthInfo, objDomainSelInfo.ConnectionOption, objDomainSelInfo.DCNameInputOption)
+        strConnectionObjectId = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, objDomainSelInfo.DomainName, objDomainSelInfo.DCName, objDomainSelInfo.UserName, objDomainSelInfo.AuthInfo, objDomainSelInfo.ConnectionOption, objDomainSelInfo.DCInputOption)
         If Not String.IsNullOrEmpty(strConnectionObjectId) Then
             '//Save the connectionobjectid in our object
             objDomainSelInfo.ConnectionObjectID = strConnectionObjectId
@@ -297,13 +297,13 @@ ErrHandler:
         blnReturn = False
 
         If strCategoryId = "PermissionsReport1" Then
-            iPermissionsReportType = ReportConstants.PermissionsReportType2.ListObjectPerAccount
+            iPermissionsReportType = ReportConstants.PermissionsReportType2.PermissionsReportTypeSecurity
             blnReturn = True
         ElseIf strCategoryId = "PermissionsReport2" Then
-            iPermissionsReportType = ReportConstants.PermissionsReportType2.ListAccountsPerObject
+            iPermissionsReportType = ReportConstants.PermissionsReportType2.PermissionsReportTypeAuditing
             blnReturn = True
         Else
-            iPermissionsReportType = ReportConstants.PermissionsReportType2.AllPermissions
+            iPermissionsReportType = ReportConstants.PermissionsReportType2.PermissionsReportTypeUnknown
             blnReturn = True
         End If
 
@@ -455,10 +455,10 @@ ErrHandler:
         Dim blnReturn As Boolean
 
         Select Case PermissionsReportType
-            Case ReportConstants.PermissionsReportType2.ListObjectPerAccount
+            Case ReportConstants.PermissionsReportType2.PermissionsReportTypeSecurity
                 strCategoryId = "PermissionsReport1"
                 blnReturn = True
-            Case ReportConstants.PermissionsReportType2.ListAccountsPerObject
+            Case ReportConstants.PermissionsReportType2.PermissionsReportTypeAuditing
                 strCategoryId = "PermissionsReport2"
                 blnReturn = True
             Case Else

@@ -201,11 +201,11 @@ ErrorHandlerExit:
                             ' Cleared before the dialog so that a cancel left over from an earlier
                             ' prompt cannot end this call. The dialog sets the flag again.
                             objConnectionInfo.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                            My.Forms.frmConnectAs.gUserContextInfoEx = objConnectionInfo
-                            My.Forms.frmConnectAs.ShowDialog()
+                            My.Forms.ConnectAsForm.gUserContextInfoEx = objConnectionInfo
+                            My.Forms.ConnectAsForm.ShowDialog()
                             ' Dropping the default instance makes the next access create a fresh
                             ' dialog.
-                            My.Forms.frmConnectAs = Nothing
+                            My.Forms.ConnectAsForm = Nothing
                             objFrm.Refresh()
 
                             If objConnectionInfo.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled) = True Then

@@ -88,7 +88,7 @@ Partial Module ReportFunctions
       ' early shows no data from the previous report.
       objFrm.grdReportData.DataSource = Nothing
       objFrm.grdReportData.RowCount = 0
-      iReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ADObject
+      iReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport
 
       'FIXEDIT-30: Emphasize the errors in Enumeration
       objFrm.ReportDBName = vbNullString
@@ -133,9 +133,9 @@ Partial Module ReportFunctions
                   ' The canceled flag is cleared before the dialog is shown, so a cancel left over
                   ' from an earlier prompt cannot end this run.
                   objADEnumConObj.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                  frmConnectAs.gUserContextInfoEx = objADEnumConObj
-                  frmConnectAs.ShowDialog()
-                  frmConnectAs = Nothing
+                  ConnectAsForm.gUserContextInfoEx = objADEnumConObj
+                  ConnectAsForm.ShowDialog()
+                  ConnectAsForm = Nothing
                   objFrm.Refresh()
                   ' This path exits before the shared reset at the end, so it resets the toolbars,
                   ' customized state and cursor itself.
@@ -160,7 +160,7 @@ Partial Module ReportFunctions
             objBuiltinReportObject.DomainName = objADEnumConObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName)
             objBuiltinReportObject.BuiltinReportItemObject = objBRReportItemObject
             objBuiltinReportObject.TargetHostName = strComputerName
-            GetReportDatabaseName(strComputerName, EVRENOManager60.Support.Common.ReportTypeEnum.ADObject, strProgIDClassName, String.Empty, strReportADFile)
+            GetReportDatabaseName(strComputerName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, strProgIDClassName, String.Empty, strReportADFile)
             'Get the proper "objBuiltinReport.DNSDomainName" property
             strDNSDomainName = CType(objADEnumConObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName), String)
             ' The DNS name found here is also stored on the connection object, so later reports do
@@ -221,7 +221,7 @@ Partial Module ReportFunctions
                End If
             End If
 
-            blnCollectFileStatus = objBuiltinReportObject.Collect(strCollectiveReportID, strProgIDClassName, objBRReportItemObject.PrimaryReportID(0), EVRENOManager60.Support.Common.ReportTypeEnum.ADObject, strReportADFile, intReturn, blnRefreshData, False)
+            blnCollectFileStatus = objBuiltinReportObject.Collect(strCollectiveReportID, strProgIDClassName, objBRReportItemObject.PrimaryReportID(0), EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, strReportADFile, intReturn, blnRefreshData, False)
 
             strTableName = objBRReportItemObject.PrimaryReportTableName(0)
 

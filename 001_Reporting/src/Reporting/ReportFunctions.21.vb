@@ -82,9 +82,9 @@ Partial Module ReportFunctions
                         ' earlier cancel does not end this run. After the dialog, a True value
                         ' means the user canceled.
                         udtConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                        frmConnectAs.gUserContextInfoEx = udtConnection
-                        frmConnectAs.ShowDialog()
-                        frmConnectAs = Nothing
+                        ConnectAsForm.gUserContextInfoEx = udtConnection
+                        ConnectAsForm.ShowDialog()
+                        ConnectAsForm = Nothing
                         objFrm.Refresh()
                         If udtConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled) = True Then
                             objFrm.InvalidateMDIToolBar(False)
@@ -109,7 +109,7 @@ Partial Module ReportFunctions
 
                 ' strADEnumDatabaseName is filled by reference here. It starts as "", so every
                 ' later path built from it depends on this call.
-                GetReportDatabaseName(strAdminHostName, Common.ReportTypeEnum.Builtin_SecurityReports, String.Empty, objBRSecurityReportItemObject.ReportID, strADEnumDatabaseName)
+                GetReportDatabaseName(strAdminHostName, Common.ReportTypeEnum.BuiltinSecurityReports, String.Empty, objBRSecurityReportItemObject.ReportID, strADEnumDatabaseName)
                 strDnsDomainName = udtConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName)
 
                 ' The DNS name is looked up only when the connection has none, and it is stored
@@ -215,7 +215,7 @@ Partial Module ReportFunctions
                 ' For a customized report, the query is rebuilt from the saved column list plus
                 ' the original query from "from" onward. With saved columns "a", "SELECT a, b FROM
                 ' t WHERE x" becomes "Select a FROM t WHERE x".
-                If ISCustomized(objBRSecurityReportItemObject.ReportID, Common.ReportTypeEnum.Builtin_SecurityReports) = True Then
+                If ISCustomized(objBRSecurityReportItemObject.ReportID, Common.ReportTypeEnum.BuiltinSecurityReports) = True Then
                     ' The "C" in Tag is what SetCustomized reads after the connection block.
                     objFrm.Tag = "C"
                     strRemaningQuery = strQuery.Substring(strQuery.IndexOf("from", StringComparison.OrdinalIgnoreCase))

@@ -183,7 +183,7 @@ Partial Module ReportFunctions
         Dim strQuery As String
         Dim strSortBy As String
         Dim iType As Short
-        iType = ReportTypeEnum.QuickReports
+        iType = ReportTypeEnum.ReportTypeObjectQuickReports
         ' Cleared so the print window cannot pick up the previous report's database, table or
         ' query when this call exits early.
         objFrm.ReportDBName = Nothing
@@ -214,8 +214,8 @@ Partial Module ReportFunctions
         ' counts as present. Dir returns an empty string only when the file is missing.
         If Len(Dir(CurrentPath("EVRENOEnum.ark"), FileAttribute.Hidden Or FileAttribute.ReadOnly Or FileAttribute.System)) = 0 Then
             objADObjectInfo = New ADObjectInfoBase
-            objADObjectInfo.AppPath = CurrentPath()
-            objADObjectInfo.AppInstallFolderPath = CurrentPath()
+            objADObjectInfo.AppPath = CurrentPath("")
+            objADObjectInfo.AppInstallFolderPath = CurrentPath("")
             'Checks if ADEnum DB is present or not in the application folder
             'Creates automatically in reports database current path if not present
             objADObjectInfo.CheckDB("ADEnum")
@@ -231,10 +231,10 @@ Partial Module ReportFunctions
                         ' The cancel flag is cleared before the dialog, so a cancel left over from
                         ' an earlier prompt is not read as this one.
                         oConnectionObj.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                        My.Forms.frmConnectAs.gUserContextInfoEx = oConnectionObj
-                        My.Forms.frmConnectAs.ShowDialog()
+                        My.Forms.ConnectAsForm.gUserContextInfoEx = oConnectionObj
+                        My.Forms.ConnectAsForm.ShowDialog()
                         ' Dropping the default instance makes the next use create a fresh dialog.
-                        My.Forms.frmConnectAs = Nothing
+                        My.Forms.ConnectAsForm = Nothing
                         objFrm.Refresh()
                         If oConnectionObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled) = True Then
                             objFrm.InvalidateMDIToolBar(False)
@@ -249,14 +249,14 @@ Partial Module ReportFunctions
                     End If
                 End If
                 oReports = New QuickReports
-                oReports.AppPath = CurrentPath()
-                oReports.AppInstallFolderPath = CurrentPath()
+                oReports.AppPath = CurrentPath("")
+                oReports.AppInstallFolderPath = CurrentPath("")
                 strHostName = oConnectionObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName)
                 oReports.HostName = strHostName
                 oReports.DomainName = oConnectionObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName)
                 oReports.TargetHostName = strHostName
                 'Database path of the report
-                GetReportDatabaseName(strHostName, ReportTypeEnum.QuickReports, strProgIDClassName, strReportID, strDBNameOfReport)
+                GetReportDatabaseName(strHostName, ReportTypeEnum.ReportTypeObjectQuickReports, strProgIDClassName, strReportID, strDBNameOfReport)
 
                 strDNSName = oConnectionObj.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName)
                 If String.IsNullOrEmpty(strDNSName) Then
@@ -277,7 +277,7 @@ Partial Module ReportFunctions
                 End If
 
                 'Starts the report generation process
-                If iType = ReportTypeEnum.QuickReports Then
+                If iType = ReportTypeEnum.ReportTypeObjectQuickReports Then
                     'Don't delay the process since it calls third party control
                     If blnShowWarningMessages = True Then
                         lngProcess = objFrm.Handle.ToInt32
@@ -324,7 +324,7 @@ Partial Module ReportFunctions
                         ' build the same key.
                         UpdateReportInfoObject(strHostName, strDomainName, strPrimaryReportID, CurrentPath(strDBNameOfReport), strReportOutputPath, lRecordCount, lCollectionErrorCount, strHostName & "-" & strDesc, iType)
                     Else
-                        UpdateReportInfoObject(strHostName, strDomainName, strReportID, CurrentPath(strDBNameOfReport), strReportOutputPath, lRecordCount, lCollectionErrorCount, strHostName & "-\custom\-" & strDesc, ReportTypeEnum.CustomReports, arrPrimaryreportIDs)
+                        UpdateReportInfoObject(strHostName, strDomainName, strReportID, CurrentPath(strDBNameOfReport), strReportOutputPath, lRecordCount, lCollectionErrorCount, strHostName & "-\custom\-" & strDesc, ReportTypeEnum.ReportTypeObjectBasedCustomReport, arrPrimaryreportIDs)
                         ' Custom queries show their error dialog here. The Quick Reports check
                         ' below skips them, so the dialog appears only once.
                         If lRecordCount <> 0 Or lCollectionErrorCount <> 0 Then
@@ -334,7 +334,7 @@ Partial Module ReportFunctions
                         End If
                     End If
 
-                    If iType = ReportTypeEnum.QuickReports Then
+                    If iType = ReportTypeEnum.ReportTypeObjectQuickReports Then
                         If lRecordCount <> 0 OrElse lCollectionErrorCount <> 0 Then
                             If strProgIDClassName <> "Custom Queries" Then
                                 If ReportConstants.gobjReportInfoMGR.GetReportInfoObject(strHostName & "-" & strDesc, oReportInfoObj) Then
@@ -368,7 +368,7 @@ Partial Module ReportFunctions
                     objFrm.Tag = String.Empty
                 End If
 
-                If iType = ReportTypeEnum.QuickReports Then
+                If iType = ReportTypeEnum.ReportTypeObjectQuickReports Then
                     ' A query with its own ORDER BY gets non-sortable columns so the grid keeps
                     ' that order. Otherwise header clicks sort the grid. The match ignores case.
                     If InStr(1, strQuery, "ORDER BY", vbTextCompare) > 0 Then

@@ -42,7 +42,7 @@ Namespace Reporting
          Dim objReportInfo1 As ReportInfo = Nothing
          Dim strActiveTab As String = ""
 
-         intReturnType = ReportTypeEnum.Report
+         intReturnType = ReportTypeEnum.ReportTypeObjectBasedADSummary
 
          ' Re-entry guard: while processing is flagged, nothing is changed, including the grid and
          ' the cursor.
@@ -82,11 +82,11 @@ Namespace Reporting
 
                      'connection is failed then display the reason for failure
                      objUserCtx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False) 'set it as false since without canceling the dialog test connection auto called 
-                     My.Forms.frmConnectAs.gUserContextInfoEx = objUserCtx
-                     My.Forms.frmConnectAs.ShowDialog()
+                     My.Forms.ConnectAsForm.gUserContextInfoEx = objUserCtx
+                     My.Forms.ConnectAsForm.ShowDialog()
 
                      'avoid the multiple active Connect As window
-                     My.Forms.frmConnectAs = Nothing
+                     My.Forms.ConnectAsForm = Nothing
 
                      objFrm.Refresh()
                      'shows the tree node information if connection status is success
@@ -114,7 +114,7 @@ Namespace Reporting
 
                objUserContext.DomainName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName))
 
-               GetReportDatabaseName(strControllerName, ReportTypeEnum.Report, strProgIDClassName, String.Empty, strSQLDBName)
+               GetReportDatabaseName(strControllerName, ReportTypeEnum.ReportTypeObjectBasedADSummary, strProgIDClassName, String.Empty, strSQLDBName)
 
                strDNSName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName))
 
@@ -146,7 +146,7 @@ Namespace Reporting
 
                ' intReturnType is set to Report at the top and never changed, so this branch and
                ' the later Report checks always run.
-               If intReturnType = ReportTypeEnum.Report Then
+               If intReturnType = ReportTypeEnum.ReportTypeObjectBasedADSummary Then
 
                   ' The form's handle is passed to Collect only when warning messages are wanted;
                   ' otherwise 0 is passed.
@@ -179,7 +179,7 @@ Namespace Reporting
                   UpdateReportInfoObject(strControllerName, strADDomainName, strReportID, CurrentPath(strSQLDBName), _
                                          strErrorText, 0, lngErrRecord, strControllerName & "-" & strActiveTab, intReturnType, Nothing)
 
-                  If intReturnType = ReportTypeEnum.Report Then
+                  If intReturnType = ReportTypeEnum.ReportTypeObjectBasedADSummary Then
 
                      ' The error dialog appears only when the collection logged error records and
                      ' the report info entry stored above is found.
@@ -195,7 +195,7 @@ Namespace Reporting
                strSQLQuery = objUserContext.Query(strReportID)
                SetGridPropertiesForTabType(intReturnType, objFrm.grdReportData)
 
-               If intReturnType = ReportTypeEnum.Report Then
+               If intReturnType = ReportTypeEnum.ReportTypeObjectBasedADSummary Then
 
                   ' The query text decides the sort mode: 0 when it already has its own ORDER BY
                   ' (case-insensitive), 1 otherwise.

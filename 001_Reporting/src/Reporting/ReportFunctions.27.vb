@@ -78,7 +78,7 @@ Partial Module ReportFunctions
 
                     ' Group membership and built-in principal options are shown only when the
                     ' search is not over every account in the container.
-                    If FinalSettings.AccountSelectionType <> Common.AccountsSelectionEnum.ALL_ACCOUNTS_IN_THE_SELECTED_CONTAINER Then
+                    If FinalSettings.AccountSelectionType <> Common.AccountsSelectionEnum.AllAccounts Then
                         .AppendText(Microsoft.VisualBasic.Space(1) & AppendBoldLabel("Include group membership: ", rtxtSummary) & IIf(FinalSettings.IncludeGroupMemberShip = True, "Yes", "No"))
                         .AppendText(vbCrLf)
                         .AppendText(vbCrLf)
@@ -98,7 +98,7 @@ Partial Module ReportFunctions
                     .AppendText(Microsoft.VisualBasic.Space(1) & AppendBoldLabel("Accounts selection type:" & Space(1), rtxtSummary) & PowerSearchSettings.EnumToString("Accounts selection type", CInt(FinalSettings.AccountSelectionType)))
                     .AppendText(vbCrLf)
                     .AppendText(vbCrLf)
-                    If FinalSettings.AccountSelectionType <> Common.AccountsSelectionEnum.ALL_ACCOUNTS_IN_THE_SELECTED_CONTAINER Then
+                    If FinalSettings.AccountSelectionType <> Common.AccountsSelectionEnum.AllAccounts Then
                         .AppendText(Microsoft.VisualBasic.Space(1) & AppendBoldLabel("Accounts filters:" & Space(1), rtxtSummary) & PowerSearchSettings.EnumToString("Accounts filters", CInt(FinalSettings.AccountsStatusFilters)))
                         .AppendText(vbCrLf)
                         .AppendText(vbCrLf)
@@ -111,7 +111,7 @@ Partial Module ReportFunctions
                         .AppendText(vbCrLf)
                         .AppendText(vbCrLf)
                     End If
-                    If FinalSettings.AccountSelectionType = Common.AccountsSelectionEnum.SPECIFIC_ACCOUNT_OR_GROUP Then
+                    If FinalSettings.AccountSelectionType = Common.AccountsSelectionEnum.SpecificAccounts Then
                         .AppendText(Microsoft.VisualBasic.Space(1) & AppendBoldLabel("Included account(s):", rtxtSummary) & vbCrLf)
                         For Each objSelectedObject As KeyValuePair(Of String, ContainerInfo) In FinalSettings.AccountsInfo
                             .AppendText(Microsoft.VisualBasic.Space(30) & objSelectedObject.Value.ObjectName & vbCrLf)

@@ -9,14 +9,14 @@ Partial Module ReportFunctions
     'Added on dec 12 2006
     Public Function CheckAuthentication(ByVal strDCName As String, ByVal strDomainName As String, _
                                         ByRef strUserName As Object, ByRef strPassWord As String, _
-                                        ByRef DCInputOption As DomainSelectionClass.DcNameInputOption) As Boolean
+                                        ByRef DCInputOption As DomainSelectionInfo.DcNameInputOption) As Boolean
 
 
         Dim objDsTableConnectionManager As DataTable
-        Dim DomainSelectionInfo As DomainSelectionClass = Nothing
+        Dim DomainSelectionInfo As DomainSelectionInfo = Nothing
         Try
             'Fixed with logged in user connection monitoring, may 2 2008
-            objDsTableConnectionManager = My.Forms.mdiEVRENO.ConnectionMGRFromXMLtoDataTable
+            objDsTableConnectionManager = My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable
             If objDsTableConnectionManager IsNot Nothing Then
                 Dim intLoop As Integer
                 For intLoop = 0 To objDsTableConnectionManager.Rows.Count - 1
@@ -99,10 +99,10 @@ EndHere:
     End Function
     'Added on dec 12 2006
     Public Sub ShowConnectToDomainControllerDialog(ByVal strDcName As String, ByVal strDomainName As String, _
-                                                   ByVal strUserName As String, ByVal DCInputOption As DomainSelectionClass.DcNameInputOption, _
-                                                   ByRef DomainSelectionInfo As DomainSelectionClass, _
+                                                   ByVal strUserName As String, ByVal DCInputOption As DomainSelectionInfo.DcNameInputOption, _
+                                                   ByRef DomainSelectionInfo As DomainSelectionInfo, _
                                                    Optional ByVal IsSelectServer As Boolean = False)
-        Dim objSelectionInfo As New DomainSelectionClass
+        Dim objSelectionInfo As New DomainSelectionInfo
         Dim strTitle As String = "Connect to domain controller"
         Dim strDescription As String = "Enter user name and password or select 'Log on as current user' to connect to the domain controller and retrieve permissions. You can click 'Store the above credentials in Microsoft Stored user Nameand Password applet' to store the credential for future use."
         Try
@@ -110,7 +110,7 @@ EndHere:
                 .MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
                 .SelectedHostName = strDcName
                 .SelectedDomainName = strDomainName
-                .DCNameInputOption = DCInputOption
+                .DCInputOption = DCInputOption
                 .UserName = strUserName
             End With
             Dim frm As DomainSelectionForm = My.Forms.DomainSelectionForm
@@ -131,14 +131,14 @@ EndHere:
             WriteToLog("mFunctions", "", ex.Message, 0L, "", "")
         End Try
     End Sub
-    Public Function ShowConnectionManagerDialog() As DomainSelectionClass
+    Public Function ShowConnectionManagerDialog() As DomainSelectionInfo
         Try
-            Dim DomainSelectionInfo As New DomainSelectionClass
-            Dim frm As New ConnectionManagerDialog
+            Dim DomainSelectionInfo As New DomainSelectionInfo
+            Dim frm As New frmConnectionManager
             frm.DomainSelectionObject = DomainSelectionInfo
-            frm.ConnectionTreeView.Nodes.Remove(frm.ConnectionTreeView.Nodes("AzureADReport"))
-            frm.ConnectionTreeView.Nodes.Remove(frm.ConnectionTreeView.Nodes("EMailSettings"))
-            frm.ConnectionTreeView.Nodes.Remove(frm.ConnectionTreeView.Nodes("ProfileManager"))
+            frm.TvwADReportConfiguration.Nodes.Remove(frm.TvwADReportConfiguration.Nodes("AzureADReport"))
+            frm.TvwADReportConfiguration.Nodes.Remove(frm.TvwADReportConfiguration.Nodes("EMailSettings"))
+            frm.TvwADReportConfiguration.Nodes.Remove(frm.TvwADReportConfiguration.Nodes("ProfileManager"))
             frm.ShowDialog()
             frm.Dispose()
             frm = Nothing
@@ -148,7 +148,7 @@ EndHere:
         End Try
     End Function
     'Updates the connection manager xml
-    Public Sub UpdateConnectionInfo(ByRef objDomainSelectionInfo As DomainSelectionClass)
+    Public Sub UpdateConnectionInfo(ByRef objDomainSelectionInfo As DomainSelectionInfo)
         Dim objDsTableConnectionManager As New DataTable
         Dim objDrConnectionManager As DataRow
         Dim intLoop As Integer
@@ -156,12 +156,12 @@ EndHere:
         Dim intIndex As Integer
         Dim strDCNameInputOption As String
         Try
-            objDsTableConnectionManager = My.Forms.mdiEVRENO.ConnectionMGRFromXMLtoDataTable
+            objDsTableConnectionManager = My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable
             intLoop = 0
             If objDsTableConnectionManager.Columns.Count = 0 Then
                 SetReportHeader("ConnectionMGR Settings", objDsTableConnectionManager)
             End If
-            strDCNameInputOption = CStr(objDomainSelectionInfo.DCNameInputOption)
+            strDCNameInputOption = CStr(objDomainSelectionInfo.DCInputOption)
             For intLoop = 0 To objDsTableConnectionManager.Rows.Count - 1
                 If String.Compare(CStr(objDsTableConnectionManager.Rows(intLoop).Item("Server Name")), _
                 objDomainSelectionInfo.SelectedHostName, True) = 0 Then
@@ -189,7 +189,7 @@ EndHere:
             objDsTableConnectionManager.Rows.Add(objDrConnectionManager)
             If objDsTableConnectionManager.Rows.Count > 0 Then
                 WriteConnectionMGRSettingsToXML(Common.ApplicationSettingsPath("ConnectionMGRSettings.XML"), objDsTableConnectionManager)
-                My.Forms.mdiEVRENO.ConnectionMGRFromXMLtoDataTable = objDsTableConnectionManager
+                My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable = objDsTableConnectionManager
             End If
         Catch ex As Exception
             WriteToLog("mFunctions", "UpdateConnectionInfo", ex.Message, 0L, "", "")

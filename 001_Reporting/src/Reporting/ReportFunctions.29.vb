@@ -238,9 +238,9 @@ Partial Friend Module ReportFunctions
                     EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, strMDBFileName, False, , , , , , , , , String.Empty, CCList, ReportConstants.gstrLicenseType)
                 End If
                 ' Any other status, such as a closed dialog, is neither logged nor saved.
-                If EmailStatus = Pelvera.DirectoryServices.EMailStaus.FAILED_WITH_ERRORS Then
+                If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then
                     StartupHelpers.WriteToLog("mFunctions", "SendEMailReport", "Error occured while sending mail" & IIf(String.IsNullOrEmpty(SenderAddress), ".", " to " & SenderAddress & "."), 0, "", "")
-                ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.EMAIL_SENT Then
+                ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.Success Then
                     ' Settings are written only after a successful send, and only when the server
                     ' or sender differs from the stored value. Case is ignored, so a change of
                     ' case alone is not saved.
@@ -286,9 +286,9 @@ Partial Friend Module ReportFunctions
                 xMailer.AddReportHeader("Source", ServerName)
                 Dim EmailStatus As Pelvera.DirectoryServices.EMailStaus
                 EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, MDBFileList, False, , , , , , , , , String.Empty, CCList, ReportConstants.gstrLicenseType)
-                If EmailStatus = Pelvera.DirectoryServices.EMailStaus.FAILED_WITH_ERRORS Then
+                If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then
                     StartupHelpers.WriteToLog("mFunctions", "SendEMailReport", "Error occured while sending mail" & IIf(String.IsNullOrEmpty(SenderAddress), ".", " to " & SenderAddress & "."), 0, "", "")
-                ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.EMAIL_SENT Then
+                ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.Success Then
                     If String.Compare(xMailer.SMTPServerName, SmtpServeNme, True, System.Globalization.CultureInfo.InvariantCulture) <> 0 OrElse String.Compare(xMailer.FromAddress, SenderAddress, True, System.Globalization.CultureInfo.InvariantCulture) <> 0 Then
                         WriteSMTPServerSettingstoXML(Common.ApplicationSettingsPath("ServerSettings.XML"), xMailer.SMTPServerName, xMailer.FromAddress)
                     End If

@@ -144,7 +144,7 @@ ErrHandler:
 
         ' intReportType stays rt_UNDEFINED throughout this method, so the Collect, error-dialog
         ' and grid-fill branches below run whenever they are reached.
-        intReportType = ReportTypeEnum.rt_UNDEFINED
+        intReportType = ReportTypeEnum.ReportTypeObjectReport
 
         ' Set current database and table name to nothing
         objFrm.ReportDBName = Nothing
@@ -219,9 +219,9 @@ ErrHandler:
                         ' The cancel flag is reset before the prompt so a cancel left over from an
                         ' earlier prompt does not abort this one.
                         objConnectionInfo.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                        frmConnectAs.gUserContextInfoEx = objConnectionInfo
-                        frmConnectAs.ShowDialog()
-                        frmConnectAs = Nothing
+                        ConnectAsForm.gUserContextInfoEx = objConnectionInfo
+                        ConnectAsForm.ShowDialog()
+                        ConnectAsForm = Nothing
 
                         objFrm.Refresh()
 
@@ -257,7 +257,7 @@ ErrHandler:
                 objReportObject.TargetHostName = strTargetName
 
                 '2008-05-06
-                GetReportDatabaseName(strTargetName, ReportTypeEnum.rt_UNDEFINED, strProgIDClassName, String.Empty, strDBPath)
+                GetReportDatabaseName(strTargetName, ReportTypeEnum.ReportTypeObjectReport, strProgIDClassName, String.Empty, strDBPath)
 
                 ' A DNS name looked up here is stored on the connection, so GetDNSNameEx runs only
                 ' while the connection has none.
@@ -293,7 +293,7 @@ ErrHandler:
 
                 End If
 
-                If intReportType = ReportTypeEnum.rt_UNDEFINED Then
+                If intReportType = ReportTypeEnum.ReportTypeObjectReport Then
 
                     If blnShowWarningMessages Then
 
@@ -311,7 +311,7 @@ ErrHandler:
                     ' errors are shown.
                     blnGeneratePermissionGranted = objReportObject.Collect(strCollectionKey, _
                                                                            strReportID, _
-                                                                           ReportTypeEnum.rt_UNDEFINED, _
+                                                                           ReportTypeEnum.ReportTypeObjectReport, _
                                                                            strDBPath, _
                                                                            intWaitDialogHandler, _
                                                                            blnRefreshData, _
@@ -355,7 +355,7 @@ ErrHandler:
                                            intReportType, _
                                            Nothing)
 
-                    If intReportType = ReportTypeEnum.rt_UNDEFINED Then
+                    If intReportType = ReportTypeEnum.ReportTypeObjectReport Then
 
                         ' Check if Reports errors exists
                         If Not (intADEnumErrorRecordCount = 0) Or Not (intReportCollectionErrorRecordCount = 0) Then
@@ -396,7 +396,7 @@ ErrHandler:
 
                 End If
 
-                If intReportType = ReportTypeEnum.rt_UNDEFINED Then
+                If intReportType = ReportTypeEnum.ReportTypeObjectReport Then
 
                     ' When the query already orders its rows, column sorting is turned off so a
                     ' header click cannot override that order; the comparison ignores case.

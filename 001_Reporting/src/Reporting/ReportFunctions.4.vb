@@ -115,10 +115,10 @@ Partial Module ReportFunctions
                         ' over from an earlier prompt cannot abort this click.
                         objReportConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
 
-                        frmConnectAs.gUserContextInfoEx = objReportConnection
-                        frmConnectAs.ShowDialog()
+                        ConnectAsForm.gUserContextInfoEx = objReportConnection
+                        ConnectAsForm.ShowDialog()
                         ' Clearing the default instance gives the next prompt a fresh form.
-                        frmConnectAs = Nothing
+                        ConnectAsForm = Nothing
                         objFrm.Refresh()
 
                         ' The dialog leaves this flag True when the user cancels. The handler then
@@ -151,7 +151,7 @@ Partial Module ReportFunctions
                 objMyReportConnection.DomainName = objReportConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName)
                 objMyReportConnection.TargetHostName = strDCName
 
-                GetReportDatabaseName(strDCName, Common.ReportTypeEnum.ModuleReportRegistry_EVRENOEnum, strProgIDClassName, String.Empty, strADEnumReportDBName)
+                GetReportDatabaseName(strDCName, Common.ReportTypeEnum.ReportTypeObjectReport, strProgIDClassName, String.Empty, strADEnumReportDBName)
 
                 ' The DNS name is stored on the connection once it is resolved, so later clicks
                 ' skip GetDNSNameEx.
@@ -181,14 +181,14 @@ Partial Module ReportFunctions
                 End If
 
 
-                varReportTypeValue = CShort(EVRENOManager60.Support.Common.ReportTypeEnum.ModuleReportRegistry_EVRENOEnum)
+                varReportTypeValue = CShort(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport)
 
 
                 ' The flags are bits: 1 collects, 2 fills the grid and 4 refreshes the toolbars. A
                 ' value of 7 does all three, and 2 redraws from already collected data.
                 If (iProcessingFlags And 1) = 1 Then
 
-                    lngReturnCode = objMyReportConnection.Collect(strADEnumReportCollectionStatus, strReportID, EVRENOManager60.Support.Common.ReportTypeEnum.ModuleReportRegistry_EVRENOEnum, strADEnumReportDBName, objFrm.Handle.ToInt32, blnRefreshData, False, varInsightReportItemObjects, blnADEnumSelectedInMultiReportCollection)
+                    lngReturnCode = objMyReportConnection.Collect(strADEnumReportCollectionStatus, strReportID, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, strADEnumReportDBName, objFrm.Handle.ToInt32, blnRefreshData, False, varInsightReportItemObjects, blnADEnumSelectedInMultiReportCollection)
 
                     'Confirm ADEnum data collection.
                     lngADEnumErrorsCount = GetADEnumErrorRecordCount("tblError", Common.CurrentPath("EVRENOEnum.ark"), strDCName, strReportID)
@@ -202,7 +202,7 @@ Partial Module ReportFunctions
                         ' In a multi-report collection, the report error count is replaced by the
                         ' total summed over the individual report items.
                         If blnADEnumSelectedInMultiReportCollection = True Then
-                            varCollectionCount = UpdateReportInfoObjectForInsightReportItems(varInsightReportItemObjects, strDomainName, strDCName, Common.CurrentPath(strADEnumReportDBName), Common.ReportTypeEnum.ModuleReportRegistry_None)
+                            varCollectionCount = UpdateReportInfoObjectForInsightReportItems(varInsightReportItemObjects, strDomainName, strDCName, Common.CurrentPath(strADEnumReportDBName), Common.ReportTypeEnum.ReportTypeUnknown)
                             lngReportErrorsCount = varCollectionCount
 
                         End If
@@ -238,7 +238,7 @@ Partial Module ReportFunctions
                     'calling this procedure to display the Grid is enough rather calling other
                     'Creating SQL Queries and filling Grid twice
 
-                    SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.ModuleReportRegistry_EVRENOEnum, objFrm.grdReportData)
+                    SetGridPropertiesForTabType(EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, objFrm.grdReportData)
                     ShowInsightReport(objFrm.grdReportData, varInsightReportItemObjects, Common.CurrentPath(strADEnumReportDBName))
 
                 End If
@@ -269,9 +269,9 @@ Partial Module ReportFunctions
     Public Sub ShowErrorDialog(ByRef objReportInfo As ReportInfo)
         ' The report info is handed to the default dialog instance, which is cleared afterwards so
         ' the next call gets a fresh form.
-        frmErrorMsg.gobjReportInfo = objReportInfo
-        frmErrorMsg.ShowDialog()
-        frmErrorMsg = Nothing
+        ErrorMessageForm.gobjReportInfo = objReportInfo
+        ErrorMessageForm.ShowDialog()
+        ErrorMessageForm = Nothing
     End Sub
 
     ''' <summary>
@@ -508,7 +508,7 @@ CatchOptimise:
             SourceGrid.Columns.Clear()
             SourceGrid.ColumnCount = 0
         Catch ex As Exception
-            WriteToLog(ENUM_BASIC_INFO.ENUM_ERROR, ex.Message, "mFunctions", "ClearDataGridViewContents", "")
+            WriteToLog(Err.Number, ex.Message, "mFunctions", "ClearDataGridViewContents", "")
         End Try
     End Sub
 

@@ -15,7 +15,7 @@ Partial Module ReportFunctions
                 Exit Sub
             End If
 
-            ReportConstants.LockWindowUpdate(My.Forms.mdiEVRENO.Handle.ToInt32)
+            ReportConstants.LockWindowUpdate(My.Forms.MainForm.Handle.ToInt32)
 
             With .tvwEnterprise
                 .Left = 0

@@ -192,7 +192,7 @@ ErrorHandler:
         objTreeview.FindForm.Enabled = False
         objTreeview.Nodes.Clear()
 
-        objTreeview.ImageList = My.Forms.mdiEVRENO.img16by16
+        objTreeview.ImageList = My.Forms.MainForm.img16by16
         If blnWithRoot Then
             objRootNode = objTreeview.Nodes.Add("enterprise domain", "Enterprise Domains", "net")
             objRootNode.ForeColor = System.Drawing.SystemColors.Highlight
@@ -262,7 +262,7 @@ ErrorHandler:
         objTreeview.FindForm.Enabled = False
         objTreeview.Nodes.Clear()
 
-        objTreeview.ImageList = My.Forms.mdiEVRENO.img16by16
+        objTreeview.ImageList = My.Forms.MainForm.img16by16
         If blnWithRoot Then
             objRootNode = objTreeview.Nodes.Add("", "Enterprise Domains", "net")
             objRootNode.ForeColor = System.Drawing.SystemColors.Highlight

@@ -16,9 +16,9 @@ Module StartupHelpers
 
     Public Function AskForRegister() As Boolean
 
-        frmAbout.ShowDialog()
+        AboutDialog.ShowDialog()
         ' Clearing the default instance makes the next ShowDialog use a new form.
-        My.Forms.frmAbout = Nothing
+        My.Forms.AboutDialog = Nothing
 
         ' Registration is refused only when the evaluation has expired once the dialog closes.
         AskForRegister = Not (gFennodexEvalType = ReportConstants.FennodexEvalType.FennodexEvalTypeExpired)
@@ -764,7 +764,7 @@ ErrRoutine:
     ''' when objConMGR is Nothing. objConMGR is only tested for Nothing; the ID and the add both go
     ''' through gobjConnectionMGR.
     ''' </summary>
-    Function AddUserContextInfoOfDomainToConnMGR(ByRef objConMGR As ConnectionManager, ByVal strDomainName As String, ByVal strDCName As String, ByVal strAccount As String, ByVal strAuthInfo As String, ByVal ConnectOptionVal As ConnectionManager.ConnectionOption, ByVal DCNameInputOptionVal As DcNameInputOption) As String
+    Function AddUserContextInfoOfDomainToConnMGR(ByRef objConMGR As ConnectionManager, ByVal strDomainName As String, ByVal strDCName As String, ByVal strAccount As String, ByVal strAuthInfo As String, ByVal ConnectOptionVal As ConnectionManager.ConnectionOption, ByVal DCNameInputOptionVal As DomainSelectionInfo.DcNameInputOption) As String
 
         Dim strConnectionID As String
         Dim strFinalConnectionID As String
@@ -848,7 +848,7 @@ ErrRoutine:
         ePropertySet = ConnectionManager.ConnectionProperty.ConMGRPropertyDCNameInputOption
         strPropertyValue = DCNameInputOptionVal
         objEx.SetInfo(ePropertySet, strPropertyValue)
-        DCNameInputOptionVal = CType(strPropertyValue, DcNameInputOption)
+        DCNameInputOptionVal = CType(strPropertyValue, DomainSelectionInfo.DcNameInputOption)
 
         If gobjConnectionMGR.AddConnection(objEx) Then
             strFinalConnectionID = strConnectionID

@@ -65,7 +65,7 @@ Friend Class ViewPermissionsReportsWizard
             ' DefaultButton2 makes No the default answer, so pressing Enter does not delete.
             If (MsgBox("Are you sure you want to delete the report " & ReportFunctions.Quotes(sReportName) & "?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo Or MsgBoxStyle.DefaultButton2, "EVRENO") = MsgBoxResult.Yes) Then
 
-                blnReportLocked = ReportConstants.gobjReportInfoMGR.GetReportState(sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.EVRENOReportTypePermissions, objReportState)
+                blnReportLocked = ReportConstants.gobjReportInfoMGR.GetReportState(sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, objReportState)
 
                 ' Deletion goes ahead when the report is not locked or its state cannot be
                 ' determined. Otherwise the user is told the report is in use.
@@ -87,15 +87,15 @@ Friend Class ViewPermissionsReportsWizard
                                         EVRENOManager60.Support.Common.CurrentPath(""))
 
 
-                    _FilterInfo.DeleteFilterForReport(sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.EVRENOReportTypePermissions)
+                    _FilterInfo.DeleteFilterForReport(sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport)
 
                     ' Scheduled reports are matched by the report name stored in [Report ID]
                     ' together with the permissions report type.
-                    Call ReportFunctions.Zap("tblScheduledReports", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(sReportName) & " AND [Report Type] = " & EVRENOManager60.Support.Common.ReportTypeEnum.EVRENOReportTypePermissions)
+                    Call ReportFunctions.Zap("tblScheduledReports", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(sReportName) & " AND [Report Type] = " & EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport)
 
                     ' Criteria are removed only when GetReportCriteriaInfo finds an ID for the
                     ' report.
-                    If (ReportFunctions.GetReportCriteriaInfo(String.Empty, sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.EVRENOReportTypePermissions, sReportID) = True) Then
+                    If (ReportFunctions.GetReportCriteriaInfo(String.Empty, sReportName, EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, sReportID) = True) Then
                         Call ReportFunctions.DeleteReportFilterCriteria(sReportID)
                         Call ReportFunctions.Zap("[tblReportFilterCriteria]", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"), "[Report ID] = " & ReportFunctions.Quotes(sReportName))
                     End If
@@ -183,7 +183,7 @@ SubError:
                     mobjfrmNewPRWizard.PermissionsReportName = sSelectedReportName
                     mobjfrmNewPRWizard.PermissionReportDescription = sReportDescription
                     mobjfrmNewPRWizard.PermissionsReportType = iReportType
-                    mobjfrmNewPRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.EditPermissionsReport
+                    mobjfrmNewPRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeEdit
 
                     Call mobjfrmNewPRWizard.ShowDialog()
 
@@ -247,7 +247,7 @@ SubError:
         miLastValidPermissionsReportSaveID = 0
 
         mobjfrmNewPRWizard = New PermissionsReportWizard
-        mobjfrmNewPRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.AddPermissionsReport
+        mobjfrmNewPRWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
 
         Call mobjfrmNewPRWizard.ShowDialog()
         mobjfrmNewPRWizard = Nothing
@@ -444,11 +444,11 @@ SubError:
                     conSelectedDomain.MonikerType = ReportConstants.MonikerType2.MonikerTypeLDAP
                     conSelectedDomain.DomainName = sTempDomainName
                     conSelectedDomain.DCName = sTempDCName
-                    conSelectedDomain.DCNameInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC
+                    conSelectedDomain.DCInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC
                     conSelectedDomain.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeValidateAndInitConnMGRForDC
 
-                    My.Forms.frmDomainListStatus.DomainSelectionObject = conSelectedDomain
-                    My.Forms.frmDomainListStatus.ShowDialog()
+                    My.Forms.DomainListStatusForm.DomainSelectionObject = conSelectedDomain
+                    My.Forms.DomainListStatusForm.ShowDialog()
 
                     If conSelectedDomain.IsDomainSelectionValid Then
                         If Not (Me.mobjReportSelectionInfo Is Nothing) Then
@@ -559,7 +559,7 @@ SubError:
         Dim sTempUserID As String
         Dim sConnectionObjectID As String
         Dim conTempInfo As ReportPropertyStore
-        Dim conSelectionForm As New frmDomainList
+        Dim conSelectionForm As New frmConnectionManager
         Dim conSelectedDomain As DomainSelectionInfo
         Dim conMGRConnOption As ConnectionManager.ConnectionOption
 
@@ -628,9 +628,9 @@ SubError:
             conSelectionForm.DomainSelectionObject = conSelectedDomain
 
             ' These navigation nodes are taken out of the picker's tree before it is shown.
-            conSelectionForm.tvwNavigation.Nodes.Remove(conSelectionForm.tvwNavigation.Nodes("AzureADReport"))
-            conSelectionForm.tvwNavigation.Nodes.Remove(conSelectionForm.tvwNavigation.Nodes("EMailSettings"))
-            conSelectionForm.tvwNavigation.Nodes.Remove(conSelectionForm.tvwNavigation.Nodes("ProfileManager"))
+            conSelectionForm.TvwADReportConfiguration.Nodes.Remove(conSelectionForm.TvwADReportConfiguration.Nodes("AzureADReport"))
+            conSelectionForm.TvwADReportConfiguration.Nodes.Remove(conSelectionForm.TvwADReportConfiguration.Nodes("EMailSettings"))
+            conSelectionForm.TvwADReportConfiguration.Nodes.Remove(conSelectionForm.TvwADReportConfiguration.Nodes("ProfileManager"))
 
             conSelectionForm.ShowDialog()
 
@@ -705,10 +705,10 @@ SubError:
             Exit Sub
         End If
         If (lviSelectedItem.ImageKey = "report") Then
-            My.Forms.frmPermissionsReportDetails.ReportDescription = lviSelectedItem.SubItems.Item(2).Text
-            My.Forms.frmPermissionsReportDetails.ReportName = lviSelectedItem.Text
+            My.Forms.PermissionReportDetailsForm.ReportDescription = lviSelectedItem.SubItems.Item(2).Text
+            My.Forms.PermissionReportDetailsForm.ReportName = lviSelectedItem.Text
 
-            Call My.Forms.frmPermissionsReportDetails.ShowDialog()
+            Call My.Forms.PermissionReportDetailsForm.ShowDialog()
 
             If Not (Me.lvwPermissionsReports.Enabled = False) Then
                 Me.lvwPermissionsReports.Focus()

@@ -230,9 +230,9 @@ Partial Class frmConnectionManager
                 End If
 
             Case "EVRENO Settings"
-                Me.BeginInvoke(New VoidHandler(AddressOf Process_EVRENOSettings_CModuleName))
+                Me.BeginInvoke(New MethodInvoker(AddressOf Process_EVRENOSettings_CModuleName))
                 If Not String.IsNullOrEmpty(SMTPValue.Text) Then
-                    Me.BeginInvoke(New VoidHandler(AddressOf Process_EVRENOSettings_CModuleStatusMsg))
+                    Me.BeginInvoke(New MethodInvoker(AddressOf Process_EVRENOSettings_CModuleStatusMsg))
                     ReportFunctions.WriteSMTPServerSettingstoXML(Common.ApplicationSettingsPath("ServerSettings.XML"), SMTPValue.Text, FromAddressValue.Text)
                 End If
 
@@ -244,7 +244,7 @@ Partial Class frmConnectionManager
 
                 ProcessStatus.MarqueeStyle = True
                 LoadProfilesToDialog()
-                Me.BeginInvoke(New VoidHandler(AddressOf Process_LoadProfiles_CModuleStatusMsg))
+                Me.BeginInvoke(New MethodInvoker(AddressOf Process_LoadProfiles_CModuleStatusMsg))
             Case "Remove Profiles"
                 RemoveSelectedProfiles()
         End Select
@@ -327,7 +327,7 @@ Partial Class frmConnectionManager
         Try
 
             'Retrieve the stored profiles
-            Me.BeginInvoke(New VoidHandler(AddressOf Process_LoadProfiles_CStartProgress))
+            Me.BeginInvoke(New MethodInvoker(AddressOf Process_LoadProfiles_CStartProgress))
             strProfiles = GetProfiles()
 
             m_drDescription = GetProfilesDescriptionFromXML()
@@ -344,7 +344,7 @@ Partial Class frmConnectionManager
                         End If
                     Next
                 End If
-                Me.BeginInvoke(New VoidHandler(Sub() lvwProfiles.Items.Add(tmpItem)))
+                Me.BeginInvoke(New MethodInvoker(Sub() lvwProfiles.Items.Add(tmpItem)))
 
             Next
         Catch ex As Exception
@@ -353,7 +353,7 @@ Partial Class frmConnectionManager
 
         Finally
 
-            Me.BeginInvoke(New VoidHandler(AddressOf Process_LoadProfiles_CEndProgress))
+            Me.BeginInvoke(New MethodInvoker(AddressOf Process_LoadProfiles_CEndProgress))
         End Try
 
     End Sub
@@ -390,13 +390,13 @@ Partial Class frmConnectionManager
             Dim intProfileCount As Integer
             Dim intRemovedCount As Integer = 0
 
-            Me.BeginInvoke(New VoidHandler(Sub()
+            Me.BeginInvoke(New MethodInvoker(Sub()
                                                 intProfileCount = lvwProfiles.SelectedItems.Count
                                                 ProcessStatus.OnProcessStatusUpdate("Removing profiles...", 0)
                                                 strProfilesToRemove = New ListViewItem(intProfileCount - 1) {}
                                                 lvwProfiles.SelectedItems.CopyTo(strProfilesToRemove, 0)
                                             End Sub))
-            Me.BeginInvoke(New VoidHandler(Sub()
+            Me.BeginInvoke(New MethodInvoker(Sub()
                                                 For Each objListViewItem As ListViewItem In strProfilesToRemove
                                                     Try
                                                         With objListViewItem
@@ -417,7 +417,7 @@ Partial Class frmConnectionManager
             StartupHelpers.WriteToLog("frmConnectionManager", "ProfileManagerDialog -Remove", ex.Message, 0, "", "")
             blnRemoveSucceeded = False
         Finally
-            Me.BeginInvoke(New VoidHandler(AddressOf Process_RemoveProfiles_CUpdateProgress))
+            Me.BeginInvoke(New MethodInvoker(AddressOf Process_RemoveProfiles_CUpdateProgress))
 
             If Not blnRemoveSucceeded Then
                 LoadProfilesToDialog()
@@ -558,7 +558,7 @@ Partial Class frmConnectionManager
             myCon = MessageBox.Show("Are you sure you want to remove the selected user profile(s)?", "Remove profile", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
             If (myCon = DialogResult.Yes) Then
-                Me.BeginInvoke(New VoidHandler(AddressOf Process_MTHREMOVE))
+                Me.BeginInvoke(New MethodInvoker(AddressOf Process_MTHREMOVE))
 
                 Me.Invalidate()
             End If

@@ -283,7 +283,7 @@ Partial Friend Class frmConnectionManager
                     End If
                     objTempDomainSelectionInfo.DomainName = objSelectedRow.Cells(DOMAIN_COLUMN_NAME).Value
                     objTempDomainSelectionInfo.DCName = objSelectedRow.Cells(SERVER_COLUMN_NAME).Value
-                    objTempDomainSelectionInfo.DCNameInputOption = CInt(objSelectedRow.Cells(OPTIONS_COLUMN_NAME).Value)
+                    objTempDomainSelectionInfo.DCInputOption = CInt(objSelectedRow.Cells(OPTIONS_COLUMN_NAME).Value)
 
                     If objTempDomainSelectionInfo.ResetActionType Then
                         objTempDomainSelectionInfo.ActionToPerform = iActionType
@@ -298,7 +298,7 @@ Partial Friend Class frmConnectionManager
                     Next
                     If flag = True Then
 
-                        ConnectionObjectID = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, objTempDomainSelectionInfo.DomainName, objTempDomainSelectionInfo.DCName, objTempDomainSelectionInfo.UserName, objTempDomainSelectionInfo.AuthInfo, objTempDomainSelectionInfo.ConnectionOption, objTempDomainSelectionInfo.DCNameInputOption)
+                        ConnectionObjectID = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, objTempDomainSelectionInfo.DomainName, objTempDomainSelectionInfo.DCName, objTempDomainSelectionInfo.UserName, objTempDomainSelectionInfo.AuthInfo, objTempDomainSelectionInfo.ConnectionOption, objTempDomainSelectionInfo.DCInputOption)
                         objTempDomainSelectionInfo.ConnectionObjectID = ConnectionObjectID
                         objTempDomainSelectionInfo.IsDomainSelectionValid = True
 
@@ -334,8 +334,8 @@ Partial Friend Class frmConnectionManager
                         If Not String.IsNullOrEmpty(objTempDomainSelectionInfo.AuthInfo) OrElse objTempDomainSelectionInfo.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
 
                             'Custom:AL5022
-                            My.Forms.frmDomainListStatus.DomainSelectionObject = objTempDomainSelectionInfo
-                            My.Forms.frmDomainListStatus.ShowDialog()
+                            My.Forms.DomainListStatusForm.DomainSelectionObject = objTempDomainSelectionInfo
+                            My.Forms.DomainListStatusForm.ShowDialog()
                             'End:AL5022
 
                         End If
@@ -484,8 +484,8 @@ Partial Friend Class frmConnectionManager
 
             'AL-4512
             'Once the connection manager form is closed the connection manager entries are stored in mdiEVRENO property
-            My.Forms.mdiEVRENO.ConnectionMGRFromXMLtoDataTable = ConnectionMGREntries
-            My.Forms.mdiEVRENO.ConnectionAzureMGRFromXMLtoDataTable = AzureConnectionMGREntries
+            My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable = ConnectionMGREntries
+            My.Forms.MainForm.ConnectionAzureMGRFromXMLtoDataTable = AzureConnectionMGREntries
 
 
             Dim CMGRPath As String = "ConnectionMGRSettings.XML"
@@ -545,10 +545,10 @@ Partial Friend Class frmConnectionManager
         TvwADReportConfiguration.Select()
         Try
 
-            ConnectionMGREntries = My.Forms.mdiEVRENO.ConnectionMGRFromXMLtoDataTable
+            ConnectionMGREntries = My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable
             LoadGridfromConnectionMGREntries(ConnectionMGREntries)
 
-            AzureConnectionMGREntries = My.Forms.mdiEVRENO.ConnectionAzureMGRFromXMLtoDataTable
+            AzureConnectionMGREntries = My.Forms.MainForm.ConnectionAzureMGRFromXMLtoDataTable
             AzureLoadGridfromConnectionMGREntries(AzureConnectionMGREntries)
 
         Catch ex As Exception
@@ -882,9 +882,9 @@ Partial Friend Class frmConnectionManager
                 objDCSelection.ShowDialog()
                 objDCSelection.Dispose()
                 'AL-4832
-                My.Forms.frmDomainSelection = Nothing
+                My.Forms.DomainSelectionForm = Nothing
                 If Not objDomainSelectionInfo.IsDialogCanceled Then
-                    AddOrUpdateGrid(objDomainSelectionInfo.DCName, objDomainSelectionInfo.DomainName, objDomainSelectionInfo.UserName, objDomainSelectionInfo.AuthInfo, objDomainSelectionInfo.DCNameInputOption, objDomainSelectionInfo.ConnectAs, objDomainSelectionInfo.SaveAs, objDomainSelectionInfo.ConnectionStatus, IsConnectorMode)
+                    AddOrUpdateGrid(objDomainSelectionInfo.DCName, objDomainSelectionInfo.DomainName, objDomainSelectionInfo.UserName, objDomainSelectionInfo.AuthInfo, objDomainSelectionInfo.DCInputOption, objDomainSelectionInfo.ConnectAs, objDomainSelectionInfo.SaveAs, objDomainSelectionInfo.ConnectionStatus, IsConnectorMode)
                 End If
 
             ElseIf strNodeName = cmdServerProperties.Name Then
@@ -984,7 +984,7 @@ Partial Friend Class frmConnectionManager
                 .DomainName = strDomainName
                 .UserName = strUserName
                 .AuthInfo = strPassword
-                .DCNameInputOption = CType(shtCNI, DomainSelectionInfo.DcNameInputOption)
+                .DCInputOption = CType(shtCNI, DomainSelectionInfo.DcNameInputOption)
                 .ConnectAs = blnConnectAsInfo
                 .ConnectionStatus = strConnect
                 .SaveAs = blnSaveasprofile

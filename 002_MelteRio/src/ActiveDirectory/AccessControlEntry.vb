@@ -4,7 +4,7 @@ Namespace ActiveDirectory
 ''' is a String left as Nothing until set, so readers must handle Nothing for any column that was
 ''' never filled.
 ''' </summary>
-Friend Class AccessControlEntry
+Friend Class AceEntry
     'Retrieve the parent name (x) of the current parent-child object (y).
     Private m_OwnerAccountname As String
     Public Property OwnerAccountname() As String

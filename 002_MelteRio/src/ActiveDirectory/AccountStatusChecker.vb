@@ -158,19 +158,19 @@ Namespace ActiveDirectory
                         ' All three checks run against the entry before it is disposed below.
                         ' Moving the disposal earlier would make them read a released entry.
                         blnIsAccountExpired = IsAccountExpired()
-                        isAccountDisabled = IsAccountDisabled()
+                        isAccountDisabled = Me.IsAccountDisabled()
                         isAtiveLastLogon = IsAccountInActive(LastLogon)
-                        If blnIsAccountExpired = Common.Triad.True Then
+                        If blnIsAccountExpired = Common.Triad.Yes Then
                             lngMaskedAccountStatus += Common.AccountsStatus.Expired
                         End If
-                        If isAccountDisabled = Common.Triad.True Then
+                        If isAccountDisabled = Common.Triad.Yes Then
                             lngMaskedAccountStatus += Common.AccountsStatus.Disabled
                         End If
-                        If isAtiveLastLogon = Common.Triad.True Then
+                        If isAtiveLastLogon = Common.Triad.Yes Then
                             lngMaskedAccountStatus += Common.AccountsStatus.Inactive
                         End If
                         ' When this holds, any flags added above are replaced by AccessDenied.
-                        If (blnIsAccountExpired And isAccountDisabled And isAtiveLastLogon) = Common.Triad.False Then
+                        If (blnIsAccountExpired And isAccountDisabled And isAtiveLastLogon) = Common.Triad.Undetermined Then
                             lngMaskedAccountStatus = Common.AccountsStatus.AccessDenied
                         End If
                     Else
@@ -244,23 +244,23 @@ Namespace ActiveDirectory
                         ' Bit 2 of userAccountControl is the account-disabled flag.
                         If (ADObjectUserControlFlags And 2) = 2 Then
                             ' UserControl Is Disabled
-                            Return Common.Triad.True
+                            Return Common.Triad.Yes
                         Else
                             ' UserControl Is enabled
-                            Return Common.Triad.False
+                            Return Common.Triad.No
                         End If
                     Else
                         ' Names the binding user, falling back to the current session identity
                         ' when no explicit user name was given.
-                        ErrorDescription = "Access Denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(_objectUserName), SessionContext.CurrentIdentity.User.Name, _objectUserName)) & " on the account " & _ObjectDirectoryEntry.Properties("cn").Value
+                        ErrorDescription = "Access Denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(_objectUserName), My.User.Name, _objectUserName)) & " on the account " & _ObjectDirectoryEntry.Properties("cn").Value
                         FillErrorBag("userAccountControl", ErrorDescription)
                         DirectoryUtilities.WriteToLog(Err.Number, "userAccountControl - " & ErrorDescription, strModuleName, "IsAccountDisabled")
-                        Return Common.Triad.Indeterminate
+                        Return Common.Triad.Undetermined
                     End If
                 End If
             Catch ex As Exception
                 DirectoryUtilities.WriteToLog(Err.Number, ex.Message, strModuleName, "IsAccountDisabled")
-                Return Common.Triad.Indeterminate
+                Return Common.Triad.Undetermined
             End Try
 
         End Function
@@ -293,7 +293,7 @@ Namespace ActiveDirectory
                                     ' expires.
                                     If ADAccountExpiryProp = Long.MaxValue Then
                                         'means account never expires.
-                                        Return Common.Triad.False
+                                        Return Common.Triad.No
                                         'Else account is expired.
                                     End If
                                 Case GetType(DateTime)
@@ -306,7 +306,7 @@ Namespace ActiveDirectory
                                     ' zero point.
                                     If (AccountExpiryDate.Year = 1970 Or AccountExpiryDate.Year = 1601) Then
                                         'if account expires property is set Not to expire
-                                        Return Common.Triad.False
+                                        Return Common.Triad.No
                                     Else
                                         ' Comparing yyyyMMdd as integers ignores the time of day.
                                         ' An account expiring later today still counts as not
@@ -315,9 +315,9 @@ Namespace ActiveDirectory
                                         ADAccountexpiry = CLng(AccountExpiryDate.ToString("yyyyMMdd"))
                                         'if account is expired 
                                         If ADAccountexpiry < ADTodayDate Then
-                                            Return Common.Triad.True
+                                            Return Common.Triad.Yes
                                         Else
-                                            Return Common.Triad.False
+                                            Return Common.Triad.No
                                         End If
                                     End If
                             End Select
@@ -325,15 +325,15 @@ Namespace ActiveDirectory
                     Else
                         ' Same access-denied handling as in IsAccountDisabled, keyed
                         ' "accountExpires".
-                        ErrorDescription = "Access Denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(_objectUserName), SessionContext.CurrentIdentity.User.Name, _objectUserName)) & " on the account " & _ObjectDirectoryEntry.Properties("cn").Value
+                        ErrorDescription = "Access Denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(_objectUserName), My.User.Name, _objectUserName)) & " on the account " & _ObjectDirectoryEntry.Properties("cn").Value
                         FillErrorBag("accountExpires", ErrorDescription)
                         DirectoryUtilities.WriteToLog(Err.Number, "accountExpires - " & ErrorDescription, strModuleName, "IsAccountExpired")
-                        Return Common.Triad.Indeterminate
+                        Return Common.Triad.Undetermined
                     End If
                 End If
             Catch ex As Exception
                 DirectoryUtilities.WriteToLog(Err.Number, ex.Message, strModuleName, "IsAccountExpired")
-                Return Common.Triad.Indeterminate
+                Return Common.Triad.Undetermined
             End Try
 
         End Function
@@ -364,10 +364,10 @@ Namespace ActiveDirectory
                         ' Written only on the inactive path. Otherwise the caller's LastLogon is
                         ' left unchanged.
                         LastLogon = CDate(obj)
-                        Return Common.Triad.True
+                        Return Common.Triad.Yes
                     Else
                         'if lastlogon later than inactivity threshold date.
-                        Return Common.Triad.False
+                        Return Common.Triad.No
                     End If
 
                 End If
@@ -375,15 +375,15 @@ Namespace ActiveDirectory
                 ' These two exceptions are recorded in the error bag without being logged, unlike
                 ' the general catch below.
                 FillErrorBag("LastLogon", aNullEx.Message)
-                Return Common.Triad.Indeterminate
+                Return Common.Triad.Undetermined
             Catch aUnAuthEx As UnauthorizedAccessException
                 FillErrorBag("LastLogon", aUnAuthEx.Message)
-                Return Common.Triad.Indeterminate
+                Return Common.Triad.Undetermined
             Catch ex As Exception
                 'Write this exception to log file
                 DirectoryUtilities.WriteToLog(Err.Number, ex.Message, strModuleName, "IsAccountInActive")
                 FillErrorBag("LastLogon", ex.Message)
-                Return Common.Triad.Indeterminate
+                Return Common.Triad.Undetermined
             End Try
         End Function
 

@@ -5,7 +5,7 @@ Imports EVRENOManager60.Support.Common
 #End Region
 
 Namespace ActiveDirectory
-Friend Module DirectoryConstants
+Friend Module AdsConstants
 #Region "Constants"
     Public Const LDAP_FILTER_OU As String = "(objectCategory=organizationalUnit)"
     Public Const LDAP_FILTER_COMPUTER As String = "(objectCategory=Computer)"
@@ -526,6 +526,8 @@ Friend Module DirectoryConstants
         ADS_RIGHT_DS_DELETE_TREE = &H40S
         ADS_RIGHT_DS_LIST_OBJECT = &H80S
         ADS_RIGHT_DS_CONTROL_ACCESS = &H100S
+        Self_Write = &H3S
+        Validated_Write = &H30S
     End Enum
 
     ' Acetype

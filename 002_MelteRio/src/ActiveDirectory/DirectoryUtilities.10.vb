@@ -1,6 +1,6 @@
 Namespace ActiveDirectory
 
-Partial Module DirectoryUtilities
+Partial Module AdHelper
 
     Public Sub PingHostStatus(ByVal strTargetHostName As String, ByVal strUserName As String, ByVal strPassword As String, ByRef lngPingStatusCode As Integer)
         Dim bolSessionOpened As Boolean

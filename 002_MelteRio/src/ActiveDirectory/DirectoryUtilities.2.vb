@@ -1,5 +1,5 @@
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
     Public Function LookupPrimaryGroupName(ByRef strGroupListDBName As String, ByRef lngPrimaryGroupID As Integer) As String
         ' Any error skips to the cleanup and leaves the result unassigned.
         On Error GoTo PROC_EXIT

@@ -4,7 +4,7 @@ Option Explicit On
 Imports Microsoft.VisualBasic.Compatibility
 Imports EVRENOManager60
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
 #Region " Database Operation for Registry file "
     ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
     'This function will open a connection for the given database
@@ -166,7 +166,7 @@ SubError:
         i = 90 - Len(aObjectName & "-" & aFunctionName)
         ' Print adds no line break, so the MM-DD-YYYY date, the time and the message all land on
         ' one line.
-        Print(intNumber, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
+        Print(intNumber, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(DateAndTime.Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
         Print(intNumber, " " & VB6.Format(Hour(Now), "0#") & ":" & VB6.Format(Minute(Now), "0#") & ":" & VB6.Format(Second(Now), "0#"))
         PrintLine(intNumber, Space(3) & aObjectName & "-" & aFunctionName & Space(i) & aErrorNumber & vbTab & aErrorMessage)
         FileClose(intNumber)
@@ -200,7 +200,7 @@ SubError:
 
         i = 90 - Len(strObjectName & "-" & strFunctionName & Space(8) & strTargetHostName)
 
-        Print(intNumber, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
+        Print(intNumber, VB6.Format(Month(Now), "0#") & "-" & VB6.Format(DateAndTime.Day(Now), "0#") & "-" & VB6.Format(Year(Now), "####"))
         Print(intNumber, " " & VB6.Format(Hour(Now), "0#") & ":" & VB6.Format(Minute(Now), "0#") & ":" & VB6.Format(Second(Now), "0#"))
         PrintLine(intNumber, Space(3) & strObjectName & "-" & strFunctionName & vbTab & strTargetHostName & vbTab & lngErrNumber & vbTab & strErrMessage & vbTab & strErrorItemDesc)
 

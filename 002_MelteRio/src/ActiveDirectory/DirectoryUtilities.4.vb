@@ -1,7 +1,7 @@
 Imports System.Math
 Imports System.Runtime.InteropServices.Marshal
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
     '-----------------------------------------------'
     Public Function GetGPOName(ByVal strADsGPLink As String, ByVal strDNGPLink As String, ByVal strAccountName As String, ByVal strPassword As String, ByRef strGPOName As String, Optional ByRef varErrorInfo As Object = Nothing) As Boolean
         Dim blnResult As Boolean

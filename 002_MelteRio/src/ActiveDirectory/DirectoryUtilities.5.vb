@@ -14,7 +14,7 @@ Imports System.Management
 Namespace ActiveDirectory
 
 
-Partial Module DirectoryUtilities
+Partial Module AdHelper
     Public Function GetTimeZoneInformation(ByRef lngTimeZoneBias As Integer, ByRef lngTimeZoneDaylightBias As Integer, ByRef varErrorInfo As Object) As Boolean
 
         On Error GoTo ERROR_HANDLER

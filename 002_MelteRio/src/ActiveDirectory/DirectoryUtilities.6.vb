@@ -6,7 +6,7 @@ Imports System.Windows.Forms
 Imports GPMGMTLib
 
 Namespace ActiveDirectory
-    Partial Module DirectoryUtilities
+    Partial Module AdHelper
 
         Public Function GetObjectAttributesEx(strobjectDistinguishedName As String, strHostName As String, strUserName As String, strPassword As String, ByRef strObjectName As String, ByRef strObjectClass As String, ByRef strObjectGuid As String, ByRef strObjectSid As String, ByRef strObjectFqdn As String,
                                               ByRef lngGroupToken As Integer, ByRef varErrorInfo As Object, Optional ByRef strLogonName As String = "", Optional ByRef strPre2000LogonName As String = "", Optional ByRef strInitials As String = "") As Boolean

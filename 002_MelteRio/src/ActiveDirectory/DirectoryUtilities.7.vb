@@ -6,7 +6,7 @@ Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
 
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
 
     Function PrepareSearchCriteria(ByVal strReportID As String, _
                                ByRef objGPMSearchCriteria As GPMGMTLib.GPMSearchCriteria, _

@@ -6,7 +6,7 @@ Imports System.DirectoryServices
 Imports System.DirectoryServices.ActiveDirectory
 
 Namespace ActiveDirectory
-Partial Friend Module DirectoryUtilities
+Partial Friend Module AdHelper
 
 #Region " Public Method GetDomainDNSName "
 

@@ -9,7 +9,7 @@ Imports System.Runtime.InteropServices
 Imports System.Runtime.Serialization.Formatters.Binary
 
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
 
     ''' <summary>
     ''' The return type is Object. It is a SearchResult when IsSingleObjectSearch is True and a

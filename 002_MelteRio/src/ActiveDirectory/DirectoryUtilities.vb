@@ -6,7 +6,7 @@ Imports System.Management
 Imports System.Text.RegularExpressions
 
 Namespace ActiveDirectory
-Partial Module DirectoryUtilities
+Partial Module AdHelper
     Private Const DataComTag As String = "mGlob-DataCom"
 
     Public ErrorLogFlag As Boolean

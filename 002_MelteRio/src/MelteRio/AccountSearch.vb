@@ -4,8 +4,8 @@ Imports EVRENOManager60.Support
 Imports EVRENOManager60
 Imports System.DirectoryServices.AccountManagement
 Imports ActiveDirectory
-Imports ActiveDirectory.DirectoryUtilities
-Imports ActiveDirectory.DirectoryConstants
+Imports ActiveDirectory.AdHelper
+Imports ActiveDirectory.AdsConstants
 
 Namespace MelteRio
 ''' <summary>

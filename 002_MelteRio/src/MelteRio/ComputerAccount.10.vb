@@ -80,7 +80,7 @@ Partial Public Class ComputerAccount
 
                                 ' The SACL has to be part of the security mask for SystemAcl to be
                                 ' read below.
-                                AD.SetOption(ActiveDirectory.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_DACL Or ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_SACL)
+                                AD.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
                                 Err.Clear()
 
                                 ' This error is not cleared before the Get, so a failed GetInfoEx

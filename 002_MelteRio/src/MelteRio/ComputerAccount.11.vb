@@ -108,7 +108,7 @@ Partial Public Class ComputerAccount
                                         Err.Clear()
                                         ' The SACL flag is needed here; without it the descriptor
                                         ' read below comes back without audit entries.
-                                        objComputer.SetOption(ActiveDirectory.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.AdsOptionFlags.ATADS_SECURITY_INFO_SACL Or ActiveDirectory.AdsConstants.AdsOptionFlags.ATADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.AdsOptionFlags.ATADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.AdsOptionFlags.ATADS_SECURITY_INFO_DACL)
+                                        objComputer.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL)
 
                                         Err.Clear()
                                         ' canonicalName is a constructed attribute, so it has to

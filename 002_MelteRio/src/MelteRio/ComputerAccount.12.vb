@@ -13,15 +13,6 @@ Imports ActiveDirectory
 Namespace MelteRio
 Partial Public Class ComputerAccount
 #Region " Private Variables "
-    Private _domainName As String
-    Private _password As String
-    Private _hostName As String
-    Private _className As String
-    Private _reportName As String
-    Private _cancelRequested As Boolean
-    Private _errorSource As String
-    Private _tableName As String
-    Private WithEvents objProcessingDlg As ReportProgressController
 #End Region
     
 #Region " Private Methods "

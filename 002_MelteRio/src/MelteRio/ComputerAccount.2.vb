@@ -17,15 +17,6 @@ Namespace MelteRio
 Partial Public Class ComputerAccount
 
 #Region "Private data - General Properties"
-    Private _domainName As String
-    Private _password As String
-    Private _hostName As String
-    Private _className As String
-    Private _reportName As String
-    Private _cancelRequested As Boolean
-    Private _errorSource As String
-    Private _tableName As String
-    Private _operationName As String
 
 #End Region
 

@@ -108,7 +108,7 @@ Partial Public Class Contact
                                             ' The security mask must be set before GetInfoEx so
                                             ' that the descriptor it loads carries the SystemAcl
                                             ' read below.
-                                            objADContact.SetOption(AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, AdsConstants.AdsOptionFlags.All)
+                                            objADContact.SetOption(AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, CType(15, AdsConstants.SecurityInformation))
 
                                             Err.Clear()
                                             objADContact.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)

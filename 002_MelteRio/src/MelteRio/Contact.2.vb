@@ -13,7 +13,7 @@ Partial Public Class Contact
 	Private _tableName As String
 	Private _targetHostName As String
 	
-	Private WithEvents objProcessingDlg As ActiveDirectory.ProgressDialog
+	Private WithEvents objProcessingDlg As ActiveDirectory.ReportProgressController
 	
 	''' <summary>
 	''' Reads the tblADEnum rows for the target host and class, binds to each object by its adspath

@@ -95,7 +95,7 @@ Partial Public Class Contact
 
                                 ' The option is set before GetInfoEx so the properties are loaded
                                 ' with it.
-                                objContact.SetOption(AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, CType(15, AdsConstants.AdsOptionFlags))
+                                objContact.SetOption(AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, CType(15, AdsConstants.SecurityInformation))
 
                                 Err.Clear()
                                 objContact.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)

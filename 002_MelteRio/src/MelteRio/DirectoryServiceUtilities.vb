@@ -179,7 +179,7 @@ Public Class DirectoryServiceUtilities
                 Return "distinguishedName"
             Case Common.DirectoryObjectRepresentation.Sid
                 Return "objectSID"
-            Case Common.DirectoryObjectRepresentation.ObjectGuid
+            Case Common.DirectoryObjectRepresentation.GUID
                 Return "ObjectGUID"
             Case Else
                 Return "name"
@@ -206,7 +206,7 @@ Public Class DirectoryServiceUtilities
                     If _propertyValue IsNot Nothing Then
                         Return ActiveDirectoryObjectParser.GetSIDForByteArray(_propertyValue).ToString()
                     End If
-                Case Common.DirectoryObjectRepresentation.ObjectGuid
+                Case Common.DirectoryObjectRepresentation.GUID
                     If _propertyValue IsNot Nothing Then
                         Return ActiveDirectoryObjectParser.GetGUIDForByteArray(_propertyValue).ToString()
                     End If
@@ -398,7 +398,7 @@ Public Class DirectoryServiceUtilities
                         ' comparison. The UnauthorizedAccessException is rethrown by the catch
                         ' below rather than turned into False, so callers must handle it. When
                         ' UserName is empty, the message names the current session identity.
-                        Dim _Message As String = DatePropertyName & "- Access denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(UserName), SessionContext.CurrentIdentity.User.Name, UserName)) & " on " & DistinguishedName & " or directory property cannot be found in the cache"
+                        Dim _Message As String = DatePropertyName & "- Access denied for the account " & DirectoryUtilities.Quotes(IIf(String.IsNullOrEmpty(UserName), My.User.Name, UserName)) & " on " & DistinguishedName & " or directory property cannot be found in the cache"
                         DirectoryUtilities.WriteToLog(0, _Message, _ClassName, "GetLatestDateFromDCsForLargeIntegerType")
                         Throw New UnauthorizedAccessException(_Message)
 
@@ -700,7 +700,7 @@ Public Class DirectoryServiceUtilities
     ''' <param name="IsCheckActiveState">Determine whether the DCs enumerated to be checked for available state</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Shared Function GetDCsForAuthenticatedDC(ByVal DCName As String, ByVal UserName As String, ByVal PassWord As String, ByRef arrDCList() As String, Optional ByVal DcEnumerationLocation As Common.DCEnumerationLocation = Common.DCEnumerationLocation.LDAP, Optional ByVal IsCheckActiveState As Boolean = False) As Boolean
+    Public Shared Function GetDCsForAuthenticatedDC(ByVal DCName As String, ByVal UserName As String, ByVal PassWord As String, ByRef arrDCList() As String, Optional ByVal DcEnumerationLocation As Common.DCEnumerationLocation = Common.DCEnumerationLocation.PartitionsContainer, Optional ByVal IsCheckActiveState As Boolean = False) As Boolean
         Dim strRootDN As String
         Dim strSearchFilter As String
         Dim arrProp() As String
@@ -713,7 +713,7 @@ Public Class DirectoryServiceUtilities
             ' The LDAP location searches the configuration naming context, which the whole forest
             ' shares, so controllers of every domain are returned. The other location searches
             ' only the default naming context of the domain DCName belongs to.
-            If DcEnumerationLocation = Common.DCEnumerationLocation.LDAP Then
+            If DcEnumerationLocation = Common.DCEnumerationLocation.PartitionsContainer Then
 
                 strRootDN = DirectoryUtilities.GetConfigurationNamingContext(DCName, UserName, PassWord)
                 strSearchFilter = "(objectClass=nTDSDSA)"
@@ -743,7 +743,7 @@ Public Class DirectoryServiceUtilities
                     If (adsSearchResults IsNot Nothing) Then
                         Dim _result As SearchResult
                         For Each _result In adsSearchResults
-                            If DcEnumerationLocation = Common.DCEnumerationLocation.LDAP Then
+                            If DcEnumerationLocation = Common.DCEnumerationLocation.PartitionsContainer Then
 
                                 ' An nTDSDSA object sits beneath its server object, so the
                                 ' controller name is taken from the cn of the parent rather than

@@ -56,7 +56,7 @@ Partial Public Class Domain
                         Err.Clear()
                         ' The mask must include SACL_SECURITY_INFORMATION before the descriptor is
                         ' loaded, or the SystemAcl read below is not part of what is fetched.
-                        oInfo.SetOption(ActiveDirectory.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.AdsOptionFlags.OWNER_SECURITY_INFORMATION Or ActiveDirectory.AdsConstants.AdsOptionFlags.GROUP_SECURITY_INFORMATION Or ActiveDirectory.AdsConstants.AdsOptionFlags.DACL_SECURITY_INFORMATION Or ActiveDirectory.AdsConstants.AdsOptionFlags.SACL_SECURITY_INFORMATION)
+                        oInfo.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
                         Err.Clear()
 
                         ' An error here is cleared, so a failed load shows up instead at the Get

@@ -50,11 +50,11 @@ Partial Public Class Domain
 		Dim lDaylightBias As Integer
 		
 		
-		If ActiveDirectory.DirectoryUtilities.GetTimeZoneInformation(lBias, lDaylightBias, errArray) = False Then
+		If ActiveDirectory.AdHelper.GetTimeZoneInformation(lBias, lDaylightBias, errArray) = False Then
 			
 			' A time zone failure is logged, but the report still runs with whatever bias values
 			' the call left.
-			ActiveDirectory.DirectoryUtilities.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", errArray(0), errArray(1), "Domain", GetReportName(_reportName))
+			ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", errArray(0), errArray(1), "Domain", GetReportName(_reportName))
 			
 			If IsNothing(errArray) = False Then
 				
@@ -81,22 +81,22 @@ Partial Public Class Domain
 				rootDSE = "LDAP://" & _targetHostName & "/RootDSE"
 				' DoEvents runs only when input is pending, so the dialog's Cancel button still
 				' responds during binds.
-				If ActiveDirectory.DirectoryConstants.GetInputState Then
+				If ActiveDirectory.AdsConstants.GetInputState Then
 					System.Windows.Forms.Application.DoEvents()
 				End If
 				Err.Clear()
-				If ActiveDirectory.DirectoryUtilities.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
+				If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
 					
 					rootDSE = Replace(rootDSE, "RootDSE", "")
 					rootDSE = rootDSE & objRootDSE.Get("defaultNamingContext")
 					
-					If ActiveDirectory.DirectoryConstants.GetInputState Then
+					If ActiveDirectory.AdsConstants.GetInputState Then
 						System.Windows.Forms.Application.DoEvents()
 					End If
 					Err.Clear()
-					If ActiveDirectory.DirectoryUtilities.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
+					If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
 						
-						If ActiveDirectory.DirectoryConstants.GetInputState Then
+						If ActiveDirectory.AdsConstants.GetInputState Then
 							System.Windows.Forms.Application.DoEvents()
 						End If
 						Err.Clear()
@@ -170,12 +170,12 @@ Partial Public Class Domain
 						objRS.Update()
 						' A failed Update is logged, and CancelUpdate discards the pending row.
 						If Err.Number Then
-							ActiveDirectory.DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Domain", GetReportName(_reportName))
+							ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Domain", GetReportName(_reportName))
 							objRS.CancelUpdate()
 						End If
 						Err.Clear()
 					Else
-						ActiveDirectory.DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & rootDSE, errArray(0), errArray(1), "Domain", GetReportName(_reportName))
+						ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & rootDSE, errArray(0), errArray(1), "Domain", GetReportName(_reportName))
 						
 						If IsNothing(errArray) = False Then
 							
@@ -183,7 +183,7 @@ Partial Public Class Domain
 						End If
 					End If
 				Else
-					ActiveDirectory.DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & rootDSE, errArray(0), errArray(1), "Domain", GetReportName(_reportName))
+					ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & rootDSE, errArray(0), errArray(1), "Domain", GetReportName(_reportName))
 					
 					If IsNothing(errArray) = False Then
 						

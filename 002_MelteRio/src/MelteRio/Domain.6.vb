@@ -94,7 +94,7 @@ Partial Public Class Domain
 
         ' A failure here is only logged. DCs that are not found in DCColl then get rows without
         ' role names.
-        If GetDomainDCProp(databaseFile, _targetHostName, userName, _password, FsmoRoleMapping, DCColl, ADsError) = False Then
+        If InitializeFSMORoleInfoCollection(databaseFile, _targetHostName, userName, _password, FsmoRoleMapping, DCColl, ADsError) = False Then
             If Not IsNothing(ADsError) Then
                 DirectoryUtilities.WriteToLog(ADsError(0), ADsError(1), "Domain", "GetDomainDCProp-" & _targetHostName)
                 ADsError = Nothing
@@ -199,7 +199,7 @@ Partial Public Class Domain
                                                 If PingReturnCode <= 0 Then
                                                     'attempt to retrieve gc property only if ping was successful
                                                     Err.Clear()
-                                                    If IsDCGC(FQDName, userName, _password, IsGC, ADsError) Then
+                                                    If IsComputerAGlobalCatalogServer(FQDName, userName, _password, IsGC, ADsError) Then
                                                         If IsGC = True Then
                                                             GlobalCatalog = "Yes"
                                                         Else
@@ -282,7 +282,7 @@ Partial Public Class Domain
                                                         ' That failure is logged only and is not recorded as
                                                         ' a report error.
                                                         SiteName = String.Empty
-                                                        If GetSiteNameOfComputer(FQDName, userName, _password, SiteName, ADsError) = False Then
+                                                        If GetSiteNameOfDomainController(FQDName, userName, _password, SiteName, ADsError) = False Then
                                                             If Not IsNothing(ADsError) Then
                                                                 DirectoryUtilities.WriteToLog(ADsError(0), ADsError(1), "Domain", "Site Name for " & FQDName)
                                                                 ADsError = Nothing

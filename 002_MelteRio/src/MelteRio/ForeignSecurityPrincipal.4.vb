@@ -72,7 +72,7 @@ Partial Public Class ForeignSecurityPrincipal
                             intDS = 1
                         End If
 
-                        AdHelper.EnumerateDirectoryPersistAdoRecordset(strADsPath, _userName, _password, strSearchFilter, CType(intDS, AdsConstants.SearchScope), "distinguishedName", objConnection_SourceDatabase, objRecordset_SourceDatabase, objSearchResults)
+                        AdHelper.EnumerateDirectoryPersistAdoRecordset(strADsPath, _userName, _password, strSearchFilter, CType(intDS, AdsConstants.SearchScope2), "distinguishedName", objConnection_SourceDatabase, objRecordset_SourceDatabase, objSearchResults)
 
                         ' A non-empty objSearchResults holds an error number at index 0 and a
                         ' description at index 1. It is cleared after logging so a later check

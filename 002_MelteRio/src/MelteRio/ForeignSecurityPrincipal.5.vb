@@ -78,11 +78,11 @@ Partial Public Class ForeignSecurityPrincipal
                                 Err.Clear()
                                 ' The mask includes SACL so that the security descriptor fetched
                                 ' next carries the SystemAcl that this report reads.
-                                objFSP.SetOption(ActiveDirectory.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, _
-                                                (ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_OWNER Or _
-                                                    ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_GROUP Or _
-                                                    ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_DACL Or _
-                                                    ActiveDirectory.AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_SACL))
+                                objFSP.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, _
+                                                (ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or _
+                                                    ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or _
+                                                    ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or _
+                                                    ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL))
 
                                 Err.Clear()
                                 ' GetInfoEx loads these attributes into the property cache before

@@ -1,6 +1,6 @@
 Imports ActiveDirectory
-Imports ActiveDirectory.DirectoryConstants
-Imports ActiveDirectory.DirectoryUtilities
+Imports ActiveDirectory.AdsConstants
+Imports ActiveDirectory.AdHelper
 
 Namespace MelteRio
 Partial Public Class ForeignSecurityPrincipal
@@ -93,7 +93,7 @@ Partial Public Class ForeignSecurityPrincipal
                                         objProcessingDlg.SetReportItemDescription("Processing: " & objSecurityPrincipal.name)
                                         Err.Clear()
                                         'Set the SECURITY_INFORMATION options to enumarate the security desciptor information.
-                                        objSecurityPrincipal.SetOption(AdsOption.ADS_OPTION_SECURITY_MASK, SecurityInformation.OWNER_SECURITY_INFORMATION Or SecurityInformation.DACL_SECURITY_INFORMATION Or SecurityInformation.SACL_SECURITY_INFORMATION Or SecurityInformation.GROUP_SECURITY_INFORMATION)
+                                        objSecurityPrincipal.SetOption(AdsOption.ADS_OPTION_SECURITY_MASK, SecurityInformation.ADS_SECURITY_INFO_OWNER Or SecurityInformation.ADS_SECURITY_INFO_DACL Or SecurityInformation.ADS_SECURITY_INFO_SACL Or SecurityInformation.ADS_SECURITY_INFO_GROUP)
 
                                         'Pre-load properties
                                         Err.Clear()

@@ -1,7 +1,7 @@
 Imports ActiveDirectory
-Imports ActiveDirectory.DirectoryConstants.AceType
-Imports ActiveDirectory.DirectoryConstants.AceFlags
-Imports ActiveDirectory.DirectoryConstants.AccessRights
+Imports ActiveDirectory.AdsConstants.AceType
+Imports ActiveDirectory.AdsConstants.AceFlags
+Imports ActiveDirectory.AdsConstants.AccessRights
 
 Namespace MelteRio
 Partial Public Class Group

@@ -229,7 +229,7 @@ ERROR_HANDLER:
                         ' The default naming context is fetched once and cached for later calls on
                         ' this instance.
                         If String.IsNullOrEmpty(_defaultNamingContext) Then
-                            a.NamingContextResolver.GetDefaultNamingContext(_hostName, _userName, _password, _defaultNamingContext,
+                            a.DirectoryFunctions.GetDefaultNamingContext(_hostName, _userName, _password, _defaultNamingContext,
                                                                               Nothing)
                         End If
                         If Not String.IsNullOrEmpty(_defaultNamingContext) Then

@@ -11,7 +11,6 @@ Namespace MelteRio
 
 #Region " Variables/Properties "
 
-        Private Property objProcessingDlg As ReportProgressController
 
 #End Region
 

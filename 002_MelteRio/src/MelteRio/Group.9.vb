@@ -61,7 +61,7 @@ Partial Public Class Group
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objOwner("Name").Value)
                                 Err.Clear()
-                                Obj.SetOption(a.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, a.AdsConstants.AdsOptionFlags.DACL_SECURITY_INFORMATION Or a.AdsConstants.AdsOptionFlags.GROUP_SECURITY_INFORMATION Or a.AdsConstants.AdsOptionFlags.OWNER_SECURITY_INFORMATION Or a.AdsConstants.AdsOptionFlags.SACL_SECURITY_INFORMATION)
+                                Obj.SetOption(a.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
 
                                 Err.Clear()
                                 Obj.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "ntSecurityDescriptor"}, 0)

@@ -389,7 +389,7 @@ Err_Label:
 
                         End If
 
-                        Call CollectGroupAuditSettings(_adEnumerationDbName, DatabaseFilePath, _userName2)
+                        Call Collect_GroupInAd(_adEnumerationDbName, DatabaseFilePath, _userName2)
 
                         If IsNothing(_userName) <> True Then
                             If blnIsConnected = True Then
@@ -450,7 +450,7 @@ Err_Label:
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ComponentName, "PrepareReport")
                             End If
                         ElseIf Me._scanOption = 0 Then
-                            Call CollectGroupAuditSettings(_adEnumerationDbName, DatabaseFilePath, _userName2)
+                            Call Collect_GroupInAd(_adEnumerationDbName, DatabaseFilePath, _userName2)
                         End If
 
                         If IsNothing(_userName) <> True Then

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports ActiveDirectory
-Imports ActiveDirectory.DirectoryUtilities
-Imports ActiveDirectory.DirectoryConstants
+Imports ActiveDirectory.AdHelper
+Imports ActiveDirectory.AdsConstants
 
 Namespace MelteRio
 Partial Public Class GroupPolicyObject

@@ -79,7 +79,7 @@ Partial Public Class GroupPolicyObject
       _appPath = Value
       ' Also updates the shared application path constant, so every reader of
       ' DirectoryConstants.gstrAppPath sees this value.
-      ActiveDirectory.DirectoryConstants.gstrAppPath = Value
+      ActiveDirectory.AdsConstants.gstrAppPath = Value
     End Set
   End Property
   Public WriteOnly Property ErrorLogFile() As String
@@ -258,26 +258,26 @@ Err_CollectData:
         objProcessingDlg.SetReportItemDescription("Connecting to domain...")
         ' This resolves the DNS domain name into _domainName for the GPM bind; _domainName2 stays
         ' the configured name used for sessions and status.
-        blnSuccess = (ActiveDirectory.DirectoryUtilities.GetDnsDomainName(_targetHost, _connectAsAccount, OrganizationalUnit, _domainName, varErrorInfo))
+        blnSuccess = (ActiveDirectory.AdHelper.GetDnsDomainName(_targetHost, _connectAsAccount, OrganizationalUnit, _domainName, varErrorInfo))
         If (blnSuccess) Then
-          blnSuccess = (ActiveDirectory.DirectoryUtilities.GetGpmDomainObject(_domainName, _targetHost, 0, _gpoDisplayName, GpoProvider, varErrorInfo))
+          blnSuccess = (ActiveDirectory.AdHelper.GetGpmDomainObject(_domainName, _targetHost, 0, _gpoDisplayName, GpoProvider, varErrorInfo))
           If (blnSuccess) Then
             If (_reportId <> SomLinksReportId) Then
-              iTotalRecs = ActiveDirectory.DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & _
-                   ActiveDirectory.DirectoryUtilities.Quotes(_targetHost) & " AND [ClassName] = " & ActiveDirectory.DirectoryUtilities.Quotes(_className))
+              iTotalRecs = ActiveDirectory.AdHelper.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & _
+                   ActiveDirectory.AdHelper.Quotes(_targetHost) & " AND [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className))
               ' The GPO list is fetched only when no rows exist for this host and class, so a
               ' previously stored list is used as is.
               If (iTotalRecs = 0) Then
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
                 objProcessingDlg.SetReportItemDescription("Enumerating directory structure. Please wait...")
-                If (ActiveDirectory.DirectoryUtilities.PrepareSearchCriteria(_reportId, objGpoSearchCriteria, varErrorInfo, _
+                If (ActiveDirectory.AdHelper.PrepareSearchCriteria(_reportId, objGpoSearchCriteria, varErrorInfo, _
                 Nothing, Nothing, Nothing)) Then
                   blnSuccess = (EnumerateGroupPolicyObjects(_domainName, _targetHost, _className, GpoProvider, objGpoSearchCriteria, objGroupPolicyObjects, varErrorInfo, _
-                   ActiveDirectory.DirectoryConstants.GpoSearchObjectType.SearchObjectTypeGPOs))
+                   ActiveDirectory.AdsConstants.GpoSearchObjectType.SearchObjectTypeGPOs))
                   ' Enumeration errors are recorded even when the call reported success, so
                   ' partial failures still appear in the error log.
                   If (Not IsNothing(varErrorInfo)) Then
-                    ActiveDirectory.DirectoryUtilities.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "GPO list", varErrorInfo(0), _
+                    ActiveDirectory.AdHelper.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "GPO list", varErrorInfo(0), _
                      varErrorInfo(1), _gpoProgId, GetReportName(_reportId))
                   End If
                   If (blnSuccess) Then
@@ -287,7 +287,7 @@ Err_CollectData:
                     objGroupPolicyObjects = Nothing
                   End If
                 ElseIf (Not IsNothing(varErrorInfo)) Then
-                  ActiveDirectory.DirectoryUtilities.WriteToLog(varErrorInfo(0), varErrorInfo(1), _gpoProgId, "PrepareReport")
+                  ActiveDirectory.AdHelper.WriteToLog(varErrorInfo(0), varErrorInfo(1), _gpoProgId, "PrepareReport")
                   varErrorInfo = Nothing
                 End If
               End If
@@ -295,11 +295,11 @@ Err_CollectData:
               blnSuccess = EnumerateDirectory()
             End If
           Else
-            ActiveDirectory.DirectoryUtilities.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Bind to domain: " & _
+            ActiveDirectory.AdHelper.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Bind to domain: " & _
             _domainName, varErrorInfo(0), varErrorInfo(1), _gpoProgId, GetReportName(_reportId))
           End If
         Else
-          ActiveDirectory.DirectoryUtilities.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Domain DNS name", varErrorInfo(0), varErrorInfo(1), _
+          ActiveDirectory.AdHelper.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Domain DNS name", varErrorInfo(0), varErrorInfo(1), _
           _gpoProgId, GetReportName(_reportId))
         End If
       End If
@@ -322,35 +322,35 @@ Err_CollectData:
             ' A session is opened only when a user was set, and removed only if it was actually
             ' established.
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
               Trim(OrganizationalUnit)))
             End If
             CollectSecurityFiltering(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
             If (Not IsNothing(ParentContainer)) Then
               If (blnIsFileDemo) Then
-                Call ActiveDirectory.DirectoryUtilities.RemoveSession(_hostName)
+                Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case _reportIdGpoPermissions
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
             If (Not IsNothing(ParentContainer)) Then
               If (blnIsFileDemo) Then
-                Call ActiveDirectory.DirectoryUtilities.RemoveSession(_hostName)
+                Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case _reportIdGpoLinks
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
             If (Not IsNothing(ParentContainer)) Then
               If (blnIsFileDemo) Then
-                Call ActiveDirectory.DirectoryUtilities.RemoveSession(_hostName)
+                Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case _reportIdGpoWmi
@@ -362,24 +362,24 @@ Err_CollectData:
         Select Case _permissionsReportType
           Case 1
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
             If (Not IsNothing(ParentContainer)) Then
               If (blnIsFileDemo) Then
-                Call ActiveDirectory.DirectoryUtilities.RemoveSession(_hostName)
+                Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case 2
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(_domainName2 & "\" & ParentContainer), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
             If (Not IsNothing(ParentContainer)) Then
               If (blnIsFileDemo) Then
-                Call ActiveDirectory.DirectoryUtilities.RemoveSession(_hostName)
+                Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
         End Select
@@ -402,11 +402,11 @@ Err_CollectData:
     If (Not _collectionFailed) Then
       strCollectionStatus = "C"
     End If
-    ActiveDirectory.DirectoryUtilities.SetReportCollectionStatus(_domainName2, _targetHost, _reportId, strReportExportFileName, _
+    ActiveDirectory.AdHelper.SetReportCollectionStatus(_domainName2, _targetHost, _reportId, strReportExportFileName, _
     ErrorContext, strCollectionStatus)
     ' Header info is saved after the collection status, only for permissions reports.
     If (_objectType = 4) Then
-      ActiveDirectory.DirectoryUtilities.SavePermissionsReportHeaderInfo(ErrorContext, _domainName2, _targetHost, _reportId, _
+      ActiveDirectory.AdHelper.SavePermissionsReportHeaderInfo(ErrorContext, _domainName2, _targetHost, _reportId, _
       ObjectFilter)
     End If
     System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -446,8 +446,8 @@ Err_CollectData:
           End If
           ' Enumeration runs only when tblADEnum has no rows for this server, class and Enumerator
           ' ID 1, so existing rows are reused rather than refreshed.
-          iADEnumRec = ActiveDirectory.DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & ActiveDirectory.DirectoryUtilities.Quotes(serverName) & _
-          " AND [ClassName] = " & ActiveDirectory.DirectoryUtilities.Quotes(_enumeratedClassNames(i)) & " AND [Enumerator ID] = " & 1)
+          iADEnumRec = ActiveDirectory.AdHelper.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & ActiveDirectory.AdHelper.Quotes(serverName) & _
+          " AND [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_enumeratedClassNames(i)) & " AND [Enumerator ID] = " & 1)
           If (iADEnumRec = 0) Then
             objProcessingDlg.SetReportItemDescription("Enumerating directory structure. Please wait...")
             ' Late-bound by ProgID; if the component is not registered, CreateObject raises and
@@ -469,7 +469,7 @@ Err_CollectData:
           ' The count is taken again after enumeration because EnumObjects reports its result only
           ' through rows written to the database.
           If (iADEnumRec = 0) Then
-            iADEnumRec = ActiveDirectory.DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & ActiveDirectory.DirectoryUtilities.Quotes(serverName) & " AND [ClassName] = " & ActiveDirectory.DirectoryUtilities.Quotes(_enumeratedClassNames(i)) & _
+            iADEnumRec = ActiveDirectory.AdHelper.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & ActiveDirectory.AdHelper.Quotes(serverName) & " AND [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_enumeratedClassNames(i)) & _
             " AND [Enumerator ID] = " & 1)
             ' A class that still has no rows makes the whole function return False, but the loop
             ' continues with the remaining classes.

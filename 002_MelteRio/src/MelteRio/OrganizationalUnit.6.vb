@@ -94,7 +94,7 @@ Partial Public Class OrganizationalUnit
                                         ' The mask must be set before GetInfoEx. The descriptor it
                                         ' loads then holds the owner, group, SACL and DACL, and
                                         ' Owner and SystemAcl below are read from it.
-                                        objOU.SetOption(AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, (AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_GROUP Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_OWNER Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_SACL Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_DACL))
+                                        objOU.SetOption(AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, (AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL))
 
                                         Err.Clear()
                                         objOU.GetInfoEx(New Object() {"ou", "canonicalName", "ntSecurityDescriptor"}, 0)

@@ -1,5 +1,5 @@
 Imports ActiveDirectory
-Imports Ds = ActiveDirectory.DirectoryConstants
+Imports Ds = ActiveDirectory.AdsConstants
 
 Namespace MelteRio
 Partial Public Class OrganizationalUnit

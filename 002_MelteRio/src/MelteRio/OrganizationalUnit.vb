@@ -1,6 +1,6 @@
 Imports System.DirectoryServices
 Imports ActiveDirectory
-Imports ActiveDirectory.DirectoryUtilities
+Imports ActiveDirectory.AdHelper
 
 Namespace MelteRio
 <System.Runtime.InteropServices.ProgId("OrganizationalUnit_NET.OrganizationalUnit")> _
@@ -104,7 +104,7 @@ Partial Public Class OrganizationalUnit
     Public Function CollectData( _
                                 ByVal strReportID As String, _
                                  ByVal iReportType As Int16, _
-                                ByRef varClassName, _
+                                ByRef varClassName As Object, _
                                 ByVal strADEnumerationDBName As String, _
                                 ByVal strOUReportDBName As String, _
                                 ByVal strReportTableName As String, _
@@ -174,15 +174,15 @@ ErrorHandler:
                                 ByVal strReportID As String, _
                                  ByVal iReportType As Int16, _
                                  ByVal iPermissionsReportType As Int16, _
-                                ByRef varClassName, _
+                                ByRef varClassName As Object, _
                                 ByVal strADEnumerationDBName As String, _
                                 ByVal strReportDBName As String, _
                                 ByVal strReportTableName As String, _
-                                ByVal strReportErrorStatusInfoDbName, _
+                                ByVal strReportErrorStatusInfoDbName As Object, _
                                 ByVal iScanOption As Int16, _
-                                ByVal varContainerDNList, _
-                                ByVal varIncludeChildContainers, _
-                                ByVal varContainerEnumLevel, _
+                                ByVal varContainerDNList As Object, _
+                                ByVal varIncludeChildContainers As Object, _
+                                ByVal varContainerEnumLevel As Object, _
                                 ByVal lngWndHandle As Int32, _
                                 ByVal blnRefreshData As Boolean, _
                                 ByVal IsScheduleMode As Boolean)
@@ -330,7 +330,7 @@ ErrorHandler:
                             End If
                         End If
                     Case "organizationalUnitReport6"
-                        OrgUnitsWithManagedBySpecifiedReport(_adEnumerationDbName, _memberFilter, _userName)
+                        GetAD(_adEnumerationDbName, _memberFilter, _userName)
                     Case "organizationalUnitReport7"
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then

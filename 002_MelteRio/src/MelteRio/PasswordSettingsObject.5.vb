@@ -92,7 +92,7 @@ Partial Public Class PasswordSettingsObject
 
                                 ' The mask includes SACL_SECURITY_INFORMATION. Without it, the
                                 ' descriptor read below would carry no audit list to walk.
-                                objADsObj.SetOption(DirectoryConstants.AdsOption.ADS_OPTION_SECURITY_MASK, DirectoryConstants.SecurityInformation.DACL_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.GROUP_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.OWNER_SECURITY_INFORMATION Or DirectoryConstants.SecurityInformation.SACL_SECURITY_INFORMATION)
+                                objADsObj.SetOption(DirectoryConstants.AdsOption.ADS_OPTION_SECURITY_MASK, DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
 
                                 Err.Clear()
                                 objADsObj.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)

@@ -319,7 +319,7 @@ Err_Renamed:
 					Case LinksReportId
 						ProcessPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
 					Case ObjectReportId
-						GetPSOObjects(_adEnumerationDbName, _objectFilter, _bindUserName)
+						PasswordSettingsObjectReport2(_adEnumerationDbName, _objectFilter, _bindUserName)
 					Case SecurityReportId
 						' The test is for Nothing only, so an empty user name still attempts a
 						' session. The session is removed only if it was actually established.

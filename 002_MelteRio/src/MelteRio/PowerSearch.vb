@@ -432,7 +432,7 @@ Partial Public Class PowerSearch
         Get
             ' The list is fetched once. A failed fetch leaves it Nothing, so the next read tries
             ' again.
-            If mstrDCList Is Nothing AndAlso Not DirectoryServiceUtilities.GetDCsForAuthenticatedDC(mstrDCName, mstrUserAccountName, mstrUserPassword, mstrDCList, Support.Common.DCEnumerationLocation.Domain, True) Then
+            If mstrDCList Is Nothing AndAlso Not DirectoryServiceUtilities.GetDCsForAuthenticatedDC(mstrDCName, mstrUserAccountName, mstrUserPassword, mstrDCList, Support.Common.DCEnumerationLocation.DefaultNamingContext, True) Then
                 mstrDCList = Nothing
             End If
             Return mstrDCList
@@ -510,7 +510,7 @@ Partial Public Class PowerSearch
                 ' them back to SIDs.
                 objRules = dsSecurity.GetAccessRules(mblnAssigned, mblnInherited, GetType(NTAccount))
             ElseIf String.IsNullOrEmpty(mstrUserAccountName) Then
-                DirectoryUtilities.SetErrorInfo(mstrDataBasePath, mstrDCName, mstrDCName, mstrTableName, "Access denied", 0, SessionContext.CurrentIdentity.User.Name & " doesn't have permission to view or edit the current permission settings for " & searchResultEntry.Name, ms_C_CONST_MODULENAME_CONST, "Get Rules")
+                DirectoryUtilities.SetErrorInfo(mstrDataBasePath, mstrDCName, mstrDCName, mstrTableName, "Access denied", 0, My.User.Name & " doesn't have permission to view or edit the current permission settings for " & searchResultEntry.Name, ms_C_CONST_MODULENAME_CONST, "Get Rules")
             Else
                 DirectoryUtilities.SetErrorInfo(mstrDataBasePath, mstrDCName, mstrDCName, mstrTableName, "Access denied", 0, mstrUserAccountName & " doesn't have permission to view or edit the current permission settings for " & searchResultEntry.Name, ms_C_CONST_MODULENAME_CONST, "Get Rules")
             End If
@@ -1273,17 +1273,17 @@ Partial Public Class PowerSearch
             ' ADAccounts accepts any account that passes ActInclude, minus built-in principals
             ' when those are excluded. BuiltInAccounts accepts only built-in principals. Both
             ' accepts only accounts present in AccountsInfo. Any other selection returns False.
-            If mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.ADAccounts Then
+            If mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.AllAccounts Then
                 ' check for included Builtin
                 If mblnExcludeBuiltInSecPrincipal AndAlso BuiltinSecurityPrincipals.Contains(strIdentityRef) Then Return False
                 If ActInclude(strIdentityRef) Then
                     Return True
                 End If
-            ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.BuiltInAccounts Then
+            ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.BuiltinSecurityPrincipals Then
                 If BuiltinSecurityPrincipals.Contains(strIdentityRef) AndAlso ActInclude(strIdentityRef) Then
                     Return True
                 End If
-            ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.Both Then
+            ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.SpecificAccounts Then
                 If AccountsInfo.ContainsKey(strIdentityRef) Then
                     If mblnExcludeBuiltInSecPrincipal AndAlso BuiltinSecurityPrincipals.Contains(strIdentityRef) Then Return False
                     If ActInclude(strIdentityRef) Then Return True

@@ -100,7 +100,7 @@ Partial Public Class Site
                                 ' The mask must be set before GetInfoEx so the fetched
                                 ' ntSecurityDescriptor includes the SACL as well as owner, group
                                 ' and DACL.
-                                objLDAPObjectHandle.SetOption(AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_OWNER Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_GROUP Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_DACL Or AdsConstants.AdsOptionFlags.ADS_SECURITY_INFO_SACL)
+                                objLDAPObjectHandle.SetOption(AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
 
                                 Err.Clear()
                                 objLDAPObjectHandle.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)

@@ -69,7 +69,7 @@ Public Class TerminalServices
         Dim objStatusUpdaterInfo As New Support.StatusUpdaterInfo
         objStatusUpdaterInfo.DataCollectorObject = Me
         objStatusUpdaterInfo.CallBackProcedureName = mstrCallBackProcedureName
-        objStatusUpdaterInfo.StatusUpdaterType = Support.Common.StatusUpdaterTypeEnum.ProgressBarWithCancelButton
+        objStatusUpdaterInfo.StatusUpdaterType = Support.Common.StatusUpdaterTypeEnum.ShowMarqueeOnly
         objStatusUpdaterInfo.IsCancelButtonNeeded = True
         objStatusUpdaterInfo.ISSynchronousMode = IsScheduleMode
         objStatusUpdater.StatusUpdaterInfo = objStatusUpdaterInfo

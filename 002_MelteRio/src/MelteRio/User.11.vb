@@ -111,7 +111,7 @@ Partial Public Class User
 
                                 ' Loads all the listed attributes into the property cache in one
                                 ' round trip, so the Get calls below read from the cache.
-                                objGroup.GetInfoEx(Array("cn", "objectGUID", "objectSID", "canonicalName", "Class", "whenCreated", "whenChanged", "uSNCreated", "uSNChanged"), 0)
+                                objGroup.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "Class", "whenCreated", "whenChanged", "uSNCreated", "uSNChanged"}, 0)
 
                                 Err.Clear()
 

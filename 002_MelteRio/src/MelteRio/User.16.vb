@@ -135,7 +135,7 @@ Partial Public Class User
                                         objProcessingDlg.SetReportItemDescription("Processing: " & objADs.name)
 
                                         Err.Clear()
-                                        objADs.SetOption(ActiveDirectory.AdsConstants.AdsOptions.ADS_OPTION_SECURITY_MASK, 15)
+                                        objADs.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, 15)
 
                                         Err.Clear()
                                         'to prevent unnecessary AD call GetInfo

@@ -141,7 +141,7 @@ Namespace ActiveDirectory
 ''' Per-user summary of create, delete, read, write and extended rights. The constructor sets
 ''' nothing, so counts start at 0, flags at False and UserName at Nothing.
 ''' </summary>
-Friend Class UserRightsEntry
+Friend Class AceCache
     Private _userName As String
     Private _extendedRightPresent As Boolean
     Private _readRightPresent As Boolean

@@ -139,9 +139,9 @@ Friend Class DirectoryBinder
         If CheckDCName(strDCName) Then
             ' Any other bind type leaves the passed object untouched.
             Select Case BindType
-                Case DirectoryBindEnum.LDAPBind
+                Case DirectoryBindEnum.DirectoryServices
                     Bind(strDCName, strUserName, strPassWord, ObjBindingObject)
-                Case DirectoryBindEnum.ContextBind
+                Case DirectoryBindEnum.Context
                     Bind(strDCName, strUserName, strPassWord, DirectoryContextType.DirectoryServer, ObjBindingObject)
             End Select
         End If

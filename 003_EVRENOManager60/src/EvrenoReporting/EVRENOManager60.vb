@@ -146,6 +146,32 @@ Module EvrenoConstants
         DateIntervalQuarter
     End Enum
 
+    Public Enum TabOption
+        AllTabs = 0
+        FailedTabs = 2
+        CollectOnlyTabs = 3
+    End Enum
+    Public Enum TabListOption
+        ListSummary = 0
+        ListPropertyNames = 2
+        ListInsightPropertyNames = 3
+    End Enum
+    Public Enum ReportType
+        UnknownReport = -1
+        MultiDomainReport = 3
+    End Enum
+    Public Enum eGetTabNames
+        ALL_TABS = 0
+        PERMISSION_ENTRIES_TABS = 2
+    End Enum
+    Public Enum LogLevels
+        lvlError = 0
+    End Enum
+    ''' <summary>
+    ''' Jet engine type of the current file format (Jet 4.0). A database of an older type needs compacting.
+    ''' </summary>
+    Public Const DB_INFO_EVRENO_COMPACT_DATABASE_REQD As Short = 5
+
     'Functions that wrap Win32 API
     Declare Function GetInputState Lib "user32" () As Integer
 

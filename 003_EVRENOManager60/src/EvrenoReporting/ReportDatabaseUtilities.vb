@@ -36,7 +36,43 @@ E0:
         CreateMDB = False
     End Function
 
-    Public Function CurrentPath(ByRef strFileName As String) As String
+    Public Function CheckCurrentDBVersion(ByRef objConnection As Object, ByVal iRequiredEngineType As Short) As Boolean
+        ' True when the open database has an older Jet file format than the one required. A
+        ' provider that reports no engine type gives 0, which asks for nothing.
+        On Error GoTo E0
+        Dim iEngineType As Short
+
+        CheckCurrentDBVersion = False
+        iEngineType = objConnection.Properties("Jet OLEDB:Engine Type")
+        CheckCurrentDBVersion = (iEngineType > 0 And iEngineType < iRequiredEngineType)
+        Exit Function
+E0:
+        WriteToLog(Err.Number, Err.Description, FILENAME, "CheckCurrentDBVersion")
+        CheckCurrentDBVersion = False
+    End Function
+
+    Public Function CompactAccessDB(ByVal strDBName As String) As Boolean
+        ' Compacts into a new file in the current Jet format, then puts it in place of the old one.
+        On Error GoTo E0
+        Dim objJetEngine As Object
+        Dim strTempDBName As String
+
+        CompactAccessDB = False
+        strTempDBName = strDBName & ".tmp"
+        objJetEngine = CreateObject("JRO.JetEngine")
+        objJetEngine.CompactDatabase("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDBName, _
+                                     "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strTempDBName & ";Jet OLEDB:Engine Type=" & DB_INFO_EVRENO_COMPACT_DATABASE_REQD)
+        Kill(strDBName)
+        Rename(strTempDBName, strDBName)
+        objJetEngine = Nothing
+        CompactAccessDB = True
+        Exit Function
+E0:
+        WriteToLog(Err.Number, Err.Description, FILENAME, "CompactAccessDB")
+        CompactAccessDB = False
+    End Function
+
+    Public Function CurrentPath(Optional ByRef strFileName As String = "") As String
         ' Paths are resolved against the application folder, not the current directory.
         CurrentPath = System.IO.Path.Combine(EvrenoConstants.gstrAppPath, strFileName)
     End Function
@@ -381,9 +417,9 @@ E0:
             ' YYYY - 1601 years, MM - 1 months, DD - 1 days. For example, year 2000 adds 399
             ' years. Blank input returns the base value unchanged. Non-numeric parts make CDbl
             ' throw, and this function has no handler to catch it.
-            dtConvertedDate = DateAdd(DateInterval.Year, CDbl(Mid(strANSIDate, 1, 4)) - 1601, dtConvertedDate)
-            dtConvertedDate = DateAdd(DateInterval.Month, CDbl(Mid(strANSIDate, 5, 2)) - 1, dtConvertedDate)
-            dtConvertedDate = DateAdd(DateInterval.Day, CDbl(Mid(strANSIDate, 7, 2)) - 1, dtConvertedDate)
+            dtConvertedDate = DateAdd(Microsoft.VisualBasic.DateInterval.Year, CDbl(Mid(strANSIDate, 1, 4)) - 1601, dtConvertedDate)
+            dtConvertedDate = DateAdd(Microsoft.VisualBasic.DateInterval.Month, CDbl(Mid(strANSIDate, 5, 2)) - 1, dtConvertedDate)
+            dtConvertedDate = DateAdd(Microsoft.VisualBasic.DateInterval.Day, CDbl(Mid(strANSIDate, 7, 2)) - 1, dtConvertedDate)
         End If
         ConvertANSIDateStringToDate = dtConvertedDate
     End Function
@@ -395,7 +431,7 @@ E0:
 
         intYear = Year(dtDateValue)
         intMonth = Month(dtDateValue)
-        intDay = Day(dtDateValue)
+        intDay = DateAndTime.Day(dtDateValue)
 
         ' Month and day are zero-padded to two digits, giving eight-character yyyymmdd text to
         ' match GetSQLDateFieldCondition.
@@ -1349,29 +1385,29 @@ E0:
             Select Case LCase(strReportIDClassName)
 
                 Case LCase("Domain")
-                    objReturnObject = New EVRENOManager60.Domain
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.Domain, EVRENOManager60"))
                 Case LCase("OrganizationalUnit")
-                    objReturnObject = New EVRENOManager60.OrganizationalUnit
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.OrganizationalUnit, EVRENOManager60"))
                 Case LCase("ComputerAccount")
-                    objReturnObject = New EVRENOManager60.ComputerAccount
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.ComputerAccount, EVRENOManager60"))
                 Case LCase("Site")
-                    objReturnObject = New EVRENOManager60.Site
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.Site, EVRENOManager60"))
                 Case LCase("User")
-                    objReturnObject = New EVRENOManager60.User
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.User, EVRENOManager60"))
                 Case LCase("Group"), LCase("Security")
                     ' The Case match ignores case, but String.Equals is case-sensitive, so the
                     ' Group constructor receives True only for the exact text "Security".
-                    objReturnObject = New EVRENOManager60.Group(String.Equals(strReportIDClassName, "Security"))
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.Group, EVRENOManager60"), New Object() {String.Equals(strReportIDClassName, "Security")})
                 Case LCase("Contact")
-                    objReturnObject = New EVRENOManager60.Contact
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.Contact, EVRENOManager60"))
                 Case LCase("GroupPolicyObject")
-                    objReturnObject = New EVRENOManager60.GroupPolicyObject
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.GroupPolicyObject, EVRENOManager60"))
                 Case LCase("WMIFilter")
-                    objReturnObject = New EVRENOManager60.WMIFilter
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.WMIFilter, EVRENOManager60"))
                 Case LCase("PasswordSettingsObject")
-                    objReturnObject = New EVRENOManager60.PasswordSettingsObject
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.PasswordSettingsObject, EVRENOManager60"))
                 Case LCase("ForeignSecurityPrincipal")
-                    objReturnObject = New EVRENOManager60.ForeignSecurityPrincipal
+                    objReturnObject = Activator.CreateInstance(Type.GetType("EVRENOManager60.ForeignSecurityPrincipal, EVRENOManager60"))
 
                 Case Else
                     objReturnObject = Nothing

@@ -169,7 +169,7 @@ Friend Class StatusUpdaterForm
         Try
             Me.Close()
         Catch ex As Exception
-            ReportDatabaseUtilities.WriteToLog(Err.Number, ex.Message, "frmstatusUpdater", "ProcessCompleted")
+            Support.Common.WriteToLog("frmstatusUpdater", "ProcessCompleted", ex.Message, Err.Number)
         End Try
     End Sub
 

@@ -47,7 +47,7 @@ Namespace Support
         ''' Reading schema properties may contact the directory; on any failure this logs and
         ''' returns Nothing, so callers must check the result.
         ''' </summary>
-        Public Shared Function GetObject(ByVal Attribute As System.DirectoryServices.ActiveDirectory.ActiveDirectorySchemaProperty, ByVal strPriority As String) As AttributeInfo
+        Public Shared Function GetObject(ByVal Attribute As Object, ByVal strPriority As String) As AttributeInfo
             Dim objAttributeInfo As New AttributeInfo
             Try
                 'Modified to Add AD functionality

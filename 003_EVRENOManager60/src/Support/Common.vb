@@ -256,6 +256,80 @@ Public Class Common
         ReportTypeAccountSearch = 11
         ReportTypeTerminalServicesReport = 12
         NonReport = 13
+        AzureUserReport = 14
+        AzureGroupReport = 15
+        AzureContactReport = 16
+        AzureDomainReport = 17
+        AzureRolesReport = 18
+        AzureTenantInfoReport = 19
+        AzureAuditLogReport = 20
+        ' Names that other versions of the report classes use. The multi-domain names take the forest
+        ' report's value 3, which the sibling classes test as a number; the builtin names take the
+        ' values of the report types that name their databases the same way.
+        RealTime = ReportTypeObjectReport
+        NONINSIGHT_REPORT = ReportTypeObjectReport
+        Insight = ReportTypeObjectBasedForestReport
+        SAVED_INSIGHT_REPORT = ReportTypeObjectBasedForestReport
+        ReportTypeDomain = ReportTypeObjectBasedForestReport
+        ' The kinds of a builtin security report, as the main window stores them.
+        ReportTypeSecurityBuiltin = 1
+        ReportTypeAuditingBuiltin = 2
+        BuiltinReportTypeObject = ReportTypeObjectReport
+        BuiltinReportTypeSecurity = ReportTypeInsightReport
+        ADGroupMemberUserReports = ReportTypeObjectBasedForestReport
+        BuiltinSecurityReports = ReportTypeObjectBasedBuiltinReport
+        CustomReport = ReportTypeObjectBasedCustomReport
+        BuiltinReportTypePermission = ReportTypeObjectBasedPermissionsReport
+        SummaryReport = ReportTypeObjectBasedADSummary
+        QuickReport = ReportTypeObjectQuickReports
+        TerminalServiceReports = ReportTypeTerminalServicesReport
+        ' Report types of other editions that the main program's files still name. No report of
+        ' this edition has them, so the branches that test for them never run.
+        AccountAttributeReport = 101
+        AccountAttributeSummaryReport = 102
+        AccountStatusReport = 103
+        AppHealthCheck = 104
+        DomainControllerAuditingReport = 105
+        DomainTrusts = 106
+        ExchangeMailboxReport = 107
+        ExchangeMsgTrackingReport = 108
+        ExchangeServerReports = 109
+        ExchangeStoreSummary = 110
+        ExchangeUnifiedMessagingReports = 111
+        FileAuditingReport = 112
+        GPOMigrationReportType = 113
+        GPOSettingsReportType = 114
+        GroupInventoryReport = 115
+        GroupMemberReport = 116
+        GroupMembership = 117
+        IIS_GrpByDocs = 118
+        InactiveAccountLogonReport = 119
+        InfraHealthCheck = 120
+        LicenseSummaryReport = 121
+        ModuleReportRegistry_CrystalReports = 122
+        ModuleReportRegistry_CustomReports = 123
+        NewAccountReport = 124
+        NewUserReport = 125
+        OfficeCommunicatorReports = 126
+        SQL_GrpByDocs = 127
+        SharePointReport = 128
+        UserMembership = 129
+        WebAppHealthCheck = 130
+        rptAADS_MailEnabledUserDetails = 131
+        rptActivityRptforDomain = 132
+        rptAuditChangeVolumeAnalysis = 133
+        rptAzureCustomReport = 134
+        rptDFSInfo = 135
+        rptDomain = 136
+        rptDomainController = 137
+        rptFilteredListOfOUs = 138
+        rptForest = 139
+        rptPrinterInfo = 140
+        rptSite = 141
+        rptSubnet = 142
+        rpt_AD_CommonInfo = 143
+        rptsitelink = 144
+        rptsitelinkbridge = 145
     End Enum
     Public Enum CreateDelete
 
@@ -303,6 +377,7 @@ Public Class Common
         GUID = 2
         SID = 3
         DistinguishedName = 4
+        Both = 5
     End Enum
 
     Public Enum AccountType
@@ -329,6 +404,7 @@ Public Class Common
         None = 0
         Array = 1
         GenericList = 2
+        conCollectNormalMode = None
 
     End Enum
 
@@ -409,6 +485,15 @@ Public Class Common
 
 
     End Enum
+    Public Enum TabDisplayList
+        ReportList = 0
+        DialogItems = 2
+    End Enum
+    Public Enum ReportListOption
+        ALLREPORTS = 0
+        INSIGHTREPORTS = 2
+        NONINSIGHTREPORTS = 3
+    End Enum
     Public Enum AccountsSelectionEnum
 
 
@@ -443,6 +528,8 @@ Public Class Common
         Expired = 4
         Unknown = 8
         Active = 16
+        AccessDenied = 32
+        WellKnownSecurityPrincipals = 64
 
     End Enum
 
@@ -781,7 +868,7 @@ Public Class Common
     ''' ends in separate product and version segments, not the single "&lt;short name&gt; 8.x"
     ''' segment CurrentPath uses.
     ''' </summary>
-    Public Shared Function CurrentPathofAppData(ByRef strFileName As String) As String
+    Public Shared Function CurrentPathofAppData(Optional ByRef strFileName As String = "") As String
         Dim strPathData As String = RetrieveDataFromInstallState("ProgramData")
 
         If String.IsNullOrEmpty(strPathData) Then
@@ -923,6 +1010,13 @@ Public Class Common
             objADODBConnection = Nothing
         End If
         TableExists = blnTableExists
+    End Function
+
+    ''' <summary>
+    ''' True when the database file exists.
+    ''' </summary>
+    Public Shared Function CheckDBName(ByVal strDBName As String) As Boolean
+        Return File.Exists(strDBName)
     End Function
 
     ''' <summary>

@@ -108,7 +108,7 @@ Public Class PowerSearchSettings
         Select Case EnumTitle
             Case "Accounts selection type"
                 Select Case iEnum
-                    Case Common.AccountsSelectionEnum.All
+                    Case Common.AccountsSelectionEnum.AllAccounts
                         Return "All accounts"
                     Case Common.AccountsSelectionEnum.BuiltinSecurityPrincipals
                         Return "Buit-in security principals"

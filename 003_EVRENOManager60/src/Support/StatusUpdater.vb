@@ -69,7 +69,7 @@ Public Class StatusUpdater
             ' ShowDialog replaces that form and the new one does not receive it.
             _TotalItemsCount = value
             If objfrmStatusUpdater IsNot Nothing Then
-                objfrmStatusUpdater.SetItemsCount(_TotalItemsCount)
+                objfrmStatusUpdater.TotalCallBackFromCollector(_TotalItemsCount)
             End If
         End Set
     End Property

@@ -209,7 +209,7 @@ Friend Class CleanupProcessView
 
 #Region "Cleaning files"
    ''' <summary>
-   ''' Does nothing unless CleanupWorkerFiles is set. It removes the generic stored credential named
+   ''' Does nothing unless CleanupWorkerFiles is set. It removes the domain-password stored credential named
    ''' after each profile, then deletes the configuration folder and the ProgramData folder.
    ''' </summary>
    Public Sub CleanTaskEntries()
@@ -224,14 +224,14 @@ Friend Class CleanupProcessView
          Dim profileList As String() = Support.ProfileManagerBase.GetProfiles()
 
          For Each profile As String In profileList
-            If StoredCredential.Exists(profile, StoredCredentialType.Generic) Then
-               StoredCredential.Delete(profile, StoredCredentialType.Generic)
+            If StoredCredential.Exists(profile, StoredCredentialType.DomainPassword) Then
+               StoredCredential.Delete(profile, StoredCredentialType.DomainPassword)
             End If
          Next
 
          Dim SrcuralkadPath, logPath As String
          SrcuralkadPath = Support.Common.RetrieveDataFromConfiguration()
-         logPath = Installation.clsinstallstate.RetrieveDataFromInstallState("ProgramData")
+         logPath = Support.Common.RetrieveDataFromInstallState("ProgramData")
          Dim IsDeleted As Boolean = Me.DeleteFilesAndFolders(SrcuralkadPath)
          ' The configuration folder is gone at this point, so the error log path is switched to
          ' logPath before that folder is deleted too.

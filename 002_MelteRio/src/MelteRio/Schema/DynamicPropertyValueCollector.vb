@@ -190,7 +190,7 @@ Public Class DynamicPropertyValueCollector
         ' PrepareReport is named here as a string, so renaming that method does not update this
         ' value. It must stay public under this name.
         objStatusUpdaterInfo.CallBackProcedureName = "PrepareReport"
-        objStatusUpdaterInfo.StatusUpdaterType = StatusUpdaterTypeEnum.StatusDialog
+        objStatusUpdaterInfo.StatusUpdaterType = StatusUpdaterTypeEnum.ShowNormalWithPercantage
         objStatusUpdaterInfo.IsCancelButtonNeeded = True
         objStatusUpdaterInfo.ISSynchronousMode = IsScheduleMode
 
@@ -211,7 +211,7 @@ Public Class DynamicPropertyValueCollector
             'Get the attributes list
             Dim lstrAllAttributes As New List(Of String)(mstrAttributeInfo.Keys)
 
-            Dim lstrPropertiesToLoad As String() = GetDesiredCollection(lstrAllAttributes, CollectionTypeEnum.PropertiesToLoad)
+            Dim lstrPropertiesToLoad As String() = GetDesiredCollection(lstrAllAttributes, CollectionTypeEnum.Array)
 
             'For Domain dynamic attributes, if the domains are not collected during enumeration, then no need to
             'proceed further with the dynamic attribute collection for the domains

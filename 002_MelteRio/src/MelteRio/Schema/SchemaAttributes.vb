@@ -117,7 +117,7 @@ Namespace MelteRio.Schema
             ' This must match the name of the PrepareReport method, because the callback is found
             ' by name.
             objStatus.CallBackProcedureName = "PrepareReport"
-            objStatus.StatusUpdaterType = Support.Common.StatusUpdaterTypeEnum.ASynchronousPercentMode
+            objStatus.StatusUpdaterType = Support.Common.StatusUpdaterTypeEnum.ShowProgressBarWithPercentage
             objStatus.IsCancelButtonNeeded = False
             objStatus.ISSynchronousMode = IsScheduleMode
             objStatusUpdater.StatusUpdaterInfo = objStatus
@@ -247,10 +247,10 @@ Namespace MelteRio.Schema
                 If collectionType <> Support.Common.CollectionTypeEnum.None Then
                     colkeys = New List(Of String)(dicAttributes.Keys)
                     Select Case collectionType
-                        Case Support.Common.CollectionTypeEnum.ListByName
-                            Return Support.Common.GetDesiredCollection(colkeys, Support.Common.CollectionTypeEnum.ListByName)
+                        Case Support.Common.CollectionTypeEnum.Array
+                            Return Support.Common.GetDesiredCollection(colkeys, Support.Common.CollectionTypeEnum.Array)
 
-                        Case Support.Common.CollectionTypeEnum.ListByObject
+                        Case Support.Common.CollectionTypeEnum.GenericList
                             Return colkeys
 
                     End Select

@@ -1,0 +1,248 @@
+Imports System.Management.Automation
+Imports System.Management.Automation.Runspaces
+Imports System.Security
+Imports System.Text
+Imports Reporting
+
+Namespace MelteRio
+''' <summary>
+''' Collects the Azure AD reports of a tenant through PowerShell (the MSOnline module, and the
+''' Exchange Online endpoint for mailbox and audit data) into the tenant store
+''' "&lt;AppPath&gt;\&lt;TenantName&gt;.ark", and reads them back for the report windows. The
+''' tables and their columns are those of EVRENOManager60.ADObjectInfoBase.GetAzureReportTables.
+''' </summary>
+Public Class AzureReportCollection
+    Private Const ExchangeUrl As String = "https://outlook.office365.com/powershell-liveid/"
+
+    Public AppPath As String = Nothing
+    Public SettingsPath As String = Nothing
+    Public IsCustomReport As Boolean = False
+    Public SelectedReportTableName As String = Nothing
+    Public SelectedReportParentTableName As String = Nothing
+    Public TenantName As String = Nothing
+    Public ReportNodeName As String = Nothing
+    Public ReportNodeValue As String = Nothing
+    Public UserName As String = Nothing
+    Public SavedReport As Boolean = False
+    Public BlnRefresh As Boolean = False
+    Public DaySelection As String = Nothing
+    Public selectedUser As New List(Of String)
+
+    ''' <summary>
+    ''' The tenant store is the application path plus the tenant name with ".ark".
+    ''' </summary>
+    Public Sub GetDataBaseLocation(ByRef Path As String)
+        If String.IsNullOrEmpty(AppPath) Then AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+        Path = AppPath + "\" + TenantName + ".ark"
+    End Sub
+
+    Public Function CheckTableContainsRows(ByVal DataBasePath As String, ByVal TableName As String) As Boolean
+        Dim dtRows As New DataTable
+        ReadTable(DataBasePath, "Select Count(*) From [" & TableName & "]", dtRows)
+        Return dtRows.Rows.Count > 0 AndAlso CLng(dtRows.Rows(0)(0)) > 0
+    End Function
+
+    Public Sub GetResultedTable(ByVal TableName As String, ByRef ResultTable As DataTable)
+        GetTableUsingQuery(TableName, "Select * From [" & TableName & "]", ResultTable)
+    End Sub
+
+    Public Sub GetTableUsingQuery(ByVal TableName As String, ByVal Query As String, ByRef ResultTable As DataTable)
+        Dim DataBasePath As String = Nothing
+        GetDataBaseLocation(DataBasePath)
+        ResultTable = New DataTable(TableName)
+        ReadTable(DataBasePath, Query, ResultTable)
+    End Sub
+
+    ''' <summary>
+    ''' The mailboxes of the tenant, as name and address, from Exchange Online.
+    ''' </summary>
+    Public Sub GetMailbox(ByRef MailboxTable As DataTable)
+        MailboxTable = New DataTable("Mailbox")
+        MailboxTable.Columns.Add("User")
+        MailboxTable.Columns.Add("Email Address")
+        For Each Mailbox As PSObject In RunScript("Get-Mailbox -ResultSize Unlimited | Select-Object @{n='User';e={$_.DisplayName}}, @{n='Email Address';e={$_.PrimarySmtpAddress}}", True)
+            MailboxTable.Rows.Add(Mailbox.Item("User"), Mailbox.Item("Email Address"))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Collects the selected report again and replaces the rows of its table.
+    ''' </summary>
+    Public Sub CollectData()
+        Dim DataBasePath As String = Nothing
+        GetDataBaseLocation(DataBasePath)
+        Dim Tables As Dictionary(Of String, String()) = EVRENOManager60.ADObjectInfoBase.GetAzureReportTables(ReportNodeName)
+        Dim Columns As String() = Nothing
+        If Not Tables.TryGetValue(SelectedReportTableName, Columns) AndAlso Not Tables.TryGetValue("tblAuditLog", Columns) Then
+            StartupHelpers.WriteToLog(0, "No Azure report table " & SelectedReportTableName, "AzureReportCollection", "CollectData", "")
+            Exit Sub
+        End If
+        Dim IsRemote As Boolean = False
+        Dim Script As String = GetReportScript(IsRemote)
+        If Script Is Nothing Then Exit Sub
+        Dim Selection As New List(Of String)
+        For Each Column As String In Columns
+            Selection.Add("@{n='" & Column & "';e={$_." & GetPropertyName(Column) & "}}")
+        Next
+        Dim Results As System.Collections.ObjectModel.Collection(Of PSObject) = RunScript(Script & " | Select-Object " & String.Join(", ", Selection), IsRemote)
+
+        Dim objConnection As Object = Nothing
+        Try
+            If Not ReportFunctions.OpenConnection(objConnection, DataBasePath) Then Exit Sub
+            If EVRENOManager60.Support.Common.TableExists(DataBasePath, SelectedReportTableName) Then
+                objConnection.Execute("DELETE FROM [" & SelectedReportTableName & "]")
+            Else
+                objConnection.Execute("CREATE TABLE [" & SelectedReportTableName & "] ([" & String.Join("] MEMO, [", Columns) & "] MEMO)")
+            End If
+            Dim objCommand As Object = CreateObject("ADODB.Command")
+            objCommand.ActiveConnection = objConnection
+            objCommand.CommandText = "INSERT INTO [" & SelectedReportTableName & "] ([" & String.Join("], [", Columns) & "]) VALUES (" & String.Join(", ", Enumerable.Repeat("?", Columns.Length)) & ")"
+            For Each Result As PSObject In Results
+                Dim Values(Columns.Length - 1) As Object
+                For i As Integer = 0 To Columns.Length - 1
+                    Values(i) = If(Result.Item(Columns(i)), DBNull.Value)
+                Next
+                objCommand.Execute(, Values)
+            Next
+        Finally
+            ReportFunctions.CloseConnection(objConnection)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The pipeline that gives the rows of the selected report. IsRemote is set for the reports
+    ''' that Exchange Online answers.
+    ''' </summary>
+    Private Function GetReportScript(ByRef IsRemote As Boolean) As String
+        Dim FromDate As DateTime = DateTime.MinValue
+        Dim ToDate As DateTime
+        If Not String.IsNullOrEmpty(DaySelection) Then EVRENO.AzureReportDisplay.GetFromDateandToDate(DaySelection, FromDate, ToDate)
+        Dim Since As String = "([datetime]'" & FromDate.ToString("o") & "')"
+        If IsCustomReport Then
+            IsRemote = True
+            Return GetAuditLogScript()
+        End If
+        Select Case SelectedReportTableName
+            Case "tblUser", "tblListofUsers", "tblRecentPasswordChanges" : Return "Get-MsolUser -All"
+            Case "tblDisabledAccounts" : Return "Get-MsolUser -All -EnabledFilter DisabledOnly"
+            Case "tblListofExternalUsers" : Return "Get-MsolUser -All | Where-Object {$_.UserType -eq 'Guest'}"
+            Case "tblRecentlyAddedUsers" : Return "Get-MsolUser -All | Where-Object {$_.WhenCreated -ge " & Since & "}"
+            Case "tblRecentlyDeletedUSers" : Return "Get-MsolUser -All -ReturnDeletedUsers"
+            Case "tblUsers_Whose_Password_Never_Expire" : Return "Get-MsolUser -All | Where-Object {$_.PasswordNeverExpires}"
+            Case "tblListofUserswithAdminRoles", "tblListofUsersandtheirRoles"
+                Return "Get-MsolRole | ForEach-Object {$r = $_; Get-MsolRoleMember -All -RoleObjectId $r.ObjectId | Select-Object @{n='RoleName';e={$r.Name}}, DisplayName, EmailAddress, RoleMemberType}"
+            Case "tblRecentUserLogon"
+                IsRemote = True
+                Return "Get-Mailbox -ResultSize Unlimited | Get-MailboxStatistics"
+            Case "tblUserPermissions"
+                IsRemote = True
+                Return "@(" & String.Join(", ", selectedUser.Select(Function(u) "'" & u.Replace("'", "''") & "'")) & ") | ForEach-Object {Get-MailboxPermission -Identity $_} | Select-Object Identity, User, @{n='AccessRights';e={$_.AccessRights -join ','}}, IsInherited, Deny"
+            Case "tblGroup", "tblListofGroups" : Return "Get-MsolGroup -All"
+            Case "tblRecentlyCreatedGroups"
+                IsRemote = True
+                Return "Get-Group -ResultSize Unlimited | Where-Object {$_.WhenCreated -ge " & Since & "} | Select-Object DisplayName, @{n='EmailAddress';e={$_.WindowsEmailAddress}}, GroupType, Description, ManagedBy, WhenCreated"
+            Case "tblGroupthathavenomembers" : Return "Get-MsolGroup -All | Where-Object {-not (Get-MsolGroupMember -GroupObjectId $_.ObjectId)}"
+            Case "tblGroup_that_are_not_a_member_of_anyother_group"
+                Return "$groups = Get-MsolGroup -All; $nested = $groups | ForEach-Object {Get-MsolGroupMember -All -GroupObjectId $_.ObjectId | Where-Object {$_.GroupMemberType -eq 'Group'} | ForEach-Object {$_.ObjectId}}; $groups | Where-Object {$nested -notcontains $_.ObjectId}"
+            Case "tblDistributionGroups" : Return "Get-MsolGroup -All -GroupType DistributionList"
+            Case "tblSecurityGroups" : Return "Get-MsolGroup -All -GroupType Security"
+            Case "tblOfficeGroups"
+                IsRemote = True
+                Return "Get-UnifiedGroup -ResultSize Unlimited | Select-Object DisplayName, @{n='EmailAddress';e={$_.PrimarySmtpAddress}}, GroupType, Description, ManagedBy, WhenCreated"
+            Case "tblContacts", "tblListofContacts" : Return "Get-MsolContact -All"
+            Case "tblDomains", "tblListofDomains", "tblDomainSummary" : Return "Get-MsolDomain"
+            Case "tblAzureRoles", "tblListofRoles" : Return "Get-MsolRole"
+            Case "tblTenantInformation", "tblCompanyInformations" : Return "Get-MsolCompanyInformation"
+            Case "tblPartnerInformation" : Return "Get-MsolPartnerInformation"
+        End Select
+        StartupHelpers.WriteToLog(0, "No Azure report for table " & SelectedReportTableName, "AzureReportCollection", "GetReportScript", "")
+        Return Nothing
+    End Function
+
+    ''' <summary>
+    ''' Search-UnifiedAuditLog for the saved audit log report named ReportNodeValue (events, users
+    ''' and period from tblAuditLogSettings of SettingsPath).
+    ''' </summary>
+    Private Function GetAuditLogScript() As String
+        Dim dtSettings As New DataTable
+        EVRENOManager60.Support.Common.GetDataFromXML(SettingsPath, dtSettings, "tblAuditLogSettings")
+        For Each Row As DataRow In dtSettings.Rows
+            If Row("Report Name").ToString() = ReportNodeValue Then
+                Dim Script As New StringBuilder("Search-UnifiedAuditLog -ResultSize 5000")
+                Script.Append(" -StartDate ([datetime]'" & CDate(Row("From Date")).ToString("o") & "')")
+                Script.Append(" -EndDate ([datetime]'" & CDate(Row("To Date")).ToString("o") & "')")
+                Script.Append(" -Operations " & Quote(Row("Selected Events").ToString()))
+                If Row("User FilterName").ToString() <> Boolean.TrueString AndAlso Row("Selected Users").ToString().Length > 0 Then
+                    Script.Append(" -UserIds " & Quote(Row("Selected Users").ToString()))
+                End If
+                Return Script.ToString() & " | Select-Object CreationDate, UserIds, Operations, RecordType, AuditData, ResultIndex, ResultCount"
+            End If
+        Next
+        StartupHelpers.WriteToLog(0, "No saved audit log report " & ReportNodeValue, "AzureReportCollection", "GetAuditLogScript", "")
+        Return Nothing
+    End Function
+
+    ''' <summary>The "??"-separated saved list as a PowerShell list of strings.</summary>
+    Private Shared Function Quote(ByVal SavedList As String) As String
+        Return String.Join(",", SavedList.Split(New String() {"??"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(s) "'" & s.Replace("'", "''") & "'"))
+    End Function
+
+    ''' <summary>The object property of a report column: the column name without spaces.</summary>
+    Private Shared Function GetPropertyName(ByVal Column As String) As String
+        Select Case Column
+            Case "Created Date" : Return "WhenCreated"
+            Case "Password Changed DateTime" : Return "LastPasswordChangeTimestamp"
+            Case "Deletion DateTime" : Return "SoftDeletionTimestamp"
+            Case "Name" : Return "Name"
+        End Select
+        Return Column.Replace(" ", "")
+    End Function
+
+    ''' <summary>
+    ''' Runs a pipeline with the stored credentials of UserName: after Connect-MsolService in a
+    ''' local runspace with the MSOnline module, or in a runspace of the Exchange Online endpoint.
+    ''' </summary>
+    Private Function RunScript(ByVal Script As String, ByVal IsRemote As Boolean) As System.Collections.ObjectModel.Collection(Of PSObject)
+        Dim SecurePassword As New SecureString
+        For Each c As Char In EVRENOManager60.Support.ProfileManagerBase.GetPasswordForProfile(UserName)
+            SecurePassword.AppendChar(c)
+        Next c
+        Dim Credential As New PSCredential(UserName, SecurePassword)
+        Dim objRunspace As Runspace
+        If IsRemote Then
+            Dim ConnectionInfo As New WSManConnectionInfo(New Uri(ExchangeUrl), "http://schemas.microsoft.com/powershell/Microsoft.Exchange", Credential)
+            ConnectionInfo.AuthenticationMechanism = AuthenticationMechanism.Basic
+            objRunspace = RunspaceFactory.CreateRunspace(ConnectionInfo)
+        Else
+            Dim config As InitialSessionState = InitialSessionState.CreateDefault()
+            config.ImportPSModule(New String() {"MSOnline"})
+            objRunspace = RunspaceFactory.CreateRunspace(config)
+        End If
+        objRunspace.Open()
+        Try
+            Dim PowershellCommand As PowerShell = PowerShell.Create()
+            PowershellCommand.Runspace = objRunspace
+            If Not IsRemote Then
+                PowershellCommand.AddCommand("Connect-MsolService").AddParameter("Credential", Credential)
+                PowershellCommand.Invoke()
+                PowershellCommand = PowerShell.Create()
+                PowershellCommand.Runspace = objRunspace
+            End If
+            PowershellCommand.AddScript(Script)
+            Return PowershellCommand.Invoke()
+        Finally
+            objRunspace.Close()
+        End Try
+    End Function
+
+    Private Sub ReadTable(ByVal DataBasePath As String, ByVal Query As String, ByRef ResultTable As DataTable)
+        Using objConnection As New System.Data.OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataBasePath)
+            objConnection.Open()
+            Dim dsResult As New DataSet
+            Dim Adapter As New System.Data.OleDb.OleDbDataAdapter(Query, objConnection)
+            Adapter.Fill(dsResult, "Result")
+            ResultTable = dsResult.Tables(0)
+        End Using
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,219 @@
+' Stand-in for the LDAP provider of ADSI (Active Directory Service Interfaces), which is Windows COM:
+' GetObject("LDAP://server/dn"), GetObject("LDAP:").OpenDSObject(...) and the IADs members that the
+' program calls on the bound object (Get, GetEx, GetInfo, GetInfoEx, SetOption, Name, Class,
+' ADsPath, Parent, GUID, Filter and the enumeration of a container's children). It reads the
+' directory through System.DirectoryServices and hands values back in ADSI's types: Integer8
+' attributes as IADsLargeInteger, generalized times as dates, objectGUID and objectSid as bytes.
+' VB's GetObject binds a moniker through COM, which Mono lacks, so this file is compiled into each
+' project that binds LDAP paths; its GetObject, a member of the project's root namespace, wins over
+' Microsoft.VisualBasic's. Any other moniker goes on to Microsoft.VisualBasic's GetObject.
+Imports System.DirectoryServices
+Imports System.Runtime.InteropServices
+Imports System.Security.Principal
+Imports System.Text.RegularExpressions
+
+Friend Module AdsiBinding
+    Friend Function GetObject(Optional ByVal PathName As String = Nothing, Optional ByVal [Class] As String = Nothing) As Object
+        If [Class] Is Nothing AndAlso PathName IsNot Nothing Then
+            If String.Equals(PathName, "LDAP:", StringComparison.OrdinalIgnoreCase) Then Return New AdsLdapNamespace()
+            If AdsObject.IsLdapPath(PathName) Then Return New AdsObject(PathName, Nothing, Nothing)
+        End If
+        Return Microsoft.VisualBasic.Interaction.GetObject(PathName, [Class])
+    End Function
+End Module
+
+''' <summary>The "LDAP:" namespace object, which binds with other credentials.</summary>
+Friend Class AdsLdapNamespace
+    Public Function OpenDSObject(ByVal lpszDNName As String, ByVal lpszUserName As String, ByVal lpszPassword As String, ByVal lnReserved As Integer) As Object
+        Return New AdsObject(lpszDNName, lpszUserName, lpszPassword)
+    End Function
+End Class
+
+''' <summary>An Integer8 value (IADsLargeInteger).</summary>
+Friend Class AdsLargeInteger
+    Implements ActiveDs.IADsLargeInteger
+
+    Public Property HighPart As Integer Implements ActiveDs.IADsLargeInteger.HighPart
+    Public Property LowPart As Integer Implements ActiveDs.IADsLargeInteger.LowPart
+
+    Friend Sub New(ByVal value As Long)
+        Dim lngLow As Long = value And &HFFFFFFFFL
+        HighPart = CInt(value >> 32)
+        LowPart = CInt(If(lngLow > Integer.MaxValue, lngLow - &H100000000L, lngLow))
+    End Sub
+End Class
+
+''' <summary>An object of the directory bound through its ADsPath (IADs, IADsContainer).</summary>
+Friend Class AdsObject
+    Implements IEnumerable
+
+    Private Const E_ADS_PROPERTY_NOT_FOUND As Integer = &H8000500D
+    Private Const ERROR_DS_NO_SUCH_OBJECT As Integer = &H80072030
+    Private Const ERROR_DS_SERVER_DOWN As Integer = &H8007203A
+    Private Const ERROR_LOGON_FAILURE As Integer = &H8007052E
+    Private Const E_FAIL As Integer = &H80004005
+
+    ''' <summary>The Integer8 attributes that ADSI hands back as IADsLargeInteger.</summary>
+    Private Shared ReadOnly LargeIntegerAttributes As New HashSet(Of String)(New String() {
+        "accountexpires", "badpasswordtime", "creationtime", "forcelogoff", "lastlogoff", "lastlogon",
+        "lastlogontimestamp", "lockoutduration", "lockoutobservationwindow", "lockouttime", "maxpwdage",
+        "minpwdage", "modifiedcount", "pwdlastset", "usnchanged", "usncreated", "msds-maximumpasswordage",
+        "msds-minimumpasswordage", "msds-lockoutduration", "msds-lockoutobservationwindow"}, StringComparer.OrdinalIgnoreCase)
+
+    Private ReadOnly _path As String
+    Private ReadOnly _server As String
+    Private ReadOnly _user As String
+    Private ReadOnly _password As String
+    Private ReadOnly _entry As DirectoryEntry
+    Private _options As New Dictionary(Of Integer, Object)
+
+    Public Property Filter As Object
+
+    Friend Shared Function IsLdapPath(ByVal path As String) As Boolean
+        Return Regex.IsMatch(path, "^(LDAP|GC)://[^/]+", RegexOptions.IgnoreCase)
+    End Function
+
+    Friend Sub New(ByVal path As String, ByVal user As String, ByVal password As String)
+        Dim m As Match = Regex.Match(path, "^(?:LDAP|GC)://([^/]+)(?:/(.*))?$", RegexOptions.IgnoreCase)
+        _path = path
+        _server = m.Groups(1).Value
+        _user = user
+        _password = password
+        ' Mono knows neither the GC provider nor the RootDSE path: the server's own LDAP address
+        ' reads its RootDSE.
+        Dim strDN As String = m.Groups(2).Value
+        Dim strEntryPath As String = "LDAP://" & _server & If(String.Equals(strDN, "RootDSE", StringComparison.OrdinalIgnoreCase) OrElse strDN = "", "", "/" & strDN)
+        If String.IsNullOrEmpty(user) Then
+            _entry = New DirectoryEntry(strEntryPath)
+        Else
+            _entry = New DirectoryEntry(strEntryPath, user, password, AuthenticationTypes.Secure)
+        End If
+        ' ADSI binds at once, so a missing object or an unreachable server fails here.
+        Refresh()
+    End Sub
+
+    Private Sub Refresh()
+        Try
+            _entry.RefreshCache()
+        Catch ex As Exception
+            Throw New COMException(ex.Message, ErrorCodeOf(ex))
+        End Try
+    End Sub
+
+    Private Shared Function ErrorCodeOf(ByVal ex As Exception) As Integer
+        Dim strMessage As String = ex.Message.ToLowerInvariant()
+        If strMessage.Contains("no such object") Then Return ERROR_DS_NO_SUCH_OBJECT
+        If strMessage.Contains("invalid credentials") Then Return ERROR_LOGON_FAILURE
+        If strMessage.Contains("connect") OrElse TypeOf ex Is Net.Sockets.SocketException Then Return ERROR_DS_SERVER_DOWN
+        Return E_FAIL
+    End Function
+
+    Public ReadOnly Property ADsPath As String
+        Get
+            Return _path
+        End Get
+    End Property
+
+    Public ReadOnly Property Name As String
+        Get
+            Return _entry.Name
+        End Get
+    End Property
+
+    Public ReadOnly Property [Class] As String
+        Get
+            Return _entry.SchemaClassName
+        End Get
+    End Property
+
+    Public ReadOnly Property Parent As String
+        Get
+            Dim strParentDN As String = String.Join(",", CStr(_entry.Properties("distinguishedName").Value).Split(","c).Skip(1))
+            Return "LDAP://" & _server & "/" & strParentDN
+        End Get
+    End Property
+
+    ''' <summary>The objectGUID as 32 hex digits, in the order of its bytes.</summary>
+    Public ReadOnly Property GUID As String
+        Get
+            Return String.Concat(CType([Get]("objectGUID"), Byte()).Select(Function(b) b.ToString("x2")))
+        End Get
+    End Property
+
+    Public Function [Get](ByVal bstrName As String) As Object
+        Dim values As Object() = ValuesOf(bstrName)
+        If values.Length = 1 Then Return values(0)
+        Return values
+    End Function
+
+    Public Function GetEx(ByVal bstrName As String) As Object
+        Return ValuesOf(bstrName)
+    End Function
+
+    Public Sub GetInfo()
+        Refresh()
+    End Sub
+
+    Public Sub GetInfoEx(ByVal vProperties As Object, ByVal lnReserved As Integer)
+        Refresh()
+    End Sub
+
+    Public Sub SetOption(ByVal lnControlCode As Integer, ByVal vProp As Object)
+        _options(lnControlCode) = vProp
+    End Sub
+
+    ''' <summary>The members of a group, bound one by one.</summary>
+    Public Function Members() As IEnumerable
+        Return _entry.Properties("member").Cast(Of Object)().Select(Function(dn) New AdsObject("LDAP://" & _server & "/" & CStr(dn), _user, _password)).ToList()
+    End Function
+
+    ''' <summary>The children of a container, of the classes in Filter when it is set.</summary>
+    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+        Dim classes As New List(Of String)
+        If TypeOf Filter Is Array Then
+            For Each c As Object In CType(Filter, Array)
+                classes.Add(CStr(c).ToLowerInvariant())
+            Next
+        End If
+        Dim children As New List(Of Object)
+        For Each child As DirectoryEntry In _entry.Children
+            If classes.Count = 0 OrElse classes.Contains(child.SchemaClassName.ToLowerInvariant()) Then
+                children.Add(New AdsObject("LDAP://" & _server & "/" & CStr(child.Properties("distinguishedName").Value), _user, _password))
+            End If
+        Next
+        Return children.GetEnumerator()
+    End Function
+
+    ''' <summary>The values of an attribute in ADSI's types; a missing attribute raises as ADSI does.</summary>
+    Private Function ValuesOf(ByVal strName As String) As Object()
+        Dim colValues As PropertyValueCollection = _entry.Properties(strName)
+        If colValues.Count = 0 Then
+            Throw New COMException("The directory property cannot be found in the cache.", E_ADS_PROPERTY_NOT_FOUND)
+        End If
+        Return colValues.Cast(Of Object)().Select(Function(v) ToAdsValue(strName, v)).ToArray()
+    End Function
+
+    Private Shared Function ToAdsValue(ByVal strName As String, ByVal value As Object) As Object
+        Dim strValue As String = TryCast(value, String)
+        If strValue Is Nothing Then Return value
+        Dim lngValue As Long
+        Dim objGuid As System.Guid
+        If LargeIntegerAttributes.Contains(strName) AndAlso Long.TryParse(strValue, lngValue) Then
+            Return New AdsLargeInteger(lngValue)
+        ElseIf String.Equals(strName, "objectGUID", StringComparison.OrdinalIgnoreCase) AndAlso System.Guid.TryParse(strValue, objGuid) Then
+            Return objGuid.ToByteArray()
+        ElseIf strValue.StartsWith("S-1-") AndAlso (strName.EndsWith("sid", StringComparison.OrdinalIgnoreCase) OrElse strName.Equals("sIDHistory", StringComparison.OrdinalIgnoreCase)) Then
+            Dim objSid As New SecurityIdentifier(strValue)
+            Dim bytSid(objSid.BinaryLength - 1) As Byte
+            objSid.GetBinaryForm(bytSid, 0)
+            Return bytSid
+        ElseIf Regex.IsMatch(strValue, "^\d{14}(\.\d+)?Z$") Then
+            Return DateTime.ParseExact(strValue.Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
+        ElseIf Regex.IsMatch(strValue, "^-?\d{1,10}$") AndAlso Long.TryParse(strValue, lngValue) AndAlso lngValue >= Integer.MinValue AndAlso lngValue <= Integer.MaxValue Then
+            Return CInt(lngValue)
+        ElseIf strValue = "TRUE" OrElse strValue = "FALSE" Then
+            Return strValue = "TRUE"
+        End If
+        Return strValue
+    End Function
+End Class

@@ -1,0 +1,368 @@
+' Stand-in for the System.Management.Automation classes that 001 calls (the Azure AD and Exchange
+' Online reports). Windows PowerShell is not part of Mono. A runspace runs its commands in a
+' PowerShell process of this machine ("pwsh", or the file named by EVRENO_PWSH) with the modules
+' it was given; where none is installed, a command is not found, as in PowerShell itself. A remote
+' (WSMan) runspace proves its credentials on Open with a WS-Management request to its URI (Basic
+' authentication), and runs its commands there through Invoke-Command. Results come back as CSV
+' and become PSObjects whose properties hold the text values. A type in a project's own source wins
+' over the framework's, so this file is compiled into the one project that names these types.
+Imports System.Collections.ObjectModel
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+Imports System.Runtime.InteropServices
+Imports System.Security
+Imports System.Text
+
+Namespace Global.System.Management.Automation
+    Public NotInheritable Class PSCredential
+        Public ReadOnly Property UserName As String
+        Public ReadOnly Property Password As SecureString
+
+        Public Sub New(ByVal userName As String, ByVal password As SecureString)
+            Me.UserName = userName
+            Me.Password = password
+        End Sub
+
+        Friend Function PlainPassword() As String
+            Dim ptr As IntPtr = Marshal.SecureStringToGlobalAllocUnicode(Password)
+            Try
+                Return Marshal.PtrToStringUni(ptr)
+            Finally
+                Marshal.ZeroFreeGlobalAllocUnicode(ptr)
+            End Try
+        End Function
+    End Class
+
+    Public Class RuntimeException
+        Inherits Exception
+        Public Sub New(ByVal message As String)
+            MyBase.New(message)
+        End Sub
+    End Class
+
+    Public Class CommandNotFoundException
+        Inherits RuntimeException
+        Public Sub New(ByVal message As String)
+            MyBase.New(message)
+        End Sub
+    End Class
+
+    Public Class CmdletInvocationException
+        Inherits RuntimeException
+        Public Sub New(ByVal message As String)
+            MyBase.New(message)
+        End Sub
+    End Class
+
+    Public Class PSPropertyInfo
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Value As Object
+
+        Public Sub New(ByVal name As String, ByVal value As Object)
+            Me.Name = name
+            Me.Value = value
+        End Sub
+    End Class
+
+    Public Class PSObject
+        Private ReadOnly m_Properties As New List(Of PSPropertyInfo)
+
+        Public ReadOnly Property Properties As IList(Of PSPropertyInfo)
+            Get
+                Return m_Properties
+            End Get
+        End Property
+
+        Public Function Item(ByVal name As String) As Object
+            For Each p As PSPropertyInfo In m_Properties
+                If String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase) Then Return p.Value
+            Next
+            Return Nothing
+        End Function
+    End Class
+
+    ''' <summary>One command, or one script, of a pipeline with its parameters.</summary>
+    Public Class PSCommand
+        Private ReadOnly m_Pipeline As New List(Of String)
+
+        Public Function AddCommand(ByVal command As String) As PSCommand
+            m_Pipeline.Add(command)
+            Return Me
+        End Function
+
+        Public Function AddScript(ByVal script As String) As PSCommand
+            m_Pipeline.Add("& {" & script & "}")
+            Return Me
+        End Function
+
+        Public Function AddParameter(ByVal name As String, ByVal value As Object) As PSCommand
+            m_Pipeline(m_Pipeline.Count - 1) &= " -" & name & ":" & ToLiteral(value)
+            Return Me
+        End Function
+
+        Friend Property Credential As PSCredential
+
+        Friend ReadOnly Property Text As String
+            Get
+                Return String.Join(" | ", m_Pipeline)
+            End Get
+        End Property
+
+        Private Function ToLiteral(ByVal value As Object) As String
+            If value Is Nothing Then Return "$null"
+            If TypeOf value Is PSCredential Then
+                Credential = DirectCast(value, PSCredential)
+                Return "$cred"
+            End If
+            If TypeOf value Is Boolean Then Return If(CBool(value), "$true", "$false")
+            If TypeOf value Is Date Then Return "([datetime]'" & CDate(value).ToString("o") & "')"
+            If TypeOf value Is Integer OrElse TypeOf value Is Long OrElse TypeOf value Is Double Then Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
+            Return "'" & value.ToString().Replace("'", "''") & "'"
+        End Function
+    End Class
+
+    Public NotInheritable Class PowerShell
+        Implements IDisposable
+
+        Public Property Commands As New PSCommand
+        Public Property Runspace As Runspaces.Runspace
+
+        Public Shared Function Create() As PowerShell
+            Return New PowerShell
+        End Function
+
+        Public Function AddCommand(ByVal command As String) As PowerShell
+            Commands.AddCommand(command)
+            Return Me
+        End Function
+
+        Public Function AddScript(ByVal script As String) As PowerShell
+            Commands.AddScript(script)
+            Return Me
+        End Function
+
+        Public Function AddParameter(ByVal name As String, ByVal value As Object) As PowerShell
+            Commands.AddParameter(name, value)
+            Return Me
+        End Function
+
+        Public Function Invoke() As Collection(Of PSObject)
+            If Runspace Is Nothing Then Runspace = Runspaces.RunspaceFactory.CreateRunspace(Runspaces.InitialSessionState.CreateDefault())
+            Return Runspace.Run(Commands)
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+End Namespace
+
+Namespace Global.System.Management.Automation.Remoting
+    Public Enum ProxyAccessType
+        None = 0
+        IEConfig = 1
+        WinHttpConfig = 2
+        AutoDetect = 4
+        NoProxyServer = 8
+    End Enum
+
+    Public Class PSRemotingTransportException
+        Inherits RuntimeException
+
+        Public Property ErrorCode As Integer
+        Public Property TransportMessage As String
+
+        Public Sub New(ByVal message As String, ByVal errorCode As Integer)
+            MyBase.New(message)
+            Me.ErrorCode = errorCode
+            Me.TransportMessage = message
+        End Sub
+    End Class
+End Namespace
+
+Namespace Global.System.Management.Automation.Runspaces
+    Public Enum AuthenticationMechanism
+        [Default] = 0
+        Basic = 1
+        Negotiate = 2
+        NegotiateWithImplicitCredential = 3
+        Credssp = 4
+        Digest = 5
+        Kerberos = 6
+    End Enum
+
+    Public NotInheritable Class WSManConnectionInfo
+        Public ReadOnly Property ConnectionUri As Uri
+        Public ReadOnly Property ShellUri As String
+        Public ReadOnly Property Credential As PSCredential
+        Public Property AuthenticationMechanism As AuthenticationMechanism
+        Public Property ProxyAccessType As Remoting.ProxyAccessType
+        Public Property SkipCACheck As Boolean
+        Public Property SkipRevocationCheck As Boolean
+        Public Property SkipCNCheck As Boolean
+        Public Property MaximumConnectionRedirectionCount As Integer = 5
+
+        Public Sub New(ByVal uri As Uri, ByVal shellUri As String, ByVal credential As PSCredential)
+            ConnectionUri = uri
+            Me.ShellUri = shellUri
+            Me.Credential = credential
+        End Sub
+    End Class
+
+    Public NotInheritable Class InitialSessionState
+        Friend ReadOnly Modules As New List(Of String)
+
+        Public Shared Function CreateDefault() As InitialSessionState
+            Return New InitialSessionState
+        End Function
+
+        Public Sub ImportPSModule(ByVal name() As String)
+            Modules.AddRange(name)
+        End Sub
+    End Class
+
+    Public NotInheritable Class RunspaceFactory
+        Public Shared Function CreateRunspace(ByVal connectionInfo As WSManConnectionInfo) As Runspace
+            Return New Runspace(connectionInfo, Nothing)
+        End Function
+
+        Public Shared Function CreateRunspace(ByVal initialSessionState As InitialSessionState) As Runspace
+            Return New Runspace(Nothing, initialSessionState)
+        End Function
+    End Class
+
+    Public NotInheritable Class Runspace
+        Implements IDisposable
+
+        Private ReadOnly m_Remote As WSManConnectionInfo
+        Private ReadOnly m_Session As InitialSessionState
+        ' Commands that ran without output (such as Connect-MsolService) run again before each
+        ' later pipeline, as the session state they set would stay in one PowerShell process.
+        Private ReadOnly m_SessionCommands As New List(Of PSCommand)
+
+        Friend Sub New(ByVal remote As WSManConnectionInfo, ByVal session As InitialSessionState)
+            m_Remote = remote
+            m_Session = session
+        End Sub
+
+        Public Sub Open()
+            If m_Remote Is Nothing Then Return
+            ' A WS-Management Identify request proves the credentials the way the WinRM client does.
+            Dim request As HttpWebRequest = DirectCast(WebRequest.Create(m_Remote.ConnectionUri), HttpWebRequest)
+            request.Method = "POST"
+            request.ContentType = "application/soap+xml;charset=UTF-8"
+            request.AllowAutoRedirect = m_Remote.MaximumConnectionRedirectionCount > 0
+            If m_Remote.MaximumConnectionRedirectionCount > 0 Then request.MaximumAutomaticRedirections = m_Remote.MaximumConnectionRedirectionCount
+            If m_Remote.ProxyAccessType = Remoting.ProxyAccessType.NoProxyServer Then request.Proxy = Nothing
+            If m_Remote.AuthenticationMechanism = AuthenticationMechanism.Basic AndAlso m_Remote.Credential IsNot Nothing Then
+                request.Headers(HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(m_Remote.Credential.UserName & ":" & m_Remote.Credential.PlainPassword()))
+            End If
+            Dim body() As Byte = Encoding.UTF8.GetBytes("<s:Envelope xmlns:s=""http://www.w3.org/2003/05/soap-envelope"" xmlns:wsmid=""http://schemas.dmtf.org/wbem/wsman/identity/1/wsmanidentity.xsd""><s:Header/><s:Body><wsmid:Identify/></s:Body></s:Envelope>")
+            Try
+                Using stream As Stream = request.GetRequestStream()
+                    stream.Write(body, 0, body.Length)
+                End Using
+                request.GetResponse().Close()
+            Catch ex As WebException
+                Dim response As HttpWebResponse = TryCast(ex.Response, HttpWebResponse)
+                Dim message As String = "Connecting to remote server " & m_Remote.ConnectionUri.Host & " failed with the following error message : " & ex.Message & "  "
+                If response Is Nothing Then
+                    ' WinRM: the client cannot connect to the destination specified in the request.
+                    Throw New Remoting.PSRemotingTransportException(message, -2144108526)
+                ElseIf response.StatusCode = HttpStatusCode.Unauthorized Then
+                    ' Logon failure: unknown user name or bad password.
+                    Throw New Remoting.PSRemotingTransportException(message, 1326)
+                ElseIf response.StatusCode = HttpStatusCode.Forbidden Then
+                    ' Access is denied.
+                    Throw New Remoting.PSRemotingTransportException(message, 5)
+                End If
+                Throw New Remoting.PSRemotingTransportException(message, CInt(response.StatusCode))
+            End Try
+        End Sub
+
+        Public Sub Close()
+            m_SessionCommands.Clear()
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Close()
+        End Sub
+
+        Friend Function Run(ByVal commands As PSCommand) As Collection(Of PSObject)
+            Dim script As New StringBuilder
+            script.AppendLine("$ErrorActionPreference = 'Stop'")
+            Dim credential As PSCredential = If(commands.Credential, If(m_Remote Is Nothing, Nothing, m_Remote.Credential))
+            For Each earlier As PSCommand In m_SessionCommands
+                If credential Is Nothing Then credential = earlier.Credential
+            Next
+            If credential IsNot Nothing Then
+                script.AppendLine("$cred = New-Object System.Management.Automation.PSCredential($env:EVRENO_PS_USER, (ConvertTo-SecureString $env:EVRENO_PS_PASSWORD -AsPlainText -Force))")
+            End If
+            If m_Session IsNot Nothing Then
+                For Each moduleName As String In m_Session.Modules
+                    script.AppendLine("Import-Module '" & moduleName.Replace("'", "''") & "' -ErrorAction SilentlyContinue")
+                Next
+            End If
+            For Each earlier As PSCommand In m_SessionCommands
+                script.AppendLine("$null = " & earlier.Text)
+            Next
+            If m_Remote IsNot Nothing Then
+                script.AppendLine("$session = New-PSSession -ConfigurationName Microsoft.Exchange -ConnectionUri '" & m_Remote.ConnectionUri.ToString().Replace("'", "''") & "' -Credential $cred -Authentication " & m_Remote.AuthenticationMechanism.ToString() & " -AllowRedirection")
+                script.AppendLine("$null = Import-PSSession $session -DisableNameChecking -AllowClobber")
+            End If
+            script.AppendLine(commands.Text & " | ConvertTo-Csv -NoTypeInformation")
+
+            Dim info As New ProcessStartInfo(If(Environment.GetEnvironmentVariable("EVRENO_PWSH"), "pwsh"), "-NoProfile -NonInteractive -Command -")
+            info.UseShellExecute = False
+            info.RedirectStandardInput = True
+            info.RedirectStandardOutput = True
+            info.RedirectStandardError = True
+            If credential IsNot Nothing Then
+                info.EnvironmentVariables("EVRENO_PS_USER") = credential.UserName
+                info.EnvironmentVariables("EVRENO_PS_PASSWORD") = credential.PlainPassword()
+            End If
+            Dim output As String
+            Dim errors As String
+            Dim exitCode As Integer
+            Try
+                Using p As Process = Process.Start(info)
+                    p.StandardInput.Write(script.ToString())
+                    p.StandardInput.Close()
+                    Dim errorTask = p.StandardError.ReadToEndAsync()
+                    output = p.StandardOutput.ReadToEnd()
+                    p.WaitForExit()
+                    errors = errorTask.Result
+                    exitCode = p.ExitCode
+                End Using
+            Catch ex As ComponentModel.Win32Exception
+                ' No PowerShell on this machine, so no command of the pipeline can be found.
+                Throw New CommandNotFoundException("The term '" & commands.Text.Split(" "c)(0) & "' is not recognized as the name of a cmdlet, function, script file, or operable program.")
+            End Try
+            If exitCode <> 0 OrElse errors.Trim().Length > 0 Then
+                If errors.Contains("is not recognized") Then Throw New CommandNotFoundException(errors.Trim())
+                Throw New CmdletInvocationException(errors.Trim())
+            End If
+
+            Dim results As New Collection(Of PSObject)
+            Using parser As New Microsoft.VisualBasic.FileIO.TextFieldParser(New StringReader(output))
+                parser.SetDelimiters(",")
+                parser.HasFieldsEnclosedInQuotes = True
+                Dim header() As String = Nothing
+                While Not parser.EndOfData
+                    Dim fields() As String = parser.ReadFields()
+                    If header Is Nothing Then
+                        header = fields
+                    Else
+                        Dim item As New PSObject
+                        For i As Integer = 0 To Math.Min(header.Length, fields.Length) - 1
+                            item.Properties.Add(New PSPropertyInfo(header(i), fields(i)))
+                        Next
+                        results.Add(item)
+                    End If
+                End While
+            End Using
+            If results.Count = 0 Then m_SessionCommands.Add(commands)
+            Return results
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,101 @@
+Imports Xunit
+
+''' <summary>
+''' Part 002 (MelteRio): the helpers of the module ActiveDirectory.AdHelper, the account status
+''' rule, and one collector run against the AD stand-in (slapd with the test domain corp.test)
+''' that test.sh starts.
+''' </summary>
+Public Class MelteRioTests
+    Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+
+    <Fact>
+    Public Sub QuotesWrapsTheValueAndDoublesItsQuotes()
+        Assert.Equal("'O''Brien'", ActiveDirectory.AdHelper.Quotes("O'Brien"))
+    End Sub
+
+    <Fact>
+    Public Sub OnlyTheListedDirectoryErrorsAreCritical()
+        ' 0x8007203A: the server is not operational; 0x80072030: no such object.
+        Assert.True(ActiveDirectory.AdHelper.IsCriticalErrorCode(-2147016646))
+        Assert.False(ActiveDirectory.AdHelper.IsCriticalErrorCode(-2147016656))
+    End Sub
+
+    <Fact>
+    Public Sub BinarySidBecomesItsTextForm()
+        Dim bytSid As Byte() = {1, 2, 0, 0, 0, 0, 0, 5, 32, 0, 0, 0, 32, 2, 0, 0}
+        Dim strSid As String = Nothing
+
+        Assert.True(ActiveDirectory.AdHelper.GetStringSID(bytSid, strSid))
+        Assert.Equal("S-1-5-32-544", strSid)
+    End Sub
+
+    <Fact>
+    Public Sub GuidOfWrongLengthGivesFalseAndAnEmptyString()
+        Dim strGuid As String = "old"
+
+        Assert.False(ActiveDirectory.AdHelper.GetStringGUID(New Byte() {1, 2, 3}, strGuid))
+        Assert.Equal("", strGuid)
+    End Sub
+
+    <Fact>
+    Public Sub SlashInADistinguishedNameIsEscapedForTheADsPath()
+        Assert.Equal("CN=A\/B,DC=corp,DC=test", ActiveDirectory.AdHelper.GetValidDNSegment("CN=A/B,DC=corp,DC=test"))
+    End Sub
+
+    <Fact>
+    Public Sub PercentageOfAnEmptyTotalIsZero()
+        Assert.Equal(33, ActiveDirectory.AdHelper.Percentage(3, 1))
+        Assert.Equal(0, ActiveDirectory.AdHelper.Percentage(0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub AccountWithTheDisableBitIsDisabled()
+        Dim strPath As String = "LDAP://" & Server & "/CN=Carol Chen,OU=Dev,OU=Engineering,DC=corp,DC=test"
+        Dim objChecker As New ActiveDirectory.AccountStatusChecker(strPath, "", "", False)
+
+        Assert.Equal(EVRENOManager60.Support.Common.Triad.Yes, objChecker.IsAccountDisabled())
+    End Sub
+
+    ''' <summary>
+    ''' Object Reports, Users-General, in schedule mode: the progress dialog calls the collector back
+    ''' when the window manager of the display activates it.
+    ''' </summary>
+    <Fact>
+    Public Sub UserGeneralReportCollectsTheDomainsUsers()
+        Dim strEnumDB As String = IO.Path.Combine(IO.Path.GetTempPath(), "EVRENOEnum-" & Guid.NewGuid().ToString("N") & ".ark")
+        Dim strReportDB As String = IO.Path.Combine(IO.Path.GetTempPath(), "users-" & Guid.NewGuid().ToString("N") & ".ark")
+        Dim cn As Object
+
+        CreateObject("ADOX.Catalog").Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strEnumDB)
+        cn = CreateObject("ADODB.Connection")
+        cn.Provider = "Microsoft.Jet.OLEDB.4.0"
+        cn.Open(strEnumDB)
+        cn.execute("Create table [tblADEnum] ([HostName] Text(255), [DistinguishedName] Memo, [Name] Text(255), [ADsPath] Memo, [ClassName] Text(50), [Enumerator ID] Long)", , 128)
+        cn.execute("Create Table [tblError]  ([Src] Text(255), [TargetHost] Text(255), ReportName Text(100), ErrorNumber Long, ErrorItemName Memo, ErrorMessage Memo)", , 128)
+        cn.Close()
+        Assert.True(New EVRENOManager60.User().CheckDB(strReportDB))
+
+        Dim objUser As New MelteRio.User()
+        objUser.HostName = Server
+        objUser.TargetHostName = Server
+        objUser.DomainName = "corp.test"
+        objUser.AppPath = IO.Path.GetTempPath()
+        objUser.CollectData("UserReport1", 1, "User", strEnumDB, strReportDB, "tblUserGeneral", 0, False, True)
+
+        Dim colNames As New List(Of String)
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        cn = CreateObject("ADODB.Connection")
+        cn.Provider = "Microsoft.Jet.OLEDB.4.0"
+        cn.Open(strReportDB)
+        rs.Open("SELECT [Object Name], [E-mail] FROM tblUserGeneral", cn, 0, 1)
+        Do While Not rs.EOF
+            colNames.Add(CStr(rs("Object Name").Value) & "|" & CStr(rs("E-mail").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+
+        Assert.Contains("Alice Archer|alice@corp.test", colNames)
+        Assert.Equal(5, colNames.Count)
+    End Sub
+End Class

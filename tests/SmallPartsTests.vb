@@ -1,0 +1,129 @@
+Imports System.IO
+Imports Xunit
+
+' Tests of the small parts: 006 (report filter criteria), 007 (CSV and HTML export of a report
+' database), 009 (comparison of two exports) and 010 (e-mail of reports). They run alone, as the
+' comparison's progress window must get the focus.
+<CollectionDefinition("SmallParts", DisableParallelization:=True)>
+Public Class SmallPartsCollection
+End Class
+
+<Collection("SmallParts")>
+Public Class SmallPartsTests
+
+    Private Shared Function NewFolder() As String
+        Dim folder As String = Path.Combine(Path.GetTempPath(), "evr-small-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Return folder
+    End Function
+
+    ' A report database as 003 makes it (Jet through ADOX/ADODB), with one row per user.
+    Private Shared Function NewReportDatabase(ByVal folder As String, ParamArray names() As String) As String
+        Dim fileName As String = Path.Combine(folder, Guid.NewGuid().ToString("N") & "-evreno-users.ark")
+        Dim connectString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & fileName
+        CreateObject("ADOX.Catalog").Create(connectString)
+        Dim connection As Object = CreateObject("ADODB.Connection")
+        connection.Open(connectString)
+        connection.Execute("CREATE TABLE [tblUserGeneral] ([Object Name] TEXT(255), [Department] TEXT(255))")
+        For Each name As String In names
+            connection.Execute("INSERT INTO [tblUserGeneral] ([Object Name], [Department]) VALUES ('" & name & "', 'Sales')")
+        Next
+        connection.Close()
+        Return fileName
+    End Function
+
+    ' The scheduled export of EVRENOSchedule (004): Main starts the file, ScheduleReportExportMDB
+    ' appends the rows of the query and EndCustomExportprocess ends it.
+    Private Shared Function ExportUsers(ByVal folder As String, ByVal format As String, ByVal isEval As Boolean, ByVal evalCount As Integer, Optional ByVal reportName As String = "All Users", Optional ByVal users() As String = Nothing) As Object
+        Dim database As String = NewReportDatabase(folder, If(users, {"alice", "bob", "carol"}))
+        Dim headers As New Dictionary(Of String, String) From {{"Report Name", "All Users"}, {"Source", "corp.test(dc1)"}}
+        Dim writer As Object = Nothing
+        Dim exporter As New Pelvera.ReportServices.Main("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), isEval, reportName, Date.Now.ToString(), format, writer, headers, evalCount)
+        If writer IsNot Nothing Then
+            exporter.ScheduleReportExportMDB(writer, database, "SELECT [Object Name], [Department] FROM [tblUserGeneral] ORDER BY [Object Name]", False, Nothing, "", Nothing, Nothing, Nothing)
+            exporter.EndCustomExportprocess(writer)
+        End If
+        Return writer
+    End Function
+
+    <Fact>
+    Public Sub SavedFilterCriteriaComeBackAsOneSqlCondition()
+        Dim folder As String = NewFolder()
+        Dim criteria As New EvreVik.RptFilterCriteria()
+        Assert.True(criteria.Initialize(folder, Path.Combine(folder, "error.log")))
+        Assert.True(criteria.SaveFilterCriteria("Sales users", "101", 1, New Object() {"[Department] = 'Sales'", "AND [Name] starts with 'A'"}))
+        Dim loaded As Object = Nothing
+        Assert.True(criteria.GetFilterCriteria("Sales users", EvreVik.RptFilterCriteria.FilterConditionOutputFormatEnum.FilterConditionOutputFormatString, 20, loaded))
+        Assert.Equal("([Department] = 'Sales' AND  [Name] like 'A%' )", loaded)
+    End Sub
+
+    <Fact>
+    Public Sub FilterCriteriaKeepTheBraceAndStoreTheDateAsAnsi()
+        Dim parsed As String = Nothing
+        Assert.True(New EvreVik.RptFilterCriteria().ParseFilterCondition("([Created] >= #2010-06-01#", parsed, 10))
+        Assert.Equal("([Created] >= #20100601#", parsed)
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledCsvExportWritesTheHeadersAndTheRows()
+        Dim folder As String = NewFolder()
+        ExportUsers(folder, "CSV", False, 10)
+
+        Dim lines() As String = File.ReadAllLines(Path.Combine(folder, "All Users.csv"))
+        Assert.StartsWith("""Report Kit v8.5""", lines(0))
+        Assert.Contains(lines, Function(line) line.Contains("corp.test(dc1)"))
+        Assert.Equal({"""Object Name"",""Department""", """alice"",""Sales""", """bob"",""Sales""", """carol"",""Sales"""}, lines.Skip(lines.Length - 4))
+    End Sub
+
+    <Fact>
+    Public Sub HtmlExportOfAnEvaluationCopyStopsAtItsRowLimit()
+        Dim folder As String = NewFolder()
+        ExportUsers(folder, "HTML", True, 2)
+
+        Dim text As String = File.ReadAllText(Path.Combine(folder, "All Users.html"))
+        Assert.Contains("<Td>bob</Td>", text)
+        Assert.DoesNotContain("carol", text)
+        Assert.EndsWith("</Html>", text.TrimEnd())
+    End Sub
+
+    <Fact>
+    Public Sub ExportFormatWithoutAWriterExportsNothing()
+        Dim folder As String = NewFolder()
+        Assert.Null(ExportUsers(folder, "XLSX", False, 10))
+        Assert.Empty(Directory.GetFiles(folder, "All Users.*"))
+    End Sub
+
+    ' 009 compares two exports in a work database; its progress window starts the work when it is
+    ' activated, which needs a window manager on the display.
+    <Fact>
+    Public Sub ComparisonOfTwoCsvExportsFindsTheAddedAndTheDeletedRow()
+        Dim folder As String = NewFolder()
+        ExportUsers(folder, "CSV", False, 10, "Monday", {"alice", "bob"})
+        ExportUsers(folder, "CSV", False, 10, "Tuesday", {"alice", "carol"})
+        Dim result As DataTable = Nothing
+        Dim worker As New Threading.Thread(
+            Sub()
+                Dim settings As Object = Nothing
+                Dim comparer As New Pelvera.CompareReports.ReportComparer("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), Path.Combine(folder, "Monday.csv"), Path.Combine(folder, "Tuesday.csv"), New List(Of String) From {"Report Name", "Source"}, settings)
+                comparer.CompareReportsUsingMDB(settings, "EVRENOCompareReports.ark")
+                result = comparer.CollectResultDataFromMDB()
+            End Sub)
+        worker.IsBackground = True
+        worker.SetApartmentState(Threading.ApartmentState.STA)
+        worker.Start()
+        Assert.True(worker.Join(60000), "The comparison's progress window was not activated; is a window manager running?")
+
+        Assert.Equal({"Added|carol|Sales", "Deleted|bob|Sales"}, result.Rows.Cast(Of DataRow)().Select(Function(row) String.Join("|", row.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledMailWithoutAReportNameFails()
+        Dim folder As String = NewFolder()
+        Dim mailer As New Pelvera.DirectoryServices.Mailer("Report Kit", "EVRENO", "8.5", "", folder, Path.Combine(folder, "error.log"), False, 10, "127.0.0.1", "admin@corp.test")
+        Dim table As New DataTable()
+        table.Columns.Add("Object Name")
+        Dim status = mailer.SendMailInScheduleMode(table, "boss@corp.test", "Users", "Report", "csv", False)
+        Assert.Equal(Pelvera.DirectoryServices.EMailStaus.Failure, status)
+        Assert.Contains("Report Name cannot be empty.", File.ReadAllText(Path.Combine(folder, "error.log")))
+    End Sub
+End Class

@@ -1,0 +1,43 @@
+Imports Xunit
+Imports Pelvera.Windows.Application.UI
+
+''' <summary>The maker's wizard navigator, driven through the uninstall wizard's real pages.</summary>
+Public Class WizardTests
+
+    <Fact>
+    Public Sub UninstallWizardWalksFromWelcomeToCleanupPage()
+        Dim settings As New Pelvera.EVRENO.CleanupSettings
+        Using panel As New System.Windows.Forms.Panel
+            Dim navigator As New CleanupWorkflow.CleanupNavigator(panel, settings, Nothing)
+            Dim activated As New List(Of ViewActivatedEventArgs)
+            AddHandler navigator.ViewActivated, Sub(sender, e) activated.Add(e)
+            navigator.StartNavigation()
+
+            Dim welcome = CType(navigator.CurrentView, IWizardViewTransition)
+            Assert.False(welcome.SupportsBack)
+            Assert.True(welcome.SupportsNext)
+            Assert.False(welcome.SupportsFinish)
+
+            Assert.True(navigator.Navigate("next"))
+            Dim options = CType(navigator.CurrentView, EvrenoUninstallWizard.CleanupOptionsView)
+            options.CleanupOption.Checked = True
+            Assert.True(navigator.Navigate("next"))
+
+            Assert.IsType(Of EvrenoUninstallWizard.CleanupProcessView)(navigator.CurrentView)
+            Assert.Same(navigator.CurrentView, panel.Controls(0))
+            Assert.True(settings.CleanupScheduleTasks)
+            Assert.True(settings.CleanupWorkerFiles)
+            Assert.True(settings.UninstallProduct)
+            Assert.Equal(New Integer() {0, 1, 2}, activated.Select(Function(a) a.CurrentStep).ToArray())
+            ' The welcome page is not counted as a step.
+            Assert.Equal(2, activated(2).MaxStep)
+            Assert.Equal("Cleanup Process", activated(2).View.Title)
+
+            ' Going back shows the same page, with the choice as it was left.
+            Assert.True(navigator.Navigate("back"))
+            Assert.Same(options, navigator.CurrentView)
+            Assert.True(options.CleanupOption.Checked)
+        End Using
+    End Sub
+
+End Class
