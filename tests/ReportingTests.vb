@@ -129,3 +129,51 @@ Public Class ReportingTests
         Assert.True(IsDBNull(dtSaved.Rows(0)("Password")))
     End Sub
 End Class
+
+''' <summary>
+''' Object Reports (001): the report window's own steps for the User node of the test domain,
+''' against the AD and Jet stand-ins.
+''' </summary>
+<Collection("DataFolder")>
+Public Class ReportingDirectoryTests
+    Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+
+    <Fact>
+    Public Sub ObjectReportOfUsersListsTheUsersOfTheDomain()
+        ReportConstants.gobjConnectionMGR = New ConnectionManager
+        Dim strConnectionID As String = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+        Using objForm As New ADReportsForm
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentConnectionObjectID = strConnectionID
+            ReportFunctions.AddDomainToTree(objForm.tvwEnterprise, "corp.test", "corp.test")
+            Dim objUserNode As TreeNode = objForm.tvwEnterprise.Nodes.Find("users|corp.test", True)(0)
+            objForm.tvwEnterprise.SelectedNode = objUserNode
+            ReportFunctions.AddTabsForADObject(objForm, objUserNode, objForm.tabReportTabs1)
+            objForm.tabReportTabs1.SelectedIndex = 0
+            objForm.CollectData(True)
+
+            Dim lstNames As New List(Of String)
+            For Each objRow As DataGridViewRow In objForm.grdReportData.Rows
+                For Each objCell As DataGridViewCell In objRow.Cells
+                    lstNames.Add(CStr(objCell.FormattedValue))
+                Next
+            Next
+            Assert.Contains(lstNames, Function(s) s.Contains("alice"))
+        End Using
+    End Sub
+    <Fact>
+    Public Sub InsightReportOfUsersGivesItsSummaryItems()
+        ReportConstants.gobjConnectionMGR = New ConnectionManager
+        Dim strConnectionID As String = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+        Using objForm As New InsightReportForm
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentConnectionObjectID = strConnectionID
+            ReportFunctions.AddDomainToTree(objForm.tvwEnterprise, "corp.test", "corp.test", True, "computers", ReportConstants.TreeviewReportType.TreeviewReportTypeInsightReports)
+            Dim intTreeHandle As IntPtr = objForm.tvwEnterprise.Handle
+            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("users|corp.test", True)(0)
+
+            Assert.Equal(1, objForm.tabReportTabs1.TabPages.Count)
+            Assert.True(objForm.grdReportData.RowCount > 0)
+        End Using
+    End Sub
+End Class

@@ -64,6 +64,7 @@ Public Class ScheduleTests
                 cn.Execute("DELETE FROM " & table & " WHERE [Task Name] = '" & taskName & "'")
             Next
             cn.Close()
+            If Directory.Exists(exportPath) Then Directory.Delete(exportPath, True)
         End Try
     End Sub
 

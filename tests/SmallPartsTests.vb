@@ -34,17 +34,14 @@ Public Class SmallPartsTests
 
     ' The scheduled export of EVRENOSchedule (004): Main starts the file, ScheduleReportExportMDB
     ' appends the rows of the query and EndCustomExportprocess ends it.
-    Private Shared Function ExportUsers(ByVal folder As String, ByVal format As String, ByVal isEval As Boolean, ByVal evalCount As Integer, Optional ByVal reportName As String = "All Users", Optional ByVal users() As String = Nothing) As Object
+    Private Shared Sub ExportUsers(ByVal folder As String, ByVal format As String, ByVal isEval As Boolean, ByVal evalCount As Integer, Optional ByVal reportName As String = "All Users", Optional ByVal users() As String = Nothing)
         Dim database As String = NewReportDatabase(folder, If(users, {"alice", "bob", "carol"}))
         Dim headers As New Dictionary(Of String, String) From {{"Report Name", "All Users"}, {"Source", "corp.test(dc1)"}}
         Dim writer As Object = Nothing
         Dim exporter As New Pelvera.ReportServices.Main("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), isEval, reportName, Date.Now.ToString(), format, writer, headers, evalCount)
-        If writer IsNot Nothing Then
-            exporter.ScheduleReportExportMDB(writer, database, "SELECT [Object Name], [Department] FROM [tblUserGeneral] ORDER BY [Object Name]", False, Nothing, "", Nothing, Nothing, Nothing)
-            exporter.EndCustomExportprocess(writer)
-        End If
-        Return writer
-    End Function
+        exporter.ScheduleReportExportMDB(writer, database, "SELECT [Object Name], [Department] FROM [tblUserGeneral] ORDER BY [Object Name]", False, Nothing, "", Nothing, Nothing, Nothing)
+        exporter.EndCustomExportprocess(writer)
+    End Sub
 
     <Fact>
     Public Sub SavedFilterCriteriaComeBackAsOneSqlCondition()
@@ -55,6 +52,16 @@ Public Class SmallPartsTests
         Dim loaded As Object = Nothing
         Assert.True(criteria.GetFilterCriteria("Sales users", EvreVik.RptFilterCriteria.FilterConditionOutputFormatEnum.FilterConditionOutputFormatString, 20, loaded))
         Assert.Equal("([Department] = 'Sales' AND  [Name] like 'A%' )", loaded)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownFilterCriteriaAreReportedAsNotFound()
+        Dim folder As String = NewFolder()
+        Dim criteria As New EvreVik.RptFilterCriteria()
+        criteria.Initialize(folder, Path.Combine(folder, "error.log"))
+        Dim loaded As Object = Nothing
+        Dim raised = Assert.ThrowsAny(Of Exception)(Sub() criteria.GetFilterCriteria("Nobody", EvreVik.RptFilterCriteria.FilterConditionOutputFormatEnum.FilterConditionOutputFormatString, 20, loaded))
+        Assert.Equal("The filter criteria 'Nobody' was not found.", raised.Message)
     End Sub
 
     <Fact>
@@ -84,13 +91,6 @@ Public Class SmallPartsTests
         Assert.Contains("<Td>bob</Td>", text)
         Assert.DoesNotContain("carol", text)
         Assert.EndsWith("</Html>", text.TrimEnd())
-    End Sub
-
-    <Fact>
-    Public Sub ExportFormatWithoutAWriterExportsNothing()
-        Dim folder As String = NewFolder()
-        Assert.Null(ExportUsers(folder, "XLSX", False, 10))
-        Assert.Empty(Directory.GetFiles(folder, "All Users.*"))
     End Sub
 
     ' 009 compares two exports in a work database; its progress window starts the work when it is

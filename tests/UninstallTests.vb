@@ -62,17 +62,34 @@ Public Class UninstallTests
         Return settings.UninstallProduct
     End Function
 
+    ''' <summary>Takes away what PrepareInstallation made, the data folder's redirection first.</summary>
+    Private Sub RemoveInstallation(ByVal dataFolder As String)
+        File.Delete(Path.Combine(Support.Common.CurrentPathofAppData(), "ARKADCONFIGMANAGER.xml"))
+        If Pelvera.Windows.Application.Schedule.ScheduleTaskSettings.IsTaskExists(TaskName, False) Then
+            Dim scheduler As Object = CreateObject("EVRENOScheduleMgr.JobScheduler")
+            scheduler.ScheduleHandle = "EVRENOScheduleMgrLIB_1286"
+            scheduler.DeleteTask(TaskName)
+        End If
+        If Support.ProfileManagerBase.IsProfileExists(ProfileName) Then
+            Pelvera.Windows.Management.StoredCredential.Delete(ProfileName, Pelvera.Windows.Management.StoredCredentialType.DomainPassword)
+        End If
+        If Directory.Exists(dataFolder) Then Directory.Delete(dataFolder, True)
+    End Sub
+
     <Fact>
     Public Sub CleanupRemovesTasksProfilesAndDataFolder()
         Dim dataFolder As String = PrepareInstallation()
+        Try
+            Assert.True(RunCleanup(True))
 
-        Assert.True(RunCleanup(True))
-
-        Assert.True(m_Finished)
-        Assert.False(Pelvera.Windows.Application.Schedule.ScheduleTaskSettings.IsTaskExists(TaskName, False))
-        Assert.False(Support.ProfileManagerBase.IsProfileExists(ProfileName))
-        Assert.False(Directory.Exists(dataFolder))
-        Assert.False(Directory.Exists(Support.Common.CurrentPathofAppData()))
+            Assert.True(m_Finished)
+            Assert.False(Pelvera.Windows.Application.Schedule.ScheduleTaskSettings.IsTaskExists(TaskName, False))
+            Assert.False(Support.ProfileManagerBase.IsProfileExists(ProfileName))
+            Assert.False(Directory.Exists(dataFolder))
+            Assert.False(Directory.Exists(Support.Common.CurrentPathofAppData()))
+        Finally
+            RemoveInstallation(dataFolder)
+        End Try
     End Sub
 
     <Fact>
@@ -85,12 +102,7 @@ Public Class UninstallTests
             Assert.True(Support.ProfileManagerBase.IsProfileExists(ProfileName))
             Assert.True(File.Exists(Path.Combine(dataFolder, "Exports", "report.csv")))
         Finally
-            Dim scheduler As Object = CreateObject("EVRENOScheduleMgr.JobScheduler")
-            scheduler.ScheduleHandle = "EVRENOScheduleMgrLIB_1286"
-            scheduler.DeleteTask(TaskName)
-            Pelvera.Windows.Management.StoredCredential.Delete(ProfileName, Pelvera.Windows.Management.StoredCredentialType.DomainPassword)
-            Directory.Delete(dataFolder, True)
-            Directory.Delete(Support.Common.CurrentPathofAppData(), True)
+            RemoveInstallation(dataFolder)
         End Try
     End Sub
 

@@ -40,4 +40,26 @@ Public Class WizardTests
         End Using
     End Sub
 
+    ''' <summary>The custom LDAP query wizard of the main window, from its first view to its last.</summary>
+    <Fact>
+    Public Sub CustomQueryWizardWalksFromObjectSelectionToFieldSelection()
+        Dim settings As New Reporting.ReportSettings2
+        Using panel As New System.Windows.Forms.Panel
+            Dim navigator As New WizardUI.WizardNavigator(panel, settings, Nothing)
+            Dim titles As New List(Of String)
+            AddHandler navigator.ViewActivated, Sub(sender, e) titles.Add(e.View.Title)
+            navigator.StartNavigation()
+
+            Dim objectSelection = CType(navigator.CurrentView, ObjectSelectionUI.ObjectSelectionView)
+            objectSelection.txtReportName.Text = "Wizard Test Query"
+            Assert.True(navigator.Navigate("next"))
+            Assert.Equal("Wizard Test Query", settings.CustomQueryName)
+            Assert.True(navigator.Navigate("next"))
+
+            Assert.IsType(Of Reporting.FieldSelectionView)(navigator.CurrentView)
+            Assert.Equal(String.Empty, navigator.NextViewName)
+            Assert.Equal(New String() {"Report Name && Scope", "Report criteria (Optional)", "Field Selection"}, titles.ToArray())
+        End Using
+    End Sub
+
 End Class

@@ -52,9 +52,6 @@ Public Class Main
                    ByRef ExportSettings As Object, ByVal ReportHeaders As Dictionary(Of String, String), ByVal EvalRecordCount As Integer)
         Initialize(ProductLongName, ProductVersion, ErrorLogFileName, IsEval, ReportName, ReportHeaders, EvalRecordCount)
         Try
-            If Not Directory.Exists(ExportPath) Then
-                Directory.CreateDirectory(ExportPath)
-            End If
             ExportSettings = CreateExporter(ExportFormat, Path.Combine(ExportPath, ReportName & "." & LCase(ExportFormat)))
         Catch ex As Exception
             WriteToLog(Err.Number, ex.Message, CLS_NAME, "New")

@@ -58,8 +58,9 @@ Namespace WindowsTaskScheduler
             File.Delete(TaskFile(taskName))
         End Sub
 
-        ''' <summary>True while a process runs the task's application with the task's parameters.</summary>
+        ''' <summary>True while a process runs the task's application with the task's parameters; False for no such task.</summary>
         Public Function IsRunning(ByVal taskName As String) As Boolean
+            If Not File.Exists(TaskFile(taskName)) Then Return False
             Dim values As Dictionary(Of String, String) = Read(taskName)
             Dim application As String = Nothing
             If Not values.TryGetValue("ApplicationName", application) OrElse application = "" OrElse Not Directory.Exists("/proc") Then Return False

@@ -77,6 +77,8 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
         End Function
 
         Private Function FontChangeStyle(ByVal font As Font, ByVal style As FontStyle, ByVal isSet As Boolean) As Font
+            ' A control or tree node without a font of its own (Nothing) shows the default font.
+            If font Is Nothing Then font = System.Windows.Forms.Control.DefaultFont
             Dim newStyle As FontStyle = If(isSet, font.Style Or style, font.Style And Not style)
             Return New Font(font, newStyle)
         End Function

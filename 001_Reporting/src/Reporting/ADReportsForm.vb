@@ -127,14 +127,14 @@ Partial Friend Class ADReportsForm
     ' The report ID is the key of the selected report tab.
     Public ReadOnly Property CurrentReportID() As String
         Get
-            If tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
+            If tabReportTabs1.TabPages.Count = 0 OrElse tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
             Return tabReportTabs1.SelectedTab.Name
         End Get
     End Property
 
     Public ReadOnly Property SelectedTab() As String
         Get
-            If tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
+            If tabReportTabs1.TabPages.Count = 0 OrElse tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
             Return tabReportTabs1.SelectedTab.Text
         End Get
     End Property

@@ -96,14 +96,14 @@ Partial Friend Class InsightReportForm
     ' The insight report ID is the key of the "Insight Summary" tab, for example "UserInsightReport".
     Public ReadOnly Property CurrentReportID() As String
         Get
-            If tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
+            If tabReportTabs1.TabPages.Count = 0 OrElse tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
             Return tabReportTabs1.SelectedTab.Name
         End Get
     End Property
 
     Public ReadOnly Property SelectedTab() As String
         Get
-            If tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
+            If tabReportTabs1.TabPages.Count = 0 OrElse tabReportTabs1.SelectedTab Is Nothing Then Return String.Empty
             Return tabReportTabs1.SelectedTab.Text
         End Get
     End Property

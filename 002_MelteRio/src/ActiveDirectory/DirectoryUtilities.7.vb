@@ -454,8 +454,8 @@ ErrorHandler:
                           ByRef strAccountName As Object, _
                           ByRef strAccountType As Object) As Boolean
 
-        Dim strSIDName As String
-        Dim strDomainName As String
+        Dim strSIDName As String = "" ' Mono cannot pass Nothing through a ByVal String of a Declare
+        Dim strDomainName As String = ""
         Dim lngResult As Integer
         Dim sngSIDType As Short
 

@@ -24,6 +24,8 @@ Friend Class CleanupWizardForm
 
    <STAThread()> _
    Public Shared Function Main() As Integer
+      ' Errors go to the data folder until the cleanup removes it.
+      Pelvera.Windows.Application.Logging.ErrorLog.ActiveErrorLogWriter.ErrorLogPath = EVRENOManager60.Support.Common.RetrieveDataFromConfiguration()
       Application.EnableVisualStyles()
       Dim wizard As New CleanupWizardForm
       Application.Run(wizard)
