@@ -5,5 +5,5 @@ cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive
 apt-get update
 apt-get install -y --no-install-recommends mono-complete libgdiplus xvfb xauth fonts-dejavu-core \
-    libsqlite3-0 slapd ldap-utils matchbox-window-manager
+    libsqlite3-0 slapd ldap-utils matchbox-window-manager gcc libc6-dev
 dotnet restore EVRENO.sln

@@ -17,11 +17,17 @@ matchbox-window-manager -use_titlebar no >/dev/null 2>&1 & pids+=($!)
 # The AD stand-in (slapd with the test domain corp.test); the tests connect to the server name it prints.
 EVR_LDAP_SERVER="$(bash stubs/ldap/start-slapd.sh)"; export EVR_LDAP_SERVER
 dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
+# Each test class runs in a test host of its own: the forms, the display and the program's globals
+# don't carry over from one class to the next.
 log=$(mktemp)
 rc=0
-dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" --blame-hang-timeout 10m "$@" | tee "$log" || rc=$?
-passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | tail -1)
-failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | tail -1)
+classes=${TEST_CLASSES:-$(grep -l "<Fact" tests/*.vb | xargs -n1 basename | sed 's/\.vb$//')}
+for class in $classes; do
+    dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
+        --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" | tee -a "$log" || rc=$?
+done
+passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
+failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 echo "${passed:-0} passed, ${failed:-0} failed"
 rm -f "$log"
 exit $rc

@@ -100,18 +100,10 @@ Public Class SmallPartsTests
         Dim folder As String = NewFolder()
         ExportUsers(folder, "CSV", False, 10, "Monday", {"alice", "bob"})
         ExportUsers(folder, "CSV", False, 10, "Tuesday", {"alice", "carol"})
-        Dim result As DataTable = Nothing
-        Dim worker As New Threading.Thread(
-            Sub()
-                Dim settings As Object = Nothing
-                Dim comparer As New Pelvera.CompareReports.ReportComparer("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), Path.Combine(folder, "Monday.csv"), Path.Combine(folder, "Tuesday.csv"), New List(Of String) From {"Report Name", "Source"}, settings)
-                comparer.CompareReportsUsingMDB(settings, "EVRENOCompareReports.ark")
-                result = comparer.CollectResultDataFromMDB()
-            End Sub)
-        worker.IsBackground = True
-        worker.SetApartmentState(Threading.ApartmentState.STA)
-        worker.Start()
-        Assert.True(worker.Join(60000), "The comparison's progress window was not activated; is a window manager running?")
+        Dim settings As Object = Nothing
+        Dim comparer As New Pelvera.CompareReports.ReportComparer("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), Path.Combine(folder, "Monday.csv"), Path.Combine(folder, "Tuesday.csv"), New List(Of String) From {"Report Name", "Source"}, settings)
+        comparer.CompareReportsUsingMDB(settings, "EVRENOCompareReports.ark")
+        Dim result As DataTable = comparer.CollectResultDataFromMDB()
 
         Assert.Equal({"Added|carol|Sales", "Deleted|bob|Sales"}, result.Rows.Cast(Of DataRow)().Select(Function(row) String.Join("|", row.ItemArray)))
     End Sub

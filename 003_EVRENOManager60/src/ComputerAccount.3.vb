@@ -172,9 +172,9 @@ Partial Public Class ComputerAccount
 
         If Not IsNothing(objInsightParam) Then
             strEnumDBName = GetDbName()
-            ' Takes the file name after the last backslash, e.g. "C:\Data\Site.db" gives
-            ' "Site.db". With no backslash the whole string is kept.
-            strComputerAccountName = Strings.Mid(strEnumDBName, InStrRev(strEnumDBName, "\") + 1)
+            ' Takes the file name after the last directory separator, e.g. "C:\Data\Site.db" gives
+            ' "Site.db". With no separator the whole string is kept.
+            strComputerAccountName = Strings.Mid(strEnumDBName, InStrRev(strEnumDBName, IO.Path.DirectorySeparatorChar) + 1)
 
             intPrimaryReportsCount = 0
             bLogContinueDataCollection = False

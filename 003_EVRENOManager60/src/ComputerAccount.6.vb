@@ -261,9 +261,9 @@ Partial Public Class ComputerAccount
 
     End Function
     'Purpose : Returns the Quick Report names available for Computer object
-    'Inputs  : None
+    'Inputs  : The host, domain and credentials that the callers pass; the list does not depend on them
     'Outputs : String
-    Public ReadOnly Property GetQuickReportNames() As String()
+    Public ReadOnly Property GetQuickReportNames(Optional ByVal strHostName As String = "", Optional ByVal strDomainName As String = "", Optional ByVal strUserName As String = "", Optional ByVal strPassword As String = "") As String()
         Get
             ' Returns the Quick report names for computer object
             Dim allowedRptNames As String() = Nothing

@@ -191,9 +191,9 @@ Partial Public Class Group
 
         If Not IsNothing(e) Then
             sServerName = GetDbName()
-            ' Keeps the text after the last backslash of the database path, so "C:\Data\Rep.mdb"
-            ' gives "Rep.mdb". With no backslash InStrRev returns 0 and the whole path is kept.
-            sShortReportName = Mid(sServerName, InStrRev(sServerName, "\") + 1)
+            ' Keeps the text after the last directory separator of the database path, so "C:\Data\Rep.mdb"
+            ' gives "Rep.mdb". With no separator InStrRev returns 0 and the whole path is kept.
+            sShortReportName = Mid(sServerName, InStrRev(sServerName, IO.Path.DirectorySeparatorChar) + 1)
             nCollectedCount = 0
             bUserRespRecd = False
             For i = 0 To UBound(e)

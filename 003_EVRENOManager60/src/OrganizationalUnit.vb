@@ -1301,7 +1301,7 @@ ErrHandler:
             ' Takes the file-name part of the project database path, e.g. "C:\Reports\Project.ark"
             ' gives "Project.ark". Despite its name, it is passed to Collect as the database name,
             ' not as a domain.
-            strDomainName = Mid(strDBPath, InStrRev(strDBPath, "\", -1, CompareMethod.Binary) + 1)
+            strDomainName = Mid(strDBPath, InStrRev(strDBPath, IO.Path.DirectorySeparatorChar, -1, CompareMethod.Binary) + 1)
 
             intResultCount = 0
             ' At most one prompt is shown per run. Once this flag is set, later primary reports

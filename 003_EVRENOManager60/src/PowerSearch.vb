@@ -890,7 +890,7 @@ CollectData:
                                                            .InactiveDuration, _
                                                            CInt(.InactiveDenomination), _
                                                            ReportDatabaseUtilities.Quotes(fieldsList), _
-                                                           "08.5.00"), , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
+                                                           ReportDatabaseUtilities.Quotes("08.5.00")), , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
                         'enter the Permission data into db 
                         For Each permission In .SelectedPermissionsInfo
                             For Each permission_details In permission.colPermissionDetails

@@ -160,8 +160,8 @@ Partial Public Class User
         If Not IsNothing(pArrAttributes) Then
             vDBName = GetDbName()
             ' File name part of the database path. For example, "C:\Data\x.mdb" gives "x.mdb".
-            ' With no backslash, the whole path is kept.
-            vBaseName = Mid(vDBName, InStrRev(vDBName, "\") + 1)
+            ' With no directory separator, the whole path is kept.
+            vBaseName = Mid(vDBName, InStrRev(vDBName, IO.Path.DirectorySeparatorChar) + 1)
 
             vUBound1 = UBound(pArrAttributes)
             For vIndex1 = 0 To vUBound1

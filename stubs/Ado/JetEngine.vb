@@ -73,9 +73,20 @@ Namespace Ado
             Return ""
         End Function
 
-        ' SQLite opens files itself, out of reach of MONO_IOMAP, so Windows separators are mapped here.
+        ' SQLite opens files itself, out of reach of MONO_IOMAP, so Windows separators are mapped here,
+        ' and so is the case of the file name, which Windows ignores ("host-Qcustom-x.ark" opens the
+        ' file made as "host-QCustom-x.ark").
         Friend Function NativePath(ByVal strPath As String) As String
             If IO.Path.DirectorySeparatorChar = "/"c Then strPath = strPath.Replace("\"c, "/"c)
+            Dim strDir As String = IO.Path.GetDirectoryName(strPath)
+            If Not String.IsNullOrEmpty(strDir) AndAlso IO.Directory.Exists(strDir) Then
+                Dim strNames As String() = IO.Directory.GetFiles(strDir).Select(Function(f) IO.Path.GetFileName(f)).ToArray()
+                If Not strNames.Contains(IO.Path.GetFileName(strPath)) Then
+                    For Each strName As String In strNames
+                        If String.Equals(strName, IO.Path.GetFileName(strPath), StringComparison.OrdinalIgnoreCase) Then Return IO.Path.Combine(strDir, strName)
+                    Next
+                End If
+            End If
             Return strPath
         End Function
 

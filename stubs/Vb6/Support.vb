@@ -4,7 +4,37 @@ Namespace Microsoft.VisualBasic.Compatibility.VB6
     Public Module Support
         Private Const TwipsPerPixel As Single = 15.0F
 
+        ' VB6's Format: text that reads as a number or a date is formatted as one, and in a date
+        ' style "m" is the month (the minute only right after an hour, "n" is the minute), as
+        ' the letters of a date style are read without regard to case.
         Public Function Format(ByVal expression As Object, Optional ByVal style As String = "") As String
+            If TypeOf expression Is String AndAlso style <> "" Then
+                If IsNumeric(expression) Then
+                    expression = CDbl(expression)
+                ElseIf IsDate(expression) Then
+                    expression = CDate(expression)
+                End If
+            End If
+            If TypeOf expression Is Date AndAlso style <> "" Then
+                Dim sbStyle As New System.Text.StringBuilder
+                Dim blnAfterHour As Boolean = False
+                For Each chr As Char In style
+                    Select Case chr
+                        Case "m"c, "M"c
+                            sbStyle.Append(If(blnAfterHour, "m"c, "M"c))
+                        Case "n"c, "N"c
+                            sbStyle.Append("m"c)
+                        Case Else
+                            sbStyle.Append(chr)
+                            If Char.ToLower(chr) = "h"c Then
+                                blnAfterHour = True
+                            ElseIf Char.IsLetter(chr) Then
+                                blnAfterHour = False
+                            End If
+                    End Select
+                Next
+                style = sbStyle.ToString()
+            End If
             Return Strings.Format(expression, style)
         End Function
 

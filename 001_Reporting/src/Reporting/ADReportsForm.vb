@@ -27,6 +27,7 @@ Partial Friend Class ADReportsForm
     Private mstrReportSQLQuery As String
     Private mstrReportViewerSQLQuery As String
     Private mblnIsLoading As Boolean
+    Private mblnLoaded As Boolean
 
     'Filters of this window; a new window of the same report gets a copy of them.
     Private mcolFilterItems As New Collection
@@ -201,8 +202,11 @@ Partial Friend Class ADReportsForm
     Private Sub ADReportsForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim objNodes() As TreeNode
 
+        ' Mono raises Load a second time for a form whose MdiParent is set in Load; that run is skipped.
+        If mblnLoaded Then Exit Sub
+        mblnLoaded = True
         Me.MdiParent = MainForm
-        Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("objectreports")).GetHicon)
+        Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon)
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
         tbrReport.ImageList = MainForm.img16by16
         refreshdata.ImageKey = "Refreshdata"

@@ -24,6 +24,7 @@ Partial Friend Class InsightReportForm
     Private mstrReportSQLQuery As String
     Private mstrReportViewerSQLQuery As String
     Private mblnIsLoading As Boolean
+    Private mblnLoaded As Boolean
 
     'The insight items of the selected AD object, filled by the report class's Collect.
     Private mvarInsightReportItemObjects As Object
@@ -170,6 +171,9 @@ Partial Friend Class InsightReportForm
     Private Sub InsightReportForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim objNodes() As TreeNode
 
+        ' Mono raises Load a second time for a form whose MdiParent is set in Load; that run is skipped.
+        If mblnLoaded Then Exit Sub
+        mblnLoaded = True
         Me.MdiParent = MainForm
         Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon)
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid

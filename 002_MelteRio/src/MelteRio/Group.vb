@@ -134,7 +134,7 @@ Partial Public Class Group
     ''' This only stores the array. The function returns Nothing.
     ''' </summary>
     Function PutInsightReportItemObjects(objArrayofObjects As Object) As Object
-        objInsightReportDataObjects = objArrayofObjects
+        _reportOptionArray = objArrayofObjects
 
     End Function
 

@@ -4,6 +4,7 @@
 ' ADsPath, Parent, GUID, Filter and the enumeration of a container's children). It reads the
 ' directory through System.DirectoryServices and hands values back in ADSI's types: Integer8
 ' attributes as IADsLargeInteger, generalized times as dates, objectGUID and objectSid as bytes.
+' Of the WinNT provider it binds domain users ("WinNT://server/name,user"), for their userFlags.
 ' VB's GetObject binds a moniker through COM, which Mono lacks, so this file is compiled into each
 ' project that binds LDAP paths; its GetObject, a member of the project's root namespace, wins over
 ' Microsoft.VisualBasic's. Any other moniker goes on to Microsoft.VisualBasic's GetObject.
@@ -17,6 +18,8 @@ Friend Module AdsiBinding
         If [Class] Is Nothing AndAlso PathName IsNot Nothing Then
             If String.Equals(PathName, "LDAP:", StringComparison.OrdinalIgnoreCase) Then Return New AdsLdapNamespace()
             If AdsObject.IsLdapPath(PathName) Then Return New AdsObject(PathName, Nothing, Nothing)
+            If String.Equals(PathName, "WinNT:", StringComparison.OrdinalIgnoreCase) Then Return New AdsWinNTNamespace()
+            If AdsWinNTUser.IsUserPath(PathName) Then Return New AdsWinNTUser(PathName, Nothing, Nothing)
         End If
         Return Microsoft.VisualBasic.Interaction.GetObject(PathName, [Class])
     End Function
@@ -26,6 +29,85 @@ End Module
 Friend Class AdsLdapNamespace
     Public Function OpenDSObject(ByVal lpszDNName As String, ByVal lpszUserName As String, ByVal lpszPassword As String, ByVal lnReserved As Integer) As Object
         Return New AdsObject(lpszDNName, lpszUserName, lpszPassword)
+    End Function
+End Class
+
+''' <summary>The "WinNT:" namespace object, which binds with other credentials.</summary>
+Friend Class AdsWinNTNamespace
+    Public Function OpenDSObject(ByVal lpszDNName As String, ByVal lpszUserName As String, ByVal lpszPassword As String, ByVal lnReserved As Integer) As Object
+        Return New AdsWinNTUser(lpszDNName, lpszUserName, lpszPassword)
+    End Function
+End Class
+
+''' <summary>
+''' A domain user bound through the WinNT provider, "WinNT://server/samAccountName,user": the account
+''' is looked up by its sAMAccountName in the server's default naming context. Its userFlags are the
+''' account's userAccountControl with the bits that the WinNT provider works out itself: locked out
+''' (0x10) while lockoutTime is within the domain's lockoutDuration, and password expired (0x800000)
+''' when pwdLastSet is 0 or older than the domain's maxPwdAge, unless the password never expires.
+''' </summary>
+Friend Class AdsWinNTUser
+    Private Const NERR_UserNotFound As Integer = &H800708AD
+    Private Const E_ADS_PROPERTY_NOT_FOUND As Integer = &H8000500D
+    Private Const UF_LOCKOUT As Integer = &H10
+    Private Const UF_DONT_EXPIRE_PASSWD As Integer = &H10000
+    Private Const UF_PASSWORD_EXPIRED As Integer = &H800000
+
+    Private ReadOnly _user As AdsObject
+    Private ReadOnly _domain As AdsObject
+
+    Friend Shared Function IsUserPath(ByVal path As String) As Boolean
+        Return Regex.IsMatch(path, "^WinNT://[^/]+/[^/,]+,user$", RegexOptions.IgnoreCase)
+    End Function
+
+    Friend Sub New(ByVal path As String, ByVal user As String, ByVal password As String)
+        Dim m As Match = Regex.Match(path, "^WinNT://([^/]+)/([^/,]+),user$", RegexOptions.IgnoreCase)
+        Dim strServer As String = m.Groups(1).Value
+        Dim strDomainDN As String = CStr(New AdsObject("LDAP://" & strServer & "/RootDSE", user, password).Get("defaultNamingContext"))
+        Dim objSearchRoot As DirectoryEntry = If(String.IsNullOrEmpty(user), New DirectoryEntry("LDAP://" & strServer & "/" & strDomainDN), New DirectoryEntry("LDAP://" & strServer & "/" & strDomainDN, user, password, AuthenticationTypes.Secure))
+        Dim strName As String = Regex.Replace(m.Groups(2).Value, "[*()\\]", Function(c) "\" & AscW(c.Value(0)).ToString("x2"))
+        Dim objResult As SearchResult
+        Using objSearcher As New DirectorySearcher(objSearchRoot, "(&(objectClass=user)(sAMAccountName=" & strName & "))", New String() {"distinguishedName"})
+            objResult = objSearcher.FindOne()
+        End Using
+        If objResult Is Nothing Then Throw New COMException("The user name could not be found.", NERR_UserNotFound)
+        _user = New AdsObject("LDAP://" & strServer & "/" & CStr(objResult.Properties("distinguishedName")(0)), user, password)
+        _domain = New AdsObject("LDAP://" & strServer & "/" & strDomainDN, user, password)
+    End Sub
+
+    Public Sub GetInfoEx(ByVal vProperties As Object, ByVal lnReserved As Integer)
+        _user.GetInfo()
+    End Sub
+
+    Public Function [Get](ByVal bstrName As String) As Object
+        If Not String.Equals(bstrName, "userFlags", StringComparison.OrdinalIgnoreCase) Then
+            Throw New COMException("The directory property cannot be found in the cache.", E_ADS_PROPERTY_NOT_FOUND)
+        End If
+        Dim intFlags As Integer = CInt(_user.Get("userAccountControl"))
+        Dim lngNow As Long = DateTime.UtcNow.ToFileTimeUtc()
+        Dim lngLockoutTime As Long = Integer8Of(_user, "lockoutTime")
+        If lngLockoutTime <> 0 AndAlso lngLockoutTime + Math.Abs(Integer8Of(_domain, "lockoutDuration")) > lngNow Then
+            intFlags = intFlags Or UF_LOCKOUT
+        End If
+        If (intFlags And UF_DONT_EXPIRE_PASSWD) = 0 Then
+            Dim lngPwdLastSet As Long = Integer8Of(_user, "pwdLastSet")
+            Dim lngMaxPwdAge As Long = Math.Abs(Integer8Of(_domain, "maxPwdAge"))
+            If lngPwdLastSet = 0 OrElse (lngMaxPwdAge <> 0 AndAlso lngPwdLastSet + lngMaxPwdAge < lngNow) Then
+                intFlags = intFlags Or UF_PASSWORD_EXPIRED
+            End If
+        End If
+        Return intFlags
+    End Function
+
+    ''' <summary>An Integer8 attribute as a number; an unset one counts as 0.</summary>
+    Private Shared Function Integer8Of(ByVal objEntry As AdsObject, ByVal strName As String) As Long
+        Dim objValue As ActiveDs.IADsLargeInteger
+        Try
+            objValue = CType(objEntry.Get(strName), ActiveDs.IADsLargeInteger)
+        Catch ex As COMException
+            Return 0
+        End Try
+        Return (CLng(objValue.HighPart) << 32) Or (CLng(objValue.LowPart) And &HFFFFFFFFL)
     End Function
 End Class
 

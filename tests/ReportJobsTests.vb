@@ -1,0 +1,154 @@
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' Object, insight and built-in object reports (001), each run as the main
+''' window's handler runs it after the licence check, down through 003 and 002, against the AD
+''' and Jet stand-ins.
+''' </summary>
+<Collection("DataFolder")>
+Public Class ReportJobsTests
+    Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+
+    ''' <summary>The data folder and its stores, as the program's start-up makes them, and a connection of the current user to the test domain.</summary>
+    Private Shared Function NewConnection() As String
+        IO.Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
+        StartupHelpers.InitializeADEnv()
+        Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+    End Function
+
+    ''' <summary>Every cell of the grid, as the user sees it.</summary>
+    Private Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
+        Dim lstCells As New List(Of String)
+        For Each objRow As DataGridViewRow In grid.Rows
+            For Each objCell As DataGridViewCell In objRow.Cells
+                lstCells.Add(CStr(objCell.FormattedValue))
+            Next
+        Next
+        Return lstCells
+    End Function
+
+    ''' <summary>
+    ''' Answers the program's message boxes while it waits on them, as the user does: the button
+    ''' with the given text is clicked. Returns the timer, to be disposed when the step is done.
+    ''' </summary>
+    Private Shared Function AnswerPrompts(ByVal answer As String) As Timer
+        Dim objTimer As New Timer With {.Interval = 200}
+        AddHandler objTimer.Tick,
+            Sub()
+                For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                    If objOpen.Modal Then
+                        Dim objButton As Button = objOpen.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = answer)
+                        If objButton IsNot Nothing Then
+                            objButton.PerformClick()
+                        End If
+                    End If
+                Next
+            End Sub
+        objTimer.Start()
+        Return objTimer
+    End Function
+
+    ''' <summary>The values of two columns of each grid row, joined by "|".</summary>
+    Private Shared Function GridPairs(ByVal grid As DataGridView, ByVal first As String, ByVal second As String) As List(Of String)
+        Dim lstPairs As New List(Of String)
+        For Each objRow As DataGridViewRow In grid.Rows
+            lstPairs.Add(CStr(objRow.Cells(grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.HeaderText = first).Index).FormattedValue) & "|" &
+                         CStr(objRow.Cells(grid.Columns.Cast(Of DataGridViewColumn).First(Function(c) c.HeaderText = second).Index).FormattedValue))
+        Next
+        Return lstPairs
+    End Function
+
+    ''' <summary>
+    ''' Object Reports, Groups › Members: the window opened for the action pane's Groups node, as
+    ''' mnuFileNewReport_Click opens it after the domain selection, then the Members tab chosen.
+    ''' </summary>
+    <Fact>
+    Public Sub ObjectReportOfGroupMembersListsEachMemberOfEachGroup()
+        Dim strConnectionID As String = NewConnection()
+        Using objForm As New ADReportsForm
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentHostName = Server
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.ActionPaneNodeKey = "groups|corp.test"
+            objForm.Show()
+            objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupReport2")
+
+            Dim lstMembers As List(Of String) = GridPairs(objForm.grdReportData, "Object Name", "Members")
+            Assert.Contains("Sales Team|Alice Archer", lstMembers)
+            Assert.Contains("Sales Team|Bob Baker", lstMembers)
+            Assert.Contains("Dev Team|Carol Chen", lstMembers)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Insight Reports of Groups: the window opened for the action pane's Groups node, as
+    ''' mnuFileNewInsightReport_Click opens it. The user agrees to collect the group reports that
+    ''' the summary rests on; the one tab then summarises the test domain's eight groups.
+    ''' </summary>
+    <Fact>
+    Public Sub InsightReportOfGroupsSummarisesTheGroups()
+        Dim strConnectionID As String = NewConnection()
+        Using objForm As New InsightReportForm
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentHostName = Server
+            objForm.ActionPaneNodeKey = "users|corp.test"
+            Using objAnswer As Timer = AnswerPrompts("Yes")
+                objForm.Show()
+            End Using
+
+            Console.WriteLine("UGRID " & String.Join("|", GridText(objForm.grdReportData)))
+            Dim lstItems As List(Of String) = GridText(objForm.grdReportData)
+            Assert.Contains("Total number of Groups: 8", lstItems)
+            Assert.Contains("Number of Domain local groups: 2", lstItems)
+            Assert.Contains("Number of Distribution groups: 1", lstItems)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Built-in Object Reports, Users › Disabled User accounts: the steps of OpenBuiltinObjectReport.
+    ''' The selection dialog starts on the last connection with the action pane's report chosen, and
+    ''' its OK fills the selection; the report window is then opened and collected with it (here
+    ''' without the MDI parent, which the tests don't show).
+    ''' </summary>
+    <Fact>
+    Public Sub BuiltinObjectReportOfDisabledUsersListsTheDisabledAccount()
+        NewConnection()
+        ' The built-in reports' store, as the main window makes it when it loads its action pane.
+        Dim objStore As New EVRENOManager60.ADObjectInfoBase()
+        objStore.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+        objStore.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
+        objStore.CheckDB("BuiltinReports")
+        Dim strDomainName As String = Nothing, strHostName As String = Nothing, strConnectionID As String = Nothing
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomainName, strHostName, strConnectionID)
+        Dim objSelection As New EVRENO.BuiltinReportSelInfo()
+        objSelection.ConnectionObjectID = strConnectionID
+        objSelection.TargetServerName = strHostName
+        Using dlgSel As New BuiltinReportWindowForm
+            dlgSel.ReportSelectionInfoObject = objSelection
+            dlgSel.ActionPaneNodeKey = "BRUserReportItem8"
+            dlgSel.Show()
+            dlgSel.cmdOK.PerformClick()
+        End Using
+        Assert.False(objSelection.IsDialogCanceled)
+
+        Using objForm As New BuiltinReportForm
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
+            objForm.BuiltinReportItemObject = objSelection.BuiltReportItemObject
+            objForm.CurrentDomainName = strDomainName
+            objForm.CurrentReportName = objSelection.BuiltReportItemObject.ReportName
+            objForm.CurrentHostName = objSelection.TargetServerName
+            objForm.CurrentADObjectDisplayName = objSelection.ADObjectDisplayName
+            objForm.CurrentADObjectClassName = objSelection.ADObjectClassName
+            objForm.Show()
+            objForm.Refresh()
+            objForm.CollectData(False)
+
+            Dim lstAccounts As List(Of String) = GridPairs(objForm.grdReportData, "Object Name", "Account is disabled")
+            Assert.Equal(New String() {"Carol Chen|True", "krbtgt|True"}, lstAccounts.OrderBy(Function(a) a, StringComparer.Ordinal).ToArray())
+        End Using
+    End Sub
+
+End Class

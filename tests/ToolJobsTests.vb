@@ -1,0 +1,317 @@
+Imports System.IO
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' The main window's tool jobs (AD Summary, Power Export, the scheduled tasks manager, export of
+''' the active report and Connect As), each run as its menu handler runs it after the licence
+''' check, against the AD and Jet stand-ins.
+''' </summary>
+<Collection("DataFolder")>
+Public Class ToolJobsTests
+    Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+
+    ''' <summary>The connection that the connection dialog leaves for the test domain.</summary>
+    Private Shared Function ConnectToTestDomain() As String
+        ' The data folder and its databases, which the program's startup makes.
+        Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
+        StartupHelpers.CreateDefaultADDatabases()
+        ReportConstants.gobjConnectionMGR = New ConnectionManager
+        Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+    End Function
+
+    Private Shared Function GridCells(ByVal grid As DataGridView) As List(Of String)
+        Dim lstCells As New List(Of String)
+        For Each objRow As DataGridViewRow In grid.Rows
+            lstCells.Add(String.Join("|", objRow.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.FormattedValue))))
+        Next
+        Return lstCells
+    End Function
+
+    ''' <summary>
+    ''' AD Summary (mnuFileNewADSummary): the window opens on the last connection, as
+    ''' OpenADSummaryReport opens it, and the Domain node gives the counts of the domain.
+    ''' </summary>
+    <Fact>
+    Public Sub ADSummaryOfTheDomainCountsItsUsersAndGroups()
+        Dim strDomain As String = String.Empty
+        Dim strHost As String = String.Empty
+        Dim strConnectionID As String = String.Empty
+        ConnectToTestDomain()
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+
+        Using objForm As New EVRENO.frmADSummary
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.CurrentHostName = strHost
+            objForm.CurrentDomainName = strDomain
+            objForm.Show()
+            Application.DoEvents()
+            objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("domain")
+
+            Dim lstRows = GridCells(objForm.grdReportData)
+            Assert.Contains("Total number of Users|5", lstRows)
+            Assert.Contains("Total number of Groups|8", lstRows)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Connect As (mnuFileConnectAs): the dialog on the active report's connection binds the
+    ''' account typed, here the logged-on account of the domain, and the connection takes it.
+    ''' </summary>
+    <Fact>
+    Public Sub ConnectAsStoresTheAccountOnTheReportsConnection()
+        Dim objConnection As ReportPropertyStore = Nothing
+        Dim strUserDomain As String = Environment.GetEnvironmentVariable("USERDOMAIN")
+        Dim strUser As String = Environment.GetEnvironmentVariable("USERNAME")
+        Dim strConnectionID As String = ConnectToTestDomain()
+        Assert.True(ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionID, objConnection))
+        objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus, ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected)
+
+        ' The account of the Windows logon, which the dialog binds as the current user.
+        Environment.SetEnvironmentVariable("USERDOMAIN", "corp.test")
+        Environment.SetEnvironmentVariable("USERNAME", "alice")
+        Try
+            Using objForm As New ConnectAsForm
+                objForm.gUserContextInfoEx = objConnection
+                objForm.Show()
+                Application.DoEvents()
+                Assert.Equal(Server, objForm.cboDCName.Text)
+                objForm.txtUserName.Text = "CORP\alice"
+                objForm.txtPassword.Text = "Passw0rd!"
+                objForm.cmdSave.PerformClick()
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("USERDOMAIN", strUserDomain)
+            Environment.SetEnvironmentVariable("USERNAME", strUser)
+        End Try
+
+        Assert.Equal("CORP\alice", objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
+        Assert.Equal(1, CInt(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption)))
+        Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
+    End Sub
+
+    ''' <summary>
+    ''' Scheduled tasks (mnuPowerExportScheduledTasks): the manager lists the tasks saved in
+    ''' EVRENOSettings.src with their report type, and deletes the selected one from the task
+    ''' scheduler and the settings once the user confirms.
+    ''' </summary>
+    <Fact>
+    Public Sub ScheduledTasksManagerListsAndDeletesATask()
+        Dim strTask As String = "Nightly summary " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        ConnectToTestDomain()
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"))
+        rs.Open("SELECT * FROM tblScheduleMain WHERE 1=2", cn, 2, 3)
+        rs.AddNew()
+        rs("Task Name").Value = strTask
+        rs("Report Type").Value = 6
+        rs.Update()
+        rs.Close()
+        cn.Close()
+        Dim objScheduler As Object = CreateObject("ARKADSCHEDULEMGR.JobScheduler")
+        objScheduler.ScheduleHandle = "EVRENOScheduleMgrLIB_1286"
+        objScheduler.AddTask(strTask)
+
+        ' The user answers Yes to the question whether to delete the task.
+        Using objTimer As New Timer With {.Interval = 100}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If objOpen.Visible AndAlso objOpen.GetType().Name = "MessageBoxForm" Then
+                                                  Dim objYes As Button = objOpen.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "Yes")
+                                                  If objYes Is Nothing Then objOpen.Close() Else objYes.PerformClick()
+                                              End If
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            Using objForm As New frmSchedule
+                objForm.Show()
+                Dim objItem As ListViewItem = objForm.lvwTasks.Items(strTask)
+                Assert.Equal("6", objItem.SubItems(1).Text)
+                Assert.Equal("Ready", objItem.SubItems(2).Text)
+
+                objItem.Selected = True
+                objForm.cmdDelete.PerformClick()
+                Assert.False(objForm.lvwTasks.Items.ContainsKey(strTask))
+            End Using
+        End Using
+        Assert.False(Pelvera.Windows.Application.Schedule.ScheduleTaskSettings.IsTaskExists(strTask, False))
+    End Sub
+
+    ''' <summary>
+    ''' Power Export of AD Summary reports (mnuPowerExportADSummaryReports): the wizard, opened as
+    ''' ShowNewReportDialog opens it, is stepped through to Finish; the task is saved in
+    ''' EVRENOSettings.src and registered with the task scheduler to run EVRENOSchedule.exe.
+    ''' </summary>
+    <Fact>
+    Public Sub PowerExportSavesTheTaskAndRegistersItWithTheScheduler()
+        Dim strTask As String = "Summary export " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strExportPath As String = Path.Combine(Path.GetTempPath(), "powerexport-" & Guid.NewGuid().ToString("N"))
+        Dim strDomain As String = String.Empty
+        Dim strTarget As String = String.Empty
+        Dim strHost As String = String.Empty
+        ConnectToTestDomain()
+
+        Dim objTask As New ReportTaskState
+        objTask.Mode = "Create"
+        objTask.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedADSummary
+        objTask.IsAzureReport = "False"
+        ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTask)
+        Dim strConnectionID As String = ReportConstants.gobjConnectionMGR.GetLastConnectionID()
+        ReportFunctions.AddNewConnectionFromConnectionID(strConnectionID, strDomain, strTarget, strHost)
+        If String.IsNullOrEmpty(strHost) Then strHost = strConnectionID
+        Dim objSelection As New ReportSelectionInfo
+        objSelection.ConnectionObjectID = strHost
+        objSelection.TargetServerName = strTarget
+
+        ' The user gives the run-as account's password when asked and confirms the message boxes.
+        Using objTimer As New Timer With {.Interval = 100}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              Dim objPassword As PasswordForm = TryCast(objOpen, PasswordForm)
+                                              If objPassword IsNot Nothing AndAlso objPassword.Visible Then
+                                                  objPassword.txtPassword.Text = "Passw0rd!"
+                                                  objPassword.txtConfirmPassword.Text = "Passw0rd!"
+                                                  objPassword.cmdOK.PerformClick()
+                                              End If
+                                              If objOpen.GetType().Name = "MessageBoxForm" Then objOpen.Close()
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            Using objForm As New PowerExportForm
+                objForm.ReportSelectionInfoObject = objSelection
+                objForm.gTaskSettings = objTask
+                objForm.Show()
+                Application.DoEvents()
+                ' Step 1: the Domain summary is checked, as a click on its box checks it and its report.
+                Dim objDomainNode As TreeNode = objForm.tvwReports.Nodes(0)
+                objDomainNode.Checked = True
+                objDomainNode.Nodes(0).Checked = True
+                objForm.tvwReports.SelectedNode = objDomainNode.Nodes(0)
+                ' Step 3, the domain controller of the connection; step 4, the delivery.
+                objForm.cmdNext.PerformClick()
+                objForm.cmdNext.PerformClick()
+                objForm.ChkExport.Checked = True
+                objForm.txtExportPath.Text = strExportPath
+                objForm.MonthlyOption.Checked = True
+                ' Step 5, the schedule (daily, as the defaults have it); step 6, the summary; Finish.
+                objForm.cmdNext.PerformClick()
+                objForm.TxtTaskName.Text = strTask
+                objForm.cmdNext.PerformClick()
+                Assert.Equal("&Finish", objForm.cmdNext.Text)
+                objForm.cmdNext.PerformClick()
+            End Using
+        End Using
+        Assert.False(objTask.TaskError)
+
+        Dim lstSaved As New List(Of String)
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"))
+        For Each strQuery As String In New String() {"SELECT [Task Name], [Report Type] AS [Value] FROM tblScheduleMain",
+                                                     "SELECT [Task Name], [Report ID] AS [Value] FROM tblScheduledReports",
+                                                     "SELECT [Task Name], [Host Name] AS [Value] FROM tblScheduledHosts",
+                                                     "SELECT [Task Name], [Export Path] AS [Value] FROM tblExportSettings",
+                                                     "SELECT [Task Name], [Export Format] AS [Value] FROM tblExportSettings"}
+            rs.Open(strQuery, cn, 0, 1)
+            Do While Not rs.EOF
+                If CStr(rs("Task Name").Value) = strTask Then lstSaved.Add(CStr(rs("Value").Value))
+                rs.MoveNext()
+            Loop
+            rs.Close()
+        Next
+        cn.Close()
+        Assert.Equal({"6", "DomainSummary", Server, strExportPath, "CSV"}, lstSaved.ToArray())
+
+        ' The task scheduler runs the task runner with the task's name.
+        Dim dicJob As Dictionary(Of String, String) = WindowsTaskScheduler.TaskFolder.Read(strTask)
+        Assert.EndsWith("EVRENOSchedule.Exe", dicJob("ApplicationName"), StringComparison.OrdinalIgnoreCase)
+        Assert.Equal(ChrW(34) & strTask & ChrW(34), dicJob("Parameters"))
+        Assert.Equal(Today.ToString("MM/dd/yyyy"), dicJob("Schedule1.StartDate"))
+        WindowsTaskScheduler.TaskFolder.Delete(strTask)
+    End Sub
+
+    ''' <summary>
+    ''' Export of the active report (mnuFileExport): the AD Summary window's Organizational Units
+    ''' report is exported as mnuFileExport_Click has the window export it, to the file that the
+    ''' user names in the save dialog.
+    ''' </summary>
+    <Fact>
+    Public Sub ExportOfTheActiveReportWritesItsRowsToTheChosenFile()
+        Dim strDomain As String = String.Empty
+        Dim strHost As String = String.Empty
+        Dim strConnectionID As String = String.Empty
+        Dim strFile As String = Path.Combine(Path.GetTempPath(), "ou-summary-" & Guid.NewGuid().ToString("N") & ".csv")
+        ConnectToTestDomain()
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+
+        ' The user names a CSV file in the save dialog.
+        Using objTimer As New Timer With {.Interval = 100}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If objOpen.Visible AndAlso objOpen.Text.StartsWith("Export ") Then
+                                                  Dim lstBoxes = objOpen.Controls.OfType(Of ComboBox).Where(Function(c) c.GetType() Is GetType(ComboBox)).ToList()
+                                                  Dim objType As ComboBox = lstBoxes.First(Function(c) c.Text.Contains("(*."))
+                                                  objType.SelectedIndex = objType.FindString("CSV")
+                                                  lstBoxes.First(Function(c) c IsNot objType).Text = strFile
+                                                  objOpen.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                                              End If
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            Using objForm As New EVRENO.frmADSummary
+                objForm.CurrentConnectionObjectID = strConnectionID
+                objForm.CurrentHostName = strHost
+                objForm.CurrentDomainName = strDomain
+                objForm.Show()
+                Application.DoEvents()
+                objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
+                Assert.True(objForm.grdReportData.RowCount > 0)
+                ' The user picks Export later, after the window has handled its pending messages.
+                Application.DoEvents()
+                objForm.ExportOrEmailCurrentReport("Export")
+            End Using
+        End Using
+        Dim strCsv As String = File.ReadAllText(strFile)
+        File.Delete(strFile)
+        Assert.Contains("Sales", strCsv)
+        Assert.Contains("Organizational Units - General Summary", strCsv)
+    End Sub
+
+
+    ''' <summary>
+    ''' The built-in power searches of the saved-search dialog (its Built-in tab) are stored in a
+    ''' new settings database with their settings and permissions, which RunBuiltinReports reads.
+    ''' </summary>
+    <Fact>
+    Public Sub NewSettingsDatabaseHoldsTheBuiltinPowerSearches()
+        Dim objInfo As New EVRENOManager60.ADObjectInfoBase
+        Dim lstMain As New List(Of String)
+        Dim lstPermissions As New List(Of String)
+        objInfo.AppPath = Path.Combine(Path.GetTempPath(), "EVRENO-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(objInfo.AppPath)
+        Assert.True(objInfo.CheckDB("Settings"))
+
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & objInfo.GetDbName("Settings"))
+        rs.Open("SELECT [BRID], [Version] FROM tblBuiltinPSMain", cn, 0, 1)
+        Do While Not rs.EOF
+            lstMain.Add(CStr(rs("BRID").Value) & "|" & CStr(rs("Version").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        rs.Open("SELECT [BRID], [Permissions] FROM tblBuiltinPSPermissions", cn, 0, 1)
+        Do While Not rs.EOF
+            lstPermissions.Add(CStr(rs("BRID").Value) & "|" & CStr(rs("Permissions").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+        Directory.Delete(objInfo.AppPath, True)
+
+        Assert.Contains("BPSID01|08.5.00", lstMain)
+        Assert.Contains("BPSID03|08.5.00", lstMain)
+        Assert.Contains(lstPermissions, Function(r) r.StartsWith("BPSID01|"))
+    End Sub
+End Class
