@@ -93,12 +93,12 @@ Public Class ReportJobsTests
             objForm.CurrentConnectionObjectID = strConnectionID
             objForm.CurrentDomainName = "corp.test"
             objForm.CurrentHostName = Server
-            objForm.ActionPaneNodeKey = "users|corp.test"
+            objForm.ActionPaneNodeKey = "groups|corp.test"
             Using objAnswer As Timer = AnswerPrompts("Yes")
                 objForm.Show()
             End Using
 
-            Console.WriteLine("UGRID " & String.Join("|", GridText(objForm.grdReportData)))
+            Assert.Equal("GroupInsightReport", objForm.CurrentReportID)
             Dim lstItems As List(Of String) = GridText(objForm.grdReportData)
             Assert.Contains("Total number of Groups: 8", lstItems)
             Assert.Contains("Number of Domain local groups: 2", lstItems)

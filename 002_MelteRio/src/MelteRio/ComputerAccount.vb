@@ -103,7 +103,7 @@ Partial Public Class ComputerAccount
     
     Public Function PutInsightReportItemObjects(ByVal objArrayofObjects As Object) As Object
         ' Only stores the array; the function returns Nothing.
-        objItemsArry = objArrayofObjects
+        m_arrInsightReports = objArrayofObjects
     End Function
     
     

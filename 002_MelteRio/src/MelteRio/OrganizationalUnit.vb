@@ -98,7 +98,7 @@ Partial Public Class OrganizationalUnit
     ''' The value is stored as given, and the function returns Nothing.
     ''' </summary>
     Public Function PutInsightReportItemObjects(ByVal varArrayofObjects) As Object
-        _insightReportItemObjects = varArrayofObjects
+        gDpim = varArrayofObjects
     End Function
 
     Public Function CollectData( _

@@ -293,7 +293,7 @@ PROC_ERR:
     Public Function PutInsightReportItemObjects(ByVal objArrayofObjects As Object) As Object
 
         ' Stores the reference as given; the function returns no value.
-        mvarReportItemsObjects = objArrayofObjects
+        _reportDefinitions = objArrayofObjects
     End Function
 	
     Public Sub CollectData(ByRef strReportID As String, ByRef iReportType As Short, ByRef strClassName As String, ByRef strADEnumerationDBName As String, ByRef strOUReportDBName As String, ByRef strReportTableName As String, ByRef lngWndHandle As Integer, ByVal blnRefreshData As Boolean, ByVal IsScheduleMode As Boolean, Optional ByRef strADObjectEnumerationDBName As String = "")
