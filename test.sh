@@ -22,9 +22,22 @@ dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
 log=$(mktemp)
 rc=0
 classes=${TEST_CLASSES:-$(grep -l "<Fact" tests/*.vb | xargs -n1 basename | sed 's/\.vb$//')}
+# Mono's WinForms now and then brings a test host down outright; such a class runs once more, and
+# only its second run counts. A failed assertion is never run again.
 for class in $classes; do
-    dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
-        --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" | tee -a "$log" || rc=$?
+    for try in 1 2; do
+        one=$(mktemp)
+        crc=0
+        dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
+            --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" | tee "$one" || crc=$?
+        if [ $crc -ne 0 ] && [ $try -eq 1 ] && grep -q "Test host process crashed" "$one"; then
+            echo "test.sh: the test host of $class crashed; running $class once more"
+            rm -f "$one"; continue
+        fi
+        cat "$one" >> "$log"; rm -f "$one"
+        [ $crc -eq 0 ] || rc=$crc
+        break
+    done
 done
 passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
