@@ -29,7 +29,7 @@ for class in $classes; do
         one=$(mktemp)
         crc=0
         dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
-            --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" | tee "$one" || crc=$?
+            --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" 2>&1 | tee "$one" || crc=$?
         if [ $crc -ne 0 ] && [ $try -eq 1 ] && grep -q "Test host process crashed" "$one"; then
             echo "test.sh: the test host of $class crashed; running $class once more"
             rm -f "$one"; continue
