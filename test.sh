@@ -21,6 +21,8 @@ dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
 # don't carry over from one class to the next.
 log=$(mktemp)
 rc=0
+# The tests keep their data folder, tasks and stored profiles in a home of their own.
+testhome=$(mktemp -d)
 classes=${TEST_CLASSES:-$(grep -l "<Fact" tests/*.vb | xargs -n1 basename | sed 's/\.vb$//')}
 # Mono's WinForms now and then brings a test host down outright; such a class runs once more, and
 # only its second run counts. A failed assertion is never run again.
@@ -28,7 +30,7 @@ for class in $classes; do
     for try in 1 2; do
         one=$(mktemp)
         crc=0
-        dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
+        HOME="$testhome" DOTNET_CLI_HOME="$testhome" dotnet test tests/Tests.vbproj --no-build -nologo --logger "console;verbosity=normal" \
             --blame-hang-timeout 5m --filter "FullyQualifiedName~Tests.$class." "$@" 2>&1 | tee "$one" || crc=$?
         if [ $crc -ne 0 ] && [ $try -eq 1 ] && grep -q "Test host process crashed" "$one"; then
             echo "test.sh: the test host of $class crashed; running $class once more"
@@ -42,5 +44,5 @@ done
 passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 echo "${passed:-0} passed, ${failed:-0} failed"
-rm -f "$log"
+rm -rf "$log" "$testhome"
 exit $rc
