@@ -97,13 +97,13 @@ Public Class StartupTests
     End Function
 
     ''' <summary>
-    ''' Clicks the item and gives back the names of the forms that it opened (a message box by its
+    ''' Clicks and gives back the names of the forms that it opened (a message box by its
     ''' caption). A watcher closes each new form, so that a dialog returns to the handler as if the
-    ''' user had closed it.
+    ''' user had closed it. A report window, a child of the hidden main window, is closed after.
     ''' </summary>
-    Private Shared Function FormsOpenedBy(ByVal item As ToolStripItem) As List(Of String)
+    Private Shared Function FormsOpenedBy(ByVal frmMain As Form, ByVal click As Action) As List(Of String)
         Dim opened As New List(Of String)
-        Dim known As New List(Of Form)(Application.OpenForms.Cast(Of Form)())
+        Dim known As New List(Of Form)(Application.OpenForms.Cast(Of Form)().Concat(frmMain.MdiChildren))
         Dim watching As Boolean = True
         Dim watcher As New Thread(Sub()
                                       While watching
@@ -119,58 +119,113 @@ Public Class StartupTests
                                   End Sub)
         watcher.IsBackground = True
         watcher.Start()
-        item.PerformClick()
+        click()
         Application.DoEvents()
         watching = False
         watcher.Join()
+        For Each frm As Form In frmMain.MdiChildren.Except(known)
+            opened.Add(frm.Name)
+            frm.Close()
+        Next
         Return opened
     End Function
 
-    <Fact>
-    Public Sub EachMenuItemOfTheMainWindowReachesItsJob()
-        ' The form that each job opens first, by its Name. The wizards that lock window updates
-        ' (forest, permissions, custom, built-in security, saved search and Power Export) are not
-        ' clicked: under the test host their LockWindowUpdate call fails, and the error loop of
-        ' their ToggleFrames never ends. The items that are not listed act on the active report
-        ' window, or on the main window itself.
+    ''' <summary>
+    ''' The form that each job opens first, by its Name (a message box by its caption), from lists
+    ''' of "form:item item ...". The Power Export items of saved reports answer that none is saved.
+    ''' </summary>
+    Private Shared Function FormsByItem(ByVal ParamArray strLists() As String) As Dictionary(Of String, String)
         Dim expected As New Dictionary(Of String, String)
-        For Each strItem As String In New String() {"mnuFileNewReport", "mnuFileNewInsightReport", "mnuCustomLDAPToolStripMenuItem", "mnuFileNewQuickReports", "mnuTerminalServicesReports", "mnuFileAccounts", "OptionsToolStripMenuItem", "objectreports", "insightreports", "CustomLDAPToolStripMenuItem", "ToolStripMenuItem1", "AccountSearchToolStripMenuItem", "NewTerminalServicesReports", "PowerSearchAccounts", "CustomLDAPQueries"}
-            expected.Add(strItem, "frmConnectionManager")
+        For Each strList As String In strLists
+            Dim strParts() As String = strList.Split(":"c)
+            For Each strItem As String In strParts(1).Split(" "c)
+                expected.Add(strItem, strParts(0))
+            Next
         Next
-        For Each strItem As String In New String() {"mnuBuiltinObjectReportsToolStripMenuItem", "BuiltinObjectReportsToolStripMenuItem", "BuiltinObjectReports"}
-            expected.Add(strItem, "frmViewBuiltinObjectReport")
-        Next
-        For Each strItem As String In New String() {"mnuFileNewPowersearch", "NewSearchToolStripMenuItem", "ToolStripMenuItem3"}
-            expected.Add(strItem, "frmPowerSearch")
-        Next
-        For Each strItem As String In New String() {"mnuCompareReports", "NewCompareReports"}
-            expected.Add(strItem, "frmCompareRptSelection")
-        Next
-        For Each strItem As String In New String() {"mnuPowerExportScheduledTasks", "ScheduledTasks"}
-            expected.Add(strItem, "frmSchedule")
-        Next
-        For Each strItem As String In New String() {"mnuFileNewConnectionMGR"}
-            expected.Add(strItem, "frmDomainSelection")
-        Next
+        Return expected
+    End Function
+
+    ''' <summary>
+    ''' The main window behind the licence check, with a connection to the test domain as the
+    ''' domain selection dialog adds it (the AD summary opens for the last connection).
+    ''' </summary>
+    Private Shared Sub WithMainWindow(ByVal code As Action(Of Reporting.MainForm))
         RunOnUiThread(Sub()
                           Reporting.StartupHelpers.InitializeADEnv()
+                          Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", Environment.GetEnvironmentVariable("EVR_LDAP_SERVER"), "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
                           Using frmMain As New Reporting.MainForm
-                              Dim menus = New ToolStripDropDownItem() {frmMain.mnuFile, frmMain.mnuView, frmMain.ToolsMenuItem, frmMain.newreport, frmMain.powerexport, frmMain.Powersearch, frmMain.builtinreport, frmMain.customreportsmanagerbig}
-                              Dim reached As New List(Of String)
-                              For Each menu As ToolStripDropDownItem In menus
-                                  For Each item As ToolStripMenuItem In LeafItems(menu)
-                                      Dim handlers = ClickHandlers(item)
-                                      Assert.True(handlers.Length = 1, item.Name & " has " & handlers.Length & " Click handlers")
-                                      Assert.Equal(GetType(Reporting.MainForm), handlers(0).Method.DeclaringType)
-                                      If expected.ContainsKey(item.Name) Then
-                                          Assert.Contains(expected(item.Name), FormsOpenedBy(item))
-                                          reached.Add(item.Name)
-                                      End If
-                                  Next
-                              Next
-                              Assert.Equal(expected.Count, reached.Count)
+                              code(frmMain)
                           End Using
                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EachMenuItemOfTheMainWindowReachesItsJob()
+        ' The items that are not listed act on the active report window, or on the main window.
+        Dim expected = FormsByItem("frmConnectionManager:mnuFileNewReport mnuFileNewInsightReport mnuCustomLDAPToolStripMenuItem mnuFileNewQuickReports mnuTerminalServicesReports mnuFileAccounts OptionsToolStripMenuItem objectreports insightreports CustomLDAPToolStripMenuItem ToolStripMenuItem1 AccountSearchToolStripMenuItem NewTerminalServicesReports PowerSearchAccounts CustomLDAPQueries",
+                                   "frmViewBuiltinObjectReport:mnuBuiltinObjectReportsToolStripMenuItem BuiltinObjectReportsToolStripMenuItem BuiltinObjectReports",
+                                   "frmViewBuiltinReport:mnuBuiltinSecurityReportsToolStripMenuItem BuiltinSecurityReportsToolStripMenuItem BuiltinSecurityReports",
+                                   "frmViewForestReportsWizard:mnuFileNewForestReport forestreports",
+                                   "frmViewPermissionsReportsWizard:mnuFileNewPermissionsReport permissionsreports",
+                                   "frmViewCustomReportsWizard:mnuCustomReportsToolStripMenuItem CustomReportsToolStripMenuItem CustomReports",
+                                   "frmADSummary:mnuFileNewADSummary ADSummaryreports",
+                                   "frmPowerSearch:mnuFileNewPowersearch NewSearchToolStripMenuItem ToolStripMenuItem3",
+                                   "frmCustomPowerSearch:mnuFileSavePowersearch SavedSearchToolStripMenuItem ToolStripMenuItem4",
+                                   "frmCompareRptSelection:mnuCompareReports NewCompareReports",
+                                   "frmPowerExport:mnuPowerExportObjectReports mnuPowerExportBRObjectReports mnuPowerExportBRScurityReports mnuPowerExportForestReports mnuPowerExportADSummaryReports mnuPowerExportQuickReports mnuPowerExportTerminalServicesReports ObjectReportsWizard BuiltinObjectReportsWizard BuiltinSecurityReportsWizard ForestReportsWizard ADSummaryReportsWizard ToolStripMenuItem2 TerminalServicesReportsWizard AzureUsersWizard AzrueGroupsWizard AzureContactsWizard AzureDomainsWizard AzureRolesWizard TenantInformationWizard",
+                                   "EVRENO:mnuPowerExportPermissionsReports mnuPowerExportCustomReports mnuPowerExportCustomLDAPQueries PermissionsReportsWizard CustomReportsToolStripMenuItem1 CustomLDAPQuerisToolStripMenuItem",
+                                   "Audit Log Report:AuditLogWizard",
+                                   "frmSchedule:mnuPowerExportScheduledTasks ScheduledTasks",
+                                   "frmDomainSelection:mnuFileNewConnectionMGR")
+        WithMainWindow(Sub(frmMain)
+                           Dim menus = New ToolStripDropDownItem() {frmMain.mnuFile, frmMain.mnuView, frmMain.ToolsMenuItem, frmMain.newreport, frmMain.powerexport, frmMain.Powersearch, frmMain.builtinreport, frmMain.customreportsmanagerbig}
+                           Dim reached As New List(Of String)
+                           For Each menu As ToolStripDropDownItem In menus
+                               For Each item As ToolStripMenuItem In LeafItems(menu)
+                                   Dim handlers = ClickHandlers(item)
+                                   Assert.True(handlers.Length = 1, item.Name & " has " & handlers.Length & " Click handlers")
+                                   Assert.Equal(GetType(Reporting.MainForm), handlers(0).Method.DeclaringType)
+                                   If expected.ContainsKey(item.Name) Then
+                                       Assert.Contains(expected(item.Name), FormsOpenedBy(frmMain, AddressOf item.PerformClick))
+                                       reached.Add(item.Name)
+                                   End If
+                               Next
+                           Next
+                           Assert.Equal(expected.Count, reached.Count)
+                       End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Each node of the reports pane, opened with the pane's Open button, reaches its job; a node
+    ''' that holds others opens nothing. The button's Click is raised as a click raises it: the
+    ''' window is not shown, and PerformClick does nothing on a hidden button.
+    ''' </summary>
+    <Fact>
+    Public Sub EachNodeOfTheReportsPaneReachesItsJob()
+        Dim expected = FormsByItem("frmConnectionManager:QuickReports TerminalServices ObjectReports InsightReports Customqueries Accounts",
+                                   "frmADSummary:ADSummaryReports",
+                                   "frmViewPermissionsReportsWizard:PermissionReports",
+                                   "frmCompareRptSelection:CompareReports",
+                                   "frmViewForestReportsWizard:ForestReports",
+                                   "frmViewBuiltinObjectReport:BuiltinObjectReports",
+                                   "frmViewBuiltinReport:BuiltinSecurityReports",
+                                   "frmViewCustomReportsWizard:CustomReports",
+                                   "frmPowerSearch:Newsearch",
+                                   "frmCustomPowerSearch:Savedsearch",
+                                   ":BuiltinReports Custom PowerSearch")
+        WithMainWindow(Sub(frmMain)
+                           Dim clickMethod = GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                           Dim nodes As New List(Of TreeNode)(frmMain.TvwActionStandard.Nodes.Cast(Of TreeNode)())
+                           For Each node As TreeNode In nodes.ToArray()
+                               nodes.AddRange(node.Nodes.Cast(Of TreeNode)())
+                           Next
+                           Assert.Equal(expected.Count, nodes.Count)
+                           For Each node As TreeNode In nodes
+                               frmMain.TvwActionStandard.SelectedNode = node
+                               Dim opened = FormsOpenedBy(frmMain, Sub() clickMethod.Invoke(frmMain.ActionButton, New Object() {EventArgs.Empty}))
+                               Assert.True(String.Join(",", opened) = expected(node.Name), node.Name & " opened " & String.Join(",", opened))
+                           Next
+                       End Sub)
     End Sub
 
 End Class

@@ -523,7 +523,7 @@ Partial Class MainForm
                             End If
                         Case "PowerSearch"
                             _actionPaneNodeKey = TvwActionStandard.SelectedNode.Name
-                            If String.Equals(_actionPaneNodeKey, "Permissions (DACL)") Then
+                            If String.Equals(_actionPaneNodeKey, "Newsearch") Then
                                 mnuFileNewPowersearch_Click(PrintMenuItem2, New System.EventArgs())
                             ElseIf String.Equals(_actionPaneNodeKey, "Accounts") Then
                                 RunAccountSearch(SaveMenuItem2, New System.EventArgs())
