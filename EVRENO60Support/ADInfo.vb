@@ -97,41 +97,36 @@ Namespace EVRENO60Support
             objRootDSE = OpenRootDSE(strRootDSEPath, strUserName, strPassword, strProvider, strServer)
             GetClassSearch(strClassName, objRootDSE, strBase, strFilter, enmScope)
 
-            If OpenConnection(objConnection, strDBName) Then
-                objRecordset = CreateObject("ADODB.Recordset")
-                objRecordset.Open("SELECT * FROM [" & strTableName & "] WHERE 1=2", objConnection, 1, 3)
+            objRecordset = OpenTable(objConnection, strDBName, strTableName)
 
-                objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/" & strBase, strUserName, strPassword), strFilter, _
-                                                    New String() {"distinguishedName", "name", "primaryGroupToken"}, enmScope)
-                objSearcher.PageSize = PAGE_SIZE
-                For Each objResult In objSearcher.FindAll()
-                    strDN = PropertyText(objResult.Properties, "distinguishedName")
-                    objRecordset.AddNew()
-                    PutField(objRecordset, "HostName", strHostName)
-                    PutField(objRecordset, "DistinguishedName", strDN)
-                    PutField(objRecordset, "Name", PropertyText(objResult.Properties, "name"))
-                    PutField(objRecordset, "ADsPath", strProvider & "://" & strServer & "/" & strDN)
-                    PutField(objRecordset, "ClassName", strStoredClassName)
-                    PutField(objRecordset, "Enumerator ID", ENUMERATOR_ID)
-                    If objResult.Properties.Contains("primaryGroupToken") Then
-                        PutField(objRecordset, "PrimaryGroupToken", CInt(objResult.Properties("primaryGroupToken")(0)))
-                    End If
-                    objRecordset.Update()
-                    lngCount = lngCount + 1
-                    ' The hidden text box of the progress dialog pumps the messages when its text changes.
-                    SetWindowText(lngParentHWND, CStr(lngCount))
-                Next objResult
-            End If
+            objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/" & strBase, strUserName, strPassword), strFilter, _
+                                                New String() {"distinguishedName", "name", "primaryGroupToken"}, enmScope)
+            objSearcher.PageSize = PAGE_SIZE
+            For Each objResult In objSearcher.FindAll()
+                strDN = PropertyText(objResult.Properties, "distinguishedName")
+                objRecordset.AddNew()
+                PutField(objRecordset, "HostName", strHostName)
+                PutField(objRecordset, "DistinguishedName", strDN)
+                PutField(objRecordset, "Name", PropertyText(objResult.Properties, "name"))
+                PutField(objRecordset, "ADsPath", strProvider & "://" & strServer & "/" & strDN)
+                PutField(objRecordset, "ClassName", strStoredClassName)
+                PutField(objRecordset, "Enumerator ID", ENUMERATOR_ID)
+                If objResult.Properties.Contains("primaryGroupToken") Then
+                    PutField(objRecordset, "PrimaryGroupToken", CInt(objResult.Properties("primaryGroupToken")(0)))
+                End If
+                objRecordset.Update()
+                lngCount = lngCount + 1
+                ' The hidden text box of the progress dialog pumps the messages when its text changes.
+                SetWindowText(lngParentHWND, CStr(lngCount))
+            Next objResult
 
 ExitHandler:
-            CloseRecordset(objRecordset)
-            CloseConnection(objConnection)
+            CloseTable(objRecordset, objConnection)
             EnumerateClass = lngCount
             Exit Function
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
-            SetErrorInfo(strDBName, strHostName, strHostName, strReportName, strClassName, Err.Number, Err.Description, "EnumObjects")
+            SetErrorInfo(strDBName, strHostName, strReportName, strClassName, Err.Number, Err.Description, "EnumObjects")
             Resume ExitHandler
         End Function
 
@@ -276,46 +271,41 @@ ErrHandler:
             SetWindowText(lngReportNameHWND, "Collecting deleted objects in '" & strDomainName & "'...")
 
             objRootDSE = OpenRootDSE("LDAP://" & strHostName & "/RootDSE", strUserName, strPassword, strProvider, strServer)
-            If OpenConnection(objConnection, strReportDBName) Then
-                objRecordset = CreateObject("ADODB.Recordset")
-                objRecordset.Open("SELECT * FROM [" & strTableName & "] WHERE 1=2", objConnection, 1, 3)
+            objRecordset = OpenTable(objConnection, strReportDBName, strTableName)
 
-                objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Deleted Objects," & _
-                                                    PropertyText(objRootDSE.Properties, "defaultNamingContext"), strUserName, strPassword), _
-                                                    "(&(isDeleted=TRUE)" & strFilter & ")", _
-                                                    New String() {"name", "objectGUID", "objectSid", "whenCreated", "whenChanged", "lastKnownParent"}, _
-                                                    SearchScope.OneLevel)
-                objSearcher.PageSize = PAGE_SIZE
-                ShowDeletedObjects(objSearcher)
-                For Each objResult In objSearcher.FindAll()
-                    If m_blnCancelRequested Then Exit For
-                    ' A deleted object's name is "<name>\nDEL:<guid>".
-                    strName = Split(PropertyText(objResult.Properties, "name"), vbLf)(0)
-                    SetWindowText(lngReportItemHWND, "Processing: " & strName)
-                    objRecordset.AddNew()
-                    PutField(objRecordset, "DomainName", strDomainName)
-                    PutField(objRecordset, "Domain Name", strDomainName)
-                    PutField(objRecordset, "HostName", strHostName)
-                    PutField(objRecordset, "TargetHostName", strHostName)
-                    PutField(objRecordset, "Object Name", strName)
-                    PutField(objRecordset, "Object GUID", GuidText(objResult.Properties))
-                    PutField(objRecordset, "Object SID", SidText(objResult.Properties))
-                    PutField(objRecordset, "Created", DateValueOf(objResult.Properties, "whenCreated"))
-                    PutField(objRecordset, "Deleted", DateValueOf(objResult.Properties, "whenChanged"))
-                    PutField(objRecordset, "Last known parent", PropertyText(objResult.Properties, "lastKnownParent"))
-                    objRecordset.Update()
-                Next objResult
-            End If
+            objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Deleted Objects," & _
+                                                PropertyText(objRootDSE.Properties, "defaultNamingContext"), strUserName, strPassword), _
+                                                "(&(isDeleted=TRUE)" & strFilter & ")", _
+                                                New String() {"name", "objectGUID", "objectSid", "whenCreated", "whenChanged", "lastKnownParent"}, _
+                                                SearchScope.OneLevel)
+            objSearcher.PageSize = PAGE_SIZE
+            ShowDeletedObjects(objSearcher)
+            For Each objResult In objSearcher.FindAll()
+                If m_blnCancelRequested Then Exit For
+                ' A deleted object's name is "<name>\nDEL:<guid>".
+                strName = Split(PropertyText(objResult.Properties, "name"), vbLf)(0)
+                SetWindowText(lngReportItemHWND, "Processing: " & strName)
+                objRecordset.AddNew()
+                PutField(objRecordset, "DomainName", strDomainName)
+                PutField(objRecordset, "Domain Name", strDomainName)
+                PutField(objRecordset, "HostName", strHostName)
+                PutField(objRecordset, "TargetHostName", strHostName)
+                PutField(objRecordset, "Object Name", strName)
+                PutField(objRecordset, "Object GUID", IdentifierText(objResult.Properties, "objectGUID"))
+                PutField(objRecordset, "Object SID", IdentifierText(objResult.Properties, "objectSid"))
+                PutField(objRecordset, "Created", DateValueOf(objResult.Properties, "whenCreated"))
+                PutField(objRecordset, "Deleted", DateValueOf(objResult.Properties, "whenChanged"))
+                PutField(objRecordset, "Last known parent", PropertyText(objResult.Properties, "lastKnownParent"))
+                objRecordset.Update()
+            Next objResult
 
 ExitHandler:
             If Not objCancelButton Is Nothing Then RemoveHandler objCancelButton.Click, AddressOf OnCancelClick
-            CloseRecordset(objRecordset)
-            CloseConnection(objConnection)
+            CloseTable(objRecordset, objConnection)
             Exit Sub
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
-            SetErrorInfo(strReportDBName, strHostName, strHostName, strReportName, "Deleted objects", Err.Number, Err.Description, "Get" & strClassName & "DeletedObjects")
+            SetErrorInfo(strReportDBName, strHostName, strReportName, "Deleted objects", Err.Number, Err.Description, "Get" & strClassName & "DeletedObjects")
             Resume ExitHandler
         End Sub
 
@@ -395,37 +385,32 @@ ErrHandler:
             objRootDSE = OpenRootDSE("LDAP://" & strDomainName & "/RootDSE", String.Empty, String.Empty, strProvider, strServer)
             strPDCServer = GetPDCComputerDN(objRootDSE, strProvider, strServer)
 
-            If OpenConnection(objConnection, strReportDBName) Then
-                objRecordset = CreateObject("ADODB.Recordset")
-                objRecordset.Open("SELECT * FROM [tblDCList] WHERE 1=2", objConnection, 1, 3)
+            objRecordset = OpenTable(objConnection, strReportDBName, "tblDCList")
 
-                objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/" & PropertyText(objRootDSE.Properties, "defaultNamingContext"), String.Empty, String.Empty), _
-                                                    "(&(objectCategory=computer)(userAccountControl:1.2.840.113556.1.4.803:=" & ADS_UF_SERVER_TRUST_ACCOUNT & "))", _
-                                                    New String() {"distinguishedName", "dNSHostName", "cn"}, SearchScope.Subtree)
-                objSearcher.PageSize = PAGE_SIZE
-                For Each objResult In objSearcher.FindAll()
-                    strDCName = PropertyText(objResult.Properties, "dNSHostName")
-                    If Len(strDCName) = 0 Then strDCName = PropertyText(objResult.Properties, "cn")
-                    objRecordset.AddNew()
-                    PutField(objRecordset, "Domain Name", strDomainName)
-                    PutField(objRecordset, "DC Name", strDCName)
-                    If StrComp(PropertyText(objResult.Properties, "distinguishedName"), strPDCServer, CompareMethod.Text) = 0 Then
-                        PutField(objRecordset, "DC Type", "PDC")
-                    Else
-                        PutField(objRecordset, "DC Type", "BDC")
-                    End If
-                    objRecordset.Update()
-                Next objResult
-            End If
+            objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/" & PropertyText(objRootDSE.Properties, "defaultNamingContext"), String.Empty, String.Empty), _
+                                                "(&(objectCategory=computer)(userAccountControl:1.2.840.113556.1.4.803:=" & ADS_UF_SERVER_TRUST_ACCOUNT & "))", _
+                                                New String() {"distinguishedName", "dNSHostName", "cn"}, SearchScope.Subtree)
+            objSearcher.PageSize = PAGE_SIZE
+            For Each objResult In objSearcher.FindAll()
+                strDCName = PropertyText(objResult.Properties, "dNSHostName")
+                If Len(strDCName) = 0 Then strDCName = PropertyText(objResult.Properties, "cn")
+                objRecordset.AddNew()
+                PutField(objRecordset, "Domain Name", strDomainName)
+                PutField(objRecordset, "DC Name", strDCName)
+                If StrComp(PropertyText(objResult.Properties, "distinguishedName"), strPDCServer, CompareMethod.Text) = 0 Then
+                    PutField(objRecordset, "DC Type", "PDC")
+                Else
+                    PutField(objRecordset, "DC Type", "BDC")
+                End If
+                objRecordset.Update()
+            Next objResult
 
 ExitHandler:
-            CloseRecordset(objRecordset)
-            CloseConnection(objConnection)
+            CloseTable(objRecordset, objConnection)
             Exit Sub
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
-            SetErrorInfo(strReportDBName, strDomainName, strDomainName, strReportID, "Domain controllers", Err.Number, Err.Description, "EnumAllDomainControllersInDomain")
+            SetErrorInfo(strReportDBName, strDomainName, strReportID, "Domain controllers", Err.Number, Err.Description, "EnumAllDomainControllersInDomain")
             Resume ExitHandler
         End Sub
 
@@ -475,32 +460,27 @@ ErrHandler:
             If Len(Trim(strLocalDomain)) = 0 Or strLocalDomain = "(none)" Then GoTo ExitHandler
 
             objRootDSE = OpenRootDSE("LDAP://" & strLocalDomain & "/RootDSE", String.Empty, String.Empty, strProvider, strServer)
-            If OpenConnection(objConnection, strMainDBName) Then
-                objRecordset = CreateObject("ADODB.Recordset")
-                objRecordset.Open("SELECT * FROM [tblDomains] WHERE 1=2", objConnection, 1, 3)
+            objRecordset = OpenTable(objConnection, strMainDBName, "tblDomains")
 
-                objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Partitions," & PropertyText(objRootDSE.Properties, "configurationNamingContext"), String.Empty, String.Empty), _
-                                                    "(&(objectClass=crossRef)(nETBIOSName=*))", New String() {"nETBIOSName"}, SearchScope.OneLevel)
-                For Each objResult In objSearcher.FindAll()
-                    strNetbiosName = PropertyText(objResult.Properties, "nETBIOSName")
-                    If Len(strDomainName) = 0 Or StrComp(strNetbiosName, strDomainName, CompareMethod.Text) = 0 Then
-                        objRecordset.AddNew()
-                        PutField(objRecordset, "Domain Name", strNetbiosName)
-                        objRecordset.Update()
-                        lngCount = lngCount + 1
-                    End If
-                Next objResult
-            End If
+            objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Partitions," & PropertyText(objRootDSE.Properties, "configurationNamingContext"), String.Empty, String.Empty), _
+                                                "(&(objectClass=crossRef)(nETBIOSName=*))", New String() {"nETBIOSName"}, SearchScope.OneLevel)
+            For Each objResult In objSearcher.FindAll()
+                strNetbiosName = PropertyText(objResult.Properties, "nETBIOSName")
+                If Len(strDomainName) = 0 Or StrComp(strNetbiosName, strDomainName, CompareMethod.Text) = 0 Then
+                    objRecordset.AddNew()
+                    PutField(objRecordset, "Domain Name", strNetbiosName)
+                    objRecordset.Update()
+                    lngCount = lngCount + 1
+                End If
+            Next objResult
 
 ExitHandler:
-            CloseRecordset(objRecordset)
-            CloseConnection(objConnection)
+            CloseTable(objRecordset, objConnection)
             WriteDomainList = lngCount
             Exit Function
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
-            SetErrorInfo(strMainDBName, strLocalDomain, strLocalDomain, String.Empty, "Domain list", Err.Number, Err.Description, strFunctionName)
+            SetErrorInfo(strMainDBName, strLocalDomain, String.Empty, "Domain list", Err.Number, Err.Description, strFunctionName)
             Resume ExitHandler
         End Function
 
@@ -514,6 +494,7 @@ ErrHandler:
 
             Dim objRootDSE As DirectoryEntry
             Dim objServer As DirectoryEntry
+            Dim objResult As SearchResult
             Dim strProvider As String = String.Empty
             Dim strServer As String = String.Empty
 
@@ -522,14 +503,15 @@ ErrHandler:
 
             objServer = OpenEntry(strProvider & "://" & strServer & "/" & PropertyText(objRootDSE.Properties, "serverName"), strUserName, strPassword)
             strNETBIOSComputerName = UCase(PropertyText(objServer.Properties, "cn"))
-            strNETBIOSDomainName = GetDomainNetbiosName(objRootDSE, strProvider, strServer, strUserName, strPassword)
+            objResult = FindDomainCrossRef(objRootDSE, strProvider, strServer, strUserName, strPassword, "nETBIOSName")
+            strNETBIOSDomainName = String.Empty
+            If Not objResult Is Nothing Then strNETBIOSDomainName = PropertyText(objResult.Properties, "nETBIOSName")
             GetNETBIOSName = 0
             Exit Function
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
             GetNETBIOSName = Err.Number
-            SetErrorInfo(strDBName, strComputerName, strComputerName, String.Empty, "NetBIOS name", Err.Number, Err.Description, "GetNETBIOSName")
+            SetErrorInfo(strDBName, strComputerName, String.Empty, "NetBIOS name", Err.Number, Err.Description, "GetNETBIOSName")
         End Function
 
         ''' <summary>
@@ -540,7 +522,6 @@ ErrHandler:
             On Error GoTo ErrHandler
 
             Dim objRootDSE As DirectoryEntry
-            Dim objSearcher As DirectorySearcher
             Dim objResult As SearchResult
             Dim strProvider As String = String.Empty
             Dim strServer As String = String.Empty
@@ -550,30 +531,24 @@ ErrHandler:
             objRootDSE = OpenRootDSE("LDAP://" & strDCName & "/RootDSE", strUserName, strPassword, strProvider, strServer)
             strDNSNames(0) = PropertyText(objRootDSE.Properties, "dnsHostName")
 
-            objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Partitions," & PropertyText(objRootDSE.Properties, "configurationNamingContext"), strUserName, strPassword), _
-                                                "(&(objectClass=crossRef)(nCName=" & PropertyText(objRootDSE.Properties, "defaultNamingContext") & "))", _
-                                                New String() {"dnsRoot"}, SearchScope.OneLevel)
-            objResult = objSearcher.FindOne()
+            objResult = FindDomainCrossRef(objRootDSE, strProvider, strServer, strUserName, strPassword, "dnsRoot")
             If Not objResult Is Nothing Then strDNSNames(1) = PropertyText(objResult.Properties, "dnsRoot")
             varDNSNames = strDNSNames
             Exit Sub
 
 ErrHandler:
-            m_lngLastEventCode = Err.Number
-            SetErrorInfo(strReportDBName, strDCName, strDCName, String.Empty, "DNS name", Err.Number, Err.Description, "GetDNSName")
+            SetErrorInfo(strReportDBName, strDCName, String.Empty, "DNS name", Err.Number, Err.Description, "GetDNSName")
         End Sub
 
-        Private Function GetDomainNetbiosName(ByVal objRootDSE As DirectoryEntry, ByVal strProvider As String, ByVal strServer As String, _
-                                              ByVal strUserName As String, ByVal strPassword As String) As String
+        ''' <summary>The cross-reference of the RootDSE's domain with the one attribute asked for, or Nothing.</summary>
+        Private Function FindDomainCrossRef(ByVal objRootDSE As DirectoryEntry, ByVal strProvider As String, ByVal strServer As String, _
+                                            ByVal strUserName As String, ByVal strPassword As String, ByVal strAttribute As String) As SearchResult
             Dim objSearcher As DirectorySearcher
-            Dim objResult As SearchResult
 
             objSearcher = New DirectorySearcher(OpenEntry(strProvider & "://" & strServer & "/CN=Partitions," & PropertyText(objRootDSE.Properties, "configurationNamingContext"), strUserName, strPassword), _
                                                 "(&(objectClass=crossRef)(nCName=" & PropertyText(objRootDSE.Properties, "defaultNamingContext") & "))", _
-                                                New String() {"nETBIOSName"}, SearchScope.OneLevel)
-            objResult = objSearcher.FindOne()
-            GetDomainNetbiosName = String.Empty
-            If Not objResult Is Nothing Then GetDomainNetbiosName = PropertyText(objResult.Properties, "nETBIOSName")
+                                                New String() {strAttribute}, SearchScope.OneLevel)
+            FindDomainCrossRef = objSearcher.FindOne()
         End Function
 
 #End Region
@@ -693,24 +668,16 @@ ErrHandler:
             End If
         End Function
 
-        Private Function GuidText(ByVal colProperties As ResultPropertyCollection) As String
-            GuidText = String.Empty
-            If colProperties.Contains("objectGUID") Then
-                If TypeOf colProperties("objectGUID")(0) Is Byte() Then
-                    GuidText = New Guid(CType(colProperties("objectGUID")(0), Byte())).ToString("B").ToUpper
+        ''' <summary>objectGUID ("{...}") or objectSid ("S-1-...") as text, from their bytes; "" when absent.</summary>
+        Private Function IdentifierText(ByVal colProperties As ResultPropertyCollection, ByVal strName As String) As String
+            IdentifierText = String.Empty
+            If colProperties.Contains(strName) Then
+                If Not TypeOf colProperties(strName)(0) Is Byte() Then
+                    IdentifierText = CStr(colProperties(strName)(0))
+                ElseIf strName = "objectGUID" Then
+                    IdentifierText = New Guid(CType(colProperties(strName)(0), Byte())).ToString("B").ToUpper
                 Else
-                    GuidText = CStr(colProperties("objectGUID")(0))
-                End If
-            End If
-        End Function
-
-        Private Function SidText(ByVal colProperties As ResultPropertyCollection) As String
-            SidText = String.Empty
-            If colProperties.Contains("objectSid") Then
-                If TypeOf colProperties("objectSid")(0) Is Byte() Then
-                    SidText = New System.Security.Principal.SecurityIdentifier(CType(colProperties("objectSid")(0), Byte()), 0).Value
-                Else
-                    SidText = CStr(colProperties("objectSid")(0))
+                    IdentifierText = New System.Security.Principal.SecurityIdentifier(CType(colProperties(strName)(0), Byte()), 0).Value
                 End If
             End If
         End Function
@@ -755,25 +722,28 @@ ErrHandler:
 
 #Region "Jet files and error log"
 
-        Private Function OpenConnection(ByRef objConnection As Object, ByVal strDatabaseName As String) As Boolean
+        ''' <summary>Opens the Jet file, and on it an empty recordset of the table to add rows to.</summary>
+        Private Function OpenTable(ByRef objConnection As Object, ByVal strDatabaseName As String, ByVal strTableName As String) As Object
+            Dim objRecordset As Object
+
             objConnection = CreateObject("ADODB.Connection")
             objConnection.Provider = "Microsoft.Jet.OLEDB.4.0"
             objConnection.Open(strDatabaseName)
-            OpenConnection = True
+            objRecordset = CreateObject("ADODB.Recordset")
+            objRecordset.Open("SELECT * FROM [" & strTableName & "] WHERE 1=2", objConnection, 1, 3)
+            OpenTable = objRecordset
         End Function
 
-        Private Sub CloseConnection(ByRef objConnection As Object)
+        Private Sub CloseTable(ByRef objRecordset As Object, ByRef objConnection As Object)
             On Error Resume Next
-            If objConnection Is Nothing Then Exit Sub
-            If objConnection.State = 1 Then objConnection.Close()
-            objConnection = Nothing
-        End Sub
-
-        Private Sub CloseRecordset(ByRef objRecordset As Object)
-            On Error Resume Next
-            If objRecordset Is Nothing Then Exit Sub
-            If objRecordset.State = 1 Then objRecordset.Close()
+            If Not objRecordset Is Nothing Then
+                If objRecordset.State = 1 Then objRecordset.Close()
+            End If
+            If Not objConnection Is Nothing Then
+                If objConnection.State = 1 Then objConnection.Close()
+            End If
             objRecordset = Nothing
+            objConnection = Nothing
         End Sub
 
         ''' <summary>Sets a field of the new row when the table has it; the tables of the parts differ.</summary>
@@ -788,29 +758,29 @@ ErrHandler:
             Next objField
         End Sub
 
-        ''' <summary>Writes an error to the log file and to tblError of the Jet file.</summary>
-        Private Sub SetErrorInfo(ByVal strDBName As String, ByVal strSource As String, ByVal strTargetHost As String, ByVal strReportName As String, _
+        ''' <summary>
+        ''' Keeps the error as LastEventCode and writes it to the log file and to tblError of the Jet
+        ''' file, with the host as both its source and its target host.
+        ''' </summary>
+        Private Sub SetErrorInfo(ByVal strDBName As String, ByVal strHostName As String, ByVal strReportName As String, _
                                  ByVal strErrorItemName As String, ByVal lngErrorNumber As Integer, ByVal strErrorMessage As String, ByVal strFunctionName As String)
             On Error Resume Next
 
             Dim objConnection As Object = Nothing
             Dim objRecordset As Object = Nothing
 
+            m_lngLastEventCode = lngErrorNumber
             WriteToLog(lngErrorNumber, strErrorItemName & ": " & strErrorMessage, strFunctionName)
-            If OpenConnection(objConnection, strDBName) Then
-                objRecordset = CreateObject("ADODB.Recordset")
-                objRecordset.Open("SELECT * FROM [tblError] WHERE 1=2", objConnection, 1, 3)
-                objRecordset.AddNew()
-                PutField(objRecordset, "Src", strSource)
-                PutField(objRecordset, "TargetHost", strTargetHost)
-                PutField(objRecordset, "ReportName", strReportName)
-                PutField(objRecordset, "ErrorNumber", lngErrorNumber)
-                PutField(objRecordset, "ErrorItemName", strErrorItemName)
-                PutField(objRecordset, "ErrorMessage", strErrorMessage)
-                objRecordset.Update()
-            End If
-            CloseRecordset(objRecordset)
-            CloseConnection(objConnection)
+            objRecordset = OpenTable(objConnection, strDBName, "tblError")
+            objRecordset.AddNew()
+            PutField(objRecordset, "Src", strHostName)
+            PutField(objRecordset, "TargetHost", strHostName)
+            PutField(objRecordset, "ReportName", strReportName)
+            PutField(objRecordset, "ErrorNumber", lngErrorNumber)
+            PutField(objRecordset, "ErrorItemName", strErrorItemName)
+            PutField(objRecordset, "ErrorMessage", strErrorMessage)
+            objRecordset.Update()
+            CloseTable(objRecordset, objConnection)
         End Sub
 
         Private Sub WriteToLog(ByVal lngErrorNumber As Integer, ByVal strErrorMessage As String, ByVal strFunctionName As String)
