@@ -219,7 +219,8 @@ ErrHandler:
         Public Sub GetADOrganizationalUnitInfo(ByVal strHostName As String, ByVal strDomainName As String, ByVal strUserName As String, ByVal strPassword As String, _
                                                ByVal strReportName As String, ByVal strClassName As String, ByVal strReportDBName As String, _
                                                ByVal lngCancelDialogHWND As Integer, ByVal lngReportNameHWND As Integer, ByVal lngReportItemHWND As Integer, ByVal lngCancelButtonHWND As Integer)
-            CollectDeletedObjects(strHostName, strDomainName, strUserName, strPassword, strReportName, strClassName, strReportDBName, lngReportNameHWND, lngReportItemHWND, lngCancelButtonHWND)
+            ' The OU collector passes no class for its Deleted Objects report; the method names it.
+            CollectDeletedObjects(strHostName, strDomainName, strUserName, strPassword, strReportName, "organizationalUnit", strReportDBName, lngReportNameHWND, lngReportItemHWND, lngCancelButtonHWND)
         End Sub
 
         Public Sub GetADGroupPolicyObjectInfo(ByVal strHostName As String, ByVal strDomainName As String, ByVal strUserName As String, ByVal strPassword As String, _

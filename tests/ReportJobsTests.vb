@@ -82,27 +82,45 @@ Public Class ReportJobsTests
     End Sub
 
     ''' <summary>
-    ''' Insight Reports of Groups: the window opened for the action pane's Groups node, as
-    ''' mnuFileNewInsightReport_Click opens it. The user agrees to collect the group reports that
-    ''' the summary rests on; the one tab then summarises the test domain's eight groups.
+    ''' The Insight Reports window opened for an action pane node, as mnuFileNewInsightReport_Click
+    ''' opens it. The user agrees to collect the reports that the summary rests on, and closes any
+    ''' message that follows.
     ''' </summary>
+    Private Shared Function ShowInsightReport(ByVal strNodeKey As String) As InsightReportForm
+        Dim objForm As New InsightReportForm
+        objForm.CurrentConnectionObjectID = NewConnection()
+        objForm.CurrentDomainName = "corp.test"
+        objForm.CurrentHostName = Server
+        objForm.ActionPaneNodeKey = strNodeKey
+        ' Messages left by the windows of earlier tests are handled before the window's first prompt.
+        Application.DoEvents()
+        Using objAnswer As Timer = AnswerPrompts("Yes"), objClose As Timer = AnswerPrompts("OK")
+            objForm.Show()
+        End Using
+        Return objForm
+    End Function
+
+    ''' <summary>Insight Reports of Groups: the one tab summarises the test domain's eight groups.</summary>
     <Fact>
     Public Sub InsightReportOfGroupsSummarisesTheGroups()
-        Dim strConnectionID As String = NewConnection()
-        Using objForm As New InsightReportForm
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentDomainName = "corp.test"
-            objForm.CurrentHostName = Server
-            objForm.ActionPaneNodeKey = "groups|corp.test"
-            Using objAnswer As Timer = AnswerPrompts("Yes")
-                objForm.Show()
-            End Using
-
+        Using objForm As InsightReportForm = ShowInsightReport("groups|corp.test")
             Assert.Equal("GroupInsightReport", objForm.CurrentReportID)
             Dim lstItems As List(Of String) = GridText(objForm.grdReportData)
             Assert.Contains("Total number of Groups: 8", lstItems)
             Assert.Contains("Number of Domain local groups: 2", lstItems)
             Assert.Contains("Number of Distribution groups: 1", lstItems)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Insight Reports of OUs: the summary rests on the OU reports, Deleted Objects among them,
+    ''' which collect without an error.
+    ''' </summary>
+    <Fact>
+    Public Sub InsightReportOfOUsCollectsItsReportsWithoutErrors()
+        Using objForm As InsightReportForm = ShowInsightReport("organizational units|corp.test")
+            Assert.Contains("Total number of OUs: 4", GridText(objForm.grdReportData))
+            Assert.Equal(0L, ReportFunctions.GetReportCollectionErrorRecordCount("tblError", objForm.ReportDBName, Server, "corp.test", "organizationalUnitReport9"))
         End Using
     End Sub
 

@@ -2,14 +2,14 @@
 ' Online reports). Windows PowerShell is not part of Mono. A runspace runs its commands in a
 ' PowerShell process of this machine ("pwsh", or the file named by EVRENO_PWSH) with the modules
 ' it was given; where none is installed, a command is not found, as in PowerShell itself. A remote
-' (WSMan) runspace proves its credentials on Open with a WS-Management request to its URI (Basic
-' authentication), and runs its commands there through Invoke-Command. Results come back as CSV
-' and become PSObjects whose properties hold the text values. A type in a project's own source wins
-' over the framework's, so this file is compiled into the one project that names these types.
+' (WSMan) runspace stands for the Exchange Online service, a sign-in service of another maker that
+' is not rebuilt here: its Open refuses, as the WinRM client does when it cannot reach the
+' destination, and sends nothing. Results come back as CSV and become PSObjects whose properties
+' hold the text values. A type in a project's own source wins over the framework's, so this file
+' is compiled into the one project that names these types.
 Imports System.Collections.ObjectModel
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Net
 Imports System.Runtime.InteropServices
 Imports System.Security
 Imports System.Text
@@ -159,11 +159,7 @@ End Namespace
 
 Namespace Global.System.Management.Automation.Remoting
     Public Enum ProxyAccessType
-        None = 0
         IEConfig = 1
-        WinHttpConfig = 2
-        AutoDetect = 4
-        NoProxyServer = 8
     End Enum
 
     Public Class PSRemotingTransportException
@@ -182,30 +178,20 @@ End Namespace
 
 Namespace Global.System.Management.Automation.Runspaces
     Public Enum AuthenticationMechanism
-        [Default] = 0
         Basic = 1
-        Negotiate = 2
-        NegotiateWithImplicitCredential = 3
-        Credssp = 4
-        Digest = 5
-        Kerberos = 6
     End Enum
 
     Public NotInheritable Class WSManConnectionInfo
         Public ReadOnly Property ConnectionUri As Uri
-        Public ReadOnly Property ShellUri As String
-        Public ReadOnly Property Credential As PSCredential
         Public Property AuthenticationMechanism As AuthenticationMechanism
         Public Property ProxyAccessType As Remoting.ProxyAccessType
         Public Property SkipCACheck As Boolean
         Public Property SkipRevocationCheck As Boolean
         Public Property SkipCNCheck As Boolean
-        Public Property MaximumConnectionRedirectionCount As Integer = 5
+        Public Property MaximumConnectionRedirectionCount As Integer
 
         Public Sub New(ByVal uri As Uri, ByVal shellUri As String, ByVal credential As PSCredential)
             ConnectionUri = uri
-            Me.ShellUri = shellUri
-            Me.Credential = credential
         End Sub
     End Class
 
@@ -247,37 +233,8 @@ Namespace Global.System.Management.Automation.Runspaces
 
         Public Sub Open()
             If m_Remote Is Nothing Then Return
-            ' A WS-Management Identify request proves the credentials the way the WinRM client does.
-            Dim request As HttpWebRequest = DirectCast(WebRequest.Create(m_Remote.ConnectionUri), HttpWebRequest)
-            request.Method = "POST"
-            request.ContentType = "application/soap+xml;charset=UTF-8"
-            request.AllowAutoRedirect = m_Remote.MaximumConnectionRedirectionCount > 0
-            If m_Remote.MaximumConnectionRedirectionCount > 0 Then request.MaximumAutomaticRedirections = m_Remote.MaximumConnectionRedirectionCount
-            If m_Remote.ProxyAccessType = Remoting.ProxyAccessType.NoProxyServer Then request.Proxy = Nothing
-            If m_Remote.AuthenticationMechanism = AuthenticationMechanism.Basic AndAlso m_Remote.Credential IsNot Nothing Then
-                request.Headers(HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes(m_Remote.Credential.UserName & ":" & m_Remote.Credential.PlainPassword()))
-            End If
-            Dim body() As Byte = Encoding.UTF8.GetBytes("<s:Envelope xmlns:s=""http://www.w3.org/2003/05/soap-envelope"" xmlns:wsmid=""http://schemas.dmtf.org/wbem/wsman/identity/1/wsmanidentity.xsd""><s:Header/><s:Body><wsmid:Identify/></s:Body></s:Envelope>")
-            Try
-                Using stream As Stream = request.GetRequestStream()
-                    stream.Write(body, 0, body.Length)
-                End Using
-                request.GetResponse().Close()
-            Catch ex As WebException
-                Dim response As HttpWebResponse = TryCast(ex.Response, HttpWebResponse)
-                Dim message As String = "Connecting to remote server " & m_Remote.ConnectionUri.Host & " failed with the following error message : " & ex.Message & "  "
-                If response Is Nothing Then
-                    ' WinRM: the client cannot connect to the destination specified in the request.
-                    Throw New Remoting.PSRemotingTransportException(message, -2144108526)
-                ElseIf response.StatusCode = HttpStatusCode.Unauthorized Then
-                    ' Logon failure: unknown user name or bad password.
-                    Throw New Remoting.PSRemotingTransportException(message, 1326)
-                ElseIf response.StatusCode = HttpStatusCode.Forbidden Then
-                    ' Access is denied.
-                    Throw New Remoting.PSRemotingTransportException(message, 5)
-                End If
-                Throw New Remoting.PSRemotingTransportException(message, CInt(response.StatusCode))
-            End Try
+            ' WinRM: the client cannot connect to the destination specified in the request.
+            Throw New Remoting.PSRemotingTransportException("Connecting to remote server " & m_Remote.ConnectionUri.Host & " failed with the following error message : The client cannot connect to the destination specified in the request.  ", -2144108526)
         End Sub
 
         Public Sub Close()
@@ -291,7 +248,7 @@ Namespace Global.System.Management.Automation.Runspaces
         Friend Function Run(ByVal commands As PSCommand) As Collection(Of PSObject)
             Dim script As New StringBuilder
             script.AppendLine("$ErrorActionPreference = 'Stop'")
-            Dim credential As PSCredential = If(commands.Credential, If(m_Remote Is Nothing, Nothing, m_Remote.Credential))
+            Dim credential As PSCredential = commands.Credential
             For Each earlier As PSCommand In m_SessionCommands
                 If credential Is Nothing Then credential = earlier.Credential
             Next
@@ -306,10 +263,6 @@ Namespace Global.System.Management.Automation.Runspaces
             For Each earlier As PSCommand In m_SessionCommands
                 script.AppendLine("$null = " & earlier.Text)
             Next
-            If m_Remote IsNot Nothing Then
-                script.AppendLine("$session = New-PSSession -ConfigurationName Microsoft.Exchange -ConnectionUri '" & m_Remote.ConnectionUri.ToString().Replace("'", "''") & "' -Credential $cred -Authentication " & m_Remote.AuthenticationMechanism.ToString() & " -AllowRedirection")
-                script.AppendLine("$null = Import-PSSession $session -DisableNameChecking -AllowClobber")
-            End If
             script.AppendLine(commands.Text & " | ConvertTo-Csv -NoTypeInformation")
 
             Dim info As New ProcessStartInfo(If(Environment.GetEnvironmentVariable("EVRENO_PWSH"), "pwsh"), "-NoProfile -NonInteractive -Command -")
