@@ -7,9 +7,7 @@ Namespace Reporting
 ''' </summary>
 Partial Friend Class BuiltinReportForm
 
-    Private mstrCurrentADObjectDisplayName As String
     Private mstrCurrentADObjectClassName As String
-    Private mstrReportDBName As String
     Private mstrReportTableName As String
     'The DNS name of the report's domain; the caption shows it before the NetBIOS name.
     Private gstrTempSelectedDomainDNSDomainName As String
@@ -117,13 +115,6 @@ Partial Friend Class BuiltinReportForm
     End Property
 
     Public Property CurrentADObjectDisplayName() As String
-        Get
-            Return mstrCurrentADObjectDisplayName
-        End Get
-        Set(ByVal Value As String)
-            mstrCurrentADObjectDisplayName = Value
-        End Set
-    End Property
 
     Public Property CurrentADObjectClassName() As String
         Get
@@ -138,13 +129,6 @@ Partial Friend Class BuiltinReportForm
     End Property
 
     Public Property ReportDBName() As String
-        Get
-            Return mstrReportDBName
-        End Get
-        Set(ByVal Value As String)
-            mstrReportDBName = Value
-        End Set
-    End Property
 
     ' The databases of a built-in security report, one per scanned domain controller.
     Public Property SecurityReportDBName() As Object
