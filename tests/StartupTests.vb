@@ -132,7 +132,8 @@ Public Class StartupTests
 
     ''' <summary>
     ''' The form that each job opens first, by its Name (a message box by its caption), from lists
-    ''' of "form:item item ...". The Power Export items of saved reports answer that none is saved.
+    ''' of "form:item item ...". The Power Export items of saved reports open the wizard, or answer
+    ''' that none is saved yet ("a|b": either).
     ''' </summary>
     Private Shared Function FormsByItem(ByVal ParamArray strLists() As String) As Dictionary(Of String, String)
         Dim expected As New Dictionary(Of String, String)
@@ -173,7 +174,7 @@ Public Class StartupTests
                                    "frmCustomPowerSearch:mnuFileSavePowersearch SavedSearchToolStripMenuItem ToolStripMenuItem4",
                                    "frmCompareRptSelection:mnuCompareReports NewCompareReports",
                                    "frmPowerExport:mnuPowerExportObjectReports mnuPowerExportBRObjectReports mnuPowerExportBRScurityReports mnuPowerExportForestReports mnuPowerExportADSummaryReports mnuPowerExportQuickReports mnuPowerExportTerminalServicesReports ObjectReportsWizard BuiltinObjectReportsWizard BuiltinSecurityReportsWizard ForestReportsWizard ADSummaryReportsWizard ToolStripMenuItem2 TerminalServicesReportsWizard AzureUsersWizard AzrueGroupsWizard AzureContactsWizard AzureDomainsWizard AzureRolesWizard TenantInformationWizard",
-                                   "EVRENO:mnuPowerExportPermissionsReports mnuPowerExportCustomReports mnuPowerExportCustomLDAPQueries PermissionsReportsWizard CustomReportsToolStripMenuItem1 CustomLDAPQuerisToolStripMenuItem",
+                                   "frmPowerExport|EVRENO:mnuPowerExportPermissionsReports mnuPowerExportCustomReports mnuPowerExportCustomLDAPQueries PermissionsReportsWizard CustomReportsToolStripMenuItem1 CustomLDAPQuerisToolStripMenuItem",
                                    "Audit Log Report:AuditLogWizard",
                                    "frmSchedule:mnuPowerExportScheduledTasks ScheduledTasks",
                                    "frmDomainSelection:mnuFileNewConnectionMGR")
@@ -186,7 +187,8 @@ Public Class StartupTests
                                    Assert.True(handlers.Length = 1, item.Name & " has " & handlers.Length & " Click handlers")
                                    Assert.Equal(GetType(Reporting.MainForm), handlers(0).Method.DeclaringType)
                                    If expected.ContainsKey(item.Name) Then
-                                       Assert.Contains(expected(item.Name), FormsOpenedBy(frmMain, AddressOf item.PerformClick))
+                                       Dim opened = FormsOpenedBy(frmMain, AddressOf item.PerformClick)
+                                       Assert.True(opened.Intersect(expected(item.Name).Split("|"c)).Any(), item.Name & " opened " & String.Join(",", opened))
                                        reached.Add(item.Name)
                                    End If
                                Next

@@ -10,6 +10,7 @@ Partial Friend MustInherit Class ReportWindowForm
 
     Protected mstrDNSDomainName As String
     Private mstrReportTableName As String
+    Private mblnSetUp As Boolean
 
 #Region "Properties"
 
@@ -67,9 +68,12 @@ Partial Friend MustInherit Class ReportWindowForm
 
     ''' <summary>
     ''' The part of Load that every report window shares: the window joins the main window, takes
-    ''' its images and grid menu, and counts as open, with no tabs and no columns yet.
+    ''' its images and grid menu, and counts as open, with no tabs and no columns yet. Mono raises
+    ''' Load a second time for a form whose MdiParent is set in Load: that run gets False.
     ''' </summary>
-    Protected Sub SetUpReportWindow()
+    Protected Function SetUpReportWindow() As Boolean
+        If mblnSetUp Then Return False
+        mblnSetUp = True
         Me.MdiParent = MainForm
         Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon)
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
@@ -81,7 +85,8 @@ Partial Friend MustInherit Class ReportWindowForm
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
         tabReportTabs1.TabPages.Clear()
         grdReportData.ColumnCount = 0
-    End Sub
+        Return True
+    End Function
 
     Private Sub ReportWindowForm_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount - 1

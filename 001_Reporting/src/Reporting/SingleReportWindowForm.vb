@@ -30,7 +30,7 @@ Friend MustInherit Class SingleReportWindowForm
     End Property
 
     Private Sub SingleReportWindowForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Call SetUpReportWindow()
+        If Not SetUpReportWindow() Then Exit Sub
         tabReportTabs1.TabPages.Add(mstrCurrentReportName, mstrCurrentReportName)
         Call SetCaption()
         Call InvalidateToolBars(False)

@@ -8,7 +8,6 @@ Namespace Reporting
 Partial Friend MustInherit Class TreeReportWindowForm
 
     Private mblnIsLoading As Boolean
-    Private mblnLoaded As Boolean
 
     ' The key of the action pane node that opened the window; its AD object is selected on load.
     Public Property ActionPaneNodeKey() As String
@@ -56,10 +55,7 @@ Partial Friend MustInherit Class TreeReportWindowForm
         Dim strNodeKey As String
         Dim objNodes() As TreeNode
 
-        ' Mono raises Load a second time for a form whose MdiParent is set in Load; that run is skipped.
-        If mblnLoaded Then Exit Sub
-        mblnLoaded = True
-        Call SetUpReportWindow()
+        If Not SetUpReportWindow() Then Exit Sub
 
         mstrDNSDomainName = CStr(ReportConstants.gobjConnectionMGR.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName, CurrentConnectionObjectID))
 
