@@ -230,4 +230,40 @@ Public Class StartupTests
                        End Sub)
     End Sub
 
+    ''' <summary>
+    ''' The File and View items that act on the active report window reach their jobs, with an
+    ''' object report open in the main window as a licensed copy shows it: export, e-mail,
+    ''' Add/Remove columns, Connect As, a new window of the report and a refresh.
+    ''' </summary>
+    <Fact>
+    Public Sub EachActionOnTheActiveReportWindowReachesItsJob()
+        RunOnUiThread(Sub()
+                          Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
+                          Reporting.StartupHelpers.InitializeADEnv()
+                          Reporting.ReportConstants.gFennodexEvalType = Reporting.ReportConstants.FennodexEvalType.FennodexEvalTypeCorporate
+                          Reporting.ReportConstants.gblnEvalExpired = False
+                          Reporting.ReportConstants.gstrLicenseType = "Corporate"
+                          Reporting.ReportFunctions.InitializeAppStartUpTable(Reporting.ReportConstants.gdtStartUpTable)
+                          Reporting.ReportFunctions.WriteApplicationStartUpSettingsValueToTable("ShowTips", False, Reporting.ReportConstants.gdtStartUpTable)
+                          Dim strServer As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+                          ' The program's main window, My.Forms.mdiEVRENO, stands open before the report.
+                          Dim objMyForms As Object = GetType(Reporting.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+                          Dim frmMain As Reporting.MainForm = objMyForms.MainForm
+                          frmMain.Show()
+                          Using objForm As New Reporting.ADReportsForm
+                              objForm.CurrentDomainName = "corp.test"
+                              objForm.CurrentHostName = strServer
+                              objForm.CurrentConnectionObjectID = Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", strServer, "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+                              objForm.ActionPaneNodeKey = "groups|corp.test"
+                              objForm.Show()
+                              objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupReport2")
+                              Dim expected = FormsByItem("Export Groups-Members:mnuFileExport", "E_MailWindow:mnuFileEmail", "frmCustomView:mnuViewCustomize", "frmConnectAs:mnuFileConnectAs", "frmADReports:mnuFileNewWindow", "frmProgressDialog:mnuViewRefreshData")
+                              For Each item As ToolStripMenuItem In New ToolStripMenuItem() {frmMain.mnuFileExport, frmMain.PasteMenuItem, frmMain.ExitMenuItem, frmMain.mnuFileConnectAs, frmMain.mnuFileNewWindow, frmMain.mnuViewRefreshData}
+                                  Dim opened = FormsOpenedBy(frmMain, AddressOf item.PerformClick)
+                                  Assert.True(opened.Contains(expected(item.Name)), item.Name & " opened " & String.Join(",", opened))
+                              Next
+                          End Using
+                      End Sub)
+    End Sub
+
 End Class

@@ -274,7 +274,7 @@ Partial Friend MustInherit Class ReportWindowForm
     End Sub
 
     Public Sub InvalidateMDIToolBar(ByRef blnDisableAllButtons As Boolean)
-        Dim blnReportSelected As Boolean
+        Dim blnReportSelected, blnDataExists As Boolean
 
         On Error Resume Next
         With MainForm
@@ -283,12 +283,18 @@ Partial Friend MustInherit Class ReportWindowForm
                 .mnuFileNewWindow.Enabled = False
                 .mnuViewRefreshData.Enabled = False
                 .mnuFileExport.Enabled = False
+                .PasteMenuItem.Enabled = False
+                .ExitMenuItem.Enabled = False
             Else
                 blnReportSelected = IsReportSelected
                 .mnuFileConnectAs.Enabled = HasDomainTree
                 .mnuFileNewWindow.Enabled = HasDomainTree And blnReportSelected
                 .mnuViewRefreshData.Enabled = blnReportSelected
-                .mnuFileExport.Enabled = blnReportSelected And grdReportData.RowCount >= 1
+                blnDataExists = blnReportSelected And grdReportData.RowCount >= 1
+                .mnuFileExport.Enabled = blnDataExists
+                .PasteMenuItem.Enabled = blnDataExists
+                ' Add/Remove columns needs the window's own columns button.
+                .ExitMenuItem.Enabled = blnDataExists And tbrReport.Items.Contains(customize)
             End If
         End With
     End Sub
