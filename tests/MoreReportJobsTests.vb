@@ -105,27 +105,58 @@ Public Class MoreReportJobsTests
     End Sub
 
     ''' <summary>
+    ''' The Quick Reports window, as OpenQuickReports opens it for the domain chosen in the
+    ''' connection dialog.
+    ''' </summary>
+    Private Shared Function OpenQuickReports() As EVRENO.frmQuickReports
+        Dim strConnectionID As String = StartBehindLicenceCheck()
+        Dim objForm As New EVRENO.frmQuickReports
+        objForm.CurrentConnectionObjectID = strConnectionID
+        objForm.CurrentDomainName = "corp.test"
+        objForm.CurrentHostName = Server
+        objForm.PasswordValue = ""
+        objForm.UserNameValue = ""
+        objForm.MdiParent.Show()
+        objForm.Show()
+        Return objForm
+    End Function
+
+    ''' <summary>
     ''' The Quick Reports window lists the reports of every object class for the user to pick from;
     ''' the computers' list, asked for with the connection's host and credentials, does not end it.
     ''' </summary>
     <Fact>
     Public Sub QuickReportTreeListsTheReportsOfEveryObjectClass()
-        Dim strConnectionID As String = StartBehindLicenceCheck()
-        ' As OpenQuickReports opens the window for the domain chosen in the connection dialog.
-        Using objForm As New EVRENO.frmQuickReports
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentDomainName = "corp.test"
-            objForm.CurrentHostName = Server
-            objForm.PasswordValue = ""
-            objForm.UserNameValue = ""
-            objForm.MdiParent.Show()
-            objForm.Show()
-
+        Using objForm As EVRENO.frmQuickReports = OpenQuickReports()
             Dim lstCategories As New List(Of String)
             For Each objNode As TreeNode In objForm.tvwEnterprise.Nodes(0).Nodes
                 lstCategories.Add(objNode.Text & ":" & objNode.Nodes.Count)
             Next
             Assert.Equal(New String() {"Users:23", "Computer Accounts:17", "Groups:15", "Contacts:6", "Security:1"}, lstCategories.ToArray())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A quick report, picked in the window's tree as the user picks it, lists the enabled users of the
+    ''' domain; the quick filter on one of its fields, typed by the field's type, narrows it to one.
+    ''' </summary>
+    <Fact>
+    Public Sub QuickReportOfActiveUsersListsTheEnabledUsersAndFiltersThem()
+        Using objForm As EVRENO.frmQuickReports = OpenQuickReports()
+            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("QUReport002", True)(0)
+
+            Dim lstCells As List(Of String) = GridText(objForm.grdReportData)
+            Assert.Equal(3, objForm.grdReportData.RowCount)
+            Assert.Contains("Alice Archer", lstCells)
+            Assert.DoesNotContain("Carol Chen", lstCells)
+            Assert.Equal("Status: Success", objForm.lblReportStatus.Text)
+
+            ' Object Name = Alice Archer, in the quick filter bar.
+            objForm.cboField.SelectedIndex = objForm.cboField.FindStringExact("[Object Name]")
+            objForm.txtValue.Text = "Alice Archer"
+            objForm.cmdApplyQuickFilter.PerformClick()
+            Assert.Equal(1, objForm.grdReportData.RowCount)
+            Assert.Equal("Alice Archer", objForm.grdReportData.Rows(0).Cells(0).FormattedValue)
         End Using
     End Sub
 End Class

@@ -18,6 +18,7 @@ Namespace ADODB
         Private m_PositionBeforeAdd As Integer
         Private m_Table As String
         Private m_Types As New Dictionary(Of String, String)
+        Private m_DeclaredTypes As New List(Of String)
         Private m_EditMode As Integer
         Private m_Changed As Boolean()
         Private m_Original As Object()
@@ -136,8 +137,10 @@ Namespace ADODB
                 m_Names = New List(Of String)
                 m_Rows = New List(Of Object())
                 m_RowIds = New List(Of Long)
+                m_DeclaredTypes = New List(Of String)
                 For i As Integer = iFirst To rdr.FieldCount - 1
                     m_Names.Add(rdr.GetName(i))
+                    m_DeclaredTypes.Add(LCase(rdr.GetDataTypeName(i)))
                 Next
                 While rdr.Read()
                     Dim arrRow(m_Names.Count - 1) As Object
@@ -157,6 +160,7 @@ Namespace ADODB
         ' Rows that come from elsewhere than the database, such as a directory search: read-only.
         Friend Sub OpenRows(ByVal lstNames As List(Of String), ByVal lstRows As List(Of Object()))
             m_Names = lstNames
+            m_DeclaredTypes = New List(Of String)
             m_Rows = lstRows
             m_RowIds = Enumerable.Repeat(-1L, lstRows.Count).ToList()
             m_Table = Nothing
@@ -272,6 +276,7 @@ Namespace ADODB
             rs.m_RowIds = New List(Of Long)(m_RowIds)
             rs.m_Table = m_Table
             rs.m_Types = m_Types
+            rs.m_DeclaredTypes = m_DeclaredTypes
             rs.CursorType = CursorType
             rs.CursorLocation = CursorLocation
             rs.LockType = If(LockType = -1, Me.LockType, LockType)
@@ -299,6 +304,27 @@ Namespace ADODB
                 Return CInt(Index)
             End If
             Throw New COMException("Item cannot be found in the collection corresponding to the requested name or ordinal.", Ado.JetEngine.adErrItemNotFound)
+        End Function
+
+        ' The ADO DataTypeEnum value of a column: from the Jet type that it was declared with, or, for
+        ' an expression, a table that SELECT ... INTO made, or a directory search, from its first value.
+        Friend Function FieldType(ByVal i As Integer) As Integer
+            Dim strType As String = If(i < m_DeclaredTypes.Count, Regex.Replace(m_DeclaredTypes(i), "\s*\(.*$", ""), "")
+            If strType = "" OrElse strType = "num" Then
+                Dim objValue As Object = m_Rows.Select(Function(arrRow) arrRow(i)).FirstOrDefault(Function(v) Not IsDBNull(v))
+                strType = If(objValue Is Nothing, "", LCase(objValue.GetType().Name))
+            End If
+            Select Case strType
+                Case "memo" : Return 203 ' adLongVarWChar
+                Case "date", "datetime" : Return 7 ' adDate
+                Case "yesno", "logical", "boolean" : Return 11 ' adBoolean
+                Case "long", "int", "integer", "int32" : Return 3 ' adInteger
+                Case "short", "int16" : Return 2 ' adSmallInt
+                Case "int64" : Return 20 ' adBigInt
+                Case "real", "double" : Return 5 ' adDouble
+                Case "decimal" : Return 6 ' adCurrency
+                Case Else : Return 202 ' adVarWChar
+            End Select
         End Function
 
         Friend Function GetValue(ByVal i As Integer) As Object
@@ -379,6 +405,12 @@ Namespace ADODB
         Public ReadOnly Property Name As String
             Get
                 Return m_Recordset.FieldName(m_Index)
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As Integer
+            Get
+                Return m_Recordset.FieldType(m_Index)
             End Get
         End Property
 

@@ -569,7 +569,7 @@ CleanExit:
             Return "(&(objectclass=computer)(userAccountControl:1.2.840.113556.1.4.803:=2))"
         ElseIf strReportID = "QCAReport002" Then ' All Enabled Computer Accounts
             ' Negating the bitwise match selects entries where not every bit of the value is set.
-            Return "(&(objectclass=computer)(!userAccountControl:1.2.840.113556.1.4.803:=2))"
+            Return "(&(objectclass=computer)(!(userAccountControl:1.2.840.113556.1.4.803:=2)))"
         ElseIf strReportID = "QCAReport003" Then 'All Computers trusted for delegation
             Return "(&(objectclass=computer)(useraccountcontrol:1.2.840.113556.1.4.803:=532480))"
         ElseIf strReportID = "QCAReport004" Then 'All Workstation Computer Accounts
@@ -600,7 +600,7 @@ CleanExit:
             ' managedBy=* is a presence test, true for any value; the next filter negates it.
             Return "(&(objectCategory=computer)(managedBy=*))"
         ElseIf strReportID = "QCAReport016" Then 'All Unmanaged Computers
-            Return "(&(objectCategory=computer)(!managedBy=*))"
+            Return "(&(objectCategory=computer)(!(managedBy=*)))"
         Else
             ' Unknown IDs return an empty filter, which CollectQuickReportData passes on
             ' unchanged.

@@ -104,9 +104,9 @@ Partial Public Class Group
             Case "QGReport012"
                 GetLDAPFilterString = "(&(objectCategory=group)(managedBy=*))"
             Case "QGReport013"
-                GetLDAPFilterString = "(&(objectCategory=group)(!managedBy=*))"
+                GetLDAPFilterString = "(&(objectCategory=group)(!(managedBy=*)))"
             Case "QGReport014"
-                GetLDAPFilterString = "(&(objectCategory=group)(!memberOf=*))"
+                GetLDAPFilterString = "(&(objectCategory=group)(!(memberOf=*)))"
             Case Else
                 GetLDAPFilterString = ""
         End Select

@@ -180,25 +180,25 @@ err_proc:
                 ' every bit of the given value is set in userAccountControl.
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=2))"
             ElseIf strReportID = "QUReport002" Then  'User account-Enabled
-                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!userAccountControl:1.2.840.113556.1.4.803:=2))"
+                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!(userAccountControl:1.2.840.113556.1.4.803:=2)))"
             ElseIf strReportID = "QUReport004" Then  'User-password never expires
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=65536))"
             ElseIf strReportID = "QUReport005" Then  'User-password -Must change at next logon
                 ' pwdLastSet=0 marks a password that must be changed at next logon. Accounts with
                 ' the never-expires bit are excluded.
-                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!userAccountControl:1.2.840.113556.1.4.803:=65536)(pwdLastSet=0))"
+                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!(userAccountControl:1.2.840.113556.1.4.803:=65536))(pwdLastSet=0))"
             ElseIf strReportID = "QUReport006" Then  'Locked Out Users
                 strLDAPFilterString = "(&(objectCategory=Person)(objectClass=User)(lockoutTime>=1))"
             ElseIf strReportID = "QUReport007" Then  'User-Expires
                 ' accountExpires uses both 0 and Int64.MaxValue for "never", so both are excluded.
                 ' Today.ToFileTime is local midnight today in 100-ns ticks since 1601 UTC, so
                 ' accounts expiring later today do not match.
-                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!accountExpires:=9223372036854775807)(!accountExpires=0)(accountExpires<=" & _
+                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!(accountExpires:=9223372036854775807))(!(accountExpires=0))(accountExpires<=" & _
                                         Today.ToFileTime & "))"
             ElseIf strReportID = "QUReport008" Then  'User-Never Expires
                 ' Matches only the Int64.MaxValue form of "never". Accounts stored with 0 are
                 ' excluded.
-                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(accountExpires:=9223372036854775807)(!accountExpires=0))"
+                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(accountExpires:=9223372036854775807)(!(accountExpires=0)))"
             ElseIf strReportID = "QUReport009" Then  'User-Cannot change password
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=128))"
             ElseIf strReportID = "QUReport010" Then  'User-Requires smart card for interactive login
@@ -219,30 +219,30 @@ err_proc:
                     If Not (String.IsNullOrEmpty(strGroupDN)) Then
                         ' memberof lists direct members only and omits the primary group, so users
                         ' whose primary group this is are matched through primarygroupid.
-                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & ")) " & _
-                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & "))) "
+                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & "))" & _
+                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & ")))"
                     End If
                 End If
             ElseIf strReportID = "QUReport016" Then 'Domain Administrators
                 GetGroupDnAndPrimaryGroupId("Domain Admins", strGroupDN, lngPrimaryGroupID)
                 If (lngPrimaryGroupID <> 0) Then
                     If Not (String.IsNullOrEmpty(strGroupDN)) Then
-                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & ")) " & _
-                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & "))) "
+                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & "))" & _
+                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & ")))"
                     End If
                 End If
             ElseIf strReportID = "QUReport017" Then ' Enterprise Administrators
                 GetGroupDnAndPrimaryGroupId("Enterprise Admins", strGroupDN, lngPrimaryGroupID)
                 If (lngPrimaryGroupID <> 0) Then
                     If Not (String.IsNullOrEmpty(strGroupDN)) Then
-                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & ")) " & _
-                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & "))) "
+                        strLDAPFilterString = "(|(&(objectclass=user)(memberof=" & strGroupDN & "))" & _
+                                         "(&(objectcategory=person)(primarygroupid=" & lngPrimaryGroupID & ")))"
                     End If
                 End If
             ElseIf strReportID = "QUReport018" Then ' Has manager
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(manager=*))"
             ElseIf strReportID = "QUReport019" Then 'Does not have manager
-                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)((!manager=*)))"
+                strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(!(manager=*)))"
             ElseIf strReportID = "QUReport020" Then 'Has direct reports
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(directReports=*))"
             ElseIf strReportID = "QUReport021" Then 'Users dial-in allowed
@@ -254,7 +254,7 @@ err_proc:
             ElseIf strReportID = "QUReport023" Then 'Users logon script assigned
                 strLDAPFilterString = "(&(objectCategory=person)(objectClass=user)(scriptPath=*))"
             ElseIf strReportID = "QUReport024" Then 'Users logon script NOT assigned
-                strLDAPFilterString = "(&(objectCategory=person)(objectClass=user)(!scriptPath=*))"
+                strLDAPFilterString = "(&(objectCategory=person)(objectClass=user)(!(scriptPath=*)))"
             Else
 
                 strLDAPFilterString = ""

@@ -106,7 +106,7 @@ Partial Public Class Contact
         ElseIf strReportID = "QCONReport004" Then
             Return "(&(objectclass=contact)(objectcategory=person)(memberOf=*))"
         ElseIf strReportID = "QCONReport005" Then
-            Return "(&(objectclass=contact)(objectcategory=person)(!memberOf=*))"
+            Return "(&(objectclass=contact)(objectcategory=person)(!(memberOf=*)))"
         End If
         Return String.Empty
     End Function
