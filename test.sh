@@ -36,6 +36,13 @@ for class in $classes; do
             echo "test.sh: the test host of $class crashed; running $class once more"
             rm -f "$one"; continue
         fi
+        # A test that never ended is counted neither passed nor failed: the class fails.
+        ended=0
+        for n in $(grep -oP '^\s+(Passed|Failed|Skipped):\s+\K\d+' "$one" || true); do ended=$((ended + n)); done
+        total=$(grep -oP '^Total tests:\s+\K\d+' "$one" | tail -1 || true)
+        if [ -n "$total" ] && [ "$total" -ne "$ended" ]; then
+            echo "test.sh: $class has $total tests, of which $ended ended"; crc=1
+        fi
         cat "$one" >> "$log"; rm -f "$one"
         [ $crc -eq 0 ] || rc=$crc
         break
