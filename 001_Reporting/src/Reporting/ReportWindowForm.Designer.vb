@@ -148,6 +148,7 @@ Partial Class ReportWindowForm
         Me.preview.Name = "preview"
         Me.preview.Text = "Preview"
         Me.preview.ToolTipText = "Preview the report"
+        Me.preview.Visible = False
         '
         'email
         '
