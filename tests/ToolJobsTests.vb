@@ -20,6 +20,27 @@ Public Class ToolJobsTests
         Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
     End Function
 
+    ''' <summary>
+    ''' Answers the Power Export wizard as the user does: gives the run-as account's password when
+    ''' asked and confirms the message boxes. Returns the running timer, to be disposed after Finish.
+    ''' </summary>
+    Friend Shared Function AnswerPowerExportPrompts() As Timer
+        Dim objTimer As New Timer With {.Interval = 100}
+        AddHandler objTimer.Tick, Sub()
+                                      For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                          Dim objPassword As PasswordForm = TryCast(objOpen, PasswordForm)
+                                          If objPassword IsNot Nothing AndAlso objPassword.Visible Then
+                                              objPassword.txtPassword.Text = "Passw0rd!"
+                                              objPassword.txtConfirmPassword.Text = "Passw0rd!"
+                                              objPassword.cmdOK.PerformClick()
+                                          End If
+                                          If objOpen.GetType().Name = "MessageBoxForm" Then objOpen.Close()
+                                      Next
+                                  End Sub
+        objTimer.Start()
+        Return objTimer
+    End Function
+
     Private Shared Function GridCells(ByVal grid As DataGridView) As List(Of String)
         Dim lstCells As New List(Of String)
         For Each objRow As DataGridViewRow In grid.Rows
@@ -164,20 +185,7 @@ Public Class ToolJobsTests
         objSelection.ConnectionObjectID = strHost
         objSelection.TargetServerName = strTarget
 
-        ' The user gives the run-as account's password when asked and confirms the message boxes.
-        Using objTimer As New Timer With {.Interval = 100}
-            AddHandler objTimer.Tick, Sub()
-                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              Dim objPassword As PasswordForm = TryCast(objOpen, PasswordForm)
-                                              If objPassword IsNot Nothing AndAlso objPassword.Visible Then
-                                                  objPassword.txtPassword.Text = "Passw0rd!"
-                                                  objPassword.txtConfirmPassword.Text = "Passw0rd!"
-                                                  objPassword.cmdOK.PerformClick()
-                                              End If
-                                              If objOpen.GetType().Name = "MessageBoxForm" Then objOpen.Close()
-                                          Next
-                                      End Sub
-            objTimer.Start()
+        Using objTimer As Timer = AnswerPowerExportPrompts()
             Using objForm As New PowerExportForm
                 objForm.ReportSelectionInfoObject = objSelection
                 objForm.gTaskSettings = objTask

@@ -47,6 +47,14 @@ Public Class BuiltinSecurityReports
         GetFullPath = strTemp
     End Function
 
+    ''' <summary>
+    ''' The report databases, the enumeration database and the error log are kept in the AppPath
+    ''' folder, which AppPath stores in gstrAppPath; Common.CurrentPath would name the data folder.
+    ''' </summary>
+    Private Shared Function CurrentPath(ByVal strFileName As String) As String
+        CurrentPath = ReportDatabaseUtilities.CurrentPath(strFileName)
+    End Function
+
 
     Public Property TargetHostName() As String
         Get

@@ -1098,7 +1098,8 @@ PROC_ERR:
                     strBuildQuery = strBuildQuery & Space(1) & strPrimaryReportTables & Space(1) & strConsolidatedFilterFields
 
                     If GetReportDatabaseName(mstrHostName, ReportTypeEnum.ReportTypeObjectQuickReports, String.Empty, strCustomReportID, strDBName) Then
-                        ConsolidateDataAndCreateCustomReportTable = ExecuteSQLCommand(CurrentPath(strDBName), strBuildQuery, True)
+                        ' The tab tables lie in the AppPath folder (gstrAppPath); Common.CurrentPath names the data folder.
+                        ConsolidateDataAndCreateCustomReportTable = ExecuteSQLCommand(ReportDatabaseUtilities.CurrentPath(strDBName), strBuildQuery, True)
                     End If
                 End If
             End If

@@ -126,9 +126,8 @@ Partial Friend Class ReportExportForm
                             mReportQuery = varReport.Query(strReportID)
                     End Select
                     If varReportTypeEnum = 4 Then
-                        lstData = Nothing
+                        lstData = New List(Of String)
                         If varDatabasePathList IsNot Nothing Then
-                            lstData = New List(Of String)
                             For Each strDatabasePath As String In varDatabasePathList
                                 lstData.Add(strDatabasePath)
                             Next

@@ -622,7 +622,7 @@ ErrOut:
         Dim varDatabasePathList As Object = Nothing
         Dim strReportID, strSecurityQuery, strReportDisplayTitle As String
         Dim strConnectAsUserName As String = String.Empty
-        lstData = Nothing
+        lstData = New List(Of String)
 
         If OpenConnection(varConnection, CurrentPath("EVRENOSettings.src", True)) Then
             If OpenRecordSet(varRecordset, "Select [Task Name], [Report ID], [Object Name], [Report Title] from tblScheduledReports where [Task Name] = " & Quotes(objTaskInfo.TaskName) & " and [Object Name] = " & Quotes(strObjectName) & " and [Report Type] = " & varReportTypeEnum & " order by [Report ID]", varConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient) Then

@@ -599,9 +599,9 @@ L1:
             ' Object and security report types share one naming scheme. For example, host "DC1"
             ' with class "User" gives "DC1-evreno-users.ark", and group-member reports give
             ' "DC1-arkadfr-users.ark".
-            If (ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeSecurity Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ADGroupMemberUserReports) Then
+            If (ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeSecurity Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ADGroupMemberUserReports) Then
 
-               If (ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeSecurity) Then
+               If (ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport Or ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeSecurity) Then
                   strObjectClassName = LCase("EVRENO")
                ElseIf (ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ADGroupMemberUserReports) Then
                   strObjectClassName = LCase("ARKADfr")

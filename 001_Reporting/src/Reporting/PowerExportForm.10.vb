@@ -87,6 +87,8 @@ Partial Friend Class PowerExportForm
 											reportParams = Nothing
 										Case EVRENOManager60.Support.Common.ReportTypeEnum.SharePointReport
 											sReportTitle = reportTree.Nodes(j).Nodes(i4).Text
+										Case Else
+											sReportTitle = reportTree.Nodes(j).Nodes(i4).Parent.Text & "-" & reportTree.Nodes(j).Nodes(i4).Text
 									End Select
 
 									recordset.AddNew()

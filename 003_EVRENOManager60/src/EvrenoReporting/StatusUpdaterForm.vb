@@ -39,7 +39,7 @@ Friend Class StatusUpdaterForm
         MyBase.OnLoad(e)
     End Sub
 
-    Private Sub frmstatusUpdater_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+    Friend Sub frmstatusUpdater_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         ' Activated fires each time the dialog regains focus; the flag makes the collector run
         ' only once.
         If IsCallBackFired Then Return

@@ -265,7 +265,8 @@ Public Class Common
         AzureAuditLogReport = 20
         ' Names that other versions of the report classes use. The multi-domain names take the forest
         ' report's value 3, which the sibling classes test as a number; the builtin names take the
-        ' values of the report types that name their databases the same way.
+        ' values of the report types that name their databases the same way, and
+        ' BuiltinReportTypeObject that of the built-in reports, as the Power Export wizard tests it.
         RealTime = ReportTypeObjectReport
         NONINSIGHT_REPORT = ReportTypeObjectReport
         Insight = ReportTypeObjectBasedForestReport
@@ -274,7 +275,7 @@ Public Class Common
         ' The kinds of a builtin security report, as the main window stores them.
         ReportTypeSecurityBuiltin = 1
         ReportTypeAuditingBuiltin = 2
-        BuiltinReportTypeObject = ReportTypeObjectReport
+        BuiltinReportTypeObject = ReportTypeObjectBasedBuiltinReport
         BuiltinReportTypeSecurity = ReportTypeInsightReport
         ADGroupMemberUserReports = ReportTypeObjectBasedForestReport
         BuiltinSecurityReports = ReportTypeObjectBasedBuiltinReport

@@ -28,6 +28,9 @@ Public Class StatusUpdater
         objfrmStatusUpdater.StatusUpdaterInfo = _StatusUpdaterInfo
         If Me.StatusUpdaterInfo.ISSynchronousMode Then
             objfrmStatusUpdater.Show()
+            ' Windows raises Activated, which runs the collector, within Show; Mono raises it later
+            ' from the message loop. The form runs the collector once.
+            objfrmStatusUpdater.frmstatusUpdater_Activated(objfrmStatusUpdater, EventArgs.Empty)
         Else
 
             objfrmStatusUpdater.ShowDialog()
