@@ -16,6 +16,10 @@ fi
 matchbox-window-manager -use_titlebar no >/dev/null 2>&1 & pids+=($!)
 # The AD stand-in (slapd with the test domain corp.test); the tests connect to the server name it prints.
 EVR_LDAP_SERVER="$(bash stubs/ldap/start-slapd.sh)"; export EVR_LDAP_SERVER
+# The mail server stand-in on 127.0.0.1 port 25 keeps each message that the tests send in a folder of its own.
+EVR_SMTP_MAIL=$(mktemp -d); export EVR_SMTP_MAIL
+python3 -W ignore stubs/smtp/smtp-sink.py & pids+=($!)
+for _ in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/25) 2>/dev/null && break; sleep 0.1; done
 dotnet build EVRENO.sln -nologo -v:q "-p:EVR_OUT=${EVR_OUT:-}"
 # Each test class runs in a test host of its own: the forms, the display and the program's globals
 # don't carry over from one class to the next.
@@ -51,5 +55,5 @@ done
 passed=$(grep -oP '^\s+Passed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 failed=$(grep -oP '^\s+Failed:\s+\K\d+' "$log" | awk '{s+=$1} END {print s+0}' || true)
 echo "${passed:-0} passed, ${failed:-0} failed"
-rm -rf "$log" "$testhome"
+rm -rf "$log" "$testhome" "$EVR_SMTP_MAIL"
 exit $rc

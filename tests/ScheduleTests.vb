@@ -11,14 +11,6 @@ Public Class ScheduleTests
 
     Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
 
-    Private Shared Sub Execute(ByVal connection As Object, ByVal sql As String)
-        Try
-            connection.Execute(sql)
-        Catch ex As Exception
-            ' The table is there already.
-        End Try
-    End Sub
-
     Private Shared Sub RunFormStep(ByVal form As Object, ByVal name As String, ByVal ParamArray args As Object())
         GetType(ReportGrid.ReportExportForm).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, args)
     End Sub
@@ -39,32 +31,34 @@ Public Class ScheduleTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub SavedUserReportTaskIsCollectedAndExportedAsCsv()
+    ''' <summary>
+    ''' Saves a task of the test domain's Users General report with the given export settings and
+    ''' runs it as the export form runs it.
+    ''' </summary>
+    Private Shared Sub RunUsersGeneralTask(ByVal exportSettings As Dictionary(Of String, Object))
         Dim taskName As String = "Schedule Test " & Guid.NewGuid().ToString("N")
-        Dim exportPath As String = Path.Combine(Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
+        ' The settings database as the program's start makes it.
+        Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
+        Reporting.StartupHelpers.CreateDefaultADDatabases()
         Dim settingsDb As String = ReportGrid.ScheduleHelpers.CurrentPath("EVRENOSettings.src", True)
-        Directory.CreateDirectory(Path.GetDirectoryName(settingsDb))
-        If Not File.Exists(settingsDb) Then CreateObject("ADOX.Catalog").Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & settingsDb)
         Dim cn As Object = CreateObject("ADODB.Connection")
         cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & settingsDb)
-        Execute(cn, "CREATE TABLE tblScheduleMain ([Task Name] Text(255), [Report Type] Long)")
-        Execute(cn, "CREATE TABLE tblScheduledReports ([Task Name] Text(255), [Report ID] Text(255), [Object Name] Text(255), [Report Title] Text(255), [Report Type] Long)")
-        Execute(cn, "CREATE TABLE tblScheduledHosts ([Task Name] Text(255), [Domain Name] Text(255), [Host Name] Text(255), [User Name] Text(255))")
-        Execute(cn, "CREATE TABLE tblExportSettings ([Task Name] Text(255), [Export] YesNo, [Export Path] Text(255), [Export Format] Text(6), [Printer] Text(255), [Create time stamp folder] Text(6), [E-mail] YesNo)")
         cn.Execute("INSERT INTO tblScheduleMain ([Task Name], [Report Type]) VALUES ('" & taskName & "', 0)")
         cn.Execute("INSERT INTO tblScheduledReports ([Task Name], [Report ID], [Object Name], [Report Title], [Report Type]) VALUES ('" & taskName & "', 'UserReport1', 'User', 'Users General', 0)")
         cn.Execute("INSERT INTO tblScheduledHosts ([Task Name], [Domain Name], [Host Name], [User Name]) VALUES ('" & taskName & "', 'corp.test', '" & Server & "', '')")
-        cn.Execute("INSERT INTO tblExportSettings ([Task Name], [Export], [Export Path], [Export Format], [Printer], [Create time stamp folder], [E-mail]) VALUES ('" & taskName & "', True, '" & exportPath & "', 'CSV', '', 'No', False)")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        rs.Open("SELECT * FROM tblExportSettings WHERE 1=2", cn, 2, 3)
+        rs.AddNew()
+        rs("Task Name").Value = taskName
+        For Each setting As KeyValuePair(Of String, Object) In exportSettings
+            rs(setting.Key).Value = setting.Value
+        Next
+        rs.Update()
+        rs.Close()
         cn.Close()
 
         Try
             RunTask(taskName)
-
-            Dim csv As String = File.ReadAllText(Path.Combine(exportPath, "Users General.csv"))
-            Assert.Contains("alice@corp.test", csv)
-            ' The working report databases are removed after the run.
-            Assert.Empty(Directory.GetFiles(exportPath, "*.ark"))
         Finally
             cn = CreateObject("ADODB.Connection")
             cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & settingsDb)
@@ -72,8 +66,41 @@ Public Class ScheduleTests
                 cn.Execute("DELETE FROM " & table & " WHERE [Task Name] = '" & taskName & "'")
             Next
             cn.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SavedUserReportTaskIsCollectedAndExportedAsCsv()
+        Dim exportPath As String = Path.Combine(Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
+        Try
+            RunUsersGeneralTask(New Dictionary(Of String, Object) From {{"Export", True}, {"Export Path", exportPath}, {"Export Format", "CSV"}, {"Printer", ""}, {"Create time stamp folder", "No"}, {"E-mail", False}})
+
+            Dim csv As String = File.ReadAllText(Path.Combine(exportPath, "Users General.csv"))
+            Assert.Contains("alice@corp.test", csv)
+            ' The working report databases are removed after the run.
+            Assert.Empty(Directory.GetFiles(exportPath, "*.ark"))
+        Finally
             If Directory.Exists(exportPath) Then Directory.Delete(exportPath, True)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A task with e-mail set mails its report, attached in the task's format, to the task's
+    ''' recipient through the SMTP server of its settings: the mail stand-in on this machine, which
+    ''' keeps each message in the folder EVR_SMTP_MAIL.
+    ''' </summary>
+    <Fact>
+    Public Sub SavedUserReportTaskWithEmailMailsTheReportToTheRecipient()
+        Dim subject As String = "Users " & Guid.NewGuid().ToString("N")
+        RunUsersGeneralTask(New Dictionary(Of String, Object) From {{"Export", False}, {"Create time stamp folder", "No"}, {"E-mail", True}, {"E-mail Format", "CSV"}, {"To Address", "boss@corp.test"}, {"From Address", "admin@corp.test"}, {"Mail Subject", subject}, {"Mail Body Text", "The users."}, {"SMTP Server", "127.0.0.1"}, {"Is Zip Format", False}})
+
+        Dim message As String = Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf File.ReadAllText).Single(Function(text) text.Contains(subject))
+        Assert.Contains("To: boss@corp.test", message)
+        ' The attachment's part: its headers, a blank line, then the file in Base64 up to the boundary.
+        Dim attachment As String = message.Substring(message.IndexOf("Users General.CSV"))
+        attachment = attachment.Substring(attachment.IndexOf(vbLf & vbLf))
+        attachment = attachment.Substring(0, attachment.IndexOf("--"))
+        Assert.Contains("alice@corp.test", Text.Encoding.UTF8.GetString(Convert.FromBase64String(attachment)))
     End Sub
 
     ''' <summary>
