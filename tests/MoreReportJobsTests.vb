@@ -17,7 +17,7 @@ Public Class MoreReportJobsTests
     ''' connection of the current user to the test domain, as the domain selection dialog adds
     ''' it. Report windows take the main window as their MDI parent; it stands open.
     ''' </summary>
-    Private Shared Function StartBehindLicenceCheck() As String
+    Friend Shared Function StartBehindLicenceCheck() As String
         IO.Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
         StartupHelpers.CheckMDACComponents()
         StartupHelpers.InitializeADEnv()

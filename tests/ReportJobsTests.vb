@@ -11,7 +11,7 @@ Public Class ReportJobsTests
     Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
 
     ''' <summary>The data folder and its stores, as the program's start-up makes them, and a connection of the current user to the test domain.</summary>
-    Private Shared Function NewConnection() As String
+    Friend Shared Function NewConnection() As String
         IO.Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
         StartupHelpers.InitializeADEnv()
         Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)

@@ -152,8 +152,7 @@ Public Class StartupTests
     ''' </summary>
     Private Shared Sub WithMainWindow(ByVal code As Action(Of Reporting.MainForm))
         RunOnUiThread(Sub()
-                          Reporting.StartupHelpers.InitializeADEnv()
-                          Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", Environment.GetEnvironmentVariable("EVR_LDAP_SERVER"), "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+                          ReportJobsTests.NewConnection()
                           Using frmMain As New Reporting.MainForm
                               code(frmMain)
                           End Using
@@ -238,22 +237,15 @@ Public Class StartupTests
     <Fact>
     Public Sub EachActionOnTheActiveReportWindowReachesItsJob()
         RunOnUiThread(Sub()
-                          Directory.CreateDirectory(EVRENOManager60.Support.Common.CurrentPath(""))
-                          Reporting.StartupHelpers.InitializeADEnv()
-                          Reporting.ReportConstants.gFennodexEvalType = Reporting.ReportConstants.FennodexEvalType.FennodexEvalTypeCorporate
-                          Reporting.ReportConstants.gblnEvalExpired = False
-                          Reporting.ReportConstants.gstrLicenseType = "Corporate"
-                          Reporting.ReportFunctions.InitializeAppStartUpTable(Reporting.ReportConstants.gdtStartUpTable)
-                          Reporting.ReportFunctions.WriteApplicationStartUpSettingsValueToTable("ShowTips", False, Reporting.ReportConstants.gdtStartUpTable)
-                          Dim strServer As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+                          Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
                           ' The program's main window, My.Forms.mdiEVRENO, stands open before the report.
                           Dim objMyForms As Object = GetType(Reporting.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
                           Dim frmMain As Reporting.MainForm = objMyForms.MainForm
                           frmMain.Show()
                           Using objForm As New Reporting.ADReportsForm
                               objForm.CurrentDomainName = "corp.test"
-                              objForm.CurrentHostName = strServer
-                              objForm.CurrentConnectionObjectID = Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", strServer, "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+                              objForm.CurrentHostName = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+                              objForm.CurrentConnectionObjectID = strConnectionID
                               objForm.ActionPaneNodeKey = "groups|corp.test"
                               objForm.Show()
                               objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupReport2")

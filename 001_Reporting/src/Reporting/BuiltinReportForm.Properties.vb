@@ -78,15 +78,20 @@ Partial Friend Class BuiltinReportForm
         End Get
     End Property
 
+    ''' <summary>A new value, not empty, is stored and marks the report info as changed.</summary>
+    Private Sub SetReportInfo(ByRef strField As String, ByVal strValue As String)
+        If Not String.IsNullOrEmpty(strValue) AndAlso strField <> strValue Then
+            strField = strValue
+            HasReportInfoChanged = True
+        End If
+    End Sub
+
     Public Property CurrentConnectionObjectID() As String
         Get
             Return _connectionDomain
         End Get
         Set(ByVal Value As String)
-            If Not String.IsNullOrEmpty(Value) AndAlso _connectionDomain <> Value Then
-                _connectionDomain = Value
-                HasReportInfoChanged = True
-            End If
+            SetReportInfo(_connectionDomain, Value)
         End Set
     End Property
 
@@ -95,10 +100,7 @@ Partial Friend Class BuiltinReportForm
             Return _reportKey
         End Get
         Set(ByVal Value As String)
-            If Not String.IsNullOrEmpty(Value) AndAlso _reportKey <> Value Then
-                _reportKey = Value
-                HasReportInfoChanged = True
-            End If
+            SetReportInfo(_reportKey, Value)
         End Set
     End Property
 
@@ -107,10 +109,7 @@ Partial Friend Class BuiltinReportForm
             Return _reportCaption
         End Get
         Set(ByVal Value As String)
-            If Not String.IsNullOrEmpty(Value) AndAlso _reportCaption <> Value Then
-                _reportCaption = Value
-                HasReportInfoChanged = True
-            End If
+            SetReportInfo(_reportCaption, Value)
         End Set
     End Property
 
@@ -121,10 +120,7 @@ Partial Friend Class BuiltinReportForm
             Return mstrCurrentADObjectClassName
         End Get
         Set(ByVal Value As String)
-            If Not String.IsNullOrEmpty(Value) AndAlso mstrCurrentADObjectClassName <> Value Then
-                mstrCurrentADObjectClassName = Value
-                HasReportInfoChanged = True
-            End If
+            SetReportInfo(mstrCurrentADObjectClassName, Value)
         End Set
     End Property
 
