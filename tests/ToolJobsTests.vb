@@ -72,6 +72,10 @@ Public Class ToolJobsTests
             Dim lstRows = GridCells(objForm.grdReportData)
             Assert.Contains("Total number of Users|5", lstRows)
             Assert.Contains("Total number of Groups|8", lstRows)
+            ' The grid paints its link cells (blue, underlined) without an exception.
+            Using bmp As New Drawing.Bitmap(objForm.grdReportData.Width, objForm.grdReportData.Height)
+                objForm.grdReportData.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
+            End Using
         End Using
     End Sub
 

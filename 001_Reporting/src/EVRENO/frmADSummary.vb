@@ -742,7 +742,6 @@ Public Class frmADSummary
                 grdReportData.Columns(0).AutoSizeMode = DataGridViewAutoSizeColumnMode.DisplayedCells
             End If
 
-            objFont.Dispose()
             objFont = Nothing
 
         End If
