@@ -65,7 +65,8 @@ Public Class ReportJobsTests
     ''' </summary>
     <Fact>
     Public Sub ObjectReportOfGroupMembersListsEachMemberOfEachGroup()
-        Dim strConnectionID As String = NewConnection()
+        Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
+        WindowJobsTests.ShowMainWindow()
         Using objForm As New ADReportsForm
             objForm.CurrentDomainName = "corp.test"
             objForm.CurrentHostName = Server
@@ -88,7 +89,8 @@ Public Class ReportJobsTests
     ''' </summary>
     Private Shared Function ShowInsightReport(ByVal strNodeKey As String) As InsightReportForm
         Dim objForm As New InsightReportForm
-        objForm.CurrentConnectionObjectID = NewConnection()
+        objForm.CurrentConnectionObjectID = MoreReportJobsTests.StartBehindLicenceCheck()
+        WindowJobsTests.ShowMainWindow()
         objForm.CurrentDomainName = "corp.test"
         objForm.CurrentHostName = Server
         objForm.ActionPaneNodeKey = strNodeKey

@@ -266,6 +266,7 @@ ErrorHandler:
                 frmADReportNew.AutoSelectReportID = strReportID
                 frmADReportNew.CurrentDomainName = strDomainName
                 frmADReportNew.CurrentConnectionObjectID = strConnectionObjectID
+                frmADReportNew.CurrentHostName = DirectCast(ActiveMdiChild, ADReportsForm).CurrentHostName
                 frmADReportNew.Show()
                 ' The resize is called after Show, in the same order as for a new report window.
                 frmADReportNew.ResizeADReportWindow()

@@ -10,7 +10,7 @@ Partial Module ReportFunctions
 
         iPositionOfItemInList = -1
         For iCount = 0 To SourceControl.Items.Count - 1
-            If UCase(SourceControl.Items(iCount).ToString()) = UCase(strItem) Then
+            If UCase(SourceControl.Items.Item(iCount).ToString()) = UCase(strItem) Then
                 iPositionOfItemInList = iCount
                 Return True
             End If

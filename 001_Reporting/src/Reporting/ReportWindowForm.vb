@@ -67,14 +67,23 @@ Partial Friend MustInherit Class ReportWindowForm
 #Region "Form Events"
 
     ''' <summary>
-    ''' The part of Load that every report window shares: the window joins the main window, takes
-    ''' its images and grid menu, and counts as open, with no tabs and no columns yet. Mono raises
-    ''' Load a second time for a form whose MdiParent is set in Load: that run gets False.
+    ''' The window joins the main window before it has a handle, as the program's own report
+    ''' windows do in their constructors: Mono makes the handle of a form anew when it joins in
+    ''' Load, and the closed window's old handle is still painted, which ends in exceptions.
+    ''' </summary>
+    Public Sub New()
+        InitializeComponent()
+        Me.MdiParent = MainForm
+    End Sub
+
+    ''' <summary>
+    ''' The part of Load that every report window shares: the window takes the main window's
+    ''' images and grid menu, and counts as open, with no tabs and no columns yet. A second Load
+    ''' gets False.
     ''' </summary>
     Protected Function SetUpReportWindow() As Boolean
         If mblnSetUp Then Return False
         mblnSetUp = True
-        Me.MdiParent = MainForm
         Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon)
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
         tbrReport.ImageList = MainForm.img16by16
