@@ -164,4 +164,77 @@ Public Class ScheduleTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Edit in the Scheduled Tasks window (frmSchedule): a task of Users › General that Power
+    ''' Export saved with a CSV export is opened in the wizard, walked through every step to Finish
+    ''' with HTML chosen instead, and the task then runs with an HTML export.
+    ''' </summary>
+    <Fact>
+    Public Sub EditOfAScheduledTaskSavesTheExportFormatThatTheTaskRunsWith()
+        Dim taskName As String = "Edited export " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim exportPath As String = Path.Combine(Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
+        Dim strDomain As String = String.Empty, strTarget As String = String.Empty, strHost As String = String.Empty
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Reporting.ReportFunctions.AddNewConnectionFromConnectionID(Reporting.ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strTarget, strHost)
+        Dim objTask As New Reporting.ReportTaskState With {.Mode = "Create", .ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, .IsAzureReport = "False"}
+        Reporting.ReportFunctions.MoveDataForTask(Reporting.ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTask)
+        Dim blnFinished As Boolean
+
+        Try
+            Using objTimer As Timer = ToolJobsTests.AnswerPowerExportPrompts()
+                Using objForm As New Reporting.PowerExportForm
+                    objForm.ReportSelectionInfoObject = New Reporting.ReportSelectionInfo With {.ConnectionObjectID = strHost, .TargetServerName = strTarget}
+                    objForm.gTaskSettings = objTask
+                    objForm.Show()
+                    Application.DoEvents()
+                    Dim objNode As TreeNode = objForm.tvwReports.Nodes.Find("UserReport1", True)(0)
+                    objNode.Parent.Checked = True
+                    objNode.Checked = True
+                    objForm.tvwReports.SelectedNode = objNode
+                    objForm.cmdNext.PerformClick()
+                    objForm.cmdNext.PerformClick()
+                    objForm.ChkExport.Checked = True
+                    objForm.txtExportPath.Text = exportPath
+                    objForm.MonthlyOption.Checked = True ' CSV
+                    objForm.cmdNext.PerformClick()
+                    objForm.TxtTaskName.Text = taskName
+                    objForm.cmdNext.PerformClick()
+                    objForm.cmdNext.PerformClick()
+                End Using
+
+                ' The wizard that Edit opens: every step with Next, HTML on the delivery step, then Finish.
+                Dim objEdit As New Timer With {.Interval = 200}
+                AddHandler objEdit.Tick, Sub()
+                                             Dim frmWizard As Reporting.PowerExportForm = Application.OpenForms.OfType(Of Reporting.PowerExportForm)().FirstOrDefault(Function(f) f.Visible)
+                                             If frmWizard Is Nothing Then Exit Sub
+                                             objEdit.Stop()
+                                             frmWizard.cmdNext.PerformClick()
+                                             frmWizard.cmdNext.PerformClick()
+                                             frmWizard.WeeklyOption.Checked = True ' HTML
+                                             frmWizard.cmdNext.PerformClick()
+                                             frmWizard.cmdNext.PerformClick()
+                                             blnFinished = frmWizard.cmdNext.Text = "&Finish"
+                                             frmWizard.cmdNext.PerformClick()
+                                             If frmWizard.Visible Then frmWizard.Close()
+                                         End Sub
+                objEdit.Start()
+                Using objSchedule As New Reporting.frmSchedule
+                    objSchedule.Show()
+                    objSchedule.lvwTasks.Items(taskName).Selected = True
+                    objSchedule.cmdEdit.PerformClick()
+                End Using
+                objEdit.Dispose()
+            End Using
+            Assert.True(blnFinished)
+
+            RunTask(taskName)
+
+            Dim html As String = File.ReadAllText(Directory.GetFiles(exportPath, "*.html", SearchOption.AllDirectories).Single())
+            Assert.Contains("alice@corp.test", html)
+            Assert.Empty(Directory.GetFiles(exportPath, "*.csv", SearchOption.AllDirectories))
+        Finally
+            If Directory.Exists(exportPath) Then Directory.Delete(exportPath, True)
+        End Try
+    End Sub
+
 End Class

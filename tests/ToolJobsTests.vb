@@ -133,6 +133,11 @@ Public Class ToolJobsTests
         rs("Report Type").Value = 6
         rs.Update()
         rs.Close()
+        rs.Open("SELECT * FROM tblExportSettings WHERE 1=2", cn, 2, 3)
+        rs.AddNew()
+        rs("Task Name").Value = strTask
+        rs.Update()
+        rs.Close()
         cn.Close()
         Dim objScheduler As Object = CreateObject("ARKADSCHEDULEMGR.JobScheduler")
         objScheduler.ScheduleHandle = "EVRENOScheduleMgrLIB_1286"
@@ -161,6 +166,14 @@ Public Class ToolJobsTests
             End Using
         End Using
         Assert.False(Pelvera.Windows.Application.Schedule.ScheduleTaskSettings.IsTaskExists(strTask, False))
+        ' No row of the task is left in the settings database.
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src"))
+        For Each strTable As String In New String() {"tblScheduleMain", "tblScheduledReports", "tblScheduledHosts", "tblExportSettings"}
+            rs.Open("SELECT * FROM " & strTable & " WHERE [Task Name] = '" & strTask & "'", cn, 0, 1)
+            Assert.True(rs.EOF, strTable)
+            rs.Close()
+        Next
+        cn.Close()
     End Sub
 
     ''' <summary>

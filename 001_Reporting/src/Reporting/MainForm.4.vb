@@ -773,7 +773,7 @@ ErrorHandler:
     Private Sub OnADSummaryMenuClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
         OpenADSummaryReport(CopyMenuItem, New System.EventArgs())
     End Sub
-    Private Sub SetPowerExportSelection()
+    Friend Sub SetPowerExportSelection()
 
         Dim strDomainName As String
         Dim vConnectionObjectID As String

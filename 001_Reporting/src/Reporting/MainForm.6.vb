@@ -846,11 +846,12 @@ ErrHandler:
                 ' opened and closed.
                 If Not String.IsNullOrEmpty(TaskName) Then
                     ' 128 is ADO's adExecuteNoRecords, so no recordset is built for these deletes.
-                    ' The three statements run one after another without a transaction, so a
+                    ' The four statements run one after another without a transaction, so a
                     ' failure after the first leaves the earlier deletes in place.
                     conADO.Execute("Delete * from [tblScheduleMain] where [Task Name] = " & ReportFunctions.Quotes(TaskName), , 128)
                     conADO.Execute("Delete * from [tblScheduledReports] where [Task Name] = " & ReportFunctions.Quotes(TaskName), , 128)
                     conADO.Execute("Delete * from [tblScheduledHosts] where [Task Name] = " & ReportFunctions.Quotes(TaskName), , 128)
+                    ReportFunctions.ExecuteWithParameters(conADO, "Delete * from [tblExportSettings] where [Task Name] = ?", TaskName)
                 End If
                 conADO.Close()
             End If

@@ -40,7 +40,7 @@ Partial Module ReportFunctions
 
 #Region "Database helpers"
     ' Runs strSQL on objConnection with the values bound to its "?" placeholders in order.
-    Private Function ExecuteWithParameters(ByVal objConnection As Object, ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As Object
+    Friend Function ExecuteWithParameters(ByVal objConnection As Object, ByVal strSQL As String, ByVal ParamArray arrValues() As Object) As Object
         Dim oCmd As Object = CreateObject("ADODB.Command")
         oCmd.ActiveConnection = objConnection
         oCmd.CommandText = strSQL

@@ -87,6 +87,7 @@ Friend Class frmSchedule
         objTaskSettings.ReportType = CType(objItem.Tag, EVRENOManager60.Support.Common.ReportTypeEnum)
         objTaskSettings.IsAzureReport = CStr(IsAzureReportType(CInt(objItem.Tag)))
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTaskSettings)
+        MainForm.SetPowerExportSelection()
         My.Forms.PowerExportForm.gTaskSettings = objTaskSettings
         My.Forms.PowerExportForm.ShowDialog()
         My.Forms.PowerExportForm = Nothing
