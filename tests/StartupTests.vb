@@ -258,4 +258,59 @@ Public Class StartupTests
                       End Sub)
     End Sub
 
+    ''' <summary>
+    ''' File › New › Object Reports after a new start: the first start adds the test domain's
+    ''' server in the connection dialog, and the program keeps it in its settings. After the next
+    ''' start the dialog lists the server "Not Connected", and Connect on it opens the report,
+    ''' whose Users node gives the domain's users, as it does for the server just added.
+    ''' </summary>
+    <Fact>
+    Public Sub ServerSavedInTheConnectionDialogConnectsAfterANewStart()
+        RunOnUiThread(Sub()
+                          Dim strServer As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+                          File.Delete(EVRENOManager60.Support.Common.ApplicationSettingsPath("ConnectionMGRSettings.XML"))
+                          For Each blnFirstStart As Boolean In New Boolean() {True, False}
+                              MoreReportJobsTests.StartBehindLicenceCheck()
+                              Dim frmMain As Reporting.MainForm = WindowJobsTests.ShowMainWindow()
+                              Dim lstAnswered As New List(Of Form)
+                              Dim strStatus As String = String.Empty
+                              Using objTimer As New System.Windows.Forms.Timer With {.Interval = 200}
+                                  AddHandler objTimer.Tick,
+                                      Sub()
+                                          For Each frmOpen As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible AndAlso Not lstAnswered.Contains(f)).ToArray()
+                                              Dim frmAdd As Reporting.DomainSelectionForm = TryCast(frmOpen, Reporting.DomainSelectionForm)
+                                              Dim frmConnections As Reporting.frmConnectionManager = TryCast(frmOpen, Reporting.frmConnectionManager)
+                                              lstAnswered.Add(frmOpen)
+                                              ' The clicks run after the timer's tick, so that it ticks on in the dialogs they open.
+                                              If frmAdd IsNot Nothing Then
+                                                  ' Add: the server's name, connected as the current user.
+                                                  frmAdd.optBindOption1.Checked = True
+                                                  frmAdd.txtSpecifiedDCName.Text = strServer
+                                                  frmAdd.chkConnectAs.Checked = True
+                                                  frmAdd.BeginInvoke(New MethodInvoker(AddressOf frmAdd.cmdOK.PerformClick))
+                                              ElseIf frmConnections IsNot Nothing Then
+                                                  frmConnections.BeginInvoke(New MethodInvoker(
+                                                      Sub()
+                                                          If blnFirstStart Then frmConnections.cmdADDServer.PerformClick()
+                                                          Dim objRow As DataGridViewRow = frmConnections.dgvConnectionManager.Rows.Cast(Of DataGridViewRow)().Single()
+                                                          strStatus = CStr(objRow.Cells("Connection Status").Value)
+                                                          objRow.Selected = True
+                                                          frmConnections.cmdConnect.PerformClick()
+                                                      End Sub))
+                                              End If
+                                          Next
+                                      End Sub
+                                  objTimer.Start()
+                                  frmMain.mnuFileNewReport.PerformClick()
+                              End Using
+                              Assert.Equal(If(blnFirstStart, "Connected", "Not Connected"), strStatus)
+                              Dim objForm As Reporting.ADReportsForm = frmMain.MdiChildren.OfType(Of Reporting.ADReportsForm)().Single()
+                              objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Users")
+                              Assert.Equal(5, objForm.grdReportData.RowCount)
+                              ' The program ends with its main window.
+                              frmMain.Close()
+                          Next
+                      End Sub)
+    End Sub
+
 End Class

@@ -262,7 +262,7 @@ Partial Friend Class frmConnectionManager
                         strUserName = String.Empty
                     End If
                     '-----------------------------------------
-                    iActionType = 5
+                    iActionType = 6
 
                     If Not String.IsNullOrEmpty(strUserName) Then
                         'AL-4757
