@@ -102,4 +102,72 @@ Public Class WindowJobsTests
         Assert.True(frmMain.Visible)
     End Sub
 
+    ''' <summary>
+    ''' Answers the dialogs of an export and of Compare Reports as the user does: the save dialog
+    ''' gets the file and its type, the report selection the two reports. Returns the running timer.
+    ''' </summary>
+    Private Shared Function AnswerDialogs(ByVal strFile As String, Optional ByVal strBase As String = "", Optional ByVal strCompare As String = "") As Timer
+        Dim objTimer As New Timer With {.Interval = 200}
+        AddHandler objTimer.Tick, Sub()
+                                      For Each frmOpen As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Visible).ToArray()
+                                          Dim frmSelection As EVRENO.frmCompareRptSelection = TryCast(frmOpen, EVRENO.frmCompareRptSelection)
+                                          If frmSelection IsNot Nothing Then
+                                              frmSelection.BaseFileTextBox.Text = strBase
+                                              frmSelection.CompareFileTextBox.Text = strCompare
+                                              frmSelection.OkButton.PerformClick()
+                                          ElseIf frmOpen.Text.StartsWith("Export ") Then
+                                              Dim lstBoxes = frmOpen.Controls.OfType(Of ComboBox).Where(Function(c) c.GetType() Is GetType(ComboBox)).ToList()
+                                              Dim objType As ComboBox = lstBoxes.First(Function(c) c.Text.Contains("(*."))
+                                              objType.SelectedIndex = objType.FindString(IO.Path.GetExtension(strFile).Substring(1).ToUpper())
+                                              lstBoxes.First(Function(c) c IsNot objType).Text = strFile
+                                              frmOpen.Controls.OfType(Of Button).First(Function(b) b.Text = "Save").PerformClick()
+                                          End If
+                                      Next
+                                  End Sub
+        objTimer.Start()
+        Return objTimer
+    End Function
+
+    ''' <summary>
+    ''' Compare Reports on two CSV exports of Users › General (File › Export), taken before and
+    ''' after a change of Bob Baker's description in the directory: the comparison shows his row as
+    ''' Modified, and the compare window's Export writes the comparison's rows to the HTML file
+    ''' named in the save dialog, his row in blue.
+    ''' </summary>
+    <Fact>
+    Public Sub ComparisonOfTwoExportsExportsItsRowsColouredByChangeType()
+        Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim frmMain As MainForm = ShowMainWindow()
+        Dim strFiles() As String = {"before.csv", "after.csv", "changes.html"}.Select(Function(f) IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & "-" & f)).ToArray()
+        Dim objBob As New DirectoryServices.DirectoryEntry("LDAP://" & Server & "/CN=Bob Baker,OU=Engineering,DC=corp,DC=test", "CN=Administrator,CN=Users,DC=corp,DC=test", "Passw0rd!", DirectoryServices.AuthenticationTypes.None)
+        Dim strDescription As String = CStr(objBob.Properties("description").Value)
+        Try
+            For intExport As Integer = 0 To 1
+                If intExport = 1 Then
+                    objBob.Properties("description").Value = strDescription & " (moved)"
+                    objBob.CommitChanges()
+                End If
+                ' The report collected anew (Refresh), then File › Export.
+                Using objForm As ADReportsForm = ShowUsersReport(strConnectionID), objTimer As Timer = AnswerDialogs(strFiles(intExport))
+                    objForm.CollectData(True)
+                    frmMain.mnuFileExport.PerformClick()
+                End Using
+            Next
+            Using objTimer As Timer = AnswerDialogs(strFiles(2), strFiles(0), strFiles(1))
+                frmMain.QuitMenuItem.PerformClick()
+                Dim frmCompare As EVRENO.frmCompareReports = frmMain.MdiChildren.OfType(Of EVRENO.frmCompareReports)().Single()
+                Assert.Contains("Modified [Description]|Bob Baker", frmCompare.grdReportData.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).FormattedValue) & "|" & CStr(r.Cells(1).FormattedValue)))
+                frmCompare.Export.PerformClick()
+                frmCompare.Close()
+            End Using
+            Assert.Contains("<font color=Blue>Bob Baker</font>", IO.File.ReadAllText(strFiles(2)))
+        Finally
+            objBob.Properties("description").Value = strDescription
+            objBob.CommitChanges()
+            For Each strFile As String In strFiles
+                IO.File.Delete(strFile)
+            Next
+        End Try
+    End Sub
+
 End Class

@@ -46,13 +46,13 @@ Module mGlob
     End Function
 
     ''' <summary>
-    ''' True when ColumnName is the key column and its value is KeyValue, e.g. "Added" in the
-    ''' "Change Type" column of a compare report. IsKeyColumn tells whether ColumnName is the key
-    ''' column.
+    ''' True when ColumnName is the key column and its value begins with KeyValue, e.g. "Added",
+    ''' or "Modified [Description]" for "Modified", in the "Change Type" column of a compare
+    ''' report. IsKeyColumn tells whether ColumnName is the key column.
     ''' </summary>
     Public Function IsListContaningValue(ByVal Value As String, ByVal KeyValue As String, ByVal ColumnName As String, ByVal Columnkey As String, ByRef IsKeyColumn As Boolean) As Boolean
         IsKeyColumn = String.Equals(ColumnName, Columnkey, StringComparison.InvariantCultureIgnoreCase)
-        Return IsKeyColumn AndAlso String.Equals(Value, KeyValue, StringComparison.InvariantCultureIgnoreCase)
+        Return IsKeyColumn AndAlso Value.StartsWith(KeyValue, StringComparison.InvariantCultureIgnoreCase)
     End Function
 
     ''' <summary> The comment of a highlighted row, naming the lists it was found in.</summary>

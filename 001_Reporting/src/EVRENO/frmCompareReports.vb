@@ -561,7 +561,7 @@ SetErrorHandler:
             ' matches "email".
             If String.Compare(strAction, "Export", True) = 0 Then
                 ' The title names both files as "(base file name - compare file name)".
-                ShowExportViewer(reportQuery, ExportOrViewAction.ShowReportViewWindow, reportDBpath, "Compare Reports", "(" & Path.GetFileName(BaseFile) & " - " & Path.GetFileName(CompareFile) & ")", "", showODBc)
+                ShowExportViewer(reportQuery, ExportOrViewAction.ShowExportDialog, reportDBpath, "Compare Reports", "(" & Path.GetFileName(BaseFile) & " - " & Path.GetFileName(CompareFile) & ")", "", showODBc)
 
             ElseIf String.Compare(strAction, "email", True) = 0 Then
                 ' The row count passed is that of the current tab's grid only.

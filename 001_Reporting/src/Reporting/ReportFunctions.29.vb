@@ -63,7 +63,7 @@ Partial Friend Module ReportFunctions
     ''' Exports a report from a database file through the report viewer's export dialog. Returns
     ''' True only when the interactive report object was created and the export finished. Any
     ''' exception is logged and gives False. Compare reports are exported with change-type
-    ''' highlighting instead of the query.
+    ''' highlighting of the query's rows.
     ''' </summary>
     Public Function ShowExportViewer(ByVal strQuery As String, ByVal iReportViewerShowType As ReportConstants.ExportOrViewAction, ByVal MDBFileName As String, ByVal strReportName As String, ByVal strReportSource As String, Optional ByVal strReportDescription As String = "", Optional ByVal IsCompareRprt As Boolean = False) As Boolean
         Dim xMain As Pelvera.ReportServices.Main = Nothing
@@ -112,9 +112,9 @@ Partial Friend Module ReportFunctions
                 ' and False is returned without an error.
                 If Not ReportInteractive Is Nothing Then
                     If IsCompareRprt Then
-                        ' Compare reports pass Nothing as the query. Rows are coloured by the
-                        ' "Change Type" column: Added green, Deleted red, Modified blue.
-                        xMain.ExportReportsInteractivewithMDB(ReportInteractive, MDBFileName, Nothing, True, ComapareOptions, "Change Type")
+                        ' Rows are coloured by the "Change Type" column: Added green, Deleted
+                        ' red, Modified blue.
+                        xMain.ExportReportsInteractivewithMDB(ReportInteractive, MDBFileName, strQuery, True, ComapareOptions, "Change Type")
                     Else
                         xMain.ExportReportsInteractivewithMDB(ReportInteractive, MDBFileName, strQuery, False)
                     End If
