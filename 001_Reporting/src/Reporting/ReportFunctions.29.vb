@@ -231,6 +231,9 @@ Partial Friend Module ReportFunctions
                 xMailer = New Pelvera.DirectoryServices.Mailer("ARK for Active Directory", "EVRENO", "9.0", ReportName, System.IO.Path.Combine(Common.CurrentPath(""), "Export"), Common.CurrentPath("EVRENOErrorLog.Log"), ReportConstants.gblnIsEvalVersion, CInt(lngMaxAllowedUnits), SmtpServeNme, SenderAddress)
                 xMailer.AddReportHeader("Report Name", ReportName)
                 xMailer.AddReportHeader("Source", ServerName)
+                ' The address book searches the report's server, the host of "Domain(host)"; a source
+                ' without a domain before its parenthesis leaves it serverless.
+                xMailer.DirectoryServerName = If(InStr(ServerName, "(") > 1, Mid(ServerName, InStrRev(ServerName, "(") + 1).TrimEnd(")"c), "")
                 Dim EmailStatus As Pelvera.DirectoryServices.EMailStaus
                 If IsCompareReport Then
                     EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, strMDBFileName, True, ComapareOptions, "Change Type", , , , , , , , , ReportConstants.gstrLicenseType)
@@ -284,6 +287,9 @@ Partial Friend Module ReportFunctions
                 xMailer = New Pelvera.DirectoryServices.Mailer("ARK for Active Directory", "EVRENO", "9.0", ReportName, System.IO.Path.Combine(Common.CurrentPath(""), "Export"), Common.CurrentPath("EVRENOErrorLog.Log"), ReportConstants.gblnIsEvalVersion, CInt(lngMaxAllowedUnits), SmtpServeNme, SenderAddress)
                 xMailer.AddReportHeader("Report Name", ReportName)
                 xMailer.AddReportHeader("Source", ServerName)
+                ' The address book searches the report's server, the host of "Domain(host)"; a source
+                ' without a domain before its parenthesis leaves it serverless.
+                xMailer.DirectoryServerName = If(InStr(ServerName, "(") > 1, Mid(ServerName, InStrRev(ServerName, "(") + 1).TrimEnd(")"c), "")
                 Dim EmailStatus As Pelvera.DirectoryServices.EMailStaus
                 EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, MDBFileList, False, , , , , , , , , String.Empty, CCList, ReportConstants.gstrLicenseType)
                 If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then

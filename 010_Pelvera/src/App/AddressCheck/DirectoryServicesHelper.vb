@@ -21,6 +21,11 @@ Module DirectoryServicesHelper
     ''' their log file as a parameter instead.
     ''' </summary>
     Public gErrorLogFileName As String
+    ''' <summary>
+    ''' The domain controller that the address book and the name checks search: the server of the
+    ''' report's connection. Empty binds serverless, to the machine's own domain.
+    ''' </summary>
+    Public gServerName As String
 
     Public Const NT_FORMAT As Short = 0
     Public Const AD_FORMAT As Short = 1

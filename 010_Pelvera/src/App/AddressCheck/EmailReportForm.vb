@@ -198,8 +198,10 @@ Partial Class EmailReportForm
                                 Exit For
                             Next
                         End If
-                        ' Send the E-mail
-                        If DirectoryServicesHelper.SendEmail(mailFrom, mailTo, mailSubject, mailBody, attachmentFormat, smtpServer, attachmentFile, compressAttachment, zipFile, shortProductName, longProductName, shortProductVersion, logFileName, "", FromAddressTextBox.Text) Then
+                        ' Send the E-mail. A format that the renderer refused leaves no file; it goes
+                        ' unzipped, so that SendEmail tells the user of the missing attachment instead
+                        ' of mailing an empty archive.
+                        If DirectoryServicesHelper.SendEmail(mailFrom, mailTo, mailSubject, mailBody, attachmentFormat, smtpServer, attachmentFile, compressAttachment AndAlso System.IO.File.Exists(attachmentFile), zipFile, shortProductName, longProductName, shortProductVersion, logFileName, "", FromAddressTextBox.Text) Then
                             ' The server and sender are stored only after a successful send, so
                             ' the caller reads the values that actually worked through
                             ' SMTPServerName and FromAddress.
@@ -363,9 +365,9 @@ Partial Class EmailReportForm
     End Sub
 
     ''' <summary>
-    ''' Reads defaultNamingContext from RootDSE, binds to that domain and searches for a person/user
-    ''' with the given sAMAccountName. It returns the cn of the last match, or "" when nothing is
-    ''' found or an error is logged.
+    ''' Reads defaultNamingContext from the RootDSE of the report's server, binds to that domain and
+    ''' searches for a person/user with the given sAMAccountName. It returns the cn of the last
+    ''' match, or "" when nothing is found or an error is logged.
     ''' </summary>
     Private Function CurrentlyLoggedonUserName(ByVal oSAMAccountName As String) As String
         Dim userCommonName As String = String.Empty
@@ -376,14 +378,8 @@ Partial Class EmailReportForm
             Dim ouUserSearch As DirectorySearcher = Nothing
             Dim ouUserResults As SearchResultCollection
             Dim ouResult As SearchResult
-            If DirectoryServicesHelper.OpenDirectoryEntryObject("LDAP://RootDSE", String.Empty, String.Empty, AuthenticationTypes.Secure, oADEntry) Then
-                DNSDomain = oADEntry.Properties("defaultNamingContext")(0).ToString()
-                If Not String.IsNullOrEmpty(DNSDomain) Then
-                    LDAPDomain = "LDAP://" & DNSDomain
-                    oADEntry.Close()
-                    oADEntry = Nothing
-
-                End If
+            LDAPDomain = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
+            If Not String.IsNullOrEmpty(LDAPDomain) Then
                 If DirectoryServicesHelper.OpenDirectoryEntryObject(LDAPDomain, String.Empty, String.Empty, AuthenticationTypes.Secure, oADEntry) Then
                     ' The account name is escaped so that characters like "*" or ")" in it cannot
                     ' change the structure of the search filter.

@@ -37,7 +37,6 @@ Public Class ActiveDirectory
                         lastPostion = AddressTextBox.SelectionStart + AddressTextBox.SelectionLength
                         AddressTextBox.SelectionColor = Color.Red
                         AddressTextBox.SelectionFont = NameFont
-                        NameFont.Dispose()
                     End If
                 Next
                 lastPostion = 0
@@ -68,14 +67,12 @@ Public Class ActiveDirectory
                             AddressTextBox.SelectionLength = tempName.Length
                             AddressTextBox.SelectionColor = SystemColors.WindowText
                             AddressTextBox.SelectionFont = NameFont
-                            NameFont.Dispose()
                             ' The caret is moved to the end with a regular font so text typed
                             ' afterwards is not underlined.
                             AddressTextBox.SelectionStart = AddressTextBox.Text.Length
 
                             NameFont = New Font(Control.DefaultFont, FontStyle.Regular)
                             AddressTextBox.SelectionFont = NameFont
-                            NameFont.Dispose()
                             isSuccess = True
                         Else
                             isSuccess = False
@@ -158,7 +155,7 @@ Public Class ActiveDirectory
 "(!(msExchHomeServerName=*)))))(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*))))))" +
 "(|(cn=" + EscapeLdapFilterValue(searchString) + "*)(mail=" + EscapeLdapFilterValue(searchString) + "*)))"
 
-            strADPath = DirectoryServicesHelper.GetDefalutNamingContext("")
+            strADPath = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strADPath, String.Empty, String.Empty, AuthenticationTypes.Secure, directoryEntry) = True Then
                 ' Only cn and mail are loaded; callers read Properties("cn") and
                 ' Properties("mail") and nothing else.
@@ -316,7 +313,7 @@ Public Class ActiveDirectory
     "(!(msExchHomeServerName=*)))))(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*))))))"
 
             End If
-            strADPath = DirectoryServicesHelper.GetDefalutNamingContext("")
+            strADPath = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strADPath, String.Empty, String.Empty, AuthenticationTypes.Secure, directoryEntry) = True Then
                 Dim reportLibraryArray() As String = {"cn", "mail"}
                 If DirectoryServicesHelper.OpenDirectorySearcher(directoryEntry, System.DirectoryServices.SearchScope.Subtree, reportLibraryArray, CommandText, directorySearcher) = True Then
@@ -430,7 +427,7 @@ Public Class ActiveDirectory
                     "(&(mailnickname=*)(|(&(objectCategory=person)(objectClass=user)(!(homeMDB=*))" +
                     "(!(msExchHomeServerName=*)))))(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*))))))" +
                     "(" + strADSearchFilter + "))"
-            strADPath = DirectoryServicesHelper.GetDefalutNamingContext("")
+            strADPath = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strADPath, String.Empty, String.Empty, AuthenticationTypes.Secure, directoryEntry) = True Then
                 Dim reportLibraryArray() As String = {"cn", "mail"}
                 If DirectoryServicesHelper.OpenDirectorySearcher(directoryEntry, System.DirectoryServices.SearchScope.Subtree, reportLibraryArray, CommandText, directorySearcher) = True Then

@@ -222,7 +222,7 @@ Public Class FindNamesDialog
         Dim objSearch As DirectorySearcher = Nothing
         Dim objResults As SearchResultCollection
         Try
-            strDomainName = DirectoryServicesHelper.GetDefalutNamingContext("")
+            strDomainName = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strDomainName, String.Empty, String.Empty, AuthenticationTypes.Secure, objDirectoryEntry) Then
                 ' Every attribute read from the results below must be in this list. An attribute
                 ' left out makes Contains return False, and its column shows blank.
@@ -339,13 +339,11 @@ Public Class FindNamesDialog
         txtObject.SelectionColor = SystemColors.WindowText
         txtObject.SelectionFont = ufont
         txtObject.SelectedText = name
-        ufont.Dispose()
         ufont = New Font(Control.DefaultFont, FontStyle.Regular)
         ' After inserting the name, the font at the end is reset to regular so that text typed
         ' next is not underlined.
         txtObject.SelectionStart = txtObject.Text.Length
         txtObject.SelectionFont = ufont
-        ufont.Dispose()
 
     End Sub
 

@@ -94,6 +94,19 @@ Public Class Mailer
             Me._fromAddress = value
         End Set
     End Property
+
+    ''' <summary>
+    ''' The server of the report's connection, which the E-mail window's address book and name
+    ''' checks search. It is shared with them, so it holds for every later dialog as well.
+    ''' </summary>
+    Public Property DirectoryServerName() As String
+        Get
+            Return DirectoryServicesHelper.gServerName
+        End Get
+        Set(ByVal value As String)
+            DirectoryServicesHelper.gServerName = value
+        End Set
+    End Property
 #End Region
 
 #Region "Function"

@@ -1,0 +1,118 @@
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' E-mail of the active report (mnuFileEmail), as EmailActiveReport has the report window mail it
+''' after the licence check: the E-mail window's recipient picker and a format that the renderer
+''' refuses.
+''' </summary>
+<Collection("DataFolder")>
+Public Class MailTests
+
+    ''' <summary>
+    ''' Opens the AD Summary window's Organizational Units report on the test domain and e-mails
+    ''' it; onTick acts on the open windows while the E-mail window waits on the user, and
+    ''' afterwards, if given, acts on the report window once E-mail has returned to it.
+    ''' </summary>
+    Private Shared Sub EmailTheReport(ByVal onTick As Action(Of Form), Optional ByVal afterwards As Action(Of EVRENO.frmADSummary) = Nothing)
+        Dim strDomain As String = String.Empty
+        Dim strHost As String = String.Empty
+        Dim strConnectionID As String = String.Empty
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+        Using objTimer As New Timer With {.Interval = 200}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If objOpen.Visible Then onTick(objOpen)
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            Using objForm As New EVRENO.frmADSummary
+                objForm.CurrentConnectionObjectID = strConnectionID
+                objForm.CurrentHostName = strHost
+                objForm.CurrentDomainName = strDomain
+                objForm.Show()
+                Application.DoEvents()
+                objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
+                Application.DoEvents()
+                objForm.ExportOrEmailCurrentReport("email")
+                If afterwards IsNot Nothing Then afterwards(objForm)
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The E-mail window's To button opens the address book on the report's domain: its lists of
+    ''' users, groups and contacts hold the test domain's, and To adds the chosen one to the To box.
+    ''' </summary>
+    <Fact>
+    Public Sub AddressBookListsTheDomainAndAddsTheChosenToTo()
+        Dim dicLists As New Dictionary(Of String, List(Of String))
+        Dim strTo As String = Nothing
+        Dim intStep As Integer = 0
+        EmailTheReport(Sub(objOpen)
+                           If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 Then
+                               intStep = 1
+                               objOpen.BeginInvoke(New Action(AddressOf CType(objOpen.Controls.Find("cmdAddressBook", True)(0), Button).PerformClick))
+                           ElseIf objOpen.Name = "FindNamesDialog" AndAlso intStep = 1 Then
+                               intStep = 2
+                               Dim cboFind As ComboBox = CType(objOpen.Controls.Find("cboFindNamesin", True)(0), ComboBox)
+                               Dim lvwFound As ListView = CType(objOpen.Controls.Find("lvwRecipients", True)(0), ListView)
+                               For Each strList As String In New String() {"All Groups", "All Contacts", "All Users"}
+                                   cboFind.SelectedItem = strList
+                                   CType(objOpen.Controls.Find("cmdFind", True)(0), Button).PerformClick()
+                                   dicLists(strList) = lvwFound.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()
+                               Next
+                               lvwFound.SelectedItems.Clear()
+                               lvwFound.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Alice Archer").Selected = True
+                               CType(objOpen.Controls.Find("cmdTo", True)(0), Button).PerformClick()
+                               objOpen.Close()
+                           ElseIf objOpen.Name = "E_MailWindow" AndAlso intStep = 2 Then
+                               intStep = 3
+                               strTo = objOpen.Controls.Find("txtToAddress", True)(0).Text
+                               objOpen.Close()
+                           End If
+                       End Sub)
+        Assert.Equal(New String() {"Alice Archer", "Bob Baker", "Carol Chen"}, dicLists("All Users").OrderBy(Function(s) s).ToArray())
+        Assert.Equal(New String() {"Sales Team"}, dicLists("All Groups").ToArray())
+        Assert.Equal(New String() {"Paula Partner", "Victor Vendor"}, dicLists("All Contacts").OrderBy(Function(s) s).ToArray())
+        Assert.Equal("Alice Archer", strTo)
+    End Sub
+
+    ''' <summary>
+    ''' A format that the renderer refuses (PDF): Send ends in the program's message that the
+    ''' attachment is missing, the E-mail window stays for another try, and once it is closed the
+    ''' report window can e-mail again.
+    ''' </summary>
+    <Fact>
+    Public Sub RefusedFormatEndsInTheProgramsMessage()
+        Dim strMessage As String = Nothing
+        Dim intStep As Integer = 0
+        EmailTheReport(Sub(objOpen)
+                           If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 Then
+                               intStep = 1
+                               objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
+                               objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                               objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                               CType(objOpen.Controls.Find("cboExportFormat", True)(0), ComboBox).SelectedItem = "PDF"
+                               objOpen.BeginInvoke(New Action(AddressOf CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick))
+                           ElseIf objOpen.GetType().Name = "MessageBoxForm" AndAlso intStep = 1 Then
+                               intStep = 2
+                               strMessage = objOpen.Text & ": " & CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen))
+                               objOpen.Close()
+                           ElseIf objOpen.Name = "E_MailWindow" AndAlso (intStep = 2 OrElse intStep = 4) Then
+                               intStep += 1
+                               objOpen.Close()
+                           End If
+                       End Sub,
+                       Sub(objReport)
+                           ' Back in the report window, the user can open the E-mail window again.
+                           Assert.Equal(3, intStep)
+                           intStep = 4
+                           objReport.ExportOrEmailCurrentReport("email")
+                           Assert.Equal(5, intStep)
+                       End Sub)
+        Assert.StartsWith("E-mail: Could not find file", strMessage)
+        Assert.EndsWith("Organizational Units - General Summary.PDF""", strMessage)
+    End Sub
+End Class
