@@ -77,35 +77,45 @@ Public Class ToolJobsTests
 
     ''' <summary>
     ''' Connect As (mnuFileConnectAs): the dialog on the active report's connection binds the
-    ''' account typed, here the logged-on account of the domain, and the connection takes it.
+    ''' domain account typed as CORP\name. A wrong password gets the directory's refusal and leaves
+    ''' the connection as it was; the right one reconnects it under that account.
     ''' </summary>
     <Fact>
     Public Sub ConnectAsStoresTheAccountOnTheReportsConnection()
         Dim objConnection As ReportPropertyStore = Nothing
-        Dim strUserDomain As String = Environment.GetEnvironmentVariable("USERDOMAIN")
-        Dim strUser As String = Environment.GetEnvironmentVariable("USERNAME")
+        Dim lstMessages As New List(Of String)
         Dim strConnectionID As String = ConnectToTestDomain()
         Assert.True(ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionID, objConnection))
         objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus, ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected)
 
-        ' The account of the Windows logon, which the dialog binds as the current user.
-        Environment.SetEnvironmentVariable("USERDOMAIN", "corp.test")
-        Environment.SetEnvironmentVariable("USERNAME", "alice")
-        Try
+        ' The user reads the program's message and clicks OK.
+        Using objTimer As New Timer With {.Interval = 100}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If objOpen.Visible AndAlso objOpen.GetType().Name = "MessageBoxForm" Then
+                                                  lstMessages.Add(CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen)))
+                                                  objOpen.Close()
+                                              End If
+                                          Next
+                                      End Sub
+            objTimer.Start()
             Using objForm As New ConnectAsForm
                 objForm.gUserContextInfoEx = objConnection
                 objForm.Show()
                 Application.DoEvents()
                 Assert.Equal(Server, objForm.cboDCName.Text)
                 objForm.txtUserName.Text = "CORP\alice"
+                objForm.txtPassword.Text = "wrong"
+                objForm.cmdSave.PerformClick()
+                Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
+
                 objForm.txtPassword.Text = "Passw0rd!"
                 objForm.cmdSave.PerformClick()
             End Using
-        Finally
-            Environment.SetEnvironmentVariable("USERDOMAIN", strUserDomain)
-            Environment.SetEnvironmentVariable("USERNAME", strUser)
-        End Try
+        End Using
 
+        Assert.Equal(1, lstMessages.Count)
+        Assert.Contains("Invalid Credentials", lstMessages(0), StringComparison.OrdinalIgnoreCase)
         Assert.Equal("CORP\alice", objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
         Assert.Equal(1, CInt(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption)))
         Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
