@@ -31,8 +31,9 @@ Public Class UninstallTests
         Dim dataFolder As String = Support.Common.RetrieveDataFromConfiguration()
         Directory.CreateDirectory(Path.Combine(dataFolder, "Exports"))
         File.WriteAllText(Path.Combine(dataFolder, "Exports", "report.csv"), "a,b")
-        ' Where the cleanup leaves the process; Mono names it even where it does not exist.
-        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.Desktop))
+        ' A home without a Desktop folder, where the cleanup would leave the process: Mono takes the
+        ' Desktop from XDG_DESKTOP_DIR.
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Path.Combine(dataFolder, "Desktop"))
 
         Dim settingsDb As String = Path.Combine(dataFolder, "EVRENOSettings.src")
         CreateObject("ADOX.Catalog").Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & settingsDb)
@@ -74,6 +75,7 @@ Public Class UninstallTests
             Pelvera.Windows.Management.StoredCredential.Delete(ProfileName, Pelvera.Windows.Management.StoredCredentialType.DomainPassword)
         End If
         If Directory.Exists(dataFolder) Then Directory.Delete(dataFolder, True)
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", Nothing)
     End Sub
 
     <Fact>

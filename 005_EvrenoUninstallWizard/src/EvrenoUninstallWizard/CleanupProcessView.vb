@@ -245,8 +245,9 @@ Friend Class CleanupProcessView
          ErrorLog.ActiveErrorLogWriter.WriteToLog("TaskCleaner.Startup", "CleanTaskEntries", ex.Message)
       Finally
          ' Runs even on failure, so the process is left with the Desktop as its current directory
-         ' rather than a folder that was just removed.
-         Environment.CurrentDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
+         ' rather than a folder that was just removed. In a home without a Desktop folder the
+         ' current directory stays as it was.
+         If Directory.Exists(Environment.GetFolderPath(Environment.SpecialFolder.Desktop)) Then Environment.CurrentDirectory = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
       End Try
    End Sub
 
