@@ -319,11 +319,12 @@ Namespace Ado
             Return sb.ToString()
         End Function
 
-        ' Text and Memo columns get NOCASE, and types that SQLite can't read are written out.
+        ' Text and Memo columns get NOCASE, and types that SQLite can't read are written out; a
+        ' bracketed column name stays as it is, whatever words it holds.
         Private Function ColumnTypesToSqlite(ByVal sql As String) As String
             sql = Regex.Replace(sql, "(\]|\s)(Text|Memo|String)(\s*\(\s*\d+\s*\))?(?=\s*(,|\)|$|PRIMARY|NOT|NULL))", "$1$2$3 COLLATE NOCASE", RegexOptions.IgnoreCase)
             sql = Regex.Replace(sql, "(\w+)\s*\(\s*max\s*\)", "$1", RegexOptions.IgnoreCase)
-            sql = Regex.Replace(sql, "(\]|\s)(Counter|AutoIncrement)\b", "$1INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase)
+            sql = Regex.Replace(sql, "\[[^\]]*\]|(?<=\]|\s)(Counter|AutoIncrement)\b", Function(m) If(m.Groups(1).Success, "INTEGER PRIMARY KEY AUTOINCREMENT", m.Value), RegexOptions.IgnoreCase)
             Return sql
         End Function
 

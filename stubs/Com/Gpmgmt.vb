@@ -230,6 +230,14 @@ Namespace GPMGMTLib
             Return filters
         End Function
 
+        ''' <summary>The WMI filter of a path, as its Path gives it.</summary>
+        Public Function GetWMIFilter(ByVal path As String) As GPMWMIFilter
+            For Each result As SearchResult In Search(_server, path, "(objectClass=msWMI-Som)", SearchScope.Base)
+                Return New GPMWMIFilter(result)
+            Next
+            Throw New COMException("The WMI filter " & path & " was not found.", &H80070002)
+        End Function
+
         Public Function SearchStarterGPOs(ByVal criteria As GPMSearchCriteria) As List(Of Object)
             Return New List(Of Object)
         End Function

@@ -1,7 +1,6 @@
 ' Stand-in for the TSUSEREXLib COM interop type (tsuserex.dll, the remote desktop extension of
-' a user object), which is Windows only. It holds only the members that the program reads. Mono's
-' DirectoryEntry.NativeObject never carries it, so the program takes its own branch for a user
-' whose object lacks the interface.
+' a user object), which is Windows only. It holds only the members that the program reads. The
+' ADSI stand-in's user object (stubs/Framework/Adsi/AdsiTsUser.vb) implements it.
 Namespace TSUSEREXLib
     Public Interface IADsTSUserEx
         ReadOnly Property TerminalServicesProfilePath() As String

@@ -83,7 +83,8 @@ err_Renamed:
         Me.Refresh()
         ' In display mode the grid was already filled during Load.
         If Not IsForDisplay Then
-            ' Report types not listed here load no rows, but the caption below still changes.
+            ' The report types of this version log their errors as the first case's do, under the
+            ' report's ID in the enumeration and report databases.
             Select Case gobjReportInfo.ReportType
                 Case ReportTypeEnum.AccountAttributeReport, ReportTypeEnum.AccountStatusReport, ReportTypeEnum.GroupMemberReport, ReportTypeEnum.GroupInventoryReport, ReportTypeEnum.InactiveAccountLogonReport, ReportTypeEnum.NewAccountReport, ReportTypeEnum.ExchangeMailboxReport, ReportTypeEnum.AccountAttributeSummaryReport
                     LoadComplexReportStatus()
@@ -91,6 +92,8 @@ err_Renamed:
                     LoadIISLogAnayzerStatus()
                 Case ReportTypeEnum.ExchangeMsgTrackingReport
                     LoadMessageTrackingLogReportStatus()
+                Case Else
+                    LoadComplexReportStatus()
             End Select
             lblDescription.Text = UnableToCollectText
             If cmdClose.Enabled Then cmdClose.Focus()

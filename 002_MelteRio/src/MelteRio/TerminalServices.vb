@@ -91,6 +91,8 @@ Public Class TerminalServices
         Dim bytUserGUID As Byte()
         Dim TSUSER As TSUSEREXLib.IADsTSUserEx
         Dim objUser As System.DirectoryServices.SearchResult
+        Dim objADsUser As Object = Nothing
+        Dim varBindError As Object = Nothing
 
         Dim msg As String = String.Format("Collecting Terminal Services Reports for '{0}'.", strDomainName.ToUpper)
         objStatusUpdater.ReportProgress(msg, "Please wait ...", 0)
@@ -138,13 +140,16 @@ Public Class TerminalServices
                                             Exit For
                                         End If
                                         intCurrentCount = intCurrentCount + 1
-                                        ' Index 0 assumes every result carries name, objectSID and
-                                        ' objectGUID. A missing value throws, and the outer Catch
-                                        ' marks the whole run "E".
+                                        ' Index 0 assumes every result carries name. A missing value
+                                        ' throws, and the outer Catch marks the whole run "E".
                                         strTerminalUserName = CStr(CType(objUser.Properties("name")(0), Object))
-                                        GetStringSID(TryCast(objUser.Properties("objectSID")(0), Byte()), strUserSIDString)
+                                        ' The user's ADSI object, which is NativeObject on Windows, gives
+                                        ' objectSID and objectGUID as bytes, as the object reports read them.
+                                        ' A failed bind throws, as NativeObject does.
+                                        If Not ADsOpenObject(objUser.Path, mstrUserName, mstrPassword, objADsUser, varBindError) Then Throw New System.Runtime.InteropServices.COMException(CStr(varBindError(1)), CInt(varBindError(0)))
+                                        GetStringSID(objADsUser.Get("objectSID"), strUserSIDString)
 
-                                        bytUserGUID = TryCast(objUser.Properties("objectGUID")(0), Byte())
+                                        bytUserGUID = objADsUser.Get("objectGUID")
 
 
                                         GetStringGUID(bytUserGUID, strUserGUIDString)
@@ -162,7 +167,7 @@ Public Class TerminalServices
                                         ' TryCast yields Nothing when the native object lacks the
                                         ' remote desktop interface. The row is then stored with
                                         ' identity columns only.
-                                        TSUSER = TryCast(objUser.GetDirectoryEntry.NativeObject, TSUSEREXLib.IADsTSUserEx)
+                                        TSUSER = TryCast(objADsUser, TSUSEREXLib.IADsTSUserEx)
                                         StoreTerminalUserDetails(TSUSER, objRecordset, strTerminalUserName, strUserGUIDString, strUserSIDString, strCanonicalName)
                                         TSUSER = Nothing
                                     Next objUser

@@ -1,9 +1,10 @@
 ' Stand-in for the LDAP provider of ADSI (Active Directory Service Interfaces), which is Windows COM:
 ' GetObject("LDAP://server/dn"), GetObject("LDAP:").OpenDSObject(...) and the IADs members that the
 ' program calls on the bound object (Get, GetEx, GetInfo, GetInfoEx, SetOption, Name, Class,
-' ADsPath, Parent, GUID, Filter and the enumeration of a container's children). It reads the
-' directory through System.DirectoryServices and hands values back in ADSI's types: Integer8
-' attributes as IADsLargeInteger, generalized times as dates, objectGUID and objectSid as bytes.
+' ADsPath, Parent, GUID, Filter, the enumeration of a container's children and the attributes read
+' as properties). It reads the directory through System.DirectoryServices and hands values back in
+' ADSI's types: Integer8 attributes as IADsLargeInteger, Integer-syntax attributes as numbers,
+' generalized times as dates, objectGUID and objectSid as bytes.
 ' Of the WinNT provider it binds domain users ("WinNT://server/name,user"), for their userFlags.
 ' VB's GetObject binds a moniker through COM, which Mono lacks, so this file is compiled into each
 ' project that binds LDAP paths; its GetObject, a member of the project's root namespace, wins over
@@ -142,6 +143,9 @@ Friend Class AdsObject
         "minpwdage", "modifiedcount", "pwdlastset", "usnchanged", "usncreated", "msds-maximumpasswordage",
         "msds-minimumpasswordage", "msds-lockoutduration", "msds-lockoutobservationwindow"}, StringComparer.OrdinalIgnoreCase)
 
+    ''' <summary>Per server, the attributes of Integer syntax in its schema, which ADSI hands back as numbers.</summary>
+    Private Shared ReadOnly IntegerAttributes As New Dictionary(Of String, HashSet(Of String))(StringComparer.OrdinalIgnoreCase)
+
     Private ReadOnly _path As String
     Private ReadOnly _server As String
     Private ReadOnly _user As String
@@ -266,6 +270,62 @@ Friend Class AdsObject
         Return children.GetEnumerator()
     End Function
 
+    ''' <summary>The attributes that the program reads as properties of the object, as ADSI gives them.</summary>
+    Public ReadOnly Property OU As Object
+        Get
+            Return [Get]("ou")
+        End Get
+    End Property
+
+    Public ReadOnly Property gPLink As Object
+        Get
+            Return [Get]("gPLink")
+        End Get
+    End Property
+
+    Public ReadOnly Property gPOptions As Object
+        Get
+            Return [Get]("gPOptions")
+        End Get
+    End Property
+
+    Public ReadOnly Property primaryGroupID As Object
+        Get
+            Return [Get]("primaryGroupID")
+        End Get
+    End Property
+
+    ''' <summary>Whether the server's schema gives the attribute the Integer syntax, read once from its subschema entry.</summary>
+    Private Function IsIntegerAttribute(ByVal strName As String) As Boolean
+        Dim names As HashSet(Of String) = Nothing
+        SyncLock IntegerAttributes
+            If Not IntegerAttributes.TryGetValue(_server, names) Then
+                names = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+                Dim strSubschemaDN As String
+                Using objSearcher As New DirectorySearcher(EntryOf(""), "(objectClass=*)", New String() {"subschemaSubentry"}, SearchScope.Base)
+                    strSubschemaDN = CStr(objSearcher.FindOne().Properties("subschemaSubentry")(0))
+                End Using
+                Using objSearcher As New DirectorySearcher(EntryOf(strSubschemaDN), "(objectClass=subschema)", New String() {"attributeTypes"}, SearchScope.Base)
+                    For Each strType As String In objSearcher.FindOne().Properties("attributeTypes")
+                        If Regex.IsMatch(strType, "SYNTAX\s+'?1\.3\.6\.1\.4\.1\.1466\.115\.121\.1\.27\b") Then
+                            For Each m As Match In Regex.Matches(Regex.Match(strType, "NAME\s+(\([^)]*\)|'[^']*')").Value, "'([^']+)'")
+                                names.Add(m.Groups(1).Value)
+                            Next
+                        End If
+                    Next
+                End Using
+                IntegerAttributes(_server) = names
+            End If
+        End SyncLock
+        Return names.Contains(strName)
+    End Function
+
+    Private Function EntryOf(ByVal strDN As String) As DirectoryEntry
+        Dim strEntryPath As String = "LDAP://" & _server & If(strDN = "", "", "/" & strDN)
+        If String.IsNullOrEmpty(_user) Then Return New DirectoryEntry(strEntryPath)
+        Return New DirectoryEntry(strEntryPath, _user, _password, AuthenticationTypes.Secure)
+    End Function
+
     ''' <summary>The values of an attribute in ADSI's types; a missing attribute raises as ADSI does.</summary>
     Private Function ValuesOf(ByVal strName As String) As Object()
         Dim colValues As PropertyValueCollection = _entry.Properties(strName)
@@ -275,7 +335,7 @@ Friend Class AdsObject
         Return colValues.Cast(Of Object)().Select(Function(v) ToAdsValue(strName, v)).ToArray()
     End Function
 
-    Private Shared Function ToAdsValue(ByVal strName As String, ByVal value As Object) As Object
+    Private Function ToAdsValue(ByVal strName As String, ByVal value As Object) As Object
         Dim strValue As String = TryCast(value, String)
         If strValue Is Nothing Then Return value
         Dim lngValue As Long
@@ -291,7 +351,7 @@ Friend Class AdsObject
             Return bytSid
         ElseIf Regex.IsMatch(strValue, "^\d{14}(\.\d+)?Z$") Then
             Return DateTime.ParseExact(strValue.Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
-        ElseIf Regex.IsMatch(strValue, "^-?\d{1,10}$") AndAlso Long.TryParse(strValue, lngValue) AndAlso lngValue >= Integer.MinValue AndAlso lngValue <= Integer.MaxValue Then
+        ElseIf Regex.IsMatch(strValue, "^-?\d{1,10}$") AndAlso IsIntegerAttribute(strName) AndAlso Long.TryParse(strValue, lngValue) AndAlso lngValue >= Integer.MinValue AndAlso lngValue <= Integer.MaxValue Then
             Return CInt(lngValue)
         ElseIf strValue = "TRUE" OrElse strValue = "FALSE" Then
             Return strValue = "TRUE"

@@ -1,0 +1,159 @@
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' Terminal Services reports and the object reports' tabs that read the directory through the ADSI,
+''' GPMC and Jet stand-ins (001 down through 003 and 002), each opened as the main window's handler
+''' opens it after the licence check.
+''' </summary>
+<Collection("DataFolder")>
+Public Class DirectoryReportTests
+    Private Shared ReadOnly Server As String = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
+
+    ''' <summary>Each row of the grid as "column=value" texts, as the user sees them.</summary>
+    Private Shared Function GridRows(ByVal grid As DataGridView) As List(Of Dictionary(Of String, String))
+        Dim lstRows As New List(Of Dictionary(Of String, String))
+        For Each objRow As DataGridViewRow In grid.Rows
+            lstRows.Add(grid.Columns.Cast(Of DataGridViewColumn).ToDictionary(Function(c) c.HeaderText, Function(c) CStr(objRow.Cells(c.Index).FormattedValue)))
+        Next
+        Return lstRows
+    End Function
+
+    ''' <summary>
+    ''' While the program waits on them, the error dialogs that it opens are read, each row as
+    ''' "Domain/Server|Information|Remarks", and closed; message boxes are answered OK.
+    ''' </summary>
+    Private Shared Function CloseDialogs(ByVal lstErrors As List(Of String)) As Timer
+        Dim objTimer As New Timer With {.Interval = 300}
+        AddHandler objTimer.Tick,
+            Sub()
+                For Each objOpen As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToArray()
+                    If objOpen.Name = "frmErrorMsg" Then
+                        For Each objRow As DataGridViewRow In CType(objOpen.Controls.Find("grdError", True)(0), DataGridView).Rows
+                            lstErrors.Add(String.Join("|", objRow.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))))
+                        Next
+                        objOpen.Close()
+                    Else
+                        objOpen.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = "OK")?.PerformClick()
+                    End If
+                Next
+            End Sub
+        objTimer.Start()
+        Return objTimer
+    End Function
+
+    ''' <summary>
+    ''' The object report window of an action pane node, as mnuFileNewReport_Click opens it, on one
+    ''' tab; the errors that the collection's error dialogs list are added to lstErrors.
+    ''' </summary>
+    Private Shared Function ShowObjectReport(ByVal strNodeKey As String, ByVal strTabID As String, Optional ByVal lstErrors As List(Of String) = Nothing) As ADReportsForm
+        Dim objForm As New ADReportsForm
+        objForm.CurrentConnectionObjectID = MoreReportJobsTests.StartBehindLicenceCheck()
+        objForm.CurrentDomainName = "corp.test"
+        objForm.CurrentHostName = Server
+        objForm.ActionPaneNodeKey = strNodeKey
+        Using objClose As Timer = CloseDialogs(If(lstErrors, New List(Of String)))
+            objForm.Show()
+            objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages(strTabID)
+        End Using
+        Return objForm
+    End Function
+
+    ''' <summary>
+    ''' Terminal Services reports, as RunTerminalServicesReport opens them for the domain chosen in
+    ''' the connection dialog: one row for each user, with the Remote Desktop settings that the user
+    ''' carries, or the defaults, and the user's GUID and SID.
+    ''' </summary>
+    <Fact>
+    Public Sub TerminalServicesReportListsEachUsersRemoteDesktopSettings()
+        Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
+        Using objForm As New EVRENO.frmTerminalServicesReports(Server, "corp.test", "", "")
+            objForm.CurrentConnectionID = strConnectionID
+            ' The program's main window, My.Forms.mdiEVRENO, which the handler takes as the window's MDI parent.
+            objForm.MdiParent = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing).MainForm
+            objForm.MdiParent.Show()
+            objForm.Show()
+            ' Mono still sends frame paints to the report windows that earlier tests closed; with no
+            ' handler, the error that this raises ends the message loop, and the collection's dialog with it.
+            Dim lstWindowErrors As New List(Of Exception)
+            Dim objKeep As Threading.ThreadExceptionEventHandler = Sub(sender, e) lstWindowErrors.Add(e.Exception)
+            AddHandler Application.ThreadException, objKeep
+            Try
+                Using objClose As Timer = CloseDialogs(New List(Of String))
+                    objForm.CollectData(False)
+                End Using
+            Finally
+                RemoveHandler Application.ThreadException, objKeep
+            End Try
+            Assert.All(lstWindowErrors, Sub(ex) Assert.IsType(Of ObjectDisposedException)(ex))
+
+            Dim lstRows As List(Of Dictionary(Of String, String)) = GridRows(objForm.grdReportData)
+            Assert.Equal(New String() {"Administrator", "Alice Archer", "Bob Baker", "Carol Chen", "krbtgt"}, lstRows.Select(Function(r) r("Object Name")).OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
+            Dim objAlice = lstRows.First(Function(r) r("Object Name") = "Alice Archer")
+            Assert.Equal("\\fs01\profiles\alice", objAlice("Terminal Services Profile Path"))
+            Assert.Equal("H:", objAlice("Terminal Services Home Drive"))
+            Assert.Equal("60", objAlice("Max Idle Time"))
+            Assert.Equal("5eed0000-0000-0000-0000-000000000019", objAlice("Object GUID"))
+            Assert.StartsWith("S-1-5-21-", objAlice("Object SID"))
+            Dim objBob = lstRows.First(Function(r) r("Object Name") = "Bob Baker")
+            Assert.Equal("0", objBob("Allow Logon"))
+            Dim objCarol = lstRows.First(Function(r) r("Object Name") = "Carol Chen")
+            Assert.Equal("1", objCarol("Allow Logon"))
+            Assert.Equal("", objCarol("Terminal Services Profile Path"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Object Reports, Organizational Units: the General tab gives the postal code as the directory
+    ''' holds it, leading zero and all; the Group Policy tab lists each OU's GPO links.
+    ''' </summary>
+    <Fact>
+    Public Sub ObjectReportOfOUsGivesPostalCodesAsTextAndTheGpoLinks()
+        Using objForm As ADReportsForm = ShowObjectReport("organizational units|corp.test", "organizationalUnitReport1")
+            Assert.Contains(GridRows(objForm.grdReportData), Function(r) r("Object Name") = "Engineering" AndAlso r("Zip/Postal Code") = "04101")
+            objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("organizationalUnitReport6")
+            Dim objLink = GridRows(objForm.grdReportData).Single(Function(r) r("Object Name") = "Domain Controllers")
+            Assert.Equal("Default Domain Controllers Policy", objLink("Group Policy Object Links"))
+        End Using
+    End Sub
+
+    ''' <summary>Object Reports, Computer Accounts › Member Of: each computer's primary group.</summary>
+    <Fact>
+    Public Sub ObjectReportOfComputersGivesEachPrimaryGroup()
+        Using objForm As ADReportsForm = ShowObjectReport("computer accounts|corp.test", "ComputerAccountReport2")
+            Dim lstRows As List(Of Dictionary(Of String, String)) = GridRows(objForm.grdReportData)
+            Assert.Contains(lstRows, Function(r) r("Object Name") = "WS01" AndAlso r("Primary group name") = "Domain Computers")
+        End Using
+    End Sub
+
+    ''' <summary>Object Reports, Password Settings Objects › Lockout Settings: a column whose name holds the word "counter".</summary>
+    <Fact>
+    Public Sub ObjectReportOfPsoLockoutSettingsListsThePso()
+        Using objForm As ADReportsForm = ShowObjectReport("password settings objects|corp.test", "PasswordSettingsObjectReport3")
+            Dim objPso = GridRows(objForm.grdReportData).Single()
+            Assert.Equal("5", objPso("Account Lockout Threshold (Invalid logon attempts)"))
+            Assert.NotEqual("", objPso("Reset Account Lockout counter after"))
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' A collection that logs errors opens the error dialog with them: Users › Additional Account
+    ''' Info logs what it can't read from the domain controllers, which it asks by their DNS names
+    ''' (dc01.corp.test doesn't resolve here).
+    ''' </summary>
+    <Fact>
+    Public Sub ErrorDialogListsTheErrorsThatTheCollectionLogged()
+        Dim lstErrors As New List(Of String)
+        Using objForm As ADReportsForm = ShowObjectReport("users|corp.test", "UserReport11", lstErrors)
+            Assert.NotEmpty(lstErrors)
+        End Using
+    End Sub
+
+    ''' <summary>Object Reports, WMI Filters › General: the domain's WMI filter, bound through GPMC.</summary>
+    <Fact>
+    Public Sub ObjectReportOfWmiFiltersListsTheFilter()
+        Using objForm As ADReportsForm = ShowObjectReport("wmi filters|corp.test", "WMIFilterReport1")
+            Assert.Contains(GridRows(objForm.grdReportData), Function(r) r.Values.Contains("Windows 10 only"))
+        End Using
+    End Sub
+End Class
