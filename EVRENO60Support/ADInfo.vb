@@ -95,7 +95,7 @@ Namespace EVRENO60Support
 
             m_lngLastEventCode = 0
             objRootDSE = OpenRootDSE(strRootDSEPath, strUserName, strPassword, strProvider, strServer)
-            GetClassSearch(strClassName, objRootDSE, strBase, strFilter, enmScope)
+            GetClassSearch(strClassName, objRootDSE, StrComp(Left(strRootDSEPath, 5), "GC://", CompareMethod.Text) = 0, strBase, strFilter, enmScope)
 
             objRecordset = OpenTable(objConnection, strDBName, strTableName)
 
@@ -132,9 +132,10 @@ ErrHandler:
 
         ''' <summary>
         ''' The search base, filter and scope of each class name that the parts store in tblADEnum.
-        ''' Any other name is searched as an objectClass of the domain.
+        ''' Any other name is searched as an objectClass of the domain. Through the Global Catalog
+        ''' (the forest reports' GC:// root) the domains are the forest's cross-references.
         ''' </summary>
-        Private Sub GetClassSearch(ByVal strClassName As String, ByVal objRootDSE As DirectoryEntry, ByRef strBase As String, _
+        Private Sub GetClassSearch(ByVal strClassName As String, ByVal objRootDSE As DirectoryEntry, ByVal blnGlobalCatalog As Boolean, ByRef strBase As String, _
                                    ByRef strFilter As String, ByRef enmScope As SearchScope)
             Dim strDomainNC As String = PropertyText(objRootDSE.Properties, "defaultNamingContext")
             Dim strConfigNC As String = PropertyText(objRootDSE.Properties, "configurationNamingContext")
@@ -152,7 +153,15 @@ ErrHandler:
                     strFilter = "(&(objectCategory=person)(objectClass=contact))"
                 Case "organizationalunit"
                     strFilter = "(objectCategory=organizationalUnit)"
-                Case "domain", "pdcemulatorfsmo"
+                Case "domain"
+                    If blnGlobalCatalog Then
+                        strBase = "CN=Partitions," & strConfigNC
+                        strFilter = "(objectClass=crossRef)"
+                        enmScope = SearchScope.OneLevel
+                    Else
+                        strFilter = "(objectClass=domainDNS)"
+                    End If
+                Case "pdcemulatorfsmo"
                     strFilter = "(objectClass=domainDNS)"
                 Case "ridmasterfsmo"
                     strFilter = "(objectClass=rIDManager)"

@@ -32,7 +32,7 @@ Public Class ReportJobsTests
     ''' Answers the program's message boxes while it waits on them, as the user does: the button
     ''' with the given text is clicked. Returns the timer, to be disposed when the step is done.
     ''' </summary>
-    Private Shared Function AnswerPrompts(ByVal answer As String) As Timer
+    Friend Shared Function AnswerPrompts(ByVal answer As String) As Timer
         Dim objTimer As New Timer With {.Interval = 200}
         AddHandler objTimer.Tick,
             Sub()

@@ -1,7 +1,8 @@
 ' Stand-in for the LDAP provider of ADSI (Active Directory Service Interfaces), which is Windows COM:
 ' GetObject("LDAP://server/dn"), GetObject("LDAP:").OpenDSObject(...) and the IADs members that the
 ' program calls on the bound object (Get, GetEx, GetInfo, GetInfoEx, SetOption, Name, Class,
-' ADsPath, Parent, GUID, Filter and the enumeration of a container's children). It reads the
+' ADsPath, Parent, GUID, Filter, IADsUser's PasswordLastChanged and the enumeration of a container's
+' children); its GC provider ("GC://", "GC:") binds the same directory. It reads the
 ' directory through System.DirectoryServices and hands values back in ADSI's types: Integer8
 ' attributes as IADsLargeInteger, generalized times as dates, objectGUID and objectSid as bytes.
 ' Of the WinNT provider it binds domain users ("WinNT://server/name,user"), for their userFlags.
@@ -16,7 +17,7 @@ Imports System.Text.RegularExpressions
 Friend Module AdsiBinding
     Friend Function GetObject(Optional ByVal PathName As String = Nothing, Optional ByVal [Class] As String = Nothing) As Object
         If [Class] Is Nothing AndAlso PathName IsNot Nothing Then
-            If String.Equals(PathName, "LDAP:", StringComparison.OrdinalIgnoreCase) Then Return New AdsLdapNamespace()
+            If String.Equals(PathName, "LDAP:", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(PathName, "GC:", StringComparison.OrdinalIgnoreCase) Then Return New AdsLdapNamespace()
             If AdsObject.IsLdapPath(PathName) Then Return New AdsObject(PathName, Nothing, Nothing)
             If String.Equals(PathName, "WinNT:", StringComparison.OrdinalIgnoreCase) Then Return New AdsWinNTNamespace()
             If AdsWinNTUser.IsUserPath(PathName) Then Return New AdsWinNTUser(PathName, Nothing, Nothing)
@@ -25,7 +26,7 @@ Friend Module AdsiBinding
     End Function
 End Module
 
-''' <summary>The "LDAP:" namespace object, which binds with other credentials.</summary>
+''' <summary>The "LDAP:" (and "GC:") namespace object, which binds with other credentials.</summary>
 Friend Class AdsLdapNamespace
     Public Function OpenDSObject(ByVal lpszDNName As String, ByVal lpszUserName As String, ByVal lpszPassword As String, ByVal lnReserved As Integer) As Object
         Return New AdsObject(lpszDNName, lpszUserName, lpszPassword)
@@ -219,6 +220,14 @@ Friend Class AdsObject
     Public ReadOnly Property GUID As String
         Get
             Return String.Concat(CType([Get]("objectGUID"), Byte()).Select(Function(b) b.ToString("x2")))
+        End Get
+    End Property
+
+    ''' <summary>IADsUser's PasswordLastChanged: pwdLastSet in local time; unset, it raises as Get does.</summary>
+    Public ReadOnly Property PasswordLastChanged As Date
+        Get
+            Dim objValue As AdsLargeInteger = CType([Get]("pwdLastSet"), AdsLargeInteger)
+            Return Date.FromFileTime((CLng(objValue.HighPart) << 32) Or (CLng(objValue.LowPart) And &HFFFFFFFFL))
         End Get
     End Property
 
