@@ -47,8 +47,10 @@ Public Class DirectoryReportTests
     ''' tab; the errors that the collection's error dialogs list are added to lstErrors.
     ''' </summary>
     Private Shared Function ShowObjectReport(ByVal strNodeKey As String, ByVal strTabID As String, Optional ByVal lstErrors As List(Of String) = Nothing) As ADReportsForm
+        Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
+        WindowJobsTests.ShowMainWindow()
         Dim objForm As New ADReportsForm
-        objForm.CurrentConnectionObjectID = MoreReportJobsTests.StartBehindLicenceCheck()
+        objForm.CurrentConnectionObjectID = strConnectionID
         objForm.CurrentDomainName = "corp.test"
         objForm.CurrentHostName = Server
         objForm.ActionPaneNodeKey = strNodeKey
