@@ -223,6 +223,9 @@ Friend Class AdsObject
     End Property
 
     Public Function [Get](ByVal bstrName As String) As Object
+        If String.Equals(bstrName, "ntSecurityDescriptor", StringComparison.OrdinalIgnoreCase) Then
+            Return New AdsSecurityDescriptor(_server, CStr(_entry.Properties("distinguishedName").Value), _user, _password)
+        End If
         Dim values As Object() = ValuesOf(bstrName)
         If values.Length = 1 Then Return values(0)
         Return values
