@@ -7,3 +7,6 @@ apt-get update
 apt-get install -y --no-install-recommends mono-complete libgdiplus xvfb xauth fonts-dejavu-core \
     libsqlite3-0 slapd ldap-utils matchbox-window-manager gcc libc6-dev
 dotnet restore EVRENO.sln
+# PowerShell for the Azure AD and Exchange Online stand-ins (stubs/azure), at the path where
+# stubs/Framework/PowerShell runs it; "update" installs it where it is missing.
+dotnet tool update PowerShell --version 7.6.10 --tool-path /opt/pwsh-tool

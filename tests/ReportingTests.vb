@@ -104,8 +104,8 @@ Public Class ReportingTests
         objConnection.Execute("INSERT INTO [tblListofDomains] ([Name], [Status]) VALUES ('contoso.test', 'Verified')")
         objConnection.Close()
 
-        ' No PowerShell with the MSOnline module here, so the collection fails before the table is touched.
-        Assert.Throws(Of System.Management.Automation.CommandNotFoundException)(Sub() objCollection.CollectData())
+        ' The account has no stored password, so the tenant refuses the sign-in before the table is touched.
+        Assert.Throws(Of System.Management.Automation.CmdletInvocationException)(Sub() objCollection.CollectData())
         Dim dtStored As DataTable = Nothing
         objCollection.GetResultedTable("tblListofDomains", dtStored)
         Assert.Equal(1, dtStored.Rows.Count)

@@ -155,4 +155,42 @@ ErrOut:
         Resume ErrOut
     End Sub
 
+    ''' <summary>
+    ''' Handles an Azure AD task (report types 14 to 20). The Power Export wizard keeps its report,
+    ''' tenant and account in the task's row of tblConnectionMGRSettings in ServerSettings.XML. The
+    ''' report is collected as the main window collects it, with the account's stored profile, into
+    ''' the tenant store under the output folder, then exported from it.
+    ''' </summary>
+    Private Sub CollectAzureReportInfo(ByVal strTaskAppDataADExportFolderName As String, ByRef objTaskInfo As ReportSettings)
+        Dim dtTasks As New DataTable
+        EVRENOManager60.Support.Common.GetDataFromXML(CurrentPath("ServerSettings.XML", True), dtTasks, "tblConnectionMGRSettings")
+        For Each drTask As DataRow In dtTasks.Select("[Task Name] = " & Quotes(objTaskInfo.TaskName))
+            Try
+                Dim objCollection As New MelteRio.AzureReportCollection
+                objCollection.AppPath = strTaskAppDataADExportFolderName
+                objCollection.SettingsPath = CurrentPath("ServerSettings.XML", True)
+                objCollection.TenantName = drTask("Tenant Name")
+                objCollection.UserName = drTask("User Name")
+                objCollection.ReportNodeName = drTask("Parent Name")
+                objCollection.ReportNodeValue = drTask("Report Text")
+                objCollection.SelectedReportTableName = drTask("Report TableName")
+                objCollection.SelectedReportParentTableName = drTask("Parent TableName")
+                objCollection.IsCustomReport = CBool(drTask("IsCustomReport"))
+                objCollection.DaySelection = Nvl(drTask("Day Selection"), "")
+                ' The users of a User Permissions report are saved as one "|"-separated list.
+                objCollection.selectedUser.AddRange(CStr(Nvl(drTask("User Permission"), "")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries))
+                ShowStatus("Collecting data for " & drTask("Report Text") & " report...")
+                Dim strStore As String = Nothing
+                objCollection.GetDataBaseLocation(strStore)
+                CreateMDB(strStore)
+                objCollection.CollectData()
+                ShowStatus("Exporting " & drTask("Report Text") & " report...")
+                ExportReportDetails(objTaskInfo, strTaskAppDataADExportFolderName, strStore, "Select * from [" & objCollection.SelectedReportTableName & "]", drTask("Report Text"), objCollection.TenantName)
+                ShowStatus(Nothing)
+            Catch ex As Exception
+                WriteToLog(0, ex.Message, "SCHEDULE", "CollectAzureReportInfo", "")
+            End Try
+        Next
+    End Sub
+
 End Class

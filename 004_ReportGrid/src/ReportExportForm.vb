@@ -116,7 +116,9 @@ Partial Friend Class ReportExportForm
         Dim lngCount As Integer = GetRecordCount("tblScheduledReports", CurrentPath("EVRENOSettings.src", True), "[Task Name] = " & Quotes(gstrCurrentTaskName))
         ' With no scheduled reports, End terminates the process at once. Nothing is logged and the
         ' window never shows.
-        If lngCount = 0 Then
+        ' An Azure AD task (report types 14 to 20) keeps its report in ServerSettings.XML instead.
+        Dim blnAzureTask As Boolean = GetReportTypeForTask(gstrCurrentTaskName) >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport
+        If lngCount = 0 AndAlso Not blnAzureTask Then
             End
         End If
         ' Each report row advances the bar twice, once after collection and once after export, so
@@ -125,9 +127,9 @@ Partial Friend Class ReportExportForm
         ' Fills in the domain, domain controller, user name and password. An empty password also
         ' clears the user name.
         GetTasksHostsInfo(gstrCurrentTaskName, varObjTaskInfo)
-        ' Without a domain controller the run logs its end here and closes.
-        ' CollectAllScheduledReports also refuses to collect without one.
-        If String.IsNullOrEmpty(varObjTaskInfo.DomainControllerName) Then
+        ' Without a domain controller the run logs its end here and closes, unless it is an Azure
+        ' AD task. CollectAllScheduledReports also refuses to collect without one.
+        If String.IsNullOrEmpty(varObjTaskInfo.DomainControllerName) AndAlso Not blnAzureTask Then
             WriteToLog(0, "DC name Empty.", "SCHEDULE", "Main", "")
             WriteToLog(0, "Schedule End: " & gstrCurrentTaskName, "SCHEDULE", "Main", "")
             Me.Close()
@@ -167,7 +169,8 @@ Partial Friend Class ReportExportForm
         ShowStatus("Preparing to collect data...")
         ' Both the domain and the domain controller must be set; otherwise only the cleanup below
         ' runs.
-        If String.IsNullOrEmpty(objTaskInfo.DomainName) = False AndAlso String.IsNullOrEmpty(objTaskInfo.DomainControllerName) = False Then
+        ' An Azure AD task (report types 14 to 20) names a tenant instead of a domain.
+        If (String.IsNullOrEmpty(objTaskInfo.DomainName) = False AndAlso String.IsNullOrEmpty(objTaskInfo.DomainControllerName) = False) OrElse GetReportTypeForTask(objTaskInfo.TaskName) >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then
             strAllUsersAppDataADExportFolderName = objTaskInfo.ExportPath
 
             ' The attribute flags make Dir also find a hidden, read-only or system folder, so only
@@ -212,7 +215,9 @@ Partial Friend Class ReportExportForm
             varReportTypeEnum = GetReportTypeForTask(objTaskInfo.TaskName)
 
             If CInt(varReportTypeEnum) <> -1 Then
-                If OpenConnection(varConnection, CurrentPath("EVRENOSettings.src", True)) Then
+                If varReportTypeEnum >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then
+                    CollectAzureReportInfo(strAllUsersAppDataADExportFolderName, objTaskInfo)
+                ElseIf OpenConnection(varConnection, CurrentPath("EVRENOSettings.src", True)) Then
                     ' One pass is made per distinct object name, in alphabetical order. Each
                     ' collector then reads the report rows for that name again.
                     If OpenRecordSet(varRecordset, "Select distinct [Object Name] from tblScheduledReports where [Task Name] = " & Quotes(objTaskInfo.TaskName) & " order by [Object Name]", varConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient) Then

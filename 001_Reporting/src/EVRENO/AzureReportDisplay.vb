@@ -367,7 +367,7 @@ Public Class AzureReportDisplay
                         Dim TODateTime As DateTime
                         ' SelectedItem must be set. With nothing selected this throws, the
                         ' exception is logged and the rest of the load is skipped.
-                        GetFromDateandToDate(NumberOfDaysCombo.SelectedItem.ToString(), Fromdatetime, TODateTime)
+                        MelteRio.AzureReportCollection.GetFromDateandToDate(NumberOfDaysCombo.SelectedItem.ToString(), Fromdatetime, TODateTime)
                         Me.grdReportData.ColumnHeadersVisible = True
                         Me.grdReportData.DataSource = Nothing
                         Me.grdReportData.Columns.Clear()
@@ -494,7 +494,7 @@ Public Class AzureReportDisplay
             Dim TODateTime As DateTime
             Dim Selecteditem As String
             Selecteditem = Me.NumberOfDaysCombo.SelectedItem.ToString
-            GetFromDateandToDate(Selecteditem, Fromdatetime, TODateTime)
+            MelteRio.AzureReportCollection.GetFromDateandToDate(Selecteditem, Fromdatetime, TODateTime)
             strQuery = "Select " & qfields & " from [" + Me.SelectedReportTablename & "] where [Deletion DateTime] > #" & Fromdatetime & "# and [Deletion DateTime] < #" & TODateTime & "#"
         ElseIf Me.isfilterApplied = True Then
             If Me.strQuery IsNot Nothing Then
@@ -908,35 +908,6 @@ Public Class AzureReportDisplay
         BasicFilterRefresh.Enabled = State
 
 
-    End Sub
-    ' Turns a period of the days list into its start and end, for example "Last Week" into the
-    ' Sunday before last and the last Sunday, both at midnight.
-    Friend Shared Sub GetFromDateandToDate(ByVal strPeriod As String, ByRef FromDateTime As DateTime, ByRef ToDateTime As DateTime)
-        Dim dtWeekStart As DateTime = DateTime.Today.AddDays(-CInt(DateTime.Today.DayOfWeek))
-        Dim dtMonthStart As DateTime = New DateTime(DateTime.Today.Year, DateTime.Today.Month, 1)
-
-        ToDateTime = DateTime.Now
-        Select Case strPeriod
-            Case "Today"
-                FromDateTime = DateTime.Today
-            Case "Yesterday"
-                FromDateTime = DateTime.Today.AddDays(-1)
-                ToDateTime = DateTime.Today
-            Case "Last 7 Days"
-                FromDateTime = DateTime.Now.AddDays(-7)
-            Case "This Week"
-                FromDateTime = dtWeekStart
-            Case "Last Week"
-                FromDateTime = dtWeekStart.AddDays(-7)
-                ToDateTime = dtWeekStart
-            Case "This Month"
-                FromDateTime = dtMonthStart
-            Case "Last Month"
-                FromDateTime = dtMonthStart.AddMonths(-1)
-                ToDateTime = dtMonthStart
-            Case Else
-                FromDateTime = DateTime.Now.AddDays(-90)
-        End Select
     End Sub
 
 End Class

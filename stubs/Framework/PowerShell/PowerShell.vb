@@ -1,12 +1,14 @@
-' Stand-in for the System.Management.Automation classes that 001 calls (the Azure AD and Exchange
-' Online reports). Windows PowerShell is not part of Mono. A runspace runs its commands in a
-' PowerShell process of this machine ("pwsh", or the file named by EVRENO_PWSH) with the modules
-' it was given; where none is installed, a command is not found, as in PowerShell itself. A remote
-' (WSMan) runspace stands for the Exchange Online service, a sign-in service of another maker that
-' is not rebuilt here: its Open refuses, as the WinRM client does when it cannot reach the
-' destination, and sends nothing. Results come back as CSV and become PSObjects whose properties
-' hold the text values. A type in a project's own source wins over the framework's, so this file
-' is compiled into the one project that names these types.
+' Stand-in for the System.Management.Automation classes of the Azure AD and Exchange Online
+' reports (002's collector and 001's FrmTenant). Windows PowerShell is not part of Mono. A runspace
+' runs its commands in the PowerShell that install.sh installs (/opt/pwsh-tool/pwsh, or the file
+' named by EVRENO_PWSH, else "pwsh"); where none is installed, a command is not found, as in
+' PowerShell itself. The modules are looked up first in the folder "azure" beside this assembly,
+' where the build copies the MSOnline and Exchange Online stand-ins of stubs/azure. A remote
+' (WSMan) runspace stands for the Exchange Online endpoint: its Open signs in with the credential
+' it was given, by importing the ExchangeOnline stand-in module with it, and refuses as WinRM does
+' ("Access is denied.") where that module refuses; its commands then run in that module. Results
+' come back as CSV and become PSObjects whose properties hold the text values. This file is
+' compiled into the one project that names these types; the others reach them through it.
 Imports System.Collections.ObjectModel
 Imports System.Diagnostics
 Imports System.IO
@@ -65,21 +67,23 @@ Namespace Global.System.Management.Automation
         End Sub
     End Class
 
-    Public Class PSObject
-        Private ReadOnly m_Properties As New List(Of PSPropertyInfo)
+    ''' <summary>The properties of a PSObject, found by name whatever its case, as in PowerShell.</summary>
+    Public Class PSMemberInfoCollection(Of T As PSPropertyInfo)
+        Private ReadOnly m_Members As New List(Of T)
 
-        Public ReadOnly Property Properties As IList(Of PSPropertyInfo)
+        Friend Sub Add(ByVal member As T)
+            m_Members.Add(member)
+        End Sub
+
+        Default Public ReadOnly Property Item(ByVal name As String) As T
             Get
-                Return m_Properties
+                Return m_Members.Find(Function(p) String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase))
             End Get
         End Property
+    End Class
 
-        Public Function Item(ByVal name As String) As Object
-            For Each p As PSPropertyInfo In m_Properties
-                If String.Equals(p.Name, name, StringComparison.OrdinalIgnoreCase) Then Return p.Value
-            Next
-            Return Nothing
-        End Function
+    Public Class PSObject
+        Public ReadOnly Property Properties As New PSMemberInfoCollection(Of PSPropertyInfo)
     End Class
 
     ''' <summary>One command, or one script, of a pipeline with its parameters.</summary>
@@ -183,6 +187,7 @@ Namespace Global.System.Management.Automation.Runspaces
 
     Public NotInheritable Class WSManConnectionInfo
         Public ReadOnly Property ConnectionUri As Uri
+        Friend ReadOnly Property Credential As PSCredential
         Public Property AuthenticationMechanism As AuthenticationMechanism
         Public Property ProxyAccessType As Remoting.ProxyAccessType
         Public Property SkipCACheck As Boolean
@@ -192,6 +197,7 @@ Namespace Global.System.Management.Automation.Runspaces
 
         Public Sub New(ByVal uri As Uri, ByVal shellUri As String, ByVal credential As PSCredential)
             ConnectionUri = uri
+            Me.Credential = credential
         End Sub
     End Class
 
@@ -233,8 +239,12 @@ Namespace Global.System.Management.Automation.Runspaces
 
         Public Sub Open()
             If m_Remote Is Nothing Then Return
-            ' WinRM: the client cannot connect to the destination specified in the request.
-            Throw New Remoting.PSRemotingTransportException("Connecting to remote server " & m_Remote.ConnectionUri.Host & " failed with the following error message : The client cannot connect to the destination specified in the request.  ", -2144108526)
+            Try
+                Run(New PSCommand().AddScript(""))
+            Catch ex As CmdletInvocationException
+                ' WinRM: the endpoint refused the sign-in (HTTP 401).
+                Throw New Remoting.PSRemotingTransportException("Connecting to remote server " & m_Remote.ConnectionUri.Host & " failed with the following error message : Access is denied.  ", 5)
+            End Try
         End Sub
 
         Public Sub Close()
@@ -248,12 +258,15 @@ Namespace Global.System.Management.Automation.Runspaces
         Friend Function Run(ByVal commands As PSCommand) As Collection(Of PSObject)
             Dim script As New StringBuilder
             script.AppendLine("$ErrorActionPreference = 'Stop'")
-            Dim credential As PSCredential = commands.Credential
+            Dim credential As PSCredential = If(m_Remote Is Nothing, commands.Credential, m_Remote.Credential)
             For Each earlier As PSCommand In m_SessionCommands
                 If credential Is Nothing Then credential = earlier.Credential
             Next
             If credential IsNot Nothing Then
                 script.AppendLine("$cred = New-Object System.Management.Automation.PSCredential($env:EVRENO_PS_USER, (ConvertTo-SecureString $env:EVRENO_PS_PASSWORD -AsPlainText -Force))")
+            End If
+            If m_Remote IsNot Nothing Then
+                script.AppendLine("Import-Module ExchangeOnline -ArgumentList $cred")
             End If
             If m_Session IsNot Nothing Then
                 For Each moduleName As String In m_Session.Modules
@@ -265,7 +278,11 @@ Namespace Global.System.Management.Automation.Runspaces
             Next
             script.AppendLine(commands.Text & " | ConvertTo-Csv -NoTypeInformation")
 
-            Dim info As New ProcessStartInfo(If(Environment.GetEnvironmentVariable("EVRENO_PWSH"), "pwsh"), "-NoProfile -NonInteractive -Command -")
+            Dim pwsh As String = If(Environment.GetEnvironmentVariable("EVRENO_PWSH"), If(File.Exists("/opt/pwsh-tool/pwsh"), "/opt/pwsh-tool/pwsh", "pwsh"))
+            Dim info As New ProcessStartInfo(pwsh, "-NoProfile -NonInteractive -Command -")
+            ' TERM=dumb keeps pwsh from writing terminal escape codes before its output.
+            info.EnvironmentVariables("TERM") = "dumb"
+            info.EnvironmentVariables("PSModulePath") = Path.Combine(Path.GetDirectoryName(GetType(PSObject).Assembly.Location), "azure") & Path.PathSeparator & Environment.GetEnvironmentVariable("PSModulePath")
             info.UseShellExecute = False
             info.RedirectStandardInput = True
             info.RedirectStandardOutput = True

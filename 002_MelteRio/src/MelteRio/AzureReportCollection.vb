@@ -2,14 +2,13 @@ Imports System.Management.Automation
 Imports System.Management.Automation.Runspaces
 Imports System.Security
 Imports System.Text
-Imports Reporting
 
 Namespace MelteRio
 ''' <summary>
 ''' Collects the Azure AD reports of a tenant through PowerShell (the MSOnline module, and the
 ''' Exchange Online endpoint for mailbox and audit data) into the tenant store
 ''' "&lt;AppPath&gt;\&lt;TenantName&gt;.ark", and reads them back for the report windows. The
-''' tables and their columns are those of EVRENOManager60.ADObjectInfoBase.GetAzureReportTables.
+''' tables and their columns are those of GetAzureReportTables.
 ''' </summary>
 Public Class AzureReportCollection
     Private Const ExchangeUrl As String = "https://outlook.office365.com/powershell-liveid/"
@@ -27,6 +26,51 @@ Public Class AzureReportCollection
     Public BlnRefresh As Boolean = False
     Public DaySelection As String = Nothing
     Public selectedUser As New List(Of String)
+
+    Private Shared ReadOnly AzureUserColumns As String() = {"Display Name", "User Principal Name", "First Name", "Last Name", "Department", "Title", "Is Licensed", "Block Credential", "User Type", "Password Never Expires", "Created Date", "Password Changed DateTime"}
+    Private Shared ReadOnly AzureGroupColumns As String() = {"Display Name", "Email Address", "Group Type", "Description", "Managed By", "Created Date"}
+    Private Shared ReadOnly AzureRoleMemberColumns As String() = {"Role Name", "Display Name", "Email Address", "Role Member Type"}
+
+    ''' <summary>
+    ''' The report tables of a node and their columns. An audit log report has its own table,
+    ''' named after the saved report, so the "Audit Log" node names its columns under "tblAuditLog".
+    ''' An unknown node gives an empty list.
+    ''' </summary>
+    Public Shared Function GetAzureReportTables(ByVal ReportNode As String) As Dictionary(Of String, String())
+        Dim Tables As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+        Select Case ReportNode
+            Case "AzureUsers"
+                For Each TableName As String In New String() {"tblUser", "tblListofUsers", "tblDisabledAccounts", "tblListofExternalUsers", "tblRecentlyAddedUsers", "tblRecentPasswordChanges", "tblUsers_Whose_Password_Never_Expire"}
+                    Tables.Add(TableName, AzureUserColumns)
+                Next
+                Tables.Add("tblRecentlyDeletedUSers", AzureUserColumns.Concat(New String() {"Deletion DateTime"}).ToArray())
+                Tables.Add("tblListofUserswithAdminRoles", AzureRoleMemberColumns)
+                Tables.Add("tblRecentUserLogon", New String() {"Display Name", "Last Logon Time", "Last User Action Time", "Item Count"})
+                Tables.Add("tblUserPermissions", New String() {"Identity", "User", "Access Rights", "Is Inherited", "Deny"})
+            Case "AzureGroups"
+                For Each TableName As String In New String() {"tblGroup", "tblListofGroups", "tblRecentlyCreatedGroups", "tblGroupthathavenomembers", "tblGroup_that_are_not_a_member_of_anyother_group", "tblDistributionGroups", "tblSecurityGroups", "tblOfficeGroups"}
+                    Tables.Add(TableName, AzureGroupColumns)
+                Next
+            Case "AzureContacts"
+                Tables.Add("tblContacts", New String() {"Display Name", "Email Address", "First Name", "Last Name", "Company Name", "Department", "Title"})
+                Tables.Add("tblListofContacts", Tables("tblContacts"))
+            Case "AzureDomains"
+                Tables.Add("tblDomains", New String() {"Name", "Status", "Authentication", "Is Default", "Is Initial", "Capabilities"})
+                Tables.Add("tblListofDomains", Tables("tblDomains"))
+                Tables.Add("tblDomainSummary", Tables("tblDomains"))
+            Case "AzureRoles"
+                Tables.Add("tblAzureRoles", New String() {"Name", "Description", "Is Enabled", "Is System"})
+                Tables.Add("tblListofRoles", Tables("tblAzureRoles"))
+                Tables.Add("tblListofUsersandtheirRoles", AzureRoleMemberColumns)
+            Case "TenantInformation"
+                Tables.Add("tblTenantInformation", New String() {"Display Name", "Initial Domain", "Technical Notification Emails", "Country Letter Code", "Directory Synchronization Enabled", "Password Synchronization Enabled"})
+                Tables.Add("tblCompanyInformations", Tables("tblTenantInformation"))
+                Tables.Add("tblPartnerInformation", New String() {"Company Name", "Partner Company Name", "Partner Support Email", "Partner Support Url", "Partner Commerce Url"})
+            Case "AuditLog", "Audit Log"
+                Tables.Add("tblAuditLog", New String() {"Creation Date", "User Ids", "Operations", "Record Type", "Audit Data", "ResultIndex", "ResultCount"})
+        End Select
+        Return Tables
+    End Function
 
     ''' <summary>
     ''' The tenant store is the application path plus the tenant name with ".ark".
@@ -61,7 +105,7 @@ Public Class AzureReportCollection
         MailboxTable.Columns.Add("User")
         MailboxTable.Columns.Add("Email Address")
         For Each Mailbox As PSObject In RunScript("Get-Mailbox -ResultSize Unlimited | Select-Object @{n='User';e={$_.DisplayName}}, @{n='Email Address';e={$_.PrimarySmtpAddress}}", True)
-            MailboxTable.Rows.Add(Mailbox.Item("User"), Mailbox.Item("Email Address"))
+            MailboxTable.Rows.Add(Mailbox.Properties("User").Value, Mailbox.Properties("Email Address").Value)
         Next
     End Sub
 
@@ -71,10 +115,10 @@ Public Class AzureReportCollection
     Public Sub CollectData()
         Dim DataBasePath As String = Nothing
         GetDataBaseLocation(DataBasePath)
-        Dim Tables As Dictionary(Of String, String()) = EVRENOManager60.ADObjectInfoBase.GetAzureReportTables(ReportNodeName)
+        Dim Tables As Dictionary(Of String, String()) = GetAzureReportTables(ReportNodeName)
         Dim Columns As String() = Nothing
         If Not Tables.TryGetValue(SelectedReportTableName, Columns) AndAlso Not Tables.TryGetValue("tblAuditLog", Columns) Then
-            StartupHelpers.WriteToLog(0, "No Azure report table " & SelectedReportTableName, "AzureReportCollection", "CollectData", "")
+            WriteToLog(0, "No Azure report table " & SelectedReportTableName, "AzureReportCollection", "CollectData")
             Exit Sub
         End If
         Dim IsRemote As Boolean = False
@@ -88,7 +132,7 @@ Public Class AzureReportCollection
 
         Dim objConnection As Object = Nothing
         Try
-            If Not ReportFunctions.OpenConnection(objConnection, DataBasePath) Then Exit Sub
+            If Not OpenConnection(objConnection, DataBasePath) Then Exit Sub
             If EVRENOManager60.Support.Common.TableExists(DataBasePath, SelectedReportTableName) Then
                 objConnection.Execute("DELETE FROM [" & SelectedReportTableName & "]")
             Else
@@ -100,12 +144,12 @@ Public Class AzureReportCollection
             For Each Result As PSObject In Results
                 Dim Values(Columns.Length - 1) As Object
                 For i As Integer = 0 To Columns.Length - 1
-                    Values(i) = If(Result.Item(Columns(i)), DBNull.Value)
+                    Values(i) = If(Result.Properties(Columns(i)).Value, DBNull.Value)
                 Next
                 objCommand.Execute(, Values)
             Next
         Finally
-            ReportFunctions.CloseConnection(objConnection)
+            CloseConnection(objConnection)
         End Try
     End Sub
 
@@ -116,7 +160,7 @@ Public Class AzureReportCollection
     Private Function GetReportScript(ByRef IsRemote As Boolean) As String
         Dim FromDate As DateTime = DateTime.MinValue
         Dim ToDate As DateTime
-        If Not String.IsNullOrEmpty(DaySelection) Then EVRENO.AzureReportDisplay.GetFromDateandToDate(DaySelection, FromDate, ToDate)
+        If Not String.IsNullOrEmpty(DaySelection) Then GetFromDateandToDate(DaySelection, FromDate, ToDate)
         Dim Since As String = "([datetime]'" & FromDate.ToString("o") & "')"
         If IsCustomReport Then
             IsRemote = True
@@ -155,7 +199,7 @@ Public Class AzureReportCollection
             Case "tblTenantInformation", "tblCompanyInformations" : Return "Get-MsolCompanyInformation"
             Case "tblPartnerInformation" : Return "Get-MsolPartnerInformation"
         End Select
-        StartupHelpers.WriteToLog(0, "No Azure report for table " & SelectedReportTableName, "AzureReportCollection", "GetReportScript", "")
+        WriteToLog(0, "No Azure report for table " & SelectedReportTableName, "AzureReportCollection", "GetReportScript")
         Return Nothing
     End Function
 
@@ -169,16 +213,18 @@ Public Class AzureReportCollection
         For Each Row As DataRow In dtSettings.Rows
             If Row("Report Name").ToString() = ReportNodeValue Then
                 Dim Script As New StringBuilder("Search-UnifiedAuditLog -ResultSize 5000")
-                Script.Append(" -StartDate ([datetime]'" & CDate(Row("From Date")).ToString("o") & "')")
-                Script.Append(" -EndDate ([datetime]'" & CDate(Row("To Date")).ToString("o") & "')")
-                Script.Append(" -Operations " & Quote(Row("Selected Events").ToString()))
+                ' The dates are whole days: the search ends at the midnight after the To Date.
+                Script.Append(" -StartDate ([datetime]'" & CDate(Row("From Date")).Date.ToString("o") & "')")
+                Script.Append(" -EndDate ([datetime]'" & CDate(Row("To Date")).Date.AddDays(1).ToString("o") & "')")
+                ' Each event is stored as "Text/Tag"; the Tag is the operation name that the log records.
+                Script.Append(" -Operations " & Quote(System.Text.RegularExpressions.Regex.Replace(Row("Selected Events").ToString(), "[^?/]*/", "")))
                 If Row("User FilterName").ToString() <> Boolean.TrueString AndAlso Row("Selected Users").ToString().Length > 0 Then
                     Script.Append(" -UserIds " & Quote(Row("Selected Users").ToString()))
                 End If
                 Return Script.ToString() & " | Select-Object CreationDate, UserIds, Operations, RecordType, AuditData, ResultIndex, ResultCount"
             End If
         Next
-        StartupHelpers.WriteToLog(0, "No saved audit log report " & ReportNodeValue, "AzureReportCollection", "GetAuditLogScript", "")
+        WriteToLog(0, "No saved audit log report " & ReportNodeValue, "AzureReportCollection", "GetAuditLogScript")
         Return Nothing
     End Function
 
@@ -194,6 +240,7 @@ Public Class AzureReportCollection
             Case "Password Changed DateTime" : Return "LastPasswordChangeTimestamp"
             Case "Deletion DateTime" : Return "SoftDeletionTimestamp"
             Case "Name" : Return "Name"
+            Case "Partner Support Email" : Return "PartnerSupportEmails"
         End Select
         Return Column.Replace(" ", "")
     End Function
@@ -234,6 +281,36 @@ Public Class AzureReportCollection
             objRunspace.Close()
         End Try
     End Function
+
+    ' Turns a period of the days list into its start and end, for example "Last Week" into the
+    ' Sunday before last and the last Sunday, both at midnight.
+    Public Shared Sub GetFromDateandToDate(ByVal strPeriod As String, ByRef FromDateTime As DateTime, ByRef ToDateTime As DateTime)
+        Dim dtWeekStart As DateTime = DateTime.Today.AddDays(-CInt(DateTime.Today.DayOfWeek))
+        Dim dtMonthStart As DateTime = New DateTime(DateTime.Today.Year, DateTime.Today.Month, 1)
+
+        ToDateTime = DateTime.Now
+        Select Case strPeriod
+            Case "Today"
+                FromDateTime = DateTime.Today
+            Case "Yesterday"
+                FromDateTime = DateTime.Today.AddDays(-1)
+                ToDateTime = DateTime.Today
+            Case "Last 7 Days"
+                FromDateTime = DateTime.Now.AddDays(-7)
+            Case "This Week"
+                FromDateTime = dtWeekStart
+            Case "Last Week"
+                FromDateTime = dtWeekStart.AddDays(-7)
+                ToDateTime = dtWeekStart
+            Case "This Month"
+                FromDateTime = dtMonthStart
+            Case "Last Month"
+                FromDateTime = dtMonthStart.AddMonths(-1)
+                ToDateTime = dtMonthStart
+            Case Else
+                FromDateTime = DateTime.Now.AddDays(-90)
+        End Select
+    End Sub
 
     Private Sub ReadTable(ByVal DataBasePath As String, ByVal Query As String, ByRef ResultTable As DataTable)
         Using objConnection As New System.Data.OleDb.OleDbConnection("Provider = Microsoft.jet.oledb.4.0; data source = " & DataBasePath)

@@ -1,0 +1,217 @@
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' Azure AD reports, audit-log reports and a scheduled Azure task, run as the program runs them
+''' after the licence check, against the tenant of the MSOnline and Exchange Online stand-ins
+''' (stubs/azure/tenant.psd1).
+''' </summary>
+<Collection("DataFolder")>
+Public Class AzureTests
+    Private Const Account As String = "admin@contoso.onmicrosoft.com"
+    Private Const AccountPassword As String = "Tenant#Pass1"
+
+    ''' <summary>Every cell of the grid, as the user sees it.</summary>
+    Private Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
+        Dim lstCells As New List(Of String)
+        For Each objRow As DataGridViewRow In grid.Rows
+            For Each objCell As DataGridViewCell In objRow.Cells
+                lstCells.Add(CStr(objCell.FormattedValue))
+            Next
+        Next
+        Return lstCells
+    End Function
+
+    ''' <summary>A tenant of its own for each test, signed in with the stored account as Settings › Azure AD leaves it.</summary>
+    Private Shared Function SignedInTenant() As String
+        Dim strTenant As String = "contoso" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Assert.True(EVRENOManager60.Support.ProfileManagerBase.AddProfile(Account, AccountPassword))
+        ReportFunctions.AzureTenantName = strTenant
+        ReportFunctions.AzureUserName = Account
+        Return strTenant
+    End Function
+
+    ''' <summary>The program's main window, My.Forms.mdiEVRENO, standing open.</summary>
+    Private Shared Function MainWindow() As MainForm
+        Dim objMyForms As Object = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim frmMain As MainForm = objMyForms.MainForm
+        frmMain.Show()
+        Return frmMain
+    End Function
+
+    ''' <summary>A click on a node of the Azure reports pane; returns the report window it opens.</summary>
+    Private Shared Function ClickAzureNode(ByVal frmMain As MainForm, ByVal node As TreeNode) As EVRENO.AzureReportDisplay
+        Dim objBefore As Form() = frmMain.MdiChildren
+        GetType(MainForm).GetMethod("OnAzureTreeNodeClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(frmMain, New Object() {frmMain.AzureTvwActionStandard, New TreeNodeMouseClickEventArgs(node, MouseButtons.Left, 1, 0, 0)})
+        Application.DoEvents()
+        Return frmMain.MdiChildren.Except(objBefore).OfType(Of EVRENO.AzureReportDisplay).Single()
+    End Function
+
+    <Fact>
+    Public Sub TenantIsAddedWithTheTenantsAccountAndRefusedWithAWrongPassword()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        If Pelvera.Windows.Management.StoredCredential.Exists(Account, Pelvera.Windows.Management.StoredCredentialType.DomainPassword) Then
+            Pelvera.Windows.Management.StoredCredential.Delete(Account, Pelvera.Windows.Management.StoredCredentialType.DomainPassword)
+        End If
+        Dim strTenant As String = "contoso" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim lstMessages As New List(Of String)
+        Using frmSettings As New frmConnectionManager
+            frmSettings.DomainSelectionObject = New DomainSelectionInfo()
+            frmSettings.SelectedNode = "AzureADReport"
+            frmSettings.Show()
+            For Each strPassword As String In New String() {"Wrong#Pass", AccountPassword}
+                ' Settings › Azure AD › Add: the tenant dialog is filled in and its OK clicked, as
+                ' the user does; a refused sign-in is told in a message, after which the user
+                ' cancels the dialog.
+                Dim blnEntered As Boolean = False
+                Using objTimer As New Timer With {.Interval = 300}
+                    AddHandler objTimer.Tick,
+                        Sub()
+                            For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                If TypeOf objOpen Is EVRENO.FrmTenant AndAlso objOpen.Visible Then
+                                    If Not blnEntered Then
+                                        blnEntered = True
+                                        objOpen.Controls.Find("txtTenantName", True)(0).Text = strTenant
+                                        objOpen.Controls.Find("txtUserName", True)(0).Text = Account
+                                        objOpen.Controls.Find("txtPassword", True)(0).Text = strPassword
+                                        objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnfinish", True)(0), Button).PerformClick))
+                                    ElseIf lstMessages.Count > 0 AndAlso objOpen.OwnedForms.Length = 0 Then
+                                        objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnCancel", True)(0), Button).PerformClick))
+                                    End If
+                                ElseIf objOpen.Modal AndAlso objOpen.Text = "Connection Error" Then
+                                    lstMessages.Add(objOpen.Text)
+                                    Dim objOK As Button = objOpen.Controls.OfType(Of Button).First()
+                                    objOpen.BeginInvoke(New MethodInvoker(AddressOf objOK.PerformClick))
+                                End If
+                            Next
+                        End Sub
+                    objTimer.Start()
+                    frmSettings.cmdAzureAddServer.PerformClick()
+                End Using
+                Dim lstTenants = frmSettings.AzuredgvConnectionManager.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value & "|" & r.Cells(1).Value).ToList()
+                If strPassword = AccountPassword Then
+                    Assert.Equal(1, lstMessages.Count)
+                    Assert.Contains(strTenant & "|" & Account, lstTenants)
+                    Assert.Equal(AccountPassword, EVRENOManager60.Support.ProfileManagerBase.GetPasswordForProfile(Account))
+                Else
+                    Assert.Equal(New String() {"Connection Error"}, lstMessages.ToArray())
+                    Assert.DoesNotContain(strTenant & "|" & Account, lstTenants)
+                    Assert.False(Pelvera.Windows.Management.StoredCredential.Exists(Account, Pelvera.Windows.Management.StoredCredentialType.DomainPassword))
+                End If
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EachAzureReportNodeShowsTheTenantsRowsAndItsFiltersNarrowThem()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        SignedInTenant()
+        Dim frmMain As MainForm = MainWindow()
+        Dim objNodes As Dictionary(Of String, TreeNode) = frmMain.AzureTvwActionStandard.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).ToDictionary(Function(n) n.Name)
+        ' Each node and rows of the tenant that it shows; the last value is a row it must not show.
+        Dim objExpected As New Dictionary(Of String, String()) From {
+            {"ListofUsers", {"Megan Bowen", "Pat Guest", "Dan Disabled", "Eve Deleted"}},
+            {"DisabledAccounts", {"Dan Disabled", "Megan Bowen"}},
+            {"ListofExternalUsers", {"Pat Guest", "Megan Bowen"}},
+            {"Users_Whose_Password_Never_Expire", {"Tenant Admin", "Megan Bowen"}},
+            {"ListofUsersWithAdminRoles", {"Company Administrator", "Megan Bowen", "Lee Gu"}},
+            {"RecentUserLogon", {"Megan Bowen", "1250", "Pat Guest"}},
+            {"ListofGroups", {"Sales Team", "Finance Readers", "Project Falcon", "Pat Guest"}},
+            {"Group_that_have_no_members", {"Finance Readers", "Sales Team"}},
+            {"Group_that_are_not_a_member_of_anyother_group", {"Sales Team", "Sales Leads"}},
+            {"ListofSecurityGroup", {"Sales Leads", "Finance Readers", "Sales Team"}},
+            {"ListofOfficeGroups", {"Project Falcon", "Sales Team"}},
+            {"ListofContacts", {"Ken Supplier", "ria@audit.test", "Megan Bowen"}},
+            {"ListofDomains", {"contoso.test", "sales.contoso.test", "Unverified", "fabrikam.test"}},
+            {"ListofRoles", {"Helpdesk Administrator", "User Account Administrator", "Fabrikam Partners"}},
+            {"CompanyInformations", {"contoso.onmicrosoft.com", "it@contoso.test", "Fabrikam Partners"}},
+            {"PartnerInformation", {"Fabrikam Partners", "support@fabrikam.test", "Megan Bowen"}}}
+        Try
+            For Each objReport As KeyValuePair(Of String, String()) In objExpected
+                Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes(objReport.Key))
+                Dim lstCells As List(Of String) = GridText(frmReport.grdReportData)
+                For Each strRow As String In objReport.Value.Take(objReport.Value.Length - 1)
+                    Assert.True(lstCells.Contains(strRow), objReport.Key & " lacks " & strRow & ": " & String.Join(",", lstCells))
+                Next
+                Assert.DoesNotContain(objReport.Value.Last(), lstCells)
+                frmReport.Close()
+            Next
+
+            ' The days choice of Recently Created Users: Lee Gu was created three days ago, Pat Guest twenty.
+            Dim frmRecent As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("RecentlyCreatedUsers"))
+            frmRecent.refreshdays = True
+            frmRecent.NumberOfDaysCombo.SelectedItem = "Last 7 Days"
+            Assert.Contains("Lee Gu", GridText(frmRecent.grdReportData))
+            Assert.DoesNotContain("Pat Guest", GridText(frmRecent.grdReportData))
+            frmRecent.refreshdays = True
+            frmRecent.NumberOfDaysCombo.SelectedItem = "Last 90 Days"
+            Assert.Contains("Pat Guest", GridText(frmRecent.grdReportData))
+            frmRecent.Close()
+
+            ' The quick filter of List of Users: the users of one department.
+            Dim frmUsers As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("ListofUsers"))
+            frmUsers.ColumnCombo.SelectedItem = "Department"
+            frmUsers.ValuesCombo.SelectedItem = "Sales"
+            frmUsers.BasicFilterRefresh.PerformClick()
+            Dim lstFiltered As List(Of String) = GridText(frmUsers.grdReportData)
+            Assert.Contains("Megan Bowen", lstFiltered)
+            Assert.Contains("Lee Gu", lstFiltered)
+            Assert.DoesNotContain("Dan Disabled", lstFiltered)
+            frmUsers.Close()
+        Finally
+            For Each frmOpen As Form In frmMain.MdiChildren
+                frmOpen.Close()
+            Next
+        End Try
+    End Sub
+    <Fact>
+    Public Sub AuditLogReportListsOnlyTheRecordsOfItsOperationsUsersAndDays()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        SignedInTenant()
+        Dim frmMain As MainForm = MainWindow()
+        ' Audit Log › Add New Activity Report: three operations, today, and the tenant's
+        ' administrator picked from the mailbox list, as the user fills in the wizard.
+        Dim intStep As Integer = 0
+        Using objTimer As New Timer With {.Interval = 300}
+            AddHandler objTimer.Tick,
+                Sub()
+                    Dim frmWizard As EVRENO.AzureAuditLogReportWizard = Application.OpenForms.OfType(Of EVRENO.AzureAuditLogReportWizard).FirstOrDefault(Function(f) f.Visible)
+                    Dim frmUsers As EVRENO.AzureFilterCriteria = Application.OpenForms.OfType(Of EVRENO.AzureFilterCriteria).FirstOrDefault(Function(f) f.Visible)
+                    If intStep = 0 AndAlso frmWizard IsNot Nothing Then
+                        intStep = 1
+                        For Each objEvent As TreeNode In frmWizard.ReportSelectionTree.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode))
+                            objEvent.Checked = {"Reset Password", "Added User", "User login activity"}.Contains(objEvent.Text)
+                        Next
+                        frmWizard.DayRangeComboBox.SelectedItem = "Today"
+                        frmWizard.SpecificUsersRadio.Checked = True
+                        frmWizard.BeginInvoke(New MethodInvoker(AddressOf frmWizard.ShowUsersButton.PerformClick))
+                    ElseIf intStep = 1 AndAlso frmUsers IsNot Nothing AndAlso frmUsers.GrdUserSelection.Rows.Count > 0 Then
+                        intStep = 2
+                        For Each objRow As DataGridViewRow In frmUsers.GrdUserSelection.Rows
+                            objRow.Cells(0).Value = CStr(objRow.Cells("MailAddressColumn").Value) = Account
+                        Next
+                        frmUsers.BeginInvoke(New MethodInvoker(AddressOf frmUsers.BtnOk.PerformClick))
+                    ElseIf intStep = 2 AndAlso frmUsers Is Nothing AndAlso frmWizard IsNot Nothing Then
+                        intStep = 3
+                        ' The user list's OK disposes it inside its ShowDialog, after which Mono
+                        ' leaves the wizard disabled; Windows enables it again.
+                        frmWizard.Enabled = True
+                        frmWizard.BeginInvoke(New MethodInvoker(AddressOf frmWizard.NextButton.PerformClick))
+                    End If
+                End Sub
+            objTimer.Start()
+            Dim objAdd As TreeNode = frmMain.AzureTvwActionStandard.Nodes("AuditLog").Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Add New Activity Report")
+            Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objAdd)
+            Try
+                Dim lstCells As List(Of String) = GridText(frmReport.grdReportData)
+                ' Today the administrator reset a password and Megan Bowen signed in; the other
+                ' resets and additions are older.
+                Assert.Equal(1, frmReport.grdReportData.Rows.Count)
+                Assert.Contains("Reset user password", lstCells)
+                Assert.Contains(Account, lstCells)
+            Finally
+                frmReport.Close()
+            End Try
+        End Using
+    End Sub
+End Class
