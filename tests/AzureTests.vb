@@ -148,6 +148,14 @@ Public Class AzureTests
             Assert.Contains("Pat Guest", GridText(frmRecent.grdReportData))
             frmRecent.Close()
 
+            ' The days choice of Recently Deleted Users: Eve Deleted was deleted five days ago, Old Deleted 25.
+            Dim frmDeleted As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("RecentlyDeletedUsers"))
+            frmDeleted.refreshdays = True
+            frmDeleted.NumberOfDaysCombo.SelectedItem = "Last 7 Days"
+            Assert.Contains("Eve Deleted", GridText(frmDeleted.grdReportData))
+            Assert.DoesNotContain("Old Deleted", GridText(frmDeleted.grdReportData))
+            frmDeleted.Close()
+
             ' The quick filter of List of Users: the users of one department.
             Dim frmUsers As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("ListofUsers"))
             frmUsers.ColumnCombo.SelectedItem = "Department"
@@ -158,6 +166,26 @@ Public Class AzureTests
             Assert.Contains("Lee Gu", lstFiltered)
             Assert.DoesNotContain("Dan Disabled", lstFiltered)
             frmUsers.Close()
+
+            ' User Permissions: the permissions of the mailbox that the user picks from the list.
+            Using objTimer As New Timer With {.Interval = 300}
+                AddHandler objTimer.Tick,
+                    Sub()
+                        Dim frmPick As EVRENO.AzureFilterCriteria = Application.OpenForms.OfType(Of EVRENO.AzureFilterCriteria).FirstOrDefault(Function(f) f.Visible)
+                        If frmPick IsNot Nothing AndAlso frmPick.GrdUserSelection.Rows.Count > 0 Then
+                            objTimer.Stop()
+                            For Each objRow As DataGridViewRow In frmPick.GrdUserSelection.Rows
+                                objRow.Cells(0).Value = CStr(objRow.Cells("MailAddressColumn").Value) = "megan@contoso.test"
+                            Next
+                            frmPick.BeginInvoke(New MethodInvoker(AddressOf frmPick.BtnOk.PerformClick))
+                        End If
+                    End Sub
+                objTimer.Start()
+                Dim lstPermissions As List(Of String) = GridText(ClickAzureNode(frmMain, objNodes("UserPermissions")).grdReportData)
+                Assert.Contains("Megan Bowen", lstPermissions)
+                Assert.Contains("lee@contoso.test", lstPermissions)
+                Assert.DoesNotContain("Tenant Admin", lstPermissions)
+            End Using
         Finally
             For Each frmOpen As Form In frmMain.MdiChildren
                 frmOpen.Close()
@@ -213,5 +241,50 @@ Public Class AzureTests
                 frmReport.Close()
             End Try
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledAzureTaskIsCollectedAndExportedByTheScheduler()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim strTenant As String = SignedInTenant()
+        Dim strTask As String = "Azure export " & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim strExport As String = IO.Path.Combine(IO.Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
+        ' The task as the Power Export wizard saves an Azure AD users task: its report type and
+        ' export settings in the settings database, its report, tenant and account in ServerSettings.XML.
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ReportGrid.ScheduleHelpers.CurrentPath("EVRENOSettings.src", True))
+        For Each objRow As Dictionary(Of String, Object) In {
+                New Dictionary(Of String, Object) From {{"", "tblScheduleMain"}, {"Report Type", EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport}},
+                New Dictionary(Of String, Object) From {{"", "tblExportSettings"}, {"Export", True}, {"Export Path", strExport}, {"Export Format", "CSV"}, {"Printer", ""}, {"Create time stamp folder", "No"}, {"E-mail", False}}}
+            Dim rs As Object = CreateObject("ADODB.Recordset")
+            rs.Open("SELECT * FROM " & objRow("") & " WHERE 1=2", cn, 2, 3)
+            rs.AddNew()
+            rs("Task Name").Value = strTask
+            For Each objValue As KeyValuePair(Of String, Object) In objRow.Where(Function(v) v.Key <> "")
+                rs(objValue.Key).Value = objValue.Value
+            Next
+            rs.Update()
+            rs.Close()
+        Next
+        cn.Close()
+        Dim strXml As String = EVRENOManager60.Support.Common.CurrentPath("ServerSettings.XML")
+        Dim dsSettings As New DataSet
+        If IO.File.Exists(strXml) Then dsSettings.ReadXml(strXml)
+        If Not dsSettings.Tables.Contains("tblConnectionMGRSettings") Then
+            dsSettings.Tables.Add(New DataTable("tblConnectionMGRSettings"))
+            ReportFunctions.SetReportHeader("AzureConnectionSettings", dsSettings.Tables("tblConnectionMGRSettings"))
+        End If
+        dsSettings.Tables("tblConnectionMGRSettings").Rows.Add(strTask, strTenant, Account, "tblListofUsers", "ListofUsers", "List of Users", "tblUser", "AzureUsers", "Azure AD Users", "False", "", "", "", "")
+        dsSettings.WriteXml(strXml)
+
+        Try
+            ScheduleTests.RunTask(strTask)
+            Dim strCsv As String = IO.File.ReadAllText(IO.Path.Combine(strExport, "List of Users.csv"))
+            Assert.Contains("""megan@contoso.test""", strCsv)
+            Assert.Contains("""Dan Disabled""", strCsv)
+            Assert.DoesNotContain("eve@contoso.test", strCsv)
+        Finally
+            If IO.Directory.Exists(strExport) Then IO.Directory.Delete(strExport, True)
+        End Try
     End Sub
 End Class

@@ -19,7 +19,7 @@ Public Class ScheduleTests
     ''' The task's run as EVRENOSchedule.exe makes it once the licence check has passed: its hosts,
     ''' its export settings, then the collection and export of every report.
     ''' </summary>
-    Private Shared Sub RunTask(ByVal taskName As String)
+    Friend Shared Sub RunTask(ByVal taskName As String)
         ReportGrid.ScheduleHelpers.gstrCurrentTaskName = taskName
         Using form As New ReportGrid.ReportExportForm
             Dim taskInfo As New ReportGrid.ReportSettings
