@@ -54,7 +54,6 @@ Public Class AzureTests
             Pelvera.Windows.Management.StoredCredential.Delete(Account, Pelvera.Windows.Management.StoredCredentialType.DomainPassword)
         End If
         Dim strTenant As String = "contoso" & Guid.NewGuid().ToString("N").Substring(0, 8)
-        Dim lstMessages As New List(Of String)
         Using frmSettings As New frmConnectionManager
             frmSettings.DomainSelectionObject = New DomainSelectionInfo()
             frmSettings.SelectedNode = "AzureADReport"
@@ -62,8 +61,11 @@ Public Class AzureTests
             For Each strPassword As String In New String() {"Wrong#Pass", AccountPassword}
                 ' Settings › Azure AD › Add: the tenant dialog is filled in and its OK clicked, as
                 ' the user does; a refused sign-in is told in a message, after which the user
-                ' cancels the dialog.
+                ' cancels the dialog. A sign-in that passes empties the dialog and closes it, but
+                ' Mono ignores the Close of a form behind the open status window, so the user
+                ' closes the emptied dialog.
                 Dim blnEntered As Boolean = False
+                Dim lstMessages As New List(Of String)
                 Using objTimer As New Timer With {.Interval = 300}
                     AddHandler objTimer.Tick,
                         Sub()
@@ -75,7 +77,7 @@ Public Class AzureTests
                                         objOpen.Controls.Find("txtUserName", True)(0).Text = Account
                                         objOpen.Controls.Find("txtPassword", True)(0).Text = strPassword
                                         objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnfinish", True)(0), Button).PerformClick))
-                                    ElseIf lstMessages.Count > 0 AndAlso objOpen.OwnedForms.Length = 0 Then
+                                    ElseIf (lstMessages.Count > 0 OrElse objOpen.Controls.Find("txtUserName", True)(0).Text = "") AndAlso objOpen.OwnedForms.Length = 0 Then
                                         objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnCancel", True)(0), Button).PerformClick))
                                     End If
                                 ElseIf objOpen.Modal AndAlso objOpen.Text = "Connection Error" Then
@@ -90,7 +92,7 @@ Public Class AzureTests
                 End Using
                 Dim lstTenants = frmSettings.AzuredgvConnectionManager.Rows.Cast(Of DataGridViewRow).Select(Function(r) r.Cells(0).Value & "|" & r.Cells(1).Value).ToList()
                 If strPassword = AccountPassword Then
-                    Assert.Equal(1, lstMessages.Count)
+                    Assert.Empty(lstMessages)
                     Assert.Contains(strTenant & "|" & Account, lstTenants)
                     Assert.Equal(AccountPassword, EVRENOManager60.Support.ProfileManagerBase.GetPasswordForProfile(Account))
                 Else
