@@ -11,17 +11,6 @@ Public Class AzureTests
     Private Const Account As String = "admin@contoso.onmicrosoft.com"
     Private Const AccountPassword As String = "Tenant#Pass1"
 
-    ''' <summary>Every cell of the grid, as the user sees it.</summary>
-    Private Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
-        Dim lstCells As New List(Of String)
-        For Each objRow As DataGridViewRow In grid.Rows
-            For Each objCell As DataGridViewCell In objRow.Cells
-                lstCells.Add(CStr(objCell.FormattedValue))
-            Next
-        Next
-        Return lstCells
-    End Function
-
     ''' <summary>A tenant of its own for each test, signed in with the stored account as Settings › Azure AD leaves it.</summary>
     Private Shared Function SignedInTenant() As String
         Dim strTenant As String = "contoso" & Guid.NewGuid().ToString("N").Substring(0, 8)
@@ -131,7 +120,7 @@ Public Class AzureTests
         Try
             For Each objReport As KeyValuePair(Of String, String()) In objExpected
                 Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes(objReport.Key))
-                Dim lstCells As List(Of String) = GridText(frmReport.grdReportData)
+                Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmReport.grdReportData)
                 For Each strRow As String In objReport.Value.Take(objReport.Value.Length - 1)
                     Assert.True(lstCells.Contains(strRow), objReport.Key & " lacks " & strRow & ": " & String.Join(",", lstCells))
                 Next
@@ -143,19 +132,19 @@ Public Class AzureTests
             Dim frmRecent As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("RecentlyCreatedUsers"))
             frmRecent.refreshdays = True
             frmRecent.NumberOfDaysCombo.SelectedItem = "Last 7 Days"
-            Assert.Contains("Lee Gu", GridText(frmRecent.grdReportData))
-            Assert.DoesNotContain("Pat Guest", GridText(frmRecent.grdReportData))
+            Assert.Contains("Lee Gu", MoreReportJobsTests.GridText(frmRecent.grdReportData))
+            Assert.DoesNotContain("Pat Guest", MoreReportJobsTests.GridText(frmRecent.grdReportData))
             frmRecent.refreshdays = True
             frmRecent.NumberOfDaysCombo.SelectedItem = "Last 90 Days"
-            Assert.Contains("Pat Guest", GridText(frmRecent.grdReportData))
+            Assert.Contains("Pat Guest", MoreReportJobsTests.GridText(frmRecent.grdReportData))
             frmRecent.Close()
 
             ' The days choice of Recently Deleted Users: Eve Deleted was deleted five days ago, Old Deleted 25.
             Dim frmDeleted As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNodes("RecentlyDeletedUsers"))
             frmDeleted.refreshdays = True
             frmDeleted.NumberOfDaysCombo.SelectedItem = "Last 7 Days"
-            Assert.Contains("Eve Deleted", GridText(frmDeleted.grdReportData))
-            Assert.DoesNotContain("Old Deleted", GridText(frmDeleted.grdReportData))
+            Assert.Contains("Eve Deleted", MoreReportJobsTests.GridText(frmDeleted.grdReportData))
+            Assert.DoesNotContain("Old Deleted", MoreReportJobsTests.GridText(frmDeleted.grdReportData))
             frmDeleted.Close()
 
             ' The quick filter of List of Users: the users of one department.
@@ -163,7 +152,7 @@ Public Class AzureTests
             frmUsers.ColumnCombo.SelectedItem = "Department"
             frmUsers.ValuesCombo.SelectedItem = "Sales"
             frmUsers.BasicFilterRefresh.PerformClick()
-            Dim lstFiltered As List(Of String) = GridText(frmUsers.grdReportData)
+            Dim lstFiltered As List(Of String) = MoreReportJobsTests.GridText(frmUsers.grdReportData)
             Assert.Contains("Megan Bowen", lstFiltered)
             Assert.Contains("Lee Gu", lstFiltered)
             Assert.DoesNotContain("Dan Disabled", lstFiltered)
@@ -183,7 +172,7 @@ Public Class AzureTests
                         End If
                     End Sub
                 objTimer.Start()
-                Dim lstPermissions As List(Of String) = GridText(ClickAzureNode(frmMain, objNodes("UserPermissions")).grdReportData)
+                Dim lstPermissions As List(Of String) = MoreReportJobsTests.GridText(ClickAzureNode(frmMain, objNodes("UserPermissions")).grdReportData)
                 Assert.Contains("Megan Bowen", lstPermissions)
                 Assert.Contains("lee@contoso.test", lstPermissions)
                 Assert.DoesNotContain("Tenant Admin", lstPermissions)
@@ -233,7 +222,7 @@ Public Class AzureTests
             Dim objAdd As TreeNode = frmMain.AzureTvwActionStandard.Nodes("AuditLog").Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Add New Activity Report")
             Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objAdd)
             Try
-                Dim lstCells As List(Of String) = GridText(frmReport.grdReportData)
+                Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmReport.grdReportData)
                 ' Today the administrator reset a password and Megan Bowen signed in; the other
                 ' resets and additions are older.
                 Assert.Equal(1, frmReport.grdReportData.Rows.Count)

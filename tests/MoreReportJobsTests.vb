@@ -31,7 +31,7 @@ Public Class MoreReportJobsTests
     End Function
 
     ''' <summary>Every cell of the grid, as the user sees it.</summary>
-    Private Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
+    Friend Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
         Dim lstCells As New List(Of String)
         For Each objRow As DataGridViewRow In grid.Rows
             For Each objCell As DataGridViewCell In objRow.Cells
