@@ -125,33 +125,33 @@ Public Class ReportJobsTests
     End Sub
 
     ''' <summary>
-    ''' Built-in Object Reports, Users › Disabled User accounts: the steps of OpenBuiltinObjectReport.
-    ''' The selection dialog starts on the last connection with the action pane's report chosen, and
-    ''' its OK fills the selection; the report window is then opened and collected with it (here
-    ''' without the MDI parent, which the tests don't show).
+    ''' Built-in Object Reports, Users › Disabled User accounts, as the first report after a start:
+    ''' the main window loads on a data folder without the built-in reports' store, then the steps
+    ''' of OpenBuiltinObjectReport run. The selection dialog starts on the last connection with the
+    ''' action pane's report chosen, and its OK fills the selection; the report window is then
+    ''' opened in the main window and collected with it. Its Refresh collects again, and its quick
+    ''' filter narrows the rows.
     ''' </summary>
     <Fact>
     Public Sub BuiltinObjectReportOfDisabledUsersListsTheDisabledAccount()
-        NewConnection()
-        ' The built-in reports' store, as the main window makes it when it loads its action pane.
-        Dim objStore As New EVRENOManager60.ADObjectInfoBase()
-        objStore.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
-        objStore.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
-        objStore.CheckDB("BuiltinReports")
-        Dim strDomainName As String = Nothing, strHostName As String = Nothing, strConnectionID As String = Nothing
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomainName, strHostName, strConnectionID)
-        Dim objSelection As New EVRENO.BuiltinReportSelInfo()
-        objSelection.ConnectionObjectID = strConnectionID
-        objSelection.TargetServerName = strHostName
-        Using dlgSel As New BuiltinReportWindowForm
-            dlgSel.ReportSelectionInfoObject = objSelection
-            dlgSel.ActionPaneNodeKey = "BRUserReportItem8"
-            dlgSel.Show()
-            dlgSel.cmdOK.PerformClick()
-        End Using
-        Assert.False(objSelection.IsDialogCanceled)
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        IO.File.Delete(EVRENOManager60.Support.Common.CurrentPath("ARKADBRRpt.ark"))
+        Using frmMain As New MainForm
+            frmMain.Show()
+            Dim strDomainName As String = Nothing, strHostName As String = Nothing, strConnectionID As String = Nothing
+            ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomainName, strHostName, strConnectionID)
+            Dim objSelection As New EVRENO.BuiltinReportSelInfo()
+            objSelection.ConnectionObjectID = strConnectionID
+            objSelection.TargetServerName = strHostName
+            Using dlgSel As New BuiltinReportWindowForm
+                dlgSel.ReportSelectionInfoObject = objSelection
+                dlgSel.ActionPaneNodeKey = "BRUserReportItem8"
+                dlgSel.Show()
+                dlgSel.cmdOK.PerformClick()
+            End Using
+            Assert.False(objSelection.IsDialogCanceled)
 
-        Using objForm As New BuiltinReportForm
+            Dim objForm As New BuiltinReportForm
             objForm.CurrentConnectionObjectID = strConnectionID
             objForm.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
             objForm.BuiltinReportItemObject = objSelection.BuiltReportItemObject
@@ -160,12 +160,39 @@ Public Class ReportJobsTests
             objForm.CurrentHostName = objSelection.TargetServerName
             objForm.CurrentADObjectDisplayName = objSelection.ADObjectDisplayName
             objForm.CurrentADObjectClassName = objSelection.ADObjectClassName
-            objForm.Show()
-            objForm.Refresh()
-            objForm.CollectData(False)
+            objForm.MdiParent = frmMain
+            ' An error that the window shows is closed, as the user closes it.
+            Using objClose As Timer = AnswerPrompts("OK")
+                objForm.Show()
+                objForm.Refresh()
+                objForm.CollectData(False)
+                Assert.Equal(New String() {"Carol Chen|True", "krbtgt|True"}, GridPairs(objForm.grdReportData, "Object Name", "Account is disabled").OrderBy(Function(a) a, StringComparer.Ordinal).ToArray())
 
-            Dim lstAccounts As List(Of String) = GridPairs(objForm.grdReportData, "Object Name", "Account is disabled")
-            Assert.Equal(New String() {"Carol Chen|True", "krbtgt|True"}, lstAccounts.OrderBy(Function(a) a, StringComparer.Ordinal).ToArray())
+                ' A disabled user added to the domain meanwhile appears on Refresh.
+                Using objOU As New DirectoryServices.DirectoryEntry("LDAP://" & Server & "/OU=Sales,DC=corp,DC=test", "CN=Administrator,CN=Users,DC=corp,DC=test", "Passw0rd!", DirectoryServices.AuthenticationTypes.None)
+                    Dim objUser As DirectoryServices.DirectoryEntry = objOU.Children.Add("CN=Dan Dunn", "user")
+                    objUser.Properties("objectClass").Clear()
+                    objUser.Properties("objectClass").AddRange(New String() {"top", "person", "organizationalPerson", "user"})
+                    objUser.Properties("objectCategory").Value = "person"
+                    objUser.Properties("name").Value = "Dan Dunn"
+                    objUser.Properties("distinguishedName").Value = "CN=Dan Dunn,OU=Sales,DC=corp,DC=test"
+                    objUser.Properties("sAMAccountName").Value = "dan"
+                    objUser.Properties("userAccountControl").Value = "514"
+                    objUser.CommitChanges()
+                    Try
+                        objForm.refreshdata.PerformClick()
+                        Assert.Contains("Dan Dunn|True", GridPairs(objForm.grdReportData, "Object Name", "Account is disabled"))
+                    Finally
+                        objOU.Children.Remove(objUser)
+                    End Try
+                End Using
+
+                ' Quick filter: [Object Name] = Carol Chen.
+                objForm.cboField.SelectedIndex = objForm.cboField.FindStringExact("[Object Name]")
+                objForm.txtValue.Text = "Carol Chen"
+                objForm.cmdApplyQuickFilter.PerformClick()
+                Assert.Equal(New String() {"Carol Chen|True"}, GridPairs(objForm.grdReportData, "Object Name", "Account is disabled").ToArray())
+            End Using
         End Using
     End Sub
 

@@ -150,7 +150,7 @@ Partial Friend Class BuiltinReportForm
 #End Region
 
 #Region "ToolBar Event"
-    Private Sub HandleToolbarClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub HandleToolbarClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles refreshdata.Click, export.Click, email.Click, customize.Click
         Dim objToolBtn As System.Windows.Forms.ToolStripItem
         objToolBtn = CType(sender, System.Windows.Forms.ToolStripItem)
 

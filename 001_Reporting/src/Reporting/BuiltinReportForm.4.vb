@@ -13,7 +13,7 @@ Partial Friend Class BuiltinReportForm
     ''' Handles the new, edit and delete filter buttons by control name: the first Select decides
     ''' whether to proceed, the shared block builds the editor settings, and the second Select acts.
     ''' </summary>
-    Private Sub HandleFilterCommand(sender As Object, e As EventArgs)
+    Private Sub HandleFilterCommand(sender As Object, e As EventArgs) Handles newfilter.Click, editfilter.Click, deletefilter.Click
         Dim filterSettings As ReportSettings = Nothing
         Dim canProceed As Boolean = False
         Dim domainName As String

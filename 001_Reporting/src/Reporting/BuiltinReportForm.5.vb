@@ -228,7 +228,7 @@ Partial Friend Class BuiltinReportForm
         End If
     End Sub
 
-    Private Sub cmdApplyQuickFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub cmdApplyQuickFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApplyQuickFilter.Click
 
         Dim strFilterCriteria As String
         Dim objSavedFilter As ReportFilter = Nothing
@@ -340,7 +340,7 @@ Partial Friend Class BuiltinReportForm
         objSavedFilter = Nothing
         cmdApplyQuickFilter.Focus()
     End Sub
-    Private Sub cboField_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub cboField_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboField.SelectedIndexChanged
 
         If cboField.SelectedIndex >= 0 Then
             _filterBuilder.LoadFilterOperatorsToCombo(cboOperator, CShort(VB6.GetItemData(cboField, cboField.SelectedIndex)))

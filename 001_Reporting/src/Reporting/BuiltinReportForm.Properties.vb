@@ -8,7 +8,6 @@ Namespace Reporting
 Partial Friend Class BuiltinReportForm
 
     Private mstrCurrentADObjectClassName As String
-    Private mstrReportTableName As String
     'The DNS name of the report's domain; the caption shows it before the NetBIOS name.
     Private gstrTempSelectedDomainDNSDomainName As String
 
@@ -124,7 +123,15 @@ Partial Friend Class BuiltinReportForm
         End Set
     End Property
 
+    ' The report's database, where the grid, the quick filter and the saved filters read it.
     Public Property ReportDBName() As String
+        Get
+            Return _builtinFilterPath
+        End Get
+        Set(ByVal Value As String)
+            _builtinFilterPath = Value
+        End Set
+    End Property
 
     ' The databases of a built-in security report, one per scanned domain controller.
     Public Property SecurityReportDBName() As Object
@@ -138,10 +145,10 @@ Partial Friend Class BuiltinReportForm
 
     Public Property ReportTableName() As Object
         Get
-            Return mstrReportTableName
+            Return _sortExpression
         End Get
         Set(ByVal Value As Object)
-            mstrReportTableName = CStr(Value)
+            _sortExpression = CStr(Value)
         End Set
     End Property
 

@@ -62,7 +62,7 @@ Partial Friend Class BuiltinReportForm
     Private _filterApplied As Boolean
     Private _builtinFilterPath As String
     Private _permissionsData As Object
-    'Used in determining whether XML reports are sorted or not
+    'The report's table name (ReportTableName)
     Private _sortExpression As String
     Private _connectionDomain As String
     Private _domainName As String

@@ -651,6 +651,8 @@ NewForestReport_Error:
         ReportFunctions.InitializeAppStartUpTable(ReportConstants.gdtStartUpTable)
 
         RefreshEditionMenu()
+        ' The items of the edition that the start read, and the built-in reports' store.
+        ApplyLicenseVisibility(StartupHelpers.gLicenseTypeValue)
         ReportFunctions.SetToolBarButtonsImage(tbrMain, ImgToolBar)
         ' At load the count of active windows decides whether the items are disabled, because the
         ' flag passed is False.
