@@ -75,6 +75,100 @@ Public Class MoreReportJobsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Custom Reports › New, as the custom reports window's New opens the wizard: object Users,
+    ''' four fields, a criterion made with Edit Criteria (Department = Engineering) and a name,
+    ''' after a Finish without a name has been refused. The report is listed when the window opens
+    ''' again, and runs with just the matching users and those columns.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomReportsWizardSavesAReportWithACriterionThatRunsAndReopens()
+        Dim strConnectionID As String = StartBehindLicenceCheck()
+        ReportFunctions.Zap("[tblCustomReportMain]", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"), "[Custom Report Name] = 'Engineers'")
+        Dim strFields() As String = {"Object Name", "E-mail", "Department", "Title"}
+        Dim lstMessages As New List(Of String)
+        Dim intStep As Integer = 0
+        ' The user, one action a tick on the window in front; a click that opens a dialog is
+        ' posted, so that the next ticks answer the dialog.
+        Using objUser As New Timer With {.Interval = 200}
+            AddHandler objUser.Tick,
+                Sub()
+                    Dim frmTop As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible)
+                    If frmTop Is Nothing Then Return
+                    If frmTop.GetType().Name = "MessageBoxForm" Then
+                        lstMessages.Add(CStr(frmTop.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmTop)))
+                        frmTop.Controls.OfType(Of Button).First().PerformClick()
+                    ElseIf frmTop.Name = "frmReportCriteria" AndAlso intStep = 3 Then
+                        Dim cboField As ComboBox = frmTop.Controls.Find("cboField", True)(0)
+                        cboField.SelectedIndex = cboField.FindStringExact("[Department]")
+                        Dim cboOperator As ComboBox = frmTop.Controls.Find("cboOperator", True)(0)
+                        cboOperator.SelectedIndex = cboOperator.FindStringExact("=")
+                        frmTop.Controls.Find("txtValue", True)(0).Text = "Engineering"
+                        CType(frmTop.Controls.Find("cmdAdd", True)(0), Button).PerformClick()
+                        intStep = 4
+                        frmTop.BeginInvoke(New MethodInvoker(AddressOf CType(frmTop.Controls.Find("cmdOK", True)(0), Button).PerformClick))
+                    ElseIf TypeOf frmTop Is CustomReportWizard Then
+                        Dim wizNew As CustomReportWizard = frmTop
+                        Select Case intStep
+                            Case 0
+                                wizNew.tvwADObjects.SelectedNode = wizNew.tvwADObjects.Nodes("user")
+                            Case 1
+                                For Each strField As String In strFields
+                                    wizNew.tvwAvailableFields.SelectedNode = wizNew.tvwAvailableFields.Nodes.Find(LCase(strField), True)(0)
+                                    wizNew.cmdAddField.PerformClick()
+                                Next
+                            Case 2
+                                intStep = 3
+                                wizNew.BeginInvoke(New MethodInvoker(AddressOf wizNew.cmdEditReportCriteria.PerformClick))
+                                Return
+                            Case 4
+                            Case 5
+                                wizNew.txtCustomReportDesc.Text = "Users of Engineering"
+                            Case 6
+                                wizNew.txtCustomReportName.Text = "Engineers"
+                            Case Else
+                                ' The wizard stays open after its last step only when the save failed.
+                                wizNew.Close()
+                                Return
+                        End Select
+                        intStep += 1
+                        wizNew.BeginInvoke(New MethodInvoker(AddressOf wizNew.cmdNext.PerformClick))
+                    End If
+                End Sub
+            objUser.Start()
+            Using frmReports As New CustomReportsWizardForm
+                frmReports.ReportSelectionInfoObject = New ReportSelectionInfo
+                frmReports.Show()
+                frmReports.cmdNewCustomReport.PerformClick()
+                ' The new report is chosen in the reloaded list.
+                Assert.Equal("user\engineers", frmReports.lvwCustomReports.SelectedItems(0).Name)
+            End Using
+        End Using
+        Assert.Equal(New String() {"Specify a name for the report.", "Custom report created successfully."}, lstMessages.ToArray())
+        ' The custom reports window, opened again, lists it.
+        Using frmReports As New CustomReportsWizardForm
+            frmReports.ReportSelectionInfoObject = New ReportSelectionInfo
+            frmReports.Show()
+            Application.DoEvents()
+            Assert.True(frmReports.lvwCustomReports.Items.ContainsKey("user\engineers"))
+        End Using
+        ' As NewCustomReportWizard opens the report chosen in the custom reports window; the window
+        ' stays open in the main window.
+        Dim objForm As New CustomReportForm
+        objForm.CurrentConnectionObjectID = strConnectionID
+        objForm.CurrentDomainName = "corp.test"
+        objForm.CurrentReportName = "Engineers"
+        objForm.CurrentHostName = Server
+        objForm.CurrentADObjectDisplayName = "Users"
+        objForm.CurrentADObjectClassName = "User"
+        objForm.Show()
+        objForm.Refresh()
+        objForm.CollectData(False)
+
+        Assert.Equal(strFields, objForm.grdReportData.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText).ToArray())
+        Assert.Equal(New String() {"Bob Baker", "Carol Chen"}, objForm.grdReportData.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).FormattedValue)).OrderBy(Function(s) s).ToArray())
+    End Sub
+
     <Fact>
     Public Sub CustomLdapQueryListsTheUsersOfItsScope()
         Dim strConnectionID As String = StartBehindLicenceCheck()

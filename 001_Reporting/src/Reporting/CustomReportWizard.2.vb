@@ -20,7 +20,6 @@ Partial Friend Class CustomReportWizard
 #End Region
 
 #Region " Private Variables "
-    Private mcolAttributes As Collection
     Private mstrCustomReportDescription As String
     Private mstrADObjectClassName As String
 #End Region
@@ -127,7 +126,7 @@ Partial Friend Class CustomReportWizard
     Private Sub OnObjectSelected(ByVal sender As Object, ByVal e As System.EventArgs)
         ' Fields load only when an object node is selected; the combo text and the node's Name
         ' pick the field set.
-        If (tvwADObjects.SelectedNode Is Nothing) = False Then LoadAvailableFieldsForTab(cboReports.Text, tvwADObjects.SelectedNode.Name, _fieldCollections, mcolAttributes)
+        If (tvwADObjects.SelectedNode Is Nothing) = False Then LoadAvailableFieldsForTab(cboReports.Text, tvwADObjects.SelectedNode.Name, _fieldCollections, _reportFields)
     End Sub
 
     Private Sub OnAddFieldClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAddField.Click
@@ -172,7 +171,7 @@ Partial Friend Class CustomReportWizard
                     strTableID = ocls.TabID
                     strTableName = ocls.TableName
 
-                    If AddFieldInfoToCollection(mcolAttributes, tvwAvailableFields.SelectedNode.Text, mstrADObjectClassName, tvwAvailableFields.SelectedNode.Parent.Text, strTableID, strTableName) = True Then
+                    If AddFieldInfoToCollection(_reportFields, tvwAvailableFields.SelectedNode.Text, mstrADObjectClassName, tvwAvailableFields.SelectedNode.Parent.Text, strTableID, strTableName) = True Then
                         'Add the field to the lvwSelectedFields listview
                         lngListItemIndex = CShort(tvwAvailableFields.Nodes.Count)
                         ' Passing the current count appends the field at the end, which is why the
@@ -417,9 +416,9 @@ eH_Error:
             strListviewKey = LCase(lvwSelectedFields.SelectedItems(0).Text)
 
             Err.Clear()
-            ' An error from this lookup means the field is not in mcolAttributes, and the whole
+            ' An error from this lookup means the field is not in _reportFields, and the whole
             ' return is skipped.
-            ocls = mcolAttributes.Item(strListviewKey)
+            ocls = _reportFields.Item(strListviewKey)
 
             If Err.Number = 0 Then
                 strTabName = ocls.TabName.Trim()
@@ -432,7 +431,7 @@ eH_Error:
                     tvwAvailableFields.SelectedNode = tvwAvailableFields.Nodes.Find("tab-" & LCase(strTabName), True)(0)
                 End If
 
-                'Remove the field from mcolAttributes and lvwSelectedFields and add it back to tvwAvailableFields
+                'Remove the field from _reportFields and lvwSelectedFields and add it back to tvwAvailableFields
                 If Me.LookupTabInfoCollectionAndGetAdjacentFields(_fieldCollections, Me.mstrADObjectClassName, strTabName, _
                     lvwSelectedFields.SelectedItems(0).Text, strHigherFieldName, strLowerFieldName, intTreeIndexOfNodeAboveCurrentField, _
                     objCriteria) Then
@@ -480,7 +479,7 @@ eH_Error:
                     ' afterwards.
                     lngListviewIndex = CType(lvwSelectedFields.SelectedItems(0).Index, Short)
 
-                    mcolAttributes.Remove(lvwSelectedFields.SelectedItems(0).Name)
+                    _reportFields.Remove(lvwSelectedFields.SelectedItems(0).Name)
                     lvwSelectedFields.Items.RemoveAt(lngListviewIndex)
 
                     ' The previous item is reselected; when the first item was removed, the item

@@ -106,9 +106,7 @@ Partial Friend Class CustomReportWizard
                         End If
                         ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
                         MsgBox("Custom report created successfully.", 64, "EVRENO")
-                        If _currentState IsNot Nothing Then
-                            _currentState.Invoke(_objectClassName, _adObjectDisplayName, sReportName)
-                        End If
+                        RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                     End If
                 End If
             Else
@@ -123,9 +121,7 @@ Partial Friend Class CustomReportWizard
                     If String.IsNullOrEmpty(txtReportCriteria.Text) Then sFilterCriteriaName = String.Empty
                     ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
                     MsgBox(ReportFunctions.Quotes(sReportName) & " has been updated.", 64, "EVRENO")
-                    If _currentState IsNot Nothing Then
-                        _currentState.Invoke(_objectClassName, _adObjectDisplayName, sReportName)
-                    End If
+                    RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                 End If
             End If
             Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default

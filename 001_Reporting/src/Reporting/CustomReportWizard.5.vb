@@ -368,6 +368,8 @@ ExitHere:
             _selectedObjectKey = oTN.Name
             _adObjectDisplayName = oTN.Text
             _reportFieldsText = oTN.Name
+            _objectClassName = ReportFunctions.GetProgIDClassNameForTab(oTN.Text)
+            mstrADObjectClassName = _objectClassName
 
             _isDirty = True
 

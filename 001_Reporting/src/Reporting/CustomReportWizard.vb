@@ -125,7 +125,6 @@ Partial Friend Class CustomReportWizard
     Private _isPolicyObject As Boolean
     Private _isClosing As Boolean
     Private _pendingValue As String
-    Private _currentState As CustomReportSaveHandler
     Private _attributeCount As Integer
     ''' <summary>
     ''' Declared as Object and read once by the next field's initializer, which runs in declaration

@@ -386,7 +386,8 @@ PrepareFieldDataTypeListErr:
         Private Sub SetFieldDataTypeFromSyntax(ByVal arrDynamicAttributeSyntaxList As Object, ByVal intIndex As Integer, ByRef varFieldDataTypeList As Object)
             Dim intDynamicAttributeSyntaxList As Integer
             Try
-                ' Unknown is used when no syntax list is given or this entry is Nothing.
+                ' A field with no syntax (no list given, or this entry Nothing) is text: the date,
+                ' numeric and list checks have ruled the other types out.
                 If arrDynamicAttributeSyntaxList Is Nothing OrElse arrDynamicAttributeSyntaxList(intIndex) Is Nothing Then
                     intDynamicAttributeSyntaxList = 1
                 Else
@@ -394,12 +395,12 @@ PrepareFieldDataTypeListErr:
                 End If
 
                 If intDynamicAttributeSyntaxList <> 0 Then
-                    varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeUnknown
+                    varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeText
                 Else
                     varFieldDataTypeList(intIndex) = EVRENOManager60.Support.AttributeInfo.GetDataBaseFieldType(arrDynamicAttributeSyntaxList(intIndex), False)
                 End If
             Catch ex As System.ArgumentOutOfRangeException
-                varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeUnknown
+                varFieldDataTypeList(intIndex) = EVRENOManager60.Support.Common.ReportFieldTypeEnum.FieldTypeText
             End Try
         End Sub
 
