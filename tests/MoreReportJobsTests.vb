@@ -199,6 +199,67 @@ Public Class MoreReportJobsTests
     End Sub
 
     ''' <summary>
+    ''' Custom LDAP queries, the Report Criteria step of the query wizard: Users chosen, Edit
+    ''' Criteria opens the criteria editor, and the condition made there (Department =
+    ''' Engineering) goes into the query's LDAP filter, which the query saves and then lists just
+    ''' the matching users with.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomLdapQueryCriteriaFromEditCriteriaNarrowItsRows()
+        Dim strConnectionID As String = StartBehindLicenceCheck()
+        Dim objSettings As New ReportSettings2 With {.CustomQueryName = "Engineering users"}
+        Using frmWizard As New Form, objView As New ReportCriteriaView("ReportCriteria", objSettings)
+            frmWizard.Controls.Add(objView)
+            frmWizard.Show()
+            objView.Activate()
+            objView.AvailableObjectsCombo.SelectedItem = "Users"
+            ' The user makes the condition in the criteria editor and clicks OK.
+            Using objUser As New Timer With {.Interval = 200}
+                AddHandler objUser.Tick,
+                    Sub()
+                        Dim frmTop As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible)
+                        If frmTop Is Nothing OrElse frmTop.Name <> "frmReportCriteria" Then Return
+                        objUser.Stop()
+                        Dim cboField As ComboBox = frmTop.Controls.Find("cboField", True)(0)
+                        cboField.SelectedIndex = cboField.FindStringExact("[Department]")
+                        Dim cboOperator As ComboBox = frmTop.Controls.Find("cboOperator", True)(0)
+                        cboOperator.SelectedIndex = cboOperator.FindStringExact("=")
+                        frmTop.Controls.Find("txtValue", True)(0).Text = "Engineering"
+                        CType(frmTop.Controls.Find("cmdAdd", True)(0), Button).PerformClick()
+                        CType(frmTop.Controls.Find("cmdOK", True)(0), Button).PerformClick()
+                    End Sub
+                objUser.Start()
+                objView.EditCriteriaButton.PerformClick()
+            End Using
+            Assert.Equal(1, objView.ConditionsListBox.Items.Count)
+            objView.Save()
+        End Using
+        ' The query as the custom query wizard saves it on Finish, with the domain as its scope.
+        Dim lvwSelected As New ListView
+        Dim colFields As New Collection
+        For Each strField As String In New String() {"Object Name", "E-mail"}
+            lvwSelected.Items.Add(strField)
+            colFields.Add(New ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
+        Next
+        Assert.True(StartupHelpers.SaveCustomQuery("Engineering users", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
+        Assert.True(StartupHelpers.SaveCustomQueryDetails("Engineering users", objSettings.LDAPQuery, "DC=corp,DC=test", "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
+        Using objForm As New EVRENO.frmQuickReports
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentHostName = Server
+            objForm.ShowCustomQueriesOnly = True
+            objForm.MdiParent.Show()
+            objForm.Show()
+            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("QCustom-Engineering users", True)(0)
+
+            Dim lstCells As List(Of String) = GridText(objForm.grdReportData)
+            Assert.Contains("carol@corp.test", lstCells)
+            Assert.Contains("bob@corp.test", lstCells)
+            Assert.DoesNotContain("alice@corp.test", lstCells)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' The Quick Reports window, as OpenQuickReports opens it for the domain chosen in the
     ''' connection dialog.
     ''' </summary>
