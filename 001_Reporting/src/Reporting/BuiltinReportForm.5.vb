@@ -12,7 +12,7 @@ Partial Friend Class BuiltinReportForm
     Private _selectedFields As String
 #End Region
 
-    Private Sub cboAdvancedFilters_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub cboAdvancedFilters_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdApplyAdvFilter.Click
         Dim strWhereCondition As String = ""
         Dim strResolvedSQL As String = ""
         Dim strQuery As String = ""
@@ -350,7 +350,7 @@ Partial Friend Class BuiltinReportForm
         End If
     End Sub
 
-    Private Sub lblClearFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub lblClearFilter_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdClearQuickFilter.Click
         If Len(Trim(txtValue.Text)) <> 0 Then
             txtValue.Text = String.Empty
             ' Clearing the value reruns the quick filter, which reloads the report without
@@ -360,7 +360,7 @@ Partial Friend Class BuiltinReportForm
     End Sub
 
 
-    Private Sub txtValue_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub txtValue_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtValue.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         ' Enter applies the filter, and focus then returns to the text box so the user can edit
         ' the value.
@@ -374,7 +374,7 @@ Partial Friend Class BuiltinReportForm
             eventArgs.Handled = True
         End If
     End Sub
-    Private Sub Find_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs)
+    Private Sub Find_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tbrFindValue.KeyPress
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         ' Enter runs the search, and focus then returns to the find box.
         If KeyAscii = 13 Then
@@ -388,7 +388,7 @@ Partial Friend Class BuiltinReportForm
         End If
     End Sub
 
-    Private Sub FindCmd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub FindCmd_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles FindData.Click
         Dim objTableView As DataGridView
 
         grdReportData.Focus()

@@ -302,7 +302,7 @@ Partial Friend Class BuiltinReportForm
             End If
         End With
     End Sub
-    Private Sub ShowReportErrors(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ShowReportErrors(ByVal sender As Object, ByVal e As System.EventArgs) Handles lblReportStatus.Click
         Dim reportInfo As ReportInfo = Nothing
         ' The key has the form "DCName-\builtin\-ReportID", for example
         ' "DC01-\builtin\-BRGroupReportItem5". It must match the key the report info was stored
