@@ -282,7 +282,7 @@ Friend Class PowerSearchForm
                         End If
                     End If
                 End If
-                If WizardEditMode = True Then
+                If WizardEditMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate Then
                     blnClosePowerSearchWizard = True
                     If IsForActiveDirectory = True Then
                         If SavePowerSearchOtherDetails() = True Then

@@ -213,7 +213,7 @@ EndHere:
             Common.OpenDirectoryEntryObject("LDAP://" & strDCName & "/RootDSE", strUserName, _
                                              strPassword, AuthenticationTypes.Secure, objSSBDirectoryObject)
 
-            objTempnativeObject = objSSBDirectoryObject.NativeObject
+            objTempnativeObject = GetObject("LDAP:").OpenDSObject(objSSBDirectoryObject.Path, strUserName, strPassword, AuthenticationTypes.Secure)
             objSSBDirectoryObject.Dispose()
             Return True
         Catch ex As Exception

@@ -499,7 +499,7 @@ Partial Public Class PowerSearch
         Dim dsSecurity As ActiveDirectorySecurity = Nothing
         objRules = Nothing
         Try
-            dsSecurity = searchResultEntry.ObjectSecurity
+            dsSecurity = searchResultEntry.GetObjectSecurity()
             ' A descriptor of Nothing is recorded as an access-denied error for this object, and
             ' Nothing is returned. The message names the connecting account, or the current
             ' Windows identity when no account name was given.

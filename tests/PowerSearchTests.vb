@@ -1,0 +1,146 @@
+Imports Xunit
+Imports Reporting
+
+''' <summary>
+''' Power Search (001), new and saved, as the main window's Power Search items reach it behind the
+''' licence check, down through 003 and 002, against the access rules that the AD stand-in's
+''' security descriptors hold.
+''' </summary>
+<Collection("DataFolder")>
+Public Class PowerSearchTests
+    Private Const BobSid As String = "S-1-5-21-1111111111-2222222222-3333333333-1104"
+
+    ''' <summary>The program's main window, My.Forms.mdiEVRENO, open behind the licence check.</summary>
+    Private Shared Function OpenMainWindow() As MainForm
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim objMyForms As Object = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Dim frmMain As MainForm = objMyForms.MainForm
+        frmMain.Show()
+        Return frmMain
+    End Function
+
+    ''' <summary>
+    ''' Runs a menu handler while the user acts on each dialog it opens: every 300 ms, act is given
+    ''' the topmost open form, until the handler returns. A message box is answered Yes or OK; its
+    ''' text is given back. Mono's timer doesn't tick again while its handler waits on a dialog, so
+    ''' three of them take turns, and a dialog that an action opens is acted on too.
+    ''' </summary>
+    Private Shared Function WithUser(ByVal handler As Action, ByVal act As Action(Of Form)) As List(Of String)
+        Dim lstMessages As New List(Of String)
+        Dim lstTimers As New List(Of Timer)
+        For intTimer As Integer = 0 To 2
+            Dim objTimer As New Timer With {.Interval = 300 + 100 * intTimer}
+            AddHandler objTimer.Tick,
+                Sub()
+                    Dim frm As Form = Application.OpenForms.Cast(Of Form)().Last()
+                    If frm.GetType().Name = "MessageBoxForm" Then
+                        lstMessages.Add(CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)))
+                        frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes" OrElse b.Text = "OK").PerformClick()
+                    Else
+                            act(frm)
+                    End If
+                End Sub
+            objTimer.Start()
+            lstTimers.Add(objTimer)
+        Next
+        Try
+            handler()
+        Finally
+            lstTimers.ForEach(Sub(t) t.Dispose())
+        End Try
+        Return lstMessages
+    End Function
+
+    ''' <summary>
+    ''' Tools › Power Search › New, step by step: on the rights step the given General Permissions
+    ''' are ticked (inherited ACEs only, specific permissions); the users of the Sales OU are
+    ''' searched, with their SIDs; the search is saved under strName.
+    ''' </summary>
+    Private Shared Function NewSearch(ByVal frmMain As MainForm, ByVal strName As String, ByVal strRights() As String) As List(Of String)
+        Return WithUser(Sub() frmMain.mnuFileNewPowersearch_Click(Nothing, EventArgs.Empty),
+            Sub(frm)
+                If frm.Controls.OfType(Of ListBox)().Any() Then
+                    ' The container picker: the Sales OU.
+                    Dim lstContainers As ListBox = frm.Controls.OfType(Of ListBox)().First()
+                    lstContainers.SelectedIndex = lstContainers.FindStringExact("OU=Sales,DC=corp,DC=test")
+                    frm.AcceptButton.PerformClick()
+                ElseIf TypeOf frm Is PowerSearchForm Then
+                    Dim view As Control = CType(frm, PowerSearchForm).Navigator.CurrentView
+                    If TypeOf view Is EVRENO.Rightsselection Then
+                        With CType(view, EVRENO.Rightsselection)
+                            .InheritedRadioButton.Checked = True
+                            .ShowSpecificCheckBox.Checked = True
+                            For Each node As TreeNode In .treBasicPermissions.Nodes
+                                node.Checked = strRights.Contains(node.Text)
+                            Next
+                        End With
+                    ElseIf TypeOf view Is EVRENO.ScopeSelection Then
+                        With CType(view, EVRENO.ScopeSelection)
+                            For Each chkObject As CheckBox In New CheckBox() {.ComputersCheckBox, .ContactsCheckBox, .DomainControllersCheckBox, .OrganizationalUnitsCheckBox, .GroupsCheckBox}
+                                chkObject.Checked = False
+                            Next
+                            .UsersCheckBox.Checked = True
+                            .SelectedContainersOnly.Checked = True
+                            .tbctrlAll.SelectedTab = .ContainerTab
+                            If .ContainerListView.Items.Count = 0 Then .BrowseButton.PerformClick()
+                        End With
+                    ElseIf TypeOf view Is EVRENO.AccountsSelection Then
+                        CType(view, EVRENO.AccountsSelection).SidCheckBox.Checked = True
+                    ElseIf TypeOf view Is EVRENO.SaveSearch Then
+                        CType(view, EVRENO.SaveSearch).SaveCheckBox.Checked = True
+                        CType(view, EVRENO.SaveSearch).SearchNameBox.Text = strName
+                        CType(frm, PowerSearchForm).FinishButton.PerformClick()
+                        Return
+                    End If
+                    CType(frm, PowerSearchForm).NextButton.PerformClick()
+                End If
+            End Sub)
+    End Function
+
+    ''' <summary>Object, SID and permission of each row of the newest Power Search window.</summary>
+    Private Shared Function Rows(ByVal frmMain As MainForm) As List(Of String)
+        Dim grid As DataGridView = frmMain.MdiChildren.OfType(Of EVRENO.frmPowerSearchReports)().Last().grdReportData
+        Dim lstRows As New List(Of String)
+        For Each objRow As DataGridViewRow In grid.Rows
+            lstRows.Add(String.Join("|", New String() {"Object Name", "SID", "Permissions"}.Select(Function(c) CStr(objRow.Cells(c).FormattedValue))))
+        Next
+        lstRows.Sort()
+        Return lstRows
+    End Function
+
+    ''' <summary>
+    ''' A new search of Full Control and Reset Password, inherited only, on the users of the Sales
+    ''' OU. Alice Archer, Sales' one user, takes Full Control from the domain's Administrators (a
+    ''' well-known account, named but not given a SID here), and Full Control and Reset Password
+    ''' from the ACEs that the OU gives Bob Baker on its users: the search finds those, no more.
+    ''' </summary>
+    <Fact>
+    Public Sub NewSearchFindsWhoHoldsTheChosenRightsOnTheUsersOfAnOU()
+        Dim frmMain As MainForm = OpenMainWindow()
+        Assert.Empty(NewSearch(frmMain, "Password rights in Sales", {"Full Control", "Reset Password"}))
+        Assert.Equal(New String() {"Alice Archer||Full Control", "Alice Archer|" & BobSid & "|Full Control", "Alice Archer|" & BobSid & "|Reset Password"}, Rows(frmMain))
+    End Sub
+
+    ''' <summary>With no right ticked, the rights step keeps the wizard there and says why.</summary>
+    <Fact>
+    Public Sub NoRightChosenIsRefused()
+        Dim frmMain As MainForm = OpenMainWindow()
+        Dim intWindows As Integer = frmMain.MdiChildren.Length
+        Dim lstMessages As List(Of String) = WithUser(Sub() frmMain.mnuFileNewPowersearch_Click(Nothing, EventArgs.Empty),
+            Sub(frm)
+                If TypeOf frm Is PowerSearchForm Then
+                    Dim view As Control = CType(frm, PowerSearchForm).Navigator.CurrentView
+                    If TypeOf view Is EVRENO.Rightsselection Then
+                        ' Next refuses; the user then cancels the wizard.
+                        CType(frm, PowerSearchForm).NextButton.PerformClick()
+                        CType(frm, PowerSearchForm).CancelButton.PerformClick()
+                    Else
+                        CType(frm, PowerSearchForm).NextButton.PerformClick()
+                    End If
+                End If
+            End Sub)
+        Assert.Equal("Select atleast one permission in the selected permissions category.", lstMessages.First())
+        Assert.Equal(intWindows, frmMain.MdiChildren.Length)
+    End Sub
+
+End Class
