@@ -37,7 +37,7 @@ Public Class PowerSearchTests
                         lstMessages.Add(CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)))
                         frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes" OrElse b.Text = "OK").PerformClick()
                     Else
-                            act(frm)
+                        act(frm)
                     End If
                 End Sub
             objTimer.Start()
@@ -109,6 +109,32 @@ Public Class PowerSearchTests
     End Function
 
     ''' <summary>
+    ''' Tools › Power Search › Saved: the saved search (or, on the Built-in tab, the built-in
+    ''' search) named strName is run from the list.
+    ''' </summary>
+    Private Shared Function RunSavedSearch(ByVal frmMain As MainForm, ByVal strName As String, ByVal blnBuiltin As Boolean) As List(Of String)
+        Return WithUser(AddressOf frmMain.HelpMenuItem.PerformClick,
+            Sub(frm)
+                If TypeOf frm Is EVRENO.frmCustomPowerSearch Then
+                    With CType(frm, EVRENO.frmCustomPowerSearch)
+                        Dim lvwSearches As ListView = If(blnBuiltin, .lvwTemplates, .lvwCustomPSReports)
+                        .SavedSearchTabs.SelectedTab = If(blnBuiltin, .BuiltinTab, .SavedReportsTab)
+                        lvwSearches.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = strName).Selected = True
+                        ' Mono's ListView raises SelectedIndexChanged for a click only, so it is raised as the click does.
+                        GetType(ListView).GetMethod("OnSelectedIndexChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(EventArgs)}, Nothing).Invoke(lvwSearches, New Object() {EventArgs.Empty})
+                        .btnRun.PerformClick()
+                    End With
+                ElseIf TypeOf frm Is frmConnectionManager Then
+                    ' The built-in search asks for the connection: the test domain's.
+                    With CType(frm, frmConnectionManager)
+                        .dgvConnectionManager.Rows(0).Selected = True
+                        .cmdConnect.PerformClick()
+                    End With
+                End If
+            End Sub)
+    End Function
+
+    ''' <summary>
     ''' A new search of Full Control and Reset Password, inherited only, on the users of the Sales
     ''' OU. Alice Archer, Sales' one user, takes Full Control from the domain's Administrators (a
     ''' well-known account, named but not given a SID here), and Full Control and Reset Password
@@ -119,6 +145,33 @@ Public Class PowerSearchTests
         Dim frmMain As MainForm = OpenMainWindow()
         Assert.Empty(NewSearch(frmMain, "Password rights in Sales", {"Full Control", "Reset Password"}))
         Assert.Equal(New String() {"Alice Archer||Full Control", "Alice Archer|" & BobSid & "|Full Control", "Alice Archer|" & BobSid & "|Reset Password"}, Rows(frmMain))
+    End Sub
+
+    ''' <summary>The search saved by the wizard, run again from the saved searches, finds the same rows.</summary>
+    <Fact>
+    Public Sub SavedSearchRunAgainFindsTheSameRows()
+        Dim frmMain As MainForm = OpenMainWindow()
+        NewSearch(frmMain, "Reset Password in Sales", {"Reset Password"})
+        Dim lstFirst As List(Of String) = Rows(frmMain)
+        Assert.Equal(New String() {"Alice Archer|" & BobSid & "|Reset Password"}, lstFirst)
+        Dim intWindows As Integer = frmMain.MdiChildren.Length
+        Assert.Empty(RunSavedSearch(frmMain, "Reset Password in Sales", False))
+        Assert.Equal(intWindows + 1, frmMain.MdiChildren.Length)
+        Assert.Equal(lstFirst, Rows(frmMain))
+    End Sub
+
+    ''' <summary>
+    ''' The built-in search "Members having 'Reset Password' ACEs" runs to its end, its progress
+    ''' dialog closed, and lists Bob Baker's Reset Password on Alice Archer.
+    ''' </summary>
+    <Fact>
+    Public Sub BuiltinSearchOfResetPasswordAcesCompletes()
+        Dim frmMain As MainForm = OpenMainWindow()
+        ' The test domain's connection in the connection manager, as the domain selection dialog stores it.
+        ReportFunctions.UpdateConnectionInfo(New DomainSelectionInfo With {.SelectedHostName = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER"), .SelectedDomainName = "corp.test", .UserName = "", .DCInputOption = DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC, .ConnectionStatus = "Connected"})
+        RunSavedSearch(frmMain, "Members having 'Reset Password' ACEs", True)
+        Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(f) TypeOf f Is ActiveDirectory.ProgressDialog2)
+        Assert.Contains("Alice Archer|" & BobSid & "|Reset Password", Rows(frmMain))
     End Sub
 
     ''' <summary>With no right ticked, the rights step keeps the wizard there and says why.</summary>
