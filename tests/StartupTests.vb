@@ -10,6 +10,12 @@ Imports Xunit
 <Collection("MainProgram")>
 Public Class StartupTests
 
+    ''' <summary>The main window's jobs are tried with no Azure AD tenant saved by an earlier run.</summary>
+    Public Sub New()
+        File.Delete(EVRENOManager60.Support.Common.ApplicationSettingsPath("AzureConnectionMGRSettings.XML"))
+        File.Delete(EVRENOManager60.Support.Common.CurrentPath("ServerSettings.XML"))
+    End Sub
+
     ''' <summary>Runs the code on a thread of its own, and fails when it hangs on a dialog.</summary>
     Private Shared Sub RunOnUiThread(ByVal code As Action)
         Dim failure As Exception = Nothing

@@ -52,7 +52,7 @@ Friend Class AdsSecurityDescriptor
     ''' The bytes of a binary attribute of the object, or Nothing when it has none. Novell's
     ''' LdapConnection is bound late: it is Mono's own library, not one that the project references.
     ''' </summary>
-    Private Shared Function ReadBinaryValue(ByVal server As String, ByVal dn As String, ByVal attribute As String, ByVal user As String, ByVal password As String) As Byte()
+    Friend Shared Function ReadBinaryValue(ByVal server As String, ByVal dn As String, ByVal attribute As String, ByVal user As String, ByVal password As String) As Byte()
         Dim asmLdap As Reflection.Assembly = Reflection.Assembly.Load("Novell.Directory.Ldap, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756")
         Dim objConnection As Object = Activator.CreateInstance(asmLdap.GetType("Novell.Directory.Ldap.LdapConnection", True))
         Dim strHost() As String = server.Split(":"c)

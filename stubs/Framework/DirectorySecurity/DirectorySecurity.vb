@@ -3,7 +3,8 @@
 ' which Mono leaves unimplemented (NotImplementedException). The descriptor is the object's stored
 ' nTSecurityDescriptor, a self-relative SECURITY_DESCRIPTOR in binary, which Mono's
 ' RawSecurityDescriptor parses. Mono's DirectoryEntry hands binary values back as text, so the bytes
-' are read through Novell.Directory.Ldap, the LDAP library under Mono's System.DirectoryServices.
+' are read through Novell.Directory.Ldap, the LDAP library under Mono's System.DirectoryServices, by the
+' ADSI stand-in's AdsiSecurity.vb, which 002 compiles too.
 ' The enums (ActiveDirectoryRights, ActiveDirectorySecurityInheritance) stay the framework's. A type
 ' in a project's own source wins over the framework's, so this file is compiled into the one project
 ' that reads access rules (002).
@@ -18,22 +19,11 @@ Namespace Global.System.DirectoryServices
         ''' <summary>DirectoryEntry.ObjectSecurity: the entry's descriptor, or Nothing when it has none.</summary>
         <Extension()>
         Public Function GetObjectSecurity(ByVal entry As DirectoryEntry) As ActiveDirectorySecurity
-            Dim m As Match = Regex.Match(entry.Path, "^LDAP://([^/:]+)(?::(\d+))?/(.+)$", RegexOptions.IgnoreCase)
-            Dim asmLdap As Reflection.Assembly = Reflection.Assembly.Load("Novell.Directory.Ldap, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756")
-            Dim objConnection As Object = Activator.CreateInstance(asmLdap.GetType("Novell.Directory.Ldap.LdapConnection", True))
-            Try
-                objConnection.Connect(m.Groups(1).Value, If(m.Groups(2).Success, CInt(m.Groups(2).Value), 389))
-                ' Password is write-only in the framework's reference; Mono's DirectoryEntry reads it back.
-                If Not String.IsNullOrEmpty(entry.Username) Then objConnection.Bind(entry.Username, CObj(entry).Password)
-                Dim objAttribute As Object = objConnection.Read(m.Groups(3).Value, New String() {"nTSecurityDescriptor"}).getAttribute("nTSecurityDescriptor")
-                If objAttribute Is Nothing Then Return Nothing
-                Dim sbytValue As SByte() = objAttribute.ByteValue
-                Dim bytValue(sbytValue.Length - 1) As Byte
-                Buffer.BlockCopy(sbytValue, 0, bytValue, 0, sbytValue.Length)
-                Return New ActiveDirectorySecurity(New RawSecurityDescriptor(bytValue, 0))
-            Finally
-                objConnection.Disconnect()
-            End Try
+            Dim m As Match = Regex.Match(entry.Path, "^LDAP://([^/]+)/(.+)$", RegexOptions.IgnoreCase)
+            ' Password is write-only in the framework's reference; Mono's DirectoryEntry reads it back.
+            Dim bytValue As Byte() = Global.AdsSecurityDescriptor.ReadBinaryValue(m.Groups(1).Value, m.Groups(2).Value, "nTSecurityDescriptor", entry.Username, CObj(entry).Password)
+            If bytValue Is Nothing Then Return Nothing
+            Return New ActiveDirectorySecurity(New RawSecurityDescriptor(bytValue, 0))
         End Function
     End Module
 
