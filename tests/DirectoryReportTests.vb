@@ -25,11 +25,15 @@ Public Class DirectoryReportTests
     ''' </summary>
     Private Shared Function CloseDialogs(ByVal lstErrors As List(Of String)) As Timer
         Dim objTimer As New Timer With {.Interval = 300}
+        Dim lstSeen As New List(Of Form)
         AddHandler objTimer.Tick,
             Sub()
                 For Each objOpen As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToArray()
                     If objOpen.Name = "frmErrorMsg" Then
-                        For Each objRow As DataGridViewRow In CType(objOpen.Controls.Find("grdError", True)(0), DataGridView).Rows
+                        Dim grdError As DataGridView = CType(objOpen.Controls.Find("grdError", True)(0), DataGridView)
+                        ' The dialog fills its grid after it opens: an empty one is read at the next tick.
+                        If grdError.Rows.Count = 0 AndAlso Not lstSeen.Contains(objOpen) Then lstSeen.Add(objOpen) : Continue For
+                        For Each objRow As DataGridViewRow In grdError.Rows
                             lstErrors.Add(String.Join("|", objRow.Cells.Cast(Of DataGridViewCell).Select(Function(c) CStr(c.Value))))
                         Next
                         objOpen.Close()
@@ -147,6 +151,14 @@ Public Class DirectoryReportTests
     Public Sub ErrorDialogListsTheErrorsThatTheCollectionLogged()
         Dim lstErrors As New List(Of String)
         Using objForm As ADReportsForm = ShowObjectReport("users|corp.test", "UserReport11", lstErrors)
+            ' The collection may open its error dialog after the tab is shown.
+            Using objClose As Timer = CloseDialogs(lstErrors)
+                Dim dtmEnd As Date = Now.AddSeconds(30)
+                While lstErrors.Count = 0 AndAlso Now < dtmEnd
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(50)
+                End While
+            End Using
             Assert.NotEmpty(lstErrors)
         End Using
     End Sub
