@@ -14,7 +14,7 @@ Public Class MailTests
     ''' it; onTick acts on the open windows while the E-mail window waits on the user, and
     ''' afterwards, if given, acts on the report window once E-mail has returned to it.
     ''' </summary>
-    Private Shared Sub EmailTheReport(ByVal onTick As Action(Of Form), Optional ByVal afterwards As Action(Of EVRENO.frmADSummary) = Nothing)
+    Friend Shared Sub EmailTheReport(ByVal onTick As Action(Of Form), Optional ByVal afterwards As Action(Of EVRENO.frmADSummary) = Nothing)
         Dim strDomain As String = String.Empty
         Dim strHost As String = String.Empty
         Dim strConnectionID As String = String.Empty

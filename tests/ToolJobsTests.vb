@@ -320,41 +320,20 @@ Public Class ToolJobsTests
     ''' </summary>
     <Fact>
     Public Sub EmailOfTheActiveReportMailsItToTheRecipient()
-        Dim strDomain As String = String.Empty
-        Dim strHost As String = String.Empty
-        Dim strConnectionID As String = String.Empty
         Dim strSubject As String = "OU summary " & Guid.NewGuid().ToString("N")
-        ConnectToTestDomain()
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
-
         ' The user fills the E-mail window, attaches the report uncompressed and clicks Send once,
         ' then confirms any message box.
-        Using objTimer As New Timer With {.Interval = 100}
-            AddHandler objTimer.Tick, Sub()
-                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              If objOpen.Visible AndAlso objOpen.Name = "E_MailWindow" AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text <> strSubject Then
-                                                  objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
-                                                  objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
-                                                  objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
-                                                  objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
-                                                  CType(objOpen.Controls.Find("chkZip", True)(0), CheckBox).Checked = False
-                                                  CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
-                                              End If
-                                              If objOpen.GetType().Name = "MessageBoxForm" Then objOpen.Close()
-                                          Next
-                                      End Sub
-            objTimer.Start()
-            Using objForm As New EVRENO.frmADSummary
-                objForm.CurrentConnectionObjectID = strConnectionID
-                objForm.CurrentHostName = strHost
-                objForm.CurrentDomainName = strDomain
-                objForm.Show()
-                Application.DoEvents()
-                objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
-                Application.DoEvents()
-                objForm.ExportOrEmailCurrentReport("email")
-            End Using
-        End Using
+        MailTests.EmailTheReport(Sub(objOpen)
+                                     If objOpen.Name = "E_MailWindow" AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text <> strSubject Then
+                                         objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
+                                         objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                                         objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                                         objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                                         CType(objOpen.Controls.Find("chkZip", True)(0), CheckBox).Checked = False
+                                         CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
+                                     End If
+                                     If objOpen.GetType().Name = "MessageBoxForm" Then objOpen.Close()
+                                 End Sub)
         Dim message As String = Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf File.ReadAllText).Single(Function(text) text.Contains(strSubject))
         Assert.Contains("To: alice@corp.test", message)
         ' The attachment's part: its headers, a blank line, then the report in Base64 up to the boundary.
