@@ -109,7 +109,7 @@ Friend Class AdsWinNTUser
         Catch ex As COMException
             Return 0
         End Try
-        Return (CLng(objValue.HighPart) << 32) Or (CLng(objValue.LowPart) And &HFFFFFFFFL)
+        Return AdsLargeInteger.ToLong(objValue)
     End Function
 End Class
 
@@ -125,6 +125,11 @@ Friend Class AdsLargeInteger
         HighPart = CInt(value >> 32)
         LowPart = CInt(If(lngLow > Integer.MaxValue, lngLow - &H100000000L, lngLow))
     End Sub
+
+    ''' <summary>The number that an IADsLargeInteger's two halves make.</summary>
+    Friend Shared Function ToLong(ByVal value As ActiveDs.IADsLargeInteger) As Long
+        Return (CLng(value.HighPart) << 32) Or (CLng(value.LowPart) And &HFFFFFFFFL)
+    End Function
 End Class
 
 ''' <summary>An object of the directory bound through its ADsPath (IADs, IADsContainer).</summary>
@@ -230,8 +235,7 @@ Friend Class AdsObject
     ''' <summary>IADsUser's PasswordLastChanged: pwdLastSet in local time; unset, it raises as Get does.</summary>
     Public ReadOnly Property PasswordLastChanged As Date
         Get
-            Dim objValue As AdsLargeInteger = CType([Get]("pwdLastSet"), AdsLargeInteger)
-            Return Date.FromFileTime((CLng(objValue.HighPart) << 32) Or (CLng(objValue.LowPart) And &HFFFFFFFFL))
+            Return Date.FromFileTime(AdsLargeInteger.ToLong(CType([Get]("pwdLastSet"), AdsLargeInteger)))
         End Get
     End Property
 
@@ -314,10 +318,10 @@ Friend Class AdsObject
             If Not IntegerAttributes.TryGetValue(_server, names) Then
                 names = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
                 Dim strSubschemaDN As String
-                Using objSearcher As New DirectorySearcher(EntryOf(""), "(objectClass=*)", New String() {"subschemaSubentry"}, SearchScope.Base)
+                Using objSearcher As New DirectorySearcher(EntryOf(_server, "", _user, _password), "(objectClass=*)", New String() {"subschemaSubentry"}, SearchScope.Base)
                     strSubschemaDN = CStr(objSearcher.FindOne().Properties("subschemaSubentry")(0))
                 End Using
-                Using objSearcher As New DirectorySearcher(EntryOf(strSubschemaDN), "(objectClass=subschema)", New String() {"attributeTypes"}, SearchScope.Base)
+                Using objSearcher As New DirectorySearcher(EntryOf(_server, strSubschemaDN, _user, _password), "(objectClass=subschema)", New String() {"attributeTypes"}, SearchScope.Base)
                     For Each strType As String In objSearcher.FindOne().Properties("attributeTypes")
                         If Regex.IsMatch(strType, "SYNTAX\s+'?1\.3\.6\.1\.4\.1\.1466\.115\.121\.1\.27\b") Then
                             For Each m As Match In Regex.Matches(Regex.Match(strType, "NAME\s+(\([^)]*\)|'[^']*')").Value, "'([^']+)'")
@@ -332,10 +336,11 @@ Friend Class AdsObject
         Return names.Contains(strName)
     End Function
 
-    Private Function EntryOf(ByVal strDN As String) As DirectoryEntry
-        Dim strEntryPath As String = "LDAP://" & _server & If(strDN = "", "", "/" & strDN)
-        If String.IsNullOrEmpty(_user) Then Return New DirectoryEntry(strEntryPath)
-        Return New DirectoryEntry(strEntryPath, _user, _password, AuthenticationTypes.Secure)
+    ''' <summary>The entry of a DN on the server ("" for its root DSE), bound as the user where one is given.</summary>
+    Friend Shared Function EntryOf(ByVal strServer As String, ByVal strDN As String, ByVal strUser As String, ByVal strPassword As String) As DirectoryEntry
+        Dim strEntryPath As String = "LDAP://" & strServer & If(strDN = "", "", "/" & strDN)
+        If String.IsNullOrEmpty(strUser) Then Return New DirectoryEntry(strEntryPath)
+        Return New DirectoryEntry(strEntryPath, strUser, strPassword, AuthenticationTypes.Secure)
     End Function
 
     ''' <summary>The values of an attribute in ADSI's types; a missing attribute raises as ADSI does.</summary>

@@ -182,8 +182,6 @@ Friend Class AdsTrusteeNames
     End Function
 
     Private Function Entry(ByVal dn As String) As DirectoryEntry
-        Dim strPath As String = "LDAP://" & _server & If(dn = "", "", "/" & dn)
-        If String.IsNullOrEmpty(_user) Then Return New DirectoryEntry(strPath)
-        Return New DirectoryEntry(strPath, _user, _password, AuthenticationTypes.Secure)
+        Return AdsObject.EntryOf(_server, dn, _user, _password)
     End Function
 End Class
