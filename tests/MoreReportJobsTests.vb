@@ -30,6 +30,21 @@ Public Class MoreReportJobsTests
         Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
     End Function
 
+    ''' <summary>A saved custom report of users, shown and collected as mnuFileNewCustomReport_Click opens it.</summary>
+    Private Shared Function ShowCustomReportOfUsers(ByVal strConnectionID As String, ByVal strReportName As String) As CustomReportForm
+        Dim objForm As New CustomReportForm
+        objForm.CurrentConnectionObjectID = strConnectionID
+        objForm.CurrentDomainName = "corp.test"
+        objForm.CurrentReportName = strReportName
+        objForm.CurrentHostName = Server
+        objForm.CurrentADObjectDisplayName = "Users"
+        objForm.CurrentADObjectClassName = "User"
+        objForm.Show()
+        objForm.Refresh()
+        objForm.CollectData(False)
+        Return objForm
+    End Function
+
     ''' <summary>Every cell of the grid, as the user sees it.</summary>
     Friend Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
         Dim lstCells As New List(Of String)
@@ -57,17 +72,7 @@ Public Class MoreReportJobsTests
             Assert.True(objWizard.SaveCustomReportDetails("Users and mail", "User", lvwSelected, colFields))
         End Using
         ' As mnuFileNewCustomReport_Click opens the report chosen in the custom reports wizard.
-        Using objForm As New CustomReportForm
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentDomainName = "corp.test"
-            objForm.CurrentReportName = "Users and mail"
-            objForm.CurrentHostName = Server
-            objForm.CurrentADObjectDisplayName = "Users"
-            objForm.CurrentADObjectClassName = "User"
-            objForm.Show()
-            objForm.Refresh()
-            objForm.CollectData(False)
-
+        Using objForm As CustomReportForm = ShowCustomReportOfUsers(strConnectionID, "Users and mail")
             Assert.Equal(New String() {"Object Name", "E-mail"}, objForm.grdReportData.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText).ToArray())
             Dim lstCells As List(Of String) = GridText(objForm.grdReportData)
             Assert.Equal(10, lstCells.Count)
@@ -154,17 +159,7 @@ Public Class MoreReportJobsTests
         End Using
         ' As NewCustomReportWizard opens the report chosen in the custom reports window; the window
         ' stays open in the main window.
-        Dim objForm As New CustomReportForm
-        objForm.CurrentConnectionObjectID = strConnectionID
-        objForm.CurrentDomainName = "corp.test"
-        objForm.CurrentReportName = "Engineers"
-        objForm.CurrentHostName = Server
-        objForm.CurrentADObjectDisplayName = "Users"
-        objForm.CurrentADObjectClassName = "User"
-        objForm.Show()
-        objForm.Refresh()
-        objForm.CollectData(False)
-
+        Dim objForm As CustomReportForm = ShowCustomReportOfUsers(strConnectionID, "Engineers")
         Assert.Equal(strFields, objForm.grdReportData.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) c.HeaderText).ToArray())
         Assert.Equal(New String() {"Bob Baker", "Carol Chen"}, objForm.grdReportData.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).FormattedValue)).OrderBy(Function(s) s).ToArray())
     End Sub

@@ -133,26 +133,7 @@ Public Class ScheduleTests
 
         Try
             Using objTimer As Timer = ToolJobsTests.AnswerPowerExportPrompts()
-                Using objForm As New Reporting.PowerExportForm
-                    objForm.ReportSelectionInfoObject = New Reporting.ReportSelectionInfo With {.ConnectionObjectID = strHost, .TargetServerName = strTarget}
-                    objForm.gTaskSettings = objTask
-                    objForm.Show()
-                    Application.DoEvents()
-                    ' Step 1: the report under Users; then the domain controller, the delivery, the schedule and Finish.
-                    Dim objNode As TreeNode = objForm.tvwReports.Nodes.Find("Mail list", True)(0)
-                    objNode.Parent.Checked = True
-                    objNode.Checked = True
-                    objForm.tvwReports.SelectedNode = objNode
-                    objForm.cmdNext.PerformClick()
-                    objForm.cmdNext.PerformClick()
-                    objForm.ChkExport.Checked = True
-                    objForm.txtExportPath.Text = exportPath
-                    objForm.MonthlyOption.Checked = True ' CSV
-                    objForm.cmdNext.PerformClick()
-                    objForm.TxtTaskName.Text = taskName
-                    objForm.cmdNext.PerformClick()
-                    objForm.cmdNext.PerformClick()
-                End Using
+                SaveCsvTask(objTask, strHost, strTarget, "Mail list", taskName, exportPath)
             End Using
 
             RunTask(taskName)
@@ -182,25 +163,7 @@ Public Class ScheduleTests
 
         Try
             Using objTimer As Timer = ToolJobsTests.AnswerPowerExportPrompts()
-                Using objForm As New Reporting.PowerExportForm
-                    objForm.ReportSelectionInfoObject = New Reporting.ReportSelectionInfo With {.ConnectionObjectID = strHost, .TargetServerName = strTarget}
-                    objForm.gTaskSettings = objTask
-                    objForm.Show()
-                    Application.DoEvents()
-                    Dim objNode As TreeNode = objForm.tvwReports.Nodes.Find("UserReport1", True)(0)
-                    objNode.Parent.Checked = True
-                    objNode.Checked = True
-                    objForm.tvwReports.SelectedNode = objNode
-                    objForm.cmdNext.PerformClick()
-                    objForm.cmdNext.PerformClick()
-                    objForm.ChkExport.Checked = True
-                    objForm.txtExportPath.Text = exportPath
-                    objForm.MonthlyOption.Checked = True ' CSV
-                    objForm.cmdNext.PerformClick()
-                    objForm.TxtTaskName.Text = taskName
-                    objForm.cmdNext.PerformClick()
-                    objForm.cmdNext.PerformClick()
-                End Using
+                SaveCsvTask(objTask, strHost, strTarget, "UserReport1", taskName, exportPath)
 
                 ' The wizard that Edit opens: every step with Next, HTML on the delivery step, then Finish.
                 Dim objEdit As New Timer With {.Interval = 200}
@@ -235,6 +198,33 @@ Public Class ScheduleTests
         Finally
             If Directory.Exists(exportPath) Then Directory.Delete(exportPath, True)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Power Export wizard, opened for the task state as the main window opens it, saves a task of
+    ''' one report (its node key under its object) with a CSV export to exportPath.
+    ''' </summary>
+    Private Shared Sub SaveCsvTask(ByVal objTask As Reporting.ReportTaskState, ByVal strHost As String, ByVal strTarget As String, ByVal strNodeKey As String, ByVal taskName As String, ByVal exportPath As String)
+        Using objForm As New Reporting.PowerExportForm
+            objForm.ReportSelectionInfoObject = New Reporting.ReportSelectionInfo With {.ConnectionObjectID = strHost, .TargetServerName = strTarget}
+            objForm.gTaskSettings = objTask
+            objForm.Show()
+            Application.DoEvents()
+            ' Step 1: the report under its object; then the domain controller, the delivery, the schedule and Finish.
+            Dim objNode As TreeNode = objForm.tvwReports.Nodes.Find(strNodeKey, True)(0)
+            objNode.Parent.Checked = True
+            objNode.Checked = True
+            objForm.tvwReports.SelectedNode = objNode
+            objForm.cmdNext.PerformClick()
+            objForm.cmdNext.PerformClick()
+            objForm.ChkExport.Checked = True
+            objForm.txtExportPath.Text = exportPath
+            objForm.MonthlyOption.Checked = True ' CSV
+            objForm.cmdNext.PerformClick()
+            objForm.TxtTaskName.Text = taskName
+            objForm.cmdNext.PerformClick()
+            objForm.cmdNext.PerformClick()
+        End Using
     End Sub
 
 End Class
