@@ -30,6 +30,19 @@ Public Class MoreReportJobsTests
         Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
     End Function
 
+    ''' <summary>
+    ''' Object Name and E-mail of the users' General report, as the custom report and query wizards
+    ''' hand their chosen fields over on Finish: added to the list view, and returned keyed by name.
+    ''' </summary>
+    Friend Shared Function NameAndMailFields(ByVal lvwSelected As ListView) As Collection
+        Dim colFields As New Collection
+        For Each strField As String In New String() {"Object Name", "E-mail"}
+            lvwSelected.Items.Add(strField)
+            colFields.Add(New ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
+        Next
+        Return colFields
+    End Function
+
     ''' <summary>A saved custom report of users, shown and collected as mnuFileNewCustomReport_Click opens it.</summary>
     Private Shared Function ShowCustomReportOfUsers(ByVal strConnectionID As String, ByVal strReportName As String) As CustomReportForm
         Dim objForm As New CustomReportForm
@@ -63,11 +76,7 @@ Public Class MoreReportJobsTests
         ' General report.
         Using objWizard As New CustomReportWizard
             Dim lvwSelected As New ListView
-            Dim colFields As New Collection
-            For Each strField As String In New String() {"Object Name", "E-mail"}
-                lvwSelected.Items.Add(strField)
-                colFields.Add(New ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
-            Next
+            Dim colFields As Collection = NameAndMailFields(lvwSelected)
             Assert.True(objWizard.SaveCustomReport("Users and mail", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src")))
             Assert.True(objWizard.SaveCustomReportDetails("Users and mail", "User", lvwSelected, colFields))
         End Using
@@ -169,11 +178,7 @@ Public Class MoreReportJobsTests
         Dim strConnectionID As String = StartBehindLicenceCheck()
         ' The query as the custom query wizard saves it on Finish: the users of the Sales OU.
         Dim lvwSelected As New ListView
-        Dim colFields As New Collection
-        For Each strField As String In New String() {"Object Name", "E-mail"}
-            lvwSelected.Items.Add(strField)
-            colFields.Add(New ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
-        Next
+        Dim colFields As Collection = NameAndMailFields(lvwSelected)
         Assert.True(StartupHelpers.SaveCustomQuery("Sales users", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
         Assert.True(StartupHelpers.SaveCustomQueryDetails("Sales users", "(&(objectCategory=person)(objectClass=user))", "OU=Sales,DC=corp,DC=test", "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
         ' As NewQuickReport opens the window of custom queries for the domain chosen.
@@ -231,11 +236,7 @@ Public Class MoreReportJobsTests
         End Using
         ' The query as the custom query wizard saves it on Finish, with the domain as its scope.
         Dim lvwSelected As New ListView
-        Dim colFields As New Collection
-        For Each strField As String In New String() {"Object Name", "E-mail"}
-            lvwSelected.Items.Add(strField)
-            colFields.Add(New ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
-        Next
+        Dim colFields As Collection = NameAndMailFields(lvwSelected)
         Assert.True(StartupHelpers.SaveCustomQuery("Engineering users", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
         Assert.True(StartupHelpers.SaveCustomQueryDetails("Engineering users", objSettings.LDAPQuery, "DC=corp,DC=test", "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
         Using objForm As New EVRENO.frmQuickReports

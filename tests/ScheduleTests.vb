@@ -119,11 +119,7 @@ Public Class ScheduleTests
         Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
         Using objWizard As New Reporting.CustomReportWizard
             Dim lvwSelected As New ListView
-            Dim colFields As New Collection
-            For Each strField As String In New String() {"Object Name", "E-mail"}
-                lvwSelected.Items.Add(strField)
-                colFields.Add(New Reporting.ObjectSelectionInfo With {.FieldName = strField, .ADObjectName = "User", .TabName = "General", .TableName = "tblUserGeneral", .TabID = "UserReport1"}, LCase(strField))
-            Next
+            Dim colFields As Collection = MoreReportJobsTests.NameAndMailFields(lvwSelected)
             objWizard.SaveCustomReport("Mail list", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOCustom.src"))
             objWizard.SaveCustomReportDetails("Mail list", "User", lvwSelected, colFields)
         End Using
