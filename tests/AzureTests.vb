@@ -50,9 +50,7 @@ Public Class AzureTests
             For Each strPassword As String In New String() {"Wrong#Pass", AccountPassword}
                 ' Settings › Azure AD › Add: the tenant dialog is filled in and its OK clicked, as
                 ' the user does; a refused sign-in is told in a message, after which the user
-                ' cancels the dialog. A sign-in that passes empties the dialog and closes it, but
-                ' Mono ignores the Close of a form behind the open status window, so the user
-                ' closes the emptied dialog.
+                ' cancels the dialog. A sign-in that passes closes the dialog.
                 Dim blnEntered As Boolean = False
                 Dim lstMessages As New List(Of String)
                 Using objTimer As New Timer With {.Interval = 300}
@@ -66,7 +64,7 @@ Public Class AzureTests
                                         objOpen.Controls.Find("txtUserName", True)(0).Text = Account
                                         objOpen.Controls.Find("txtPassword", True)(0).Text = strPassword
                                         objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnfinish", True)(0), Button).PerformClick))
-                                    ElseIf (lstMessages.Count > 0 OrElse objOpen.Controls.Find("txtUserName", True)(0).Text = "") AndAlso objOpen.OwnedForms.Length = 0 Then
+                                    ElseIf lstMessages.Count > 0 AndAlso objOpen.OwnedForms.Length = 0 Then
                                         objOpen.BeginInvoke(New MethodInvoker(AddressOf DirectCast(objOpen.Controls.Find("btnCancel", True)(0), Button).PerformClick))
                                     End If
                                 ElseIf objOpen.Modal AndAlso objOpen.Text = "Connection Error" Then
@@ -112,6 +110,8 @@ Public Class AzureTests
             {"Group_that_are_not_a_member_of_anyother_group", {"Sales Team", "Sales Leads"}},
             {"ListofSecurityGroup", {"Sales Leads", "Finance Readers", "Sales Team"}},
             {"ListofOfficeGroups", {"Project Falcon", "Sales Team"}},
+            {"ListofDistributionGroups", {"Sales Team", "Project Falcon", "Sales Leads"}},
+            {"RecentPasswordChanges", {"Megan Bowen", "Dan Disabled", "Eve Deleted"}},
             {"ListofContacts", {"Ken Supplier", "ria@audit.test", "Megan Bowen"}},
             {"ListofDomains", {"contoso.test", "sales.contoso.test", "Unverified", "fabrikam.test"}},
             {"ListofRoles", {"Helpdesk Administrator", "User Account Administrator", "Fabrikam Partners"}},
@@ -176,6 +176,8 @@ Public Class AzureTests
                 Assert.Contains("Megan Bowen", lstPermissions)
                 Assert.Contains("lee@contoso.test", lstPermissions)
                 Assert.DoesNotContain("Tenant Admin", lstPermissions)
+                ' The main window is usable again once the user list is closed.
+                Assert.True(frmMain.Enabled)
             End Using
         Finally
             For Each frmOpen As Form In frmMain.MdiChildren
@@ -189,7 +191,8 @@ Public Class AzureTests
         SignedInTenant()
         Dim frmMain As MainForm = MainWindow()
         ' Audit Log › Add New Activity Report: three operations, today, and the tenant's
-        ' administrator picked from the mailbox list, as the user fills in the wizard.
+        ' administrator picked from the mailbox list, saved under a name, as the user fills in the wizard.
+        Dim strName As String = "Resets " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim intStep As Integer = 0
         Using objTimer As New Timer With {.Interval = 300}
             AddHandler objTimer.Tick,
@@ -203,6 +206,8 @@ Public Class AzureTests
                         Next
                         frmWizard.DayRangeComboBox.SelectedItem = "Today"
                         frmWizard.SpecificUsersRadio.Checked = True
+                        frmWizard.SaveReportCheckBox.Checked = True
+                        frmWizard.ReportNameTextBox.Text = strName
                         frmWizard.BeginInvoke(New MethodInvoker(AddressOf frmWizard.ShowUsersButton.PerformClick))
                     ElseIf intStep = 1 AndAlso frmUsers IsNot Nothing AndAlso frmUsers.GrdUserSelection.Rows.Count > 0 Then
                         intStep = 2
@@ -212,25 +217,25 @@ Public Class AzureTests
                         frmUsers.BeginInvoke(New MethodInvoker(AddressOf frmUsers.BtnOk.PerformClick))
                     ElseIf intStep = 2 AndAlso frmUsers Is Nothing AndAlso frmWizard IsNot Nothing Then
                         intStep = 3
-                        ' The user list's OK disposes it inside its ShowDialog, after which Mono
-                        ' leaves the wizard disabled; Windows enables it again.
-                        frmWizard.Enabled = True
                         frmWizard.BeginInvoke(New MethodInvoker(AddressOf frmWizard.NextButton.PerformClick))
                     End If
                 End Sub
             objTimer.Start()
             Dim objAdd As TreeNode = frmMain.AzureTvwActionStandard.Nodes("AuditLog").Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Add New Activity Report")
-            Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objAdd)
-            Try
-                Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmReport.grdReportData)
-                ' Today the administrator reset a password and Megan Bowen signed in; the other
-                ' resets and additions are older.
-                Assert.Equal(1, frmReport.grdReportData.Rows.Count)
-                Assert.Contains("Reset user password", lstCells)
-                Assert.Contains(Account, lstCells)
-            Finally
-                frmReport.Close()
-            End Try
+            ' The report opens from the wizard, and again from its node under Audit Log.
+            For Each blnSaved As Boolean In {False, True}
+                Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, If(blnSaved, frmMain.AzureTvwActionStandard.Nodes("AuditLog").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = strName), objAdd))
+                Try
+                    Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmReport.grdReportData)
+                    ' Today the administrator reset a password and Megan Bowen signed in; the other
+                    ' resets and additions are older.
+                    Assert.Equal(1, frmReport.grdReportData.Rows.Count)
+                    Assert.Contains("Reset user password", lstCells)
+                    Assert.Contains(Account, lstCells)
+                Finally
+                    frmReport.Close()
+                End Try
+            Next
         End Using
     End Sub
 

@@ -90,8 +90,8 @@ Public Class AzureFilterCriteria
                 ListofSelectedUser.Add(GrdUserSelection.Rows(Index).Cells("MailAddressColumn").Value)
             End If
         Next Index
-        Me.Dispose()
         Me.Close()
+        Me.Dispose()
     End Sub
 
     ''' <summary>

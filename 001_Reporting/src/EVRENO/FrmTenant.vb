@@ -137,6 +137,8 @@ Public Class FrmTenant
             Else
                 Process.StartProcess(Me, "Tenant Settings", Nothing)
             End If
+            ' Mono ignores the Close of the handler while the status window is open over this dialog.
+            If Processstate Then Me.Close()
 
         End If
 

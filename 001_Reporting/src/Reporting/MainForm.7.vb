@@ -478,8 +478,10 @@ Partial Friend Class MainForm
             Call ReportFunctions.WriteAuditLogReportToXML(EVRENOManager60.Support.Common.CurrentPath(strXMLPath), dtReportsTable, objAuditReports, False)
 
             ' The tree is rebuilt before the report opens so the new saved report appears under
-            ' Audit Log.
+            ' Audit Log. Mono leaves no node selected once the clicked node is removed; Windows
+            ' selects its parent, which AzureReportsOpen reads.
             Call UpdateAzureTvwActionStandard()
+            AzureTvwActionStandard.SelectedNode = AzureTvwActionStandard.Nodes("AuditLog")
 
             _isAuditLogReport = True
             _isFormLoaded = True
