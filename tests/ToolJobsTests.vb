@@ -106,7 +106,12 @@ Public Class ToolJobsTests
             Using objForm As New ConnectAsForm
                 objForm.gUserContextInfoEx = objConnection
                 objForm.Show()
-                Application.DoEvents()
+                ' The form fills its fields when the window manager activates it.
+                Dim dtmEnd As Date = Now.AddSeconds(10)
+                While objForm.cboDCName.Items.Count = 0 AndAlso Now < dtmEnd
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(50)
+                End While
                 Assert.Equal(Server, objForm.cboDCName.Text)
                 objForm.txtUserName.Text = "CORP\alice"
                 objForm.txtPassword.Text = "wrong"
