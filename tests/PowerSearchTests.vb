@@ -145,6 +145,10 @@ Public Class PowerSearchTests
         Dim frmMain As MainForm = OpenMainWindow()
         Assert.Empty(NewSearch(frmMain, "Password rights in Sales", {"Full Control", "Reset Password"}))
         Assert.Equal(New String() {"Alice Archer||Full Control", "Alice Archer|" & BobSid & "|Full Control", "Alice Archer|" & BobSid & "|Reset Password"}, Rows(frmMain))
+        ' Bob Baker has never logged on to the domain controller: his account is inactive.
+        For Each objRow As DataGridViewRow In frmMain.MdiChildren.OfType(Of EVRENO.frmPowerSearchReports)().Last().grdReportData.Rows
+            If CStr(objRow.Cells("SID").Value) = BobSid Then Assert.StartsWith("Inactive", CStr(objRow.Cells("Account Status").Value))
+        Next
     End Sub
 
     ''' <summary>The search saved by the wizard, run again from the saved searches, finds the same rows.</summary>

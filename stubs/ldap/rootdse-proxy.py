@@ -10,8 +10,9 @@ its LDAPMessage. A domain controller also takes a simple bind as "DOMAIN\\sAMAcc
 domain's NetBIOS or DNS name) or as "user@domain" (the userPrincipalName), where slapd takes only a DN: the
 proxy looks such a name up in slapd (the crossRef of the domain, then the account in it) and hands the bind
 on with the account's DN, so that slapd checks the password as for a DN; a name that fits no account gets
-the answer a domain controller gives, invalid credentials. Everything else (other operations, controls)
-goes through unchanged.
+the answer a domain controller gives, invalid credentials. A domain controller also takes the base DN of a
+search as "<SID=S-1-...>", the object that holds that SID: the proxy looks the SID up in slapd and hands the
+search on with the object's DN. Everything else (other operations, controls) goes through unchanged.
 
     python3 rootdse-proxy.py <listen host> <listen port> <slapd ldapi socket path>
 
@@ -186,6 +187,26 @@ async def map_bind(message, socket_path):
     return ber(0x30, message[start:after_id] + op + message[op_end:end]), None
 
 
+async def map_sid_base(message, socket_path):
+    """The SearchRequest with a "<SID=...>" base replaced by the DN of the domain's object that holds the SID."""
+    try:
+        _, start, end = tlv(message, 0, len(message))
+        _, _, after_id = tlv(message, start, end)
+        _, op_start, op_end = tlv(message, after_id, end)
+        _, base_start, base_end = tlv(message, op_start, op_end)
+        base = message[base_start:base_end]
+        if not (base[:5].upper() == b"<SID=" and base.endswith(b">")):
+            return message
+        root = (await search(socket_path, b"", 0, ber(0x87, b"objectClass"), [b"defaultNamingContext"]))[0][1]
+        found = await search(socket_path, root["defaultnamingcontext"][0], 2, equals(b"objectSid", base[5:-1]), [b"1.1"])
+    except (ValueError, IndexError, KeyError, OSError):
+        return message
+    if len(found) != 1:
+        return message
+    op = ber(0x63, ber(0x04, found[0][0]) + message[base_end:op_end])
+    return ber(0x30, message[start:after_id] + op + message[op_end:end])
+
+
 async def client_to_server(reader, writer, socket_path, client_writer):
     buf = b""
     passthrough = False
@@ -220,6 +241,8 @@ async def client_to_server(reader, writer, socket_path, client_writer):
                     client_writer.write(refusal)
                     await client_writer.drain()
                     continue
+            elif op_tag(message) == 0x63:  # SearchRequest
+                message = await map_sid_base(message, socket_path)
             out.append(rewrite(message))
             if op_tag(message) == 0x77:
                 # An ExtendedRequest (StartTLS, say) may turn what follows into something other than LDAP.

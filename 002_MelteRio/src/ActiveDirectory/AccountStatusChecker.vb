@@ -446,10 +446,9 @@ Namespace ActiveDirectory
                         Return True
                     End If
                 End If
-                Dim obj As Object
-                ' Reading NativeObject forces the actual bind. A DirectoryServicesCOMException
-                ' here means the object cannot be resolved.
-                obj = _ObjectDirectoryEntry.NativeObject
+                ' RefreshCache forces the actual bind (Mono has no NativeObject). A
+                ' DirectoryServicesCOMException here means the object cannot be resolved.
+                _ObjectDirectoryEntry.RefreshCache()
 
                 Return False
             Catch ex As System.DirectoryServices.DirectoryServicesCOMException

@@ -818,10 +818,11 @@ Public Class DirectoryServiceUtilities
                         If DirectoryUtilities.OpenDirectoryEntryObject(_strADSPath, Username, Password, AuthenticationTypes.Secure, objDirectoryEntry) Then
                             Try
                                 ' A DirectoryEntry binds lazily, so opening it does not prove the
-                                ' server answers. Reading NativeObject forces the bind and throws
-                                ' if the controller is unreachable or refuses the credentials, so
-                                ' only controllers that get past this line are added.
-                                _OBject = objDirectoryEntry.NativeObject
+                                ' server answers. RefreshCache forces the bind (Mono has no
+                                ' NativeObject) and throws if the controller is unreachable or
+                                ' refuses the credentials, so only controllers that get past this
+                                ' line are added.
+                                objDirectoryEntry.RefreshCache()
                                 _ADActiveDCList.Add(_DCName)
                             Catch ex As DirectoryServicesCOMException
                                 objDirectoryServicesCOMException = ex

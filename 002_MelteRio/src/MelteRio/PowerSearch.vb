@@ -1789,7 +1789,7 @@ Partial Public Class PowerSearch
                 blnIsUnknown = mobjColCachedDelegTask.Item(strSID).IsUnknown
                 strAccountStatus = mobjColCachedDelegTask.Item(strSID).AccountStatus
                 lngPermAssignment = mobjColCachedDelegTask.Item(strSID).MaskedAccountStatus
-            ElseIf Not WellKnownSecurityPrincipals Is Nothing And WellKnownSecurityPrincipals.Contains(strSID) Then
+            ElseIf Not WellKnownSecurityPrincipals Is Nothing AndAlso WellKnownSecurityPrincipals.Contains(strSID) Then
                 strAccountStatus = Support.Common.AccountsStatus.WellKnownSecurityPrincipals.ToString
                 blnIsUnknown = False
                 ' The value 16 lies outside the mask of 15 that ActInclude tests, so these
