@@ -239,14 +239,14 @@ Public Class AzureTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub ScheduledAzureTaskIsCollectedAndExportedByTheScheduler()
-        MoreReportJobsTests.StartBehindLicenceCheck()
-        Dim strTenant As String = SignedInTenant()
+    ''' <summary>
+    ''' The CSV that EVRENOSchedule exports for an Azure AD users task, saved as the Power Export
+    ''' wizard saves it: its report type and export settings in the settings database, its report,
+    ''' tenant, account and period in ServerSettings.XML.
+    ''' </summary>
+    Private Shared Function RunScheduledUsersTask(ByVal strTenant As String, ByVal strTable As String, ByVal strReport As String, ByVal strText As String, ByVal strDays As String, ByVal strFrom As String, ByVal strTo As String) As String
         Dim strTask As String = "Azure export " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim strExport As String = IO.Path.Combine(IO.Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
-        ' The task as the Power Export wizard saves an Azure AD users task: its report type and
-        ' export settings in the settings database, its report, tenant and account in ServerSettings.XML.
         Dim cn As Object = CreateObject("ADODB.Connection")
         cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ReportGrid.ScheduleHelpers.CurrentPath("EVRENOSettings.src", True))
         For Each objRow As Dictionary(Of String, Object) In {
@@ -270,17 +270,30 @@ Public Class AzureTests
             dsSettings.Tables.Add(New DataTable("tblConnectionMGRSettings"))
             ReportFunctions.SetReportHeader("AzureConnectionSettings", dsSettings.Tables("tblConnectionMGRSettings"))
         End If
-        dsSettings.Tables("tblConnectionMGRSettings").Rows.Add(strTask, strTenant, Account, "tblListofUsers", "ListofUsers", "List of Users", "tblUser", "AzureUsers", "Azure AD Users", "False", "", "", "", "")
+        dsSettings.Tables("tblConnectionMGRSettings").Rows.Add(strTask, strTenant, Account, strTable, strReport, strText, "tblUser", "AzureUsers", "Azure AD Users", "False", "", strFrom, strTo, strDays)
         dsSettings.WriteXml(strXml)
-
         Try
             ScheduleTests.RunTask(strTask)
-            Dim strCsv As String = IO.File.ReadAllText(IO.Path.Combine(strExport, "List of Users.csv"))
-            Assert.Contains("""megan@contoso.test""", strCsv)
-            Assert.Contains("""Dan Disabled""", strCsv)
-            Assert.DoesNotContain("eve@contoso.test", strCsv)
+            Return IO.File.ReadAllText(IO.Path.Combine(strExport, strText & ".csv"))
         Finally
             If IO.Directory.Exists(strExport) Then IO.Directory.Delete(strExport, True)
         End Try
+    End Function
+
+    <Fact>
+    Public Sub ScheduledAzureTaskIsCollectedAndExportedByTheScheduler()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim strTenant As String = SignedInTenant()
+        Dim strCsv As String = RunScheduledUsersTask(strTenant, "tblListofUsers", "ListofUsers", "List of Users", "", "", "")
+        Assert.Contains("""megan@contoso.test""", strCsv)
+        Assert.Contains("""Dan Disabled""", strCsv)
+        Assert.DoesNotContain("eve@contoso.test", strCsv)
+
+        ' Recently Created Users between 25 and 10 days ago: Pat Guest was created 20 days ago,
+        ' Lee Gu three days ago and Megan Bowen long before.
+        strCsv = RunScheduledUsersTask(strTenant, "tblRecentlyAddedUsers", "RecentlyCreatedUsers", "Recently Created Users", "Between", Today.AddDays(-25).ToShortDateString(), Today.AddDays(-10).ToShortDateString())
+        Assert.Contains("""Pat Guest""", strCsv)
+        Assert.DoesNotContain("Lee Gu", strCsv)
+        Assert.DoesNotContain("Megan Bowen", strCsv)
     End Sub
 End Class

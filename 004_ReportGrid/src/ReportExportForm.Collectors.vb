@@ -177,6 +177,8 @@ ErrOut:
                 objCollection.SelectedReportParentTableName = drTask("Parent TableName")
                 objCollection.IsCustomReport = CBool(drTask("IsCustomReport"))
                 objCollection.DaySelection = Nvl(drTask("Day Selection"), "")
+                objCollection.SelectedFromDate = Nvl(drTask("From Date"), "")
+                objCollection.SelectedToDate = Nvl(drTask("To Date"), "")
                 ' The users of a User Permissions report are saved as one "|"-separated list.
                 objCollection.selectedUser.AddRange(CStr(Nvl(drTask("User Permission"), "")).Split(New Char() {"|"c}, StringSplitOptions.RemoveEmptyEntries))
                 ShowStatus("Collecting data for " & drTask("Report Text") & " report...")

@@ -25,6 +25,9 @@ Public Class AzureReportCollection
     Public SavedReport As Boolean = False
     Public BlnRefresh As Boolean = False
     Public DaySelection As String = Nothing
+    ''' <summary>The dates of a scheduled task whose DaySelection is "On" or "Between", as its settings hold them.</summary>
+    Public SelectedFromDate As String = Nothing
+    Public SelectedToDate As String = Nothing
     Public selectedUser As New List(Of String)
 
     Private Shared ReadOnly AzureUserColumns As String() = {"Display Name", "User Principal Name", "First Name", "Last Name", "Department", "Title", "Is Licensed", "Block Credential", "User Type", "Password Never Expires", "Created Date", "Password Changed DateTime"}
@@ -159,9 +162,16 @@ Public Class AzureReportCollection
     ''' </summary>
     Private Function GetReportScript(ByRef IsRemote As Boolean) As String
         Dim FromDate As DateTime = DateTime.MinValue
-        Dim ToDate As DateTime
-        If Not String.IsNullOrEmpty(DaySelection) Then GetFromDateandToDate(DaySelection, FromDate, ToDate)
-        Dim Since As String = "([datetime]'" & FromDate.ToString("o") & "')"
+        Dim ToDate As DateTime = DateTime.MaxValue
+        If DaySelection = "On" OrElse DaySelection = "Between" Then
+            ' Whole days: "On" is the From Date's day, "Between" ends after the To Date.
+            FromDate = CDate(SelectedFromDate).Date
+            ToDate = CDate(If(DaySelection = "On", SelectedFromDate, SelectedToDate)).Date.AddDays(1)
+        ElseIf Not String.IsNullOrEmpty(DaySelection) Then
+            GetFromDateandToDate(DaySelection, FromDate, ToDate)
+        End If
+        ' The objects whose date property falls in the period.
+        Dim InPeriod As Func(Of String, String) = Function(strProperty) "Where-Object {$_." & strProperty & " -ge ([datetime]'" & FromDate.ToString("o") & "') -and $_." & strProperty & " -lt ([datetime]'" & ToDate.ToString("o") & "')}"
         If IsCustomReport Then
             IsRemote = True
             Return GetAuditLogScript()
@@ -170,8 +180,8 @@ Public Class AzureReportCollection
             Case "tblUser", "tblListofUsers", "tblRecentPasswordChanges" : Return "Get-MsolUser -All"
             Case "tblDisabledAccounts" : Return "Get-MsolUser -All -EnabledFilter DisabledOnly"
             Case "tblListofExternalUsers" : Return "Get-MsolUser -All | Where-Object {$_.UserType -eq 'Guest'}"
-            Case "tblRecentlyAddedUsers" : Return "Get-MsolUser -All | Where-Object {$_.WhenCreated -ge " & Since & "}"
-            Case "tblRecentlyDeletedUSers" : Return "Get-MsolUser -All -ReturnDeletedUsers"
+            Case "tblRecentlyAddedUsers" : Return "Get-MsolUser -All | " & InPeriod("WhenCreated")
+            Case "tblRecentlyDeletedUSers" : Return "Get-MsolUser -All -ReturnDeletedUsers | " & InPeriod("SoftDeletionTimestamp")
             Case "tblUsers_Whose_Password_Never_Expire" : Return "Get-MsolUser -All | Where-Object {$_.PasswordNeverExpires}"
             Case "tblListofUserswithAdminRoles", "tblListofUsersandtheirRoles"
                 Return "Get-MsolRole | ForEach-Object {$r = $_; Get-MsolRoleMember -All -RoleObjectId $r.ObjectId | Select-Object @{n='RoleName';e={$r.Name}}, DisplayName, EmailAddress, RoleMemberType}"
@@ -184,7 +194,7 @@ Public Class AzureReportCollection
             Case "tblGroup", "tblListofGroups" : Return "Get-MsolGroup -All"
             Case "tblRecentlyCreatedGroups"
                 IsRemote = True
-                Return "Get-Group -ResultSize Unlimited | Where-Object {$_.WhenCreated -ge " & Since & "} | Select-Object DisplayName, @{n='EmailAddress';e={$_.WindowsEmailAddress}}, GroupType, Description, ManagedBy, WhenCreated"
+                Return "Get-Group -ResultSize Unlimited | " & InPeriod("WhenCreated") & " | Select-Object DisplayName, @{n='EmailAddress';e={$_.WindowsEmailAddress}}, GroupType, Description, ManagedBy, WhenCreated"
             Case "tblGroupthathavenomembers" : Return "Get-MsolGroup -All | Where-Object {-not (Get-MsolGroupMember -GroupObjectId $_.ObjectId)}"
             Case "tblGroup_that_are_not_a_member_of_anyother_group"
                 Return "$groups = Get-MsolGroup -All; $nested = $groups | ForEach-Object {Get-MsolGroupMember -All -GroupObjectId $_.ObjectId | Where-Object {$_.GroupMemberType -eq 'Group'} | ForEach-Object {$_.ObjectId}}; $groups | Where-Object {$nested -notcontains $_.ObjectId}"
