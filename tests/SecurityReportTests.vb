@@ -80,13 +80,12 @@ Public Class SecurityReportTests
     End Function
 
     ''' <summary>
-    ''' File › New › Permissions report: the wizard (category Security Permissions; OUs, users and
-    ''' groups; the Sales OU as container; accounts of CORP) saves the report on Finish, and the report
-    ''' window, opened as mnuFileNewPermissionsReport_Click opens it, lists the ACEs of the seed's
-    ''' descriptors there, with trustee, rights and inheritance.
+    ''' File › New › Permissions report: the wizard (the given category; OUs, users and groups; the
+    ''' Sales OU as container; accounts of CORP) saves the report on Finish, and the report window,
+    ''' opened as mnuFileNewPermissionsReport_Click opens it, lists the ACEs of the seed's
+    ''' descriptors there: object, trustee, type, rights, inheritance and what they apply to.
     ''' </summary>
-    <Fact>
-    Public Sub PermissionsReportOfAnOUListsItsUsersAndGroupsACEs()
+    Private Shared Function SalesPermissionsReportRows(ByVal strCategory As String) As List(Of String)
         MoreReportJobsTests.StartBehindLicenceCheck()
         Dim strReport As String = "Sales permissions " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim intType As Short
@@ -94,7 +93,7 @@ Public Class SecurityReportTests
             objWizard.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
             objWizard.Show()
             Application.DoEvents()
-            objWizard.tvwReportCategory.SelectedNode = objWizard.tvwReportCategory.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Security Permissions")
+            objWizard.tvwReportCategory.SelectedNode = objWizard.tvwReportCategory.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = strCategory)
             ReportFunctions.GetPermissionsReportTypeFromCategoryId(objWizard.tvwReportCategory.SelectedNode.Name, intType)
             ClickNext(objWizard.cmdNext)
             TickNodes(objWizard.tvwADObjects, "Organizational Units", "Users", "Groups")
@@ -126,12 +125,25 @@ Public Class SecurityReportTests
             objForm.PermissionsReportType = CType(intType, ReportConstants.PermissionsReportType2)
             objForm.Show()
             objForm.CollectData(False)
-
-            Dim lstRows As List(Of String) = GridRows(objForm.grdReportData, "Object Name", "Name", "Type", "Permissions", "Inherited", "Apply To")
-            Assert.Contains("Alice Archer|CORP\bob|Allow|Full Control|Yes|User objects", lstRows)
-            Assert.Contains("Alice Archer|CORP\bob|Allow|Reset Password|Yes|User objects", lstRows)
-            Assert.Contains("Sales Team|CORP\alice|Allow|Full Control|No|This object only", lstRows)
+            Return GridRows(objForm.grdReportData, "Object Name", "Name", "Type", "Permissions", "Inherited", "Apply To")
         End Using
+    End Function
+
+    <Fact>
+    Public Sub PermissionsReportOfAnOUListsItsUsersAndGroupsACEs()
+        Dim lstRows As List(Of String) = SalesPermissionsReportRows("Security Permissions")
+        Assert.Contains("Alice Archer|CORP\bob|Allow|Full Control|Yes|User objects", lstRows)
+        Assert.Contains("Alice Archer|CORP\bob|Allow|Reset Password|Yes|User objects", lstRows)
+        Assert.Contains("Sales Team|CORP\alice|Allow|Full Control|No|This object only", lstRows)
+    End Sub
+
+    ''' <summary>The same wizard in the category Auditing Permissions lists the audit entries of the seed's SACLs.</summary>
+    <Fact>
+    Public Sub AuditingReportOfAnOUListsItsUsersAndGroupsAuditEntries()
+        Dim lstRows As List(Of String) = SalesPermissionsReportRows("Auditing Permissions")
+        Assert.Contains("Alice Archer|CORP\bob|Fail|Reset Password|Yes|User objects", lstRows)
+        Assert.Contains("Sales|CORP\Domain Users|Success|Write All Properties|Yes|This object and all child objects", lstRows)
+        Assert.DoesNotContain(lstRows, Function(r) r.Contains("|Allow|"))
     End Sub
 
     ''' <summary>

@@ -5,6 +5,7 @@ SECURITY_DESCRIPTOR, base64 in the LDIF), as Active Directory stores it.
 Each object gets the default DACL of its class (as AD's schema gives it, shortened), the explicit ACEs
 listed in EXPLICIT, and the inheritable ACEs of its parents, marked inherited (ID), as AD propagates them:
 an ACE with an inherited object type reaches only objects of that class and passes on through others.
+The SACL is made the same way from the audit ACEs listed in AUDIT.
 Owner and group are Domain Admins. Run it after changing the entries or the ACEs below:
 
     python3 stubs/ldap/descriptors.py        (rewrites stubs/ldap/seed.ldif in place)
@@ -62,28 +63,45 @@ EXPLICIT = {
 }
 
 
+# Audit ACEs (SACL), so that the auditing reports find something; SUCCESS and FAILURE are their ACE flags.
+SUCCESS, FAILURE = 0x40, 0x80
+AUDIT = {
+    # The domain users' successful writes, deletions and permission changes, in the whole domain.
+    "DC=corp,DC=test": [ace(DU, 0x20 | 0x10000 | 0x40000, CI | SUCCESS)],
+    # Bob Baker's failed password resets on the user objects in Sales.
+    "OU=Sales,DC=corp,DC=test": [ace(BOB, CR, CI | IO | FAILURE, RESET_PASSWORD, CLASS["user"])],
+}
+
+
 def sid_bytes(sid):
     parts = [int(p) for p in sid.split("-")[1:]]
     return struct.pack("<BB", parts[0], len(parts) - 2) + parts[1].to_bytes(6, "big") + b"".join(struct.pack("<I", p) for p in parts[2:])
 
 
-def ace_bytes(a):
+def ace_bytes(a, audit=False):
     sid, mask, flags, obj, inh, deny = a
     if obj or inh:
         body = struct.pack("<II", mask, (1 if obj else 0) | (2 if inh else 0))
         body += (uuid.UUID(obj).bytes_le if obj else b"") + (uuid.UUID(inh).bytes_le if inh else b"") + sid_bytes(sid)
-        kind = 6 if deny else 5
+        kind = 7 if audit else 6 if deny else 5
     else:
         body = struct.pack("<I", mask) + sid_bytes(sid)
-        kind = 1 if deny else 0
+        kind = 2 if audit else 1 if deny else 0
     return struct.pack("<BBH", kind, flags, 4 + len(body)) + body
 
 
-def descriptor(aces):
-    acl = b"".join(ace_bytes(a) for a in aces)
-    acl = struct.pack("<BBHHH", 4, 0, 8 + len(acl), len(aces), 0) + acl
+def acl_bytes(aces, audit=False):
+    body = b"".join(ace_bytes(a, audit) for a in aces)
+    return struct.pack("<BBHHH", 4, 0, 8 + len(body), len(aces), 0) + body
+
+
+def descriptor(aces, audits):
     owner = sid_bytes(DA)
-    return struct.pack("<BBHIIII", 1, 0, 0x8404, 20, 20 + len(owner), 0, 20 + 2 * len(owner)) + owner + owner + acl
+    sacl = acl_bytes(audits, True) if audits else b""
+    control = 0x8404 | (0x810 if audits else 0)  # SACL present and auto-inherited where there is one
+    offset = 20 + 2 * len(owner)
+    return (struct.pack("<BBHIIII", 1, 0, control, 20, 20 + len(owner), offset if audits else 0, offset + len(sacl))
+            + owner + owner + sacl + acl_bytes(aces))
 
 
 def inherited(parent_aces, cls):
@@ -96,7 +114,7 @@ def inherited(parent_aces, cls):
         if flags & 0x4:  # no propagate
             flags &= ~(CI | OI)
         if inh and inh != CLASS.get(cls):
-            out.append((sid, mask, (flags & (CI | OI)) | IO | ID, obj, inh, deny))
+            out.append((sid, mask, (flags & (CI | OI | SUCCESS | FAILURE)) | IO | ID, obj, inh, deny))
         else:
             out.append((sid, mask, (flags & ~IO) | ID, obj, inh, deny))
     return out
@@ -106,7 +124,7 @@ def main():
     path = os.path.join(os.path.dirname(os.path.abspath(__file__)), "seed.ldif")
     text = open(path).read()
     records = text.rstrip("\n").split("\n\n")
-    dacls = {}
+    dacls, sacls = {}, {}
     out = []
     for rec in records:
         lines = [l for l in rec.split("\n") if not l.startswith("nTSecurityDescriptor:")]
@@ -121,7 +139,9 @@ def main():
         own = sorted(own, key=lambda a: 0 if a[5] else 1)
         dacl = own + inherited(dacls.get(parent, []), cls)
         dacls[dn] = dacl
-        value = base64.b64encode(descriptor(dacl)).decode()
+        sacl = AUDIT.get(dn, []) + inherited(sacls.get(parent, []), cls)
+        sacls[dn] = sacl
+        value = base64.b64encode(descriptor(dacl, sacl)).decode()
         at = max(i for i, l in enumerate(lines) if l.startswith(("objectCategory:", "dn:")))
         lines.insert(at + 1, "nTSecurityDescriptor:: " + value)
         out.append("\n".join(lines))
