@@ -20,14 +20,6 @@ Public Class AzureTests
         Return strTenant
     End Function
 
-    ''' <summary>The program's main window, My.Forms.mdiEVRENO, standing open.</summary>
-    Private Shared Function MainWindow() As MainForm
-        Dim objMyForms As Object = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Dim frmMain As MainForm = objMyForms.MainForm
-        frmMain.Show()
-        Return frmMain
-    End Function
-
     ''' <summary>A click on a node of the Azure reports pane; returns the report window it opens.</summary>
     Private Shared Function ClickAzureNode(ByVal frmMain As MainForm, ByVal node As TreeNode) As EVRENO.AzureReportDisplay
         Dim objBefore As Form() = frmMain.MdiChildren
@@ -95,7 +87,7 @@ Public Class AzureTests
     Public Sub EachAzureReportNodeShowsTheTenantsRowsAndItsFiltersNarrowThem()
         MoreReportJobsTests.StartBehindLicenceCheck()
         SignedInTenant()
-        Dim frmMain As MainForm = MainWindow()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
         Dim objNodes As Dictionary(Of String, TreeNode) = frmMain.AzureTvwActionStandard.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).ToDictionary(Function(n) n.Name)
         ' Each node and rows of the tenant that it shows; the last value is a row it must not show.
         Dim objExpected As New Dictionary(Of String, String()) From {
@@ -189,7 +181,7 @@ Public Class AzureTests
     Public Sub AuditLogReportListsOnlyTheRecordsOfItsOperationsUsersAndDays()
         MoreReportJobsTests.StartBehindLicenceCheck()
         SignedInTenant()
-        Dim frmMain As MainForm = MainWindow()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
         ' Audit Log › Add New Activity Report: three operations, today, and the tenant's
         ' administrator picked from the mailbox list, saved under a name, as the user fills in the wizard.
         Dim strName As String = "Resets " & Guid.NewGuid().ToString("N").Substring(0, 8)

@@ -76,8 +76,7 @@ Public Class DirectoryReportTests
         Using objForm As New EVRENO.frmTerminalServicesReports(Server, "corp.test", "", "")
             objForm.CurrentConnectionID = strConnectionID
             ' The program's main window, My.Forms.mdiEVRENO, which the handler takes as the window's MDI parent.
-            objForm.MdiParent = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing).MainForm
-            objForm.MdiParent.Show()
+            objForm.MdiParent = WindowJobsTests.ShowMainWindow()
             objForm.Show()
             ' Mono still sends frame paints to the report windows that earlier tests closed; with no
             ' handler, the error that this raises ends the message loop, and the collection's dialog with it.

@@ -13,10 +13,7 @@ Public Class PowerSearchTests
     ''' <summary>The program's main window, My.Forms.mdiEVRENO, open behind the licence check.</summary>
     Private Shared Function OpenMainWindow() As MainForm
         MoreReportJobsTests.StartBehindLicenceCheck()
-        Dim objMyForms As Object = GetType(MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-        Dim frmMain As MainForm = objMyForms.MainForm
-        frmMain.Show()
-        Return frmMain
+        Return WindowJobsTests.ShowMainWindow()
     End Function
 
     ''' <summary>

@@ -245,9 +245,7 @@ Public Class StartupTests
         RunOnUiThread(Sub()
                           Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
                           ' The program's main window, My.Forms.mdiEVRENO, stands open before the report.
-                          Dim objMyForms As Object = GetType(Reporting.MainForm).Assembly.GetType("My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
-                          Dim frmMain As Reporting.MainForm = objMyForms.MainForm
-                          frmMain.Show()
+                          Dim frmMain As Reporting.MainForm = WindowJobsTests.ShowMainWindow()
                           Using objForm As New Reporting.ADReportsForm
                               objForm.CurrentDomainName = "corp.test"
                               objForm.CurrentHostName = Environment.GetEnvironmentVariable("EVR_LDAP_SERVER")
