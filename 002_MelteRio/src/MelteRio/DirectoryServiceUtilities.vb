@@ -799,7 +799,6 @@ Public Class DirectoryServiceUtilities
             Dim _objNamingContext As Object
             Dim _strADSPath As String
             Dim objDirectoryEntry As DirectoryEntry
-            Dim _OBject As Object
             Dim objDirectoryServicesCOMException As DirectoryServicesCOMException
             Dim _strDCExceptionMesage As String
             Dim objCOMException As COMException
