@@ -147,10 +147,15 @@ async def search(socket_path, base, scope, filter_, attributes):
         writer.close()
 
 
+async def root_dse(socket_path):
+    """The naming contexts of the root DSE, as {attribute in lower case: [values]}."""
+    return (await search(socket_path, b"", 0, ber(0x87, b"objectClass"),
+                         [b"defaultNamingContext", b"configurationNamingContext"]))[0][1]
+
+
 async def account_dn(socket_path, name):
     """The DN of the account that a bind names as DOMAIN\\sAMAccountName or user@domain, or None."""
-    root = (await search(socket_path, b"", 0, ber(0x87, b"objectClass"),
-                         [b"defaultNamingContext", b"configurationNamingContext"]))[0][1]
+    root = await root_dse(socket_path)
     if b"\\" in name:
         domain, account = name.split(b"\\", 1)
         crossrefs = await search(socket_path, root["configurationnamingcontext"][0], 2,
@@ -197,7 +202,7 @@ async def map_sid_base(message, socket_path):
         base = message[base_start:base_end]
         if not (base[:5].upper() == b"<SID=" and base.endswith(b">")):
             return message
-        root = (await search(socket_path, b"", 0, ber(0x87, b"objectClass"), [b"defaultNamingContext"]))[0][1]
+        root = await root_dse(socket_path)
         found = await search(socket_path, root["defaultnamingcontext"][0], 2, equals(b"objectSid", base[5:-1]), [b"1.1"])
     except (ValueError, IndexError, KeyError, OSError):
         return message
