@@ -173,15 +173,16 @@ Public Class MoreReportJobsTests
         Assert.Equal(New String() {"Bob Baker", "Carol Chen"}, objForm.grdReportData.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(0).FormattedValue)).OrderBy(Function(s) s).ToArray())
     End Sub
 
-    <Fact>
-    Public Sub CustomLdapQueryListsTheUsersOfItsScope()
-        Dim strConnectionID As String = StartBehindLicenceCheck()
-        ' The query as the custom query wizard saves it on Finish: the users of the Sales OU.
+    ''' <summary>
+    ''' Saves a custom query of users (Object Name and E-mail) as the custom query wizard saves it on
+    ''' Finish, and gives the cells of its rows as the window of custom queries lists them, opened as
+    ''' NewQuickReport opens it for the domain chosen, with the query picked in the window's tree.
+    ''' </summary>
+    Private Shared Function CustomQueryCells(ByVal strConnectionID As String, ByVal strName As String, ByVal strLdapQuery As String, ByVal strScope As String) As List(Of String)
         Dim lvwSelected As New ListView
         Dim colFields As Collection = NameAndMailFields(lvwSelected)
-        Assert.True(StartupHelpers.SaveCustomQuery("Sales users", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
-        Assert.True(StartupHelpers.SaveCustomQueryDetails("Sales users", "(&(objectCategory=person)(objectClass=user))", "OU=Sales,DC=corp,DC=test", "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
-        ' As NewQuickReport opens the window of custom queries for the domain chosen.
+        Assert.True(StartupHelpers.SaveCustomQuery(strName, "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
+        Assert.True(StartupHelpers.SaveCustomQueryDetails(strName, strLdapQuery, strScope, "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
         Using objForm As New EVRENO.frmQuickReports
             objForm.CurrentConnectionObjectID = strConnectionID
             objForm.CurrentDomainName = "corp.test"
@@ -189,13 +190,17 @@ Public Class MoreReportJobsTests
             objForm.ShowCustomQueriesOnly = True
             objForm.MdiParent.Show()
             objForm.Show()
-            ' The user picks the query in the window's tree.
-            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("QCustom-Sales users", True)(0)
-
-            Dim lstCells As List(Of String) = GridText(objForm.grdReportData)
-            Assert.Contains("alice@corp.test", lstCells)
-            Assert.DoesNotContain("carol@corp.test", lstCells)
+            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("QCustom-" & strName, True)(0)
+            Return GridText(objForm.grdReportData)
         End Using
+    End Function
+
+    <Fact>
+    Public Sub CustomLdapQueryListsTheUsersOfItsScope()
+        ' The users of the Sales OU.
+        Dim lstCells As List(Of String) = CustomQueryCells(StartBehindLicenceCheck(), "Sales users", "(&(objectCategory=person)(objectClass=user))", "OU=Sales,DC=corp,DC=test")
+        Assert.Contains("alice@corp.test", lstCells)
+        Assert.DoesNotContain("carol@corp.test", lstCells)
     End Sub
 
     ''' <summary>
@@ -234,25 +239,11 @@ Public Class MoreReportJobsTests
             Assert.Equal(1, objView.ConditionsListBox.Items.Count)
             objView.Save()
         End Using
-        ' The query as the custom query wizard saves it on Finish, with the domain as its scope.
-        Dim lvwSelected As New ListView
-        Dim colFields As Collection = NameAndMailFields(lvwSelected)
-        Assert.True(StartupHelpers.SaveCustomQuery("Engineering users", "", "User", "9.0.00", EVRENOManager60.Support.Common.CurrentPath("EVRENOSettings.src")))
-        Assert.True(StartupHelpers.SaveCustomQueryDetails("Engineering users", objSettings.LDAPQuery, "DC=corp,DC=test", "False", "corp.test", Server, "", "", "User", "Users", lvwSelected, colFields))
-        Using objForm As New EVRENO.frmQuickReports
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentDomainName = "corp.test"
-            objForm.CurrentHostName = Server
-            objForm.ShowCustomQueriesOnly = True
-            objForm.MdiParent.Show()
-            objForm.Show()
-            objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("QCustom-Engineering users", True)(0)
-
-            Dim lstCells As List(Of String) = GridText(objForm.grdReportData)
-            Assert.Contains("carol@corp.test", lstCells)
-            Assert.Contains("bob@corp.test", lstCells)
-            Assert.DoesNotContain("alice@corp.test", lstCells)
-        End Using
+        ' The query with the domain as its scope.
+        Dim lstCells As List(Of String) = CustomQueryCells(strConnectionID, "Engineering users", objSettings.LDAPQuery, "DC=corp,DC=test")
+        Assert.Contains("carol@corp.test", lstCells)
+        Assert.Contains("bob@corp.test", lstCells)
+        Assert.DoesNotContain("alice@corp.test", lstCells)
     End Sub
 
     ''' <summary>
