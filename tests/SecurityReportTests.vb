@@ -143,17 +143,16 @@ Public Class SecurityReportTests
         Dim lstRows As List(Of String) = SalesPermissionsReportRows("Auditing Permissions")
         Assert.Contains("Alice Archer|CORP\bob|Fail|Reset Password|Yes|User objects", lstRows)
         Assert.Contains("Sales|CORP\Domain Users|Success|Write All Properties|Yes|This object and all child objects", lstRows)
+        Assert.Contains("Alice Archer|CORP\Domain Users|Success|Write All Properties|Yes|This object and all child objects", lstRows)
         Assert.DoesNotContain(lstRows, Function(r) r.Contains("|Allow|"))
     End Sub
 
     ''' <summary>
-    ''' Built-in security reports › "List of Users/Groups having Full control ...": the report dialog, as
-    ''' OpenBuiltinSecurityReport opens it (users and groups, the domain controller of the last connection,
-    ''' the whole domain), and the report window lists the accounts that hold Full Control, among them the
-    ''' seed's explicit grants.
+    ''' Built-in security reports: the report dialog, as OpenBuiltinSecurityReport opens it for the given
+    ''' report (users and groups, the domain controller of the last connection, the whole domain), and the
+    ''' rows of the report window: object, trustee and rights.
     ''' </summary>
-    <Fact>
-    Public Sub BuiltinSecurityReportOfFullControlListsTheAccountsHoldingIt()
+    Private Shared Function BuiltinSecurityReportRows(ByVal strReportKey As String) As List(Of String)
         MoreReportJobsTests.StartBehindLicenceCheck()
         Dim strDomainName As String = Nothing, strHostName As String = Nothing, strConnectionID As String = Nothing
         ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomainName, strHostName, strConnectionID)
@@ -162,7 +161,7 @@ Public Class SecurityReportTests
         objSelection.TargetServerName = strHostName
         Using objTimer As Timer = AnswerWizardDialogs(Nothing), dlgSel As New EVRENO.frmViewBuiltinReport
             dlgSel.ReportSelectionInfoObject = objSelection
-            dlgSel.ActionPaneNodeKey = "BRSecurityReport1"
+            dlgSel.ActionPaneNodeKey = strReportKey
             dlgSel.Show()
             Application.DoEvents()
             ClickNext(dlgSel._cmdNext)
@@ -186,12 +185,23 @@ Public Class SecurityReportTests
             objForm.Show()
             objForm.Refresh()
             objForm.CollectData(True)
-
-            Dim lstRows As List(Of String) = GridRows(objForm.grdReportData, "Object Name", "Name", "Permissions")
-            Assert.Contains("Sales Team|CORP\alice|Full Control", lstRows)
-            Assert.Contains("Alice Archer|CORP\bob|Full Control", lstRows)
-            Assert.All(lstRows, Sub(r) Assert.EndsWith("|Full Control", r))
+            Return GridRows(objForm.grdReportData, "Object Name", "Name", "Permissions")
         End Using
+    End Function
+
+    ''' <summary>"List of Users/Groups having Full control ..." lists the accounts that hold it, among them the seed's explicit grants.</summary>
+    <Fact>
+    Public Sub BuiltinSecurityReportOfFullControlListsTheAccountsHoldingIt()
+        Dim lstRows As List(Of String) = BuiltinSecurityReportRows("BRSecurityReport1")
+        Assert.Contains("Sales Team|CORP\alice|Full Control", lstRows)
+        Assert.Contains("Alice Archer|CORP\bob|Full Control", lstRows)
+        Assert.All(lstRows, Sub(r) Assert.EndsWith("|Full Control", r))
+    End Sub
+
+    ''' <summary>"List of Users/Groups having Deny type permissions ..." lists the seed's deny entry with its trustee.</summary>
+    <Fact>
+    Public Sub BuiltinSecurityReportOfDenyListsTheDeniedAccount()
+        Assert.Contains("Carol Chen|CORP\Domain Users|Reset Password", BuiltinSecurityReportRows("BRSecurityReport2"))
     End Sub
 
 End Class

@@ -58,8 +58,8 @@ EXPLICIT = {
     "OU=Engineering,DC=corp,DC=test": [ace(DEV_TEAM, CCDC, CI, CLASS["user"])],
     # Alice Archer: Full Control on the Sales Team group; Sales Team may change its own members.
     "CN=Sales Team,OU=Sales,DC=corp,DC=test": [ace(ALICE, FULL), ace(SALES_TEAM, RP_WP, 0, MEMBER)],
-    # Domain Users are denied deleting Carol Chen's account.
-    "CN=Carol Chen,OU=Dev,OU=Engineering,DC=corp,DC=test": [ace(DU, 0x10000, deny=True)],
+    # Domain Users are denied resetting Carol Chen's password.
+    "CN=Carol Chen,OU=Dev,OU=Engineering,DC=corp,DC=test": [ace(DU, CR, 0, RESET_PASSWORD, deny=True)],
 }
 
 

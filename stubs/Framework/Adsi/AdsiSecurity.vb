@@ -91,15 +91,15 @@ End Class
 
 ''' <summary>
 ''' An access control entry (IADsAccessControlEntry). ObjectType and InheritedObjectType are GUIDs
-''' as ADSI writes them, "{...}" in capitals, and empty where the entry has none (Flags tells).
+''' as ADSI writes them, "{...}" in capitals, and Nothing where the entry has none (Flags tells).
 ''' </summary>
 Friend Class AdsAccessControlEntry
     Public ReadOnly Property AceType As Integer
     Public ReadOnly Property AceFlags As Integer
     Public ReadOnly Property AccessMask As Integer
     Public ReadOnly Property Flags As Integer
-    Public ReadOnly Property ObjectType As String = String.Empty
-    Public ReadOnly Property InheritedObjectType As String = String.Empty
+    Public ReadOnly Property ObjectType As String
+    Public ReadOnly Property InheritedObjectType As String
     Public ReadOnly Property Trustee As String
 
     Friend Sub New(ByVal ace As KnownAce, ByVal names As AdsTrusteeNames)
