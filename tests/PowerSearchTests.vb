@@ -8,6 +8,7 @@ Imports Reporting
 ''' </summary>
 <Collection("DataFolder")>
 Public Class PowerSearchTests
+    Private Const AliceSid As String = "S-1-5-21-1111111111-2222222222-3333333333-1103"
     Private Const BobSid As String = "S-1-5-21-1111111111-2222222222-3333333333-1104"
 
     ''' <summary>The program's main window, My.Forms.mdiEVRENO, open behind the licence check.</summary>
@@ -50,10 +51,11 @@ Public Class PowerSearchTests
 
     ''' <summary>
     ''' Tools › Power Search › New, step by step: on the rights step the given General Permissions
-    ''' are ticked (inherited ACEs only, specific permissions); the users of the Sales OU are
-    ''' searched, with their SIDs; the search is saved under strName.
+    ''' are ticked (inherited ACEs only, or with blnGroups inherited and explicit ones, specific
+    ''' permissions); the users (with blnGroups, and groups) of the Sales OU are searched, with their
+    ''' SIDs; the search is saved under strName.
     ''' </summary>
-    Private Shared Function NewSearch(ByVal frmMain As MainForm, ByVal strName As String, ByVal strRights() As String) As List(Of String)
+    Private Shared Function NewSearch(ByVal frmMain As MainForm, ByVal strName As String, ByVal strRights() As String, Optional ByVal blnGroups As Boolean = False) As List(Of String)
         Return WithUser(Sub() frmMain.mnuFileNewPowersearch_Click(Nothing, EventArgs.Empty),
             Sub(frm)
                 If frm.Controls.OfType(Of ListBox)().Any() Then
@@ -65,7 +67,7 @@ Public Class PowerSearchTests
                     Dim view As Control = CType(frm, PowerSearchForm).Navigator.CurrentView
                     If TypeOf view Is EVRENO.Rightsselection Then
                         With CType(view, EVRENO.Rightsselection)
-                            .InheritedRadioButton.Checked = True
+                            If blnGroups Then .BothRadioButton.Checked = True Else .InheritedRadioButton.Checked = True
                             .ShowSpecificCheckBox.Checked = True
                             For Each node As TreeNode In .treBasicPermissions.Nodes
                                 node.Checked = strRights.Contains(node.Text)
@@ -77,6 +79,7 @@ Public Class PowerSearchTests
                                 chkObject.Checked = False
                             Next
                             .UsersCheckBox.Checked = True
+                            .GroupsCheckBox.Checked = blnGroups
                             .SelectedContainersOnly.Checked = True
                             .tbctrlAll.SelectedTab = .ContainerTab
                             If .ContainerListView.Items.Count = 0 Then .BrowseButton.PerformClick()
@@ -94,12 +97,12 @@ Public Class PowerSearchTests
             End Sub)
     End Function
 
-    ''' <summary>Object, SID and permission of each row of the newest Power Search window.</summary>
-    Private Shared Function Rows(ByVal frmMain As MainForm) As List(Of String)
+    ''' <summary>Object, SID and permission (or the columns named) of each row of the newest Power Search window.</summary>
+    Private Shared Function Rows(ByVal frmMain As MainForm, ParamArray ByVal strColumns() As String) As List(Of String)
         Dim grid As DataGridView = frmMain.MdiChildren.OfType(Of EVRENO.frmPowerSearchReports)().Last().grdReportData
         Dim lstRows As New List(Of String)
         For Each objRow As DataGridViewRow In grid.Rows
-            lstRows.Add(String.Join("|", New String() {"Object Name", "SID", "Permissions"}.Select(Function(c) CStr(objRow.Cells(c).FormattedValue))))
+            lstRows.Add(String.Join("|", If(strColumns.Length = 0, New String() {"Object Name", "SID", "Permissions"}, strColumns).Select(Function(c) CStr(objRow.Cells(c).FormattedValue))))
         Next
         lstRows.Sort()
         Return lstRows
@@ -131,21 +134,36 @@ Public Class PowerSearchTests
             End Sub)
     End Function
 
+    ''' <summary>Sets the lastLogon (a FILETIME, 0 for never) of the account strDN in the directory; gives back the one it had.</summary>
+    Private Shared Function SetLastLogon(ByVal strDN As String, ByVal lngLastLogon As Long) As Long
+        Using objAccount As New DirectoryServices.DirectoryEntry("LDAP://" & Environment.GetEnvironmentVariable("EVR_LDAP_SERVER") & "/" & strDN, "CN=Administrator,CN=Users,DC=corp,DC=test", "Passw0rd!", DirectoryServices.AuthenticationTypes.None)
+            SetLastLogon = CLng(objAccount.Properties("lastLogon").Value)
+            objAccount.Properties("lastLogon").Value = lngLastLogon.ToString()
+            objAccount.CommitChanges()
+        End Using
+    End Function
+
     ''' <summary>
-    ''' A new search of Full Control and Reset Password, inherited only, on the users of the Sales
-    ''' OU. Alice Archer, Sales' one user, takes Full Control from the domain's Administrators (a
-    ''' well-known account, named but not given a SID here), and Full Control and Reset Password
-    ''' from the ACEs that the OU gives Bob Baker on its users: the search finds those, no more.
+    ''' A new search of Full Control and Reset Password, inherited and explicit, on the users and groups
+    ''' of the Sales OU. Alice Archer, Sales' one user, takes Full Control and Reset Password from the
+    ''' ACEs that the OU gives Bob Baker on User objects; Alice holds Full Control on the Sales Team group.
+    ''' Each holder's account status comes from the last logon that the domain controller keeps: Bob,
+    ''' who never logged on, is inactive; Alice, who logged on five days ago, has none, as an active account.
     ''' </summary>
     <Fact>
-    Public Sub NewSearchFindsWhoHoldsTheChosenRightsOnTheUsersOfAnOU()
+    Public Sub NewSearchFindsWhoHoldsTheChosenRightsOnTheUsersAndGroupsOfAnOU()
         Dim frmMain As MainForm = OpenMainWindow()
-        Assert.Empty(NewSearch(frmMain, "Password rights in Sales", {"Full Control", "Reset Password"}))
-        Assert.Equal(New String() {"Alice Archer||Full Control", "Alice Archer|" & BobSid & "|Full Control", "Alice Archer|" & BobSid & "|Reset Password"}, Rows(frmMain))
-        ' Bob Baker has never logged on to the domain controller: his account is inactive.
-        For Each objRow As DataGridViewRow In frmMain.MdiChildren.OfType(Of EVRENO.frmPowerSearchReports)().Last().grdReportData.Rows
-            If CStr(objRow.Cells("SID").Value) = BobSid Then Assert.StartsWith("Inactive", CStr(objRow.Cells("Account Status").Value))
-        Next
+        Dim lngAlice As Long = SetLastLogon("CN=Alice Archer,OU=Sales,DC=corp,DC=test", Date.UtcNow.AddDays(-5).ToFileTimeUtc())
+        Dim lngBob As Long = SetLastLogon("CN=Bob Baker,OU=Engineering,DC=corp,DC=test", 0)
+        Try
+            Assert.Empty(NewSearch(frmMain, "Password rights in Sales", {"Full Control", "Reset Password"}, True))
+        Finally
+            SetLastLogon("CN=Alice Archer,OU=Sales,DC=corp,DC=test", lngAlice)
+            SetLastLogon("CN=Bob Baker,OU=Engineering,DC=corp,DC=test", lngBob)
+        End Try
+        Dim lstRows As List(Of String) = Rows(frmMain, "Object Name", "SID", "Permissions", "Account Status", "Apply To")
+        Assert.Contains("Alice Archer|" & BobSid & "|Reset Password|Inactive(Last Logon= Never)|User objects", lstRows)
+        Assert.Contains("Sales Team|" & AliceSid & "|Full Control||This object only", lstRows)
     End Sub
 
     ''' <summary>The search saved by the wizard, run again from the saved searches, finds the same rows.</summary>

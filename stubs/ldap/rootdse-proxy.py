@@ -12,7 +12,8 @@ proxy looks such a name up in slapd (the crossRef of the domain, then the accoun
 on with the account's DN, so that slapd checks the password as for a DN; a name that fits no account gets
 the answer a domain controller gives, invalid credentials. A domain controller also takes the base DN of a
 search as "<SID=S-1-...>", the object that holds that SID: the proxy looks the SID up in slapd and hands the
-search on with the object's DN. Everything else (other operations, controls) goes through unchanged.
+search on with the object's DN; a SID that no object holds gets the answer a domain controller gives, no such
+object. Everything else (other operations, controls) goes through unchanged.
 
     python3 rootdse-proxy.py <listen host> <listen port> <slapd ldapi socket path>
 
@@ -193,7 +194,9 @@ async def map_bind(message, socket_path):
 
 
 async def map_sid_base(message, socket_path):
-    """The SearchRequest with a "<SID=...>" base replaced by the DN of the domain's object that holds the SID."""
+    """(the message for slapd, None), or (None, the SearchResultDone for the client) where no object holds the SID.
+
+    A SearchRequest whose base is "<SID=...>" goes on with the DN of the domain's object that holds the SID."""
     try:
         _, start, end = tlv(message, 0, len(message))
         _, _, after_id = tlv(message, start, end)
@@ -201,15 +204,15 @@ async def map_sid_base(message, socket_path):
         _, base_start, base_end = tlv(message, op_start, op_end)
         base = message[base_start:base_end]
         if not (base[:5].upper() == b"<SID=" and base.endswith(b">")):
-            return message
+            return message, None
         root = await root_dse(socket_path)
         found = await search(socket_path, root["defaultnamingcontext"][0], 2, equals(b"objectSid", base[5:-1]), [b"1.1"])
     except (ValueError, IndexError, KeyError, OSError):
-        return message
-    if len(found) != 1:
-        return message
+        return message, None
+    if len(found) != 1:  # resultCode 32, noSuchObject, as a domain controller answers
+        return None, ber(0x30, message[start:after_id] + ber(0x65, b"\x0a\x01\x20\x04\x00\x04\x00"))
     op = ber(0x63, ber(0x04, found[0][0]) + message[base_end:op_end])
-    return ber(0x30, message[start:after_id] + op + message[op_end:end])
+    return ber(0x30, message[start:after_id] + op + message[op_end:end]), None
 
 
 async def client_to_server(reader, writer, socket_path, client_writer):
@@ -240,14 +243,15 @@ async def client_to_server(reader, writer, socket_path, client_writer):
             if len(buf) < start + length:
                 break
             message, buf = buf[:start + length], buf[start + length:]
+            refusal = None
             if op_tag(message) == 0x60:  # BindRequest
                 message, refusal = await map_bind(message, socket_path)
-                if refusal is not None:
-                    client_writer.write(refusal)
-                    await client_writer.drain()
-                    continue
             elif op_tag(message) == 0x63:  # SearchRequest
-                message = await map_sid_base(message, socket_path)
+                message, refusal = await map_sid_base(message, socket_path)
+            if refusal is not None:
+                client_writer.write(refusal)
+                await client_writer.drain()
+                continue
             out.append(rewrite(message))
             if op_tag(message) == 0x77:
                 # An ExtendedRequest (StartTLS, say) may turn what follows into something other than LDAP.

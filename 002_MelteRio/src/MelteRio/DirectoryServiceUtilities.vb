@@ -381,6 +381,8 @@ Public Class DirectoryServiceUtilities
                 If DirectoryUtilities.OpenDirectoryEntryObject(strDirectoryPath, UserName, PassWord, AuthenticationTypes.Secure, objADEntry) Then
 
                     Dim objCollDateMatchKey As Object = objADEntry.Properties(DatePropertyName).Value
+                    ' Mono gives the Integer8 value as its number in text, where ADSI gives an IADsLargeInteger.
+                    If TypeOf objCollDateMatchKey Is String Then objCollDateMatchKey = New AdsLargeInteger(CLng(objCollDateMatchKey))
                     Dim ConvertedDate As Date
 
                     If objCollDateMatchKey IsNot Nothing Then
