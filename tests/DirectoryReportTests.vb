@@ -143,8 +143,8 @@ Public Class DirectoryReportTests
 
     ''' <summary>
     ''' A collection that logs errors opens the error dialog with them: Users › Additional Account
-    ''' Info logs what it can't read from the domain controllers, which it asks by their DNS names
-    ''' (dc01.corp.test doesn't resolve here).
+    ''' Info logs the Last Logon that it can't read of a user who never logged on (the seed's Carol
+    ''' Chen holds no lastLogon).
     ''' </summary>
     <Fact>
     Public Sub ErrorDialogListsTheErrorsThatTheCollectionLogged()
@@ -158,7 +158,7 @@ Public Class DirectoryReportTests
                     Threading.Thread.Sleep(50)
                 End While
             End Using
-            Assert.NotEmpty(lstErrors)
+            Assert.Contains(lstErrors, Function(e) e.Contains("|Last Logon attribute for corp.test/Engineering/Dev/Carol Chen|"))
         End Using
     End Sub
 

@@ -98,7 +98,7 @@ Public Class MailTests
                                objOpen.BeginInvoke(New Action(AddressOf CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick))
                            ElseIf objOpen.GetType().Name = "MessageBoxForm" AndAlso intStep = 1 Then
                                intStep = 2
-                               strMessage = objOpen.Text & ": " & CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen))
+                               strMessage = objOpen.Text & ": " & MoreReportJobsTests.MessageText(objOpen)
                                objOpen.Close()
                            ElseIf objOpen.Name = "E_MailWindow" AndAlso (intStep = 2 OrElse intStep = 4) Then
                                intStep += 1

@@ -69,6 +69,11 @@ Public Class MoreReportJobsTests
         Return lstCells
     End Function
 
+    ''' <summary>The text of a message box (Mono's MessageBoxForm), as the user reads it.</summary>
+    Friend Shared Function MessageText(ByVal frm As Form) As String
+        Return CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm))
+    End Function
+
     <Fact>
     Public Sub CustomReportOfUserNamesAndMailListsTheUsers()
         Dim strConnectionID As String = StartBehindLicenceCheck()
@@ -110,7 +115,7 @@ Public Class MoreReportJobsTests
                     Dim frmTop As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible)
                     If frmTop Is Nothing Then Return
                     If frmTop.GetType().Name = "MessageBoxForm" Then
-                        lstMessages.Add(CStr(frmTop.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frmTop)))
+                        lstMessages.Add(MessageText(frmTop))
                         frmTop.Controls.OfType(Of Button).First().PerformClick()
                     ElseIf frmTop.Name = "frmReportCriteria" AndAlso intStep = 3 Then
                         Dim cboField As ComboBox = frmTop.Controls.Find("cboField", True)(0)

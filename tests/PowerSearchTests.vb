@@ -31,7 +31,7 @@ Public Class PowerSearchTests
                 Sub()
                     Dim frm As Form = Application.OpenForms.Cast(Of Form)().Last()
                     If frm.GetType().Name = "MessageBoxForm" Then
-                        lstMessages.Add(CStr(frm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(frm)))
+                        lstMessages.Add(MoreReportJobsTests.MessageText(frm))
                         frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes" OrElse b.Text = "OK").PerformClick()
                     Else
                         act(frm)

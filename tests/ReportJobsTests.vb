@@ -17,17 +17,6 @@ Public Class ReportJobsTests
         Return StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
     End Function
 
-    ''' <summary>Every cell of the grid, as the user sees it.</summary>
-    Private Shared Function GridText(ByVal grid As DataGridView) As List(Of String)
-        Dim lstCells As New List(Of String)
-        For Each objRow As DataGridViewRow In grid.Rows
-            For Each objCell As DataGridViewCell In objRow.Cells
-                lstCells.Add(CStr(objCell.FormattedValue))
-            Next
-        Next
-        Return lstCells
-    End Function
-
     ''' <summary>
     ''' Answers the program's message boxes while it waits on them, as the user does: the button
     ''' with the given text is clicked. Returns the timer, to be disposed when the step is done.
@@ -107,7 +96,7 @@ Public Class ReportJobsTests
     Public Sub InsightReportOfGroupsSummarisesTheGroups()
         Using objForm As InsightReportForm = ShowInsightReport("groups|corp.test")
             Assert.Equal("GroupInsightReport", objForm.CurrentReportID)
-            Dim lstItems As List(Of String) = GridText(objForm.grdReportData)
+            Dim lstItems As List(Of String) = MoreReportJobsTests.GridText(objForm.grdReportData)
             Assert.Contains("Total number of Groups: 8", lstItems)
             Assert.Contains("Number of Domain local groups: 2", lstItems)
             Assert.Contains("Number of Distribution groups: 1", lstItems)
@@ -121,7 +110,7 @@ Public Class ReportJobsTests
     <Fact>
     Public Sub InsightReportOfOUsCollectsItsReportsWithoutErrors()
         Using objForm As InsightReportForm = ShowInsightReport("organizational units|corp.test")
-            Assert.Contains("Total number of OUs: 4", GridText(objForm.grdReportData))
+            Assert.Contains("Total number of OUs: 4", MoreReportJobsTests.GridText(objForm.grdReportData))
             Assert.Equal(0L, ReportFunctions.GetReportCollectionErrorRecordCount("tblError", objForm.ReportDBName, Server, "corp.test", "organizationalUnitReport9"))
         End Using
     End Sub

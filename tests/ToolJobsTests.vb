@@ -97,7 +97,7 @@ Public Class ToolJobsTests
             AddHandler objTimer.Tick, Sub()
                                           For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
                                               If objOpen.Visible AndAlso objOpen.GetType().Name = "MessageBoxForm" Then
-                                                  lstMessages.Add(CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen)))
+                                                  lstMessages.Add(MoreReportJobsTests.MessageText(objOpen))
                                                   objOpen.Close()
                                               End If
                                           Next

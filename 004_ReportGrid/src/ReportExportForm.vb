@@ -167,10 +167,12 @@ Partial Friend Class ReportExportForm
         Dim strAllUsersAppDataADExportFolderName As String = String.Empty
 
         ShowStatus("Preparing to collect data...")
+        ' -1 means the task's row was missing or could not be read.
+        varReportTypeEnum = GetReportTypeForTask(objTaskInfo.TaskName)
         ' Both the domain and the domain controller must be set; otherwise only the cleanup below
         ' runs.
         ' An Azure AD task (report types 14 to 20) names a tenant instead of a domain.
-        If (String.IsNullOrEmpty(objTaskInfo.DomainName) = False AndAlso String.IsNullOrEmpty(objTaskInfo.DomainControllerName) = False) OrElse GetReportTypeForTask(objTaskInfo.TaskName) >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then
+        If (String.IsNullOrEmpty(objTaskInfo.DomainName) = False AndAlso String.IsNullOrEmpty(objTaskInfo.DomainControllerName) = False) OrElse varReportTypeEnum >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then
             strAllUsersAppDataADExportFolderName = objTaskInfo.ExportPath
 
             ' The attribute flags make Dir also find a hidden, read-only or system folder, so only
@@ -211,8 +213,6 @@ Partial Friend Class ReportExportForm
                 varADObjectClass.CheckDB("ADEnum")
                 varADObjectClass = Nothing
             End If
-            ' -1 means the task's row was missing or could not be read.
-            varReportTypeEnum = GetReportTypeForTask(objTaskInfo.TaskName)
 
             If CInt(varReportTypeEnum) <> -1 Then
                 If varReportTypeEnum >= EVRENOManager60.Support.Common.ReportTypeEnum.AzureUserReport Then

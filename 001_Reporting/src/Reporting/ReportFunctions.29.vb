@@ -231,9 +231,7 @@ Partial Friend Module ReportFunctions
                 xMailer = New Pelvera.DirectoryServices.Mailer("ARK for Active Directory", "EVRENO", "9.0", ReportName, System.IO.Path.Combine(Common.CurrentPath(""), "Export"), Common.CurrentPath("EVRENOErrorLog.Log"), ReportConstants.gblnIsEvalVersion, CInt(lngMaxAllowedUnits), SmtpServeNme, SenderAddress)
                 xMailer.AddReportHeader("Report Name", ReportName)
                 xMailer.AddReportHeader("Source", ServerName)
-                ' The address book searches the report's server, the host of "Domain(host)"; a source
-                ' without a domain before its parenthesis leaves it serverless.
-                xMailer.DirectoryServerName = If(InStr(ServerName, "(") > 1, Mid(ServerName, InStrRev(ServerName, "(") + 1).TrimEnd(")"c), "")
+                xMailer.DirectoryServerName = SourceHost(ServerName)
                 Dim EmailStatus As Pelvera.DirectoryServices.EMailStaus
                 If IsCompareReport Then
                     EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, strMDBFileName, True, ComapareOptions, "Change Type", , , , , , , , , ReportConstants.gstrLicenseType)
@@ -287,9 +285,7 @@ Partial Friend Module ReportFunctions
                 xMailer = New Pelvera.DirectoryServices.Mailer("ARK for Active Directory", "EVRENO", "9.0", ReportName, System.IO.Path.Combine(Common.CurrentPath(""), "Export"), Common.CurrentPath("EVRENOErrorLog.Log"), ReportConstants.gblnIsEvalVersion, CInt(lngMaxAllowedUnits), SmtpServeNme, SenderAddress)
                 xMailer.AddReportHeader("Report Name", ReportName)
                 xMailer.AddReportHeader("Source", ServerName)
-                ' The address book searches the report's server, the host of "Domain(host)"; a source
-                ' without a domain before its parenthesis leaves it serverless.
-                xMailer.DirectoryServerName = If(InStr(ServerName, "(") > 1, Mid(ServerName, InStrRev(ServerName, "(") + 1).TrimEnd(")"c), "")
+                xMailer.DirectoryServerName = SourceHost(ServerName)
                 Dim EmailStatus As Pelvera.DirectoryServices.EMailStaus
                 EmailStatus = xMailer.ShowEmailDialogForMDB(strExportQuery, MDBFileList, False, , , , , , , , , String.Empty, CCList, ReportConstants.gstrLicenseType)
                 If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then
@@ -308,5 +304,13 @@ Partial Friend Module ReportFunctions
     End Function
 
 
+    ''' <summary>
+    ''' The report's server, which the E-mail window's address book searches: the host of
+    ''' "Domain(host)". A source without a domain before its parenthesis gives none, which leaves it
+    ''' serverless.
+    ''' </summary>
+    Private Function SourceHost(ByVal ServerName As String) As String
+        Return If(InStr(ServerName, "(") > 1, Mid(ServerName, InStrRev(ServerName, "(") + 1).TrimEnd(")"c), "")
+    End Function
 End Module
 End Namespace
