@@ -110,15 +110,19 @@ Public Class DirectoryReportTests
 
     ''' <summary>
     ''' Object Reports, Organizational Units: the General tab gives the postal code as the directory
-    ''' holds it, leading zero and all; the Group Policy tab lists each OU's GPO links.
+    ''' holds it, leading zero and all; the Group Policy tab lists each OU's GPO links, and none for
+    ''' an OU without them.
     ''' </summary>
     <Fact>
     Public Sub ObjectReportOfOUsGivesPostalCodesAsTextAndTheGpoLinks()
         Using objForm As ADReportsForm = ShowObjectReport("organizational units|corp.test", "organizationalUnitReport1")
             Assert.Contains(GridRows(objForm.grdReportData), Function(r) r("Object Name") = "Engineering" AndAlso r("Zip/Postal Code") = "04101")
             objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("organizationalUnitReport6")
-            Dim objLink = GridRows(objForm.grdReportData).Single(Function(r) r("Object Name") = "Domain Controllers")
-            Assert.Equal("Default Domain Controllers Policy", objLink("Group Policy Object Links"))
+            Dim lstRows As List(Of Dictionary(Of String, String)) = GridRows(objForm.grdReportData)
+            Assert.Equal("Default Domain Controllers Policy", lstRows.Single(Function(r) r("Object Name") = "Domain Controllers")("Group Policy Object Links"))
+            ' Dev, below Engineering, which blocks inheritance, neither links a GPO nor blocks.
+            Dim objDev = lstRows.Single(Function(r) r("Object Name") = "Dev")
+            Assert.Equal({"", "False"}, {objDev("Group Policy Object Links"), objDev("Block Policy Inheritance")})
         End Using
     End Sub
 
@@ -168,5 +172,39 @@ Public Class DirectoryReportTests
         Using objForm As ADReportsForm = ShowObjectReport("wmi filters|corp.test", "WMIFilterReport1")
             Assert.Contains(GridRows(objForm.grdReportData), Function(r) r.Values.Contains("Windows 10 only"))
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Object Reports, Group Policy Objects › General: each GPO's domain, dates, parts, versions and
+    ''' WMI filter as its directory object holds them (flags, versionNumber, whenCreated, whenChanged,
+    ''' gPCWQLFilter).
+    ''' </summary>
+    <Fact>
+    Public Sub ObjectReportOfGposGivesEachGposGeneralProperties()
+        Using objForm As ADReportsForm = ShowObjectReport("group policy objects|corp.test", "GroupPolicyObjectReport1")
+            Dim lstRows As List(Of Dictionary(Of String, String)) = GridRows(objForm.grdReportData)
+            Dim objDcs = lstRows.Single(Function(r) r("Object Name") = "Default Domain Controllers Policy")
+            Assert.Equal({"corp.test", "False", "True", "Windows 10 only", "0 (AD) , Unknown (sysvol)", "1 (AD) , Unknown (sysvol)"},
+                         {objDcs("Domain"), objDcs("User configuration enabled"), objDcs("Computer configuration enabled"), objDcs("WMI Filter"), objDcs("User configuration version"), objDcs("Computer configuration version")})
+            Assert.Equal({New Date(2024, 1, 15, 9, 30, 0, DateTimeKind.Utc).ToLocalTime().ToString(), New Date(2025, 3, 1, 12, 0, 0, DateTimeKind.Utc).ToLocalTime().ToString()}, {objDcs("Created"), objDcs("Modified")})
+            Dim objDomain = lstRows.Single(Function(r) r("Object Name") = "Default Domain Policy")
+            Assert.Equal({"", "3 (AD) , Unknown (sysvol)"}, {objDomain("WMI Filter"), objDomain("Computer configuration version")})
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The error dialog that Computer Accounts › General opens lists the computers' errors, also
+    ''' where the window showed Users › General, a tab of the same caption, before (WS02 holds no
+    ''' lastLogon).
+    ''' </summary>
+    <Fact>
+    Public Sub ErrorDialogOfComputerAccountsListsTheComputersErrors()
+        Dim lstErrors As New List(Of String)
+        Using objForm As ADReportsForm = ShowObjectReport("users|corp.test", "UserReport1")
+            Using objClose As Timer = CloseDialogs(lstErrors)
+                objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes.Find("computer accounts|corp.test", True)(0)
+            End Using
+        End Using
+        Assert.Contains(lstErrors, Function(s) s.Contains("corp.test/Engineering/WS02"))
     End Sub
 End Class

@@ -185,7 +185,7 @@ Namespace GPMGMTLib
         Public Function SearchGPOs(ByVal criteria As GPMSearchCriteria) As List(Of GPMGPO)
             Dim gpos As New List(Of GPMGPO)
             For Each result As SearchResult In Search(_server, "CN=Policies,CN=System," & _domainDN, "(objectClass=groupPolicyContainer)", SearchScope.OneLevel)
-                Dim gpo As New GPMGPO(result)
+                Dim gpo As New GPMGPO(result, Me)
                 Dim keep As Boolean = True
                 If criteria IsNot Nothing Then
                     For Each item As Object() In criteria.Items
@@ -193,7 +193,7 @@ Namespace GPMGMTLib
                             Case 2
                                 keep = keep AndAlso Matches(gpo.DisplayName, CInt(item(1)), CStr(item(2)))
                             Case 3
-                                keep = keep AndAlso Matches(Value(result, "gPCWQLFilter"), CInt(item(1)), CStr(CallByName(item(2), "Path", CallType.Get)))
+                                keep = keep AndAlso Matches(gpo.WMIFilterPath, CInt(item(1)), CStr(CallByName(item(2), "Path", CallType.Get)))
                             Case 4
                                 keep = keep AndAlso Matches(gpo.ID, CInt(item(1)), CStr(item(2)))
                         End Select
@@ -206,7 +206,7 @@ Namespace GPMGMTLib
 
         Public Function GetGPO(ByVal gpoID As String) As GPMGPO
             For Each result As SearchResult In Search(_server, "CN=Policies,CN=System," & _domainDN, "(&(objectClass=groupPolicyContainer)(cn=" & gpoID & "))", SearchScope.OneLevel)
-                Return New GPMGPO(result)
+                Return New GPMGPO(result, Me)
             Next
             Throw New COMException("The GPO " & gpoID & " was not found.", &H80070002)
         End Function
@@ -252,12 +252,44 @@ Namespace GPMGMTLib
         Public ReadOnly ID As String
         Public ReadOnly DisplayName As String
         Public ReadOnly Path As String
+        Public ReadOnly DomainName As String
+        Public ReadOnly CreationTime As Date
+        Public ReadOnly ModificationTime As Date
+        Public ReadOnly IsUserEnabled As Boolean
+        Public ReadOnly IsComputerEnabled As Boolean
+        Public ReadOnly UserDSVersionNumber As Integer
+        Public ReadOnly ComputerDSVersionNumber As Integer
+        Friend ReadOnly WMIFilterPath As String
+        Private ReadOnly _domain As GPMDomain
 
-        Friend Sub New(ByVal result As SearchResult)
+        Friend Sub New(ByVal result As SearchResult, ByVal domain As GPMDomain)
             ID = Value(result, "cn")
             DisplayName = Value(result, "displayName")
             Path = Value(result, "distinguishedName")
+            DomainName = String.Join(".", Path.Split(","c).Where(Function(p) p.Trim().StartsWith("DC=", StringComparison.OrdinalIgnoreCase)).Select(Function(p) p.Trim().Substring(3)))
+            ' whenCreated and whenChanged are UTC generalized times; GPMC gives local times.
+            CreationTime = Date.ParseExact(Value(result, "whenCreated"), "yyyyMMddHHmmss'.0Z'", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal)
+            ModificationTime = Date.ParseExact(Value(result, "whenChanged"), "yyyyMMddHHmmss'.0Z'", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal)
+            ' flags: 1 disables the user part, 2 the computer part. versionNumber holds the user
+            ' part's version in its high 16 bits and the computer part's in the low 16.
+            Dim flags As Integer = CInt(Val(Value(result, "flags")))
+            IsUserEnabled = (flags And 1) = 0
+            IsComputerEnabled = (flags And 2) = 0
+            Dim version As Integer = CInt(Val(Value(result, "versionNumber")))
+            UserDSVersionNumber = version >> 16
+            ComputerDSVersionNumber = version And &HFFFF
+            ' gPCWQLFilter is "[domain;{filter ID};0]": the filter is CN={filter ID} under
+            ' CN=SOM,CN=WMIPolicy,CN=System of that domain.
+            Dim wql As String() = Value(result, "gPCWQLFilter").Trim("["c, "]"c).Split(";"c)
+            WMIFilterPath = If(wql.Length > 1, "CN=" & wql(1) & ",CN=SOM,CN=WMIPolicy,CN=System," & GPM.DomainDN(wql(0)), String.Empty)
+            _domain = domain
         End Sub
+
+        ''' <summary>The GPO's WMI filter, or Nothing where it has none.</summary>
+        Public Function GetWMIFilter() As GPMWMIFilter
+            If WMIFilterPath = String.Empty Then Return Nothing
+            Return _domain.GetWMIFilter(WMIFilterPath)
+        End Function
     End Class
 
     ''' <summary>A scope of management (IGPMSOM): a site, the domain head or an OU.</summary>

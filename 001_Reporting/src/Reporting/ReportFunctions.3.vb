@@ -342,7 +342,7 @@ ErrHandler:
                 'Update Expiration Time for ReportObject
                 If blnGeneratePermissionGranted Then
 
-                    ' The key is the target name and tab joined by "-", e.g. "DC01-Users"; the
+                    ' The key is the target name and report ID joined by "-", e.g. "DC01-UserReport1"; the
                     ' lookup below must build exactly the same key to find this entry.
                     UpdateReportInfoObject(strTargetName, _
                                            strDomainName, _
@@ -351,7 +351,7 @@ ErrHandler:
                                            strCollectionKey, _
                                            intADEnumErrorRecordCount, _
                                            intReportCollectionErrorRecordCount, _
-                                           strTargetName & "-" & strCurrentTab, _
+                                           strTargetName & "-" & strReportID, _
                                            intReportType, _
                                            Nothing)
 
@@ -360,7 +360,7 @@ ErrHandler:
                         ' Check if Reports errors exists
                         If Not (intADEnumErrorRecordCount = 0) Or Not (intReportCollectionErrorRecordCount = 0) Then
 
-                            If ReportConstants.gobjReportInfoMGR.GetReportInfoObject(strTargetName & "-" & strCurrentTab, objReportInfoEx) Then
+                            If ReportConstants.gobjReportInfoMGR.GetReportInfoObject(strTargetName & "-" & strReportID, objReportInfoEx) Then
 
                                 ShowErrorDialog(objReportInfoEx)
 

@@ -77,9 +77,10 @@ Partial Public Class OrganizationalUnit
                                 If Err.Number Then DomName = TopOU("distinguishedName").Value
                                 Err.Clear()
                                 optBlockPolicyInheritance = String.Empty
+                                x = Nothing
                                 x = bd.gplink
                                 If Not IsNothing(x) Then arrGpLinks = Split(CStr(x), "]")
-                                Dim gpOptions As Short
+                                Dim gpOptions As Short = 0
                                 gpOptions = bd.gPOptions
                                 ' Only a gPOptions value of exactly 1 is reported as blocked
                                 ' inheritance.
