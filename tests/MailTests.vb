@@ -43,12 +43,14 @@ Public Class MailTests
 
     ''' <summary>
     ''' The E-mail window's To button opens the address book on the report's domain: its lists of
-    ''' users, groups and contacts hold the test domain's, and To adds the chosen one to the To box.
+    ''' users, groups and contacts hold the test domain's, and To adds each chosen one to the To box.
+    ''' The two chosen there and a name typed and resolved by Check Names receive the report.
     ''' </summary>
     <Fact>
-    Public Sub AddressBookListsTheDomainAndAddsTheChosenToTo()
+    Public Sub AddressBookListsTheDomainAndItsChosenReceiveTheReport()
         Dim dicLists As New Dictionary(Of String, List(Of String))
         Dim strTo As String = Nothing
+        Dim strSubject As String = "OU summary " & Guid.NewGuid().ToString("N")
         Dim intStep As Integer = 0
         EmailTheReport(Sub(objOpen)
                            If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 Then
@@ -63,20 +65,33 @@ Public Class MailTests
                                    CType(objOpen.Controls.Find("cmdFind", True)(0), Button).PerformClick()
                                    dicLists(strList) = lvwFound.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()
                                Next
-                               lvwFound.SelectedItems.Clear()
-                               lvwFound.Items.Cast(Of ListViewItem).First(Function(i) i.Text = "Alice Archer").Selected = True
-                               CType(objOpen.Controls.Find("cmdTo", True)(0), Button).PerformClick()
+                               For Each strName As String In New String() {"Alice Archer", "Bob Baker"}
+                                   lvwFound.SelectedItems.Clear()
+                                   lvwFound.Items.Cast(Of ListViewItem).First(Function(i) i.Text = strName).Selected = True
+                                   CType(objOpen.Controls.Find("cmdTo", True)(0), Button).PerformClick()
+                               Next
                                objOpen.Close()
                            ElseIf objOpen.Name = "E_MailWindow" AndAlso intStep = 2 Then
                                intStep = 3
-                               strTo = objOpen.Controls.Find("txtToAddress", True)(0).Text
+                               Dim txtTo As Control = objOpen.Controls.Find("txtToAddress", True)(0)
+                               txtTo.Text &= "; Car"
+                               CType(objOpen.Controls.Find("ToolStrip1", True)(0), ToolStrip).Items(0).PerformClick()
+                               strTo = txtTo.Text
+                               objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                               objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                               objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                               CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
+                               ' Where Send fails, the E-mail window stays open.
                                objOpen.Close()
                            End If
                        End Sub)
         Assert.Equal(New String() {"Alice Archer", "Bob Baker", "Carol Chen"}, dicLists("All Users").OrderBy(Function(s) s).ToArray())
         Assert.Equal(New String() {"Sales Team"}, dicLists("All Groups").ToArray())
         Assert.Equal(New String() {"Paula Partner", "Victor Vendor"}, dicLists("All Contacts").OrderBy(Function(s) s).ToArray())
-        Assert.Equal("Alice Archer", strTo)
+        Assert.Equal("Alice Archer;Bob Baker;Carol Chen", strTo)
+        Dim message As String = IO.Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf IO.File.ReadAllText).Single(Function(text) text.Contains(strSubject))
+        Assert.Contains("To: alice@corp.test, bob@corp.test, carol@corp.test", message)
+        Assert.Contains("attachment; filename=", message)
     End Sub
 
     ''' <summary>

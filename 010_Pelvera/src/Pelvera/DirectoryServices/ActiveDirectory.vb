@@ -304,7 +304,7 @@ Public Class ActiveDirectory
                 CommandText = "(&(|(&(objectCategory=person)(objectClass=user)(|(homeMDB=*)(msExchHomeServerName=*)))" +
                     "(&(mailnickname=*)(|(&(objectCategory=person)(objectClass=user)(!(homeMDB=*))" +
                     "(!(msExchHomeServerName=*)))))(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*))))))" +
-                    "(" + strADSearchFilter + "))"
+                    strADSearchFilter + ")"
             Else
                 ' With no names given there is no cn restriction, and every mail recipient in the
                 ' domain is returned.
@@ -426,7 +426,7 @@ Public Class ActiveDirectory
             CommandText = "(&(|(&(objectCategory=person)(objectClass=user)(|(homeMDB=*)(msExchHomeServerName=*)))" +
                     "(&(mailnickname=*)(|(&(objectCategory=person)(objectClass=user)(!(homeMDB=*))" +
                     "(!(msExchHomeServerName=*)))))(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*))))))" +
-                    "(" + strADSearchFilter + "))"
+                    strADSearchFilter + ")"
             strADPath = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strADPath, String.Empty, String.Empty, AuthenticationTypes.Secure, directoryEntry) = True Then
                 Dim reportLibraryArray() As String = {"cn", "mail"}
