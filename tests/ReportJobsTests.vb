@@ -198,4 +198,53 @@ Public Class ReportJobsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Built-in Object Reports, Users › Disabled User accounts, as the main window's menu opens it: a
+    ''' filter saved with New Filter ([Object Name] = Carol Chen) is listed and narrows the rows; when the
+    ''' report is opened anew, it is listed again and Apply narrows the rows to it.
+    ''' </summary>
+    <Fact>
+    Public Sub BuiltinObjectReportKeepsAndAppliesItsSavedFilter()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
+        Dim objForm As BuiltinReportForm
+        Using objTimer As New Timer With {.Interval = 200}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                              If TypeOf objOpen Is BuiltinReportWindowForm AndAlso objOpen.Visible Then
+                                                  With CType(objOpen, BuiltinReportWindowForm)
+                                                      .tvwReports.SelectedNode = .tvwReports.Nodes.Find("BRUserReportItem8", True)(0)
+                                                      .cmdOK.PerformClick()
+                                                  End With
+                                              ElseIf TypeOf objOpen Is FilterEditorForm AndAlso CType(objOpen, FilterEditorForm).cboField.Items.Count > 0 AndAlso CType(objOpen, FilterEditorForm).ConditionsList.Items.Count = 0 Then
+                                                  With CType(objOpen, FilterEditorForm)
+                                                      .cboField.SelectedIndex = .cboField.FindStringExact("[Object Name]")
+                                                      .cboOperator.SelectedIndex = .cboOperator.FindStringExact("=")
+                                                      .ValueCombo.Text = "Carol Chen"
+                                                      .cmdAdd.PerformClick()
+                                                      .txtFilterName.Text = "Carol only"
+                                                      .BeginInvoke(New Action(AddressOf .cmdOK.PerformClick))
+                                                  End With
+                                              ElseIf objOpen.GetType().Name = "MessageBoxForm" Then
+                                                  objOpen.Close()
+                                              End If
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            frmMain.NewMenuItem.PerformClick()
+            objForm = frmMain.MdiChildren.OfType(Of BuiltinReportForm).Single()
+            objForm.newfilter.PerformClick()
+            Assert.NotEqual(-1, objForm.cboAdvancedFilters.FindStringExact("Carol only"))
+            Assert.Equal(New String() {"Carol Chen|True"}, GridPairs(objForm.grdReportData, "Object Name", "Account is disabled").ToArray())
+            objForm.Close()
+
+            frmMain.NewMenuItem.PerformClick()
+            objForm = frmMain.MdiChildren.OfType(Of BuiltinReportForm).Single()
+            objForm.cboAdvancedFilters.SelectedIndex = objForm.cboAdvancedFilters.FindStringExact("Carol only")
+            objForm.cmdApplyAdvFilter.PerformClick()
+            Assert.Equal(New String() {"Carol Chen|True"}, GridPairs(objForm.grdReportData, "Object Name", "Account is disabled").ToArray())
+            objForm.Close()
+        End Using
+    End Sub
+
 End Class

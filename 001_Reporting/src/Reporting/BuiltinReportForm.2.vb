@@ -507,7 +507,7 @@ Partial Friend Class BuiltinReportForm
         objFilterMGR.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
         If objFilterMGR.GetSavedFilters(CurrentReportID,
                                         SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID,
-                                        ReportTypeEnum.ReportTypeObjectBasedCustomReport,
+                                        _reportType,
                                         strSavedFilterItems) Then
             If Not IsNothing(strSavedFilterItems) Then
                 ' Index 0 is the no-filter entry with item data -1. Saved filters follow with item

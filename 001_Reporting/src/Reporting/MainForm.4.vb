@@ -143,6 +143,7 @@ Partial Class MainForm
                     objBuiltinReportForm.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
 
                     objBuiltinReportForm.BuiltinReportItemObject = builtinReportSelInfoObj.BuiltReportItemObject
+                    objBuiltinReportForm.CurrentReportID = builtinReportSelInfoObj.BuiltReportItemObject.ReportID
                     objBuiltinReportForm.CurrentDomainName = domainName
 
                     strText = String.Empty
@@ -323,6 +324,7 @@ Partial Class MainForm
                     ' Unlike the object report, the whole selection object is passed here, and the
                     ' report name at 320 is used without a parameter suffix.
                     objBuiltinReportForm.BuiltinSecurityReportItemObject = secReportSelInfoObj
+                    objBuiltinReportForm.CurrentReportID = secReportSelInfoObj.ReportID
                     objBuiltinReportForm.CurrentDomainName = domainName
 
                     strText = String.Empty
