@@ -193,16 +193,28 @@ Public Class PowerSearchTests
         Assert.Contains("Alice Archer|" & BobSid & "|Reset Password", Rows(frmMain))
     End Sub
 
-    ''' <summary>With no right ticked, the rights step keeps the wizard there and says why.</summary>
+    ''' <summary>
+    ''' On the rights step, Special(Advanced) Permissions lists the schema's classes under their
+    ''' schemaIDGUID and the object types that may hold them; with no right ticked, the step keeps
+    ''' the wizard there and says why.
+    ''' </summary>
     <Fact>
     Public Sub NoRightChosenIsRefused()
         Dim frmMain As MainForm = OpenMainWindow()
         Dim intWindows As Integer = frmMain.MdiChildren.Length
+        Dim lstClasses As New List(Of String)
         Dim lstMessages As List(Of String) = WithUser(Sub() frmMain.mnuFileNewPowersearch_Click(Nothing, EventArgs.Empty),
             Sub(frm)
                 If TypeOf frm Is PowerSearchForm Then
                     Dim view As Control = CType(frm, PowerSearchForm).Navigator.CurrentView
                     If TypeOf view Is EVRENO.Rightsselection Then
+                        ' Special(Advanced) lists the classes under Creation/Deletion-Specific.
+                        CType(view, EVRENO.Rightsselection).AdvancedRadioButton.Checked = True
+                        For Each node As TreeNode In CType(view, EVRENO.Rightsselection).AdvancedTree.Nodes.Cast(Of TreeNode)().SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)())
+                            With CType(node.Tag, EVRENOManager60.Support.PermissonAssemblerInfo)
+                                lstClasses.Add(node.Text & "|" & .GUID & "|" & .AppliesTo)
+                            End With
+                        Next
                         ' Next refuses; the user then cancels the wizard.
                         CType(frm, PowerSearchForm).NextButton.PerformClick()
                         CType(frm, PowerSearchForm).CancelButton.PerformClick()
@@ -211,6 +223,7 @@ Public Class PowerSearchTests
                     End If
                 End If
             End Sub)
+        Assert.Contains("Create user objects|BF967ABA-0DE6-11D0-A285-00AA003049E2|OrganizationalUnit", lstClasses)
         Assert.Equal("Select atleast one permission in the selected permissions category.", lstMessages.First())
         Assert.Equal(intWindows, frmMain.MdiChildren.Length)
     End Sub

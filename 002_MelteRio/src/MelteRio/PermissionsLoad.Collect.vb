@@ -107,7 +107,8 @@ Partial Public Class PermissionsLoad
         Dim strObjectTypes As String
         For Each objResult As SearchResult In colResults
             Dim strName As String = CStr(objResult.Properties("lDAPDisplayName")(0))
-            Dim strGuid As String = New Guid(CType(objResult.Properties("schemaIDGUID")(0), Byte())).ToString().ToUpper()
+            ' Mono's DirectorySearcher gives the binary schemaIDGUID as text, so its bytes are read over LDAP.
+            Dim strGuid As String = New Guid(Global.AdsSecurityDescriptor.ReadBinaryValue(m_DCName, CStr(objResult.Properties("distinguishedName")(0)), "schemaIDGUID", m_ConnectAsUserName, m_ConnectAsPassword)).ToString().ToUpper()
             If objResult.Properties("objectClass").Contains("classSchema") Then
                 strObjectTypes = String.Empty
                 GetApplicableObjectTypesForSchemaClass(ActiveDirectorySchemaClass.FindByName(objContext, strName), strObjectTypes)

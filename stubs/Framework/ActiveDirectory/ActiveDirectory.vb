@@ -2,9 +2,9 @@
 ' unimplemented (NotImplementedException): DirectoryContext, DomainController.FindAll, and the schema
 ' classes that list a class's attributes. They work over LDAP through System.DirectoryServices: the
 ' domain controllers are the domain's computer accounts of type server trust, and the schema is read
-' from the server's subschema entry. The enums (DirectoryContextType, ActiveDirectorySyntax) stay the
-' framework's. A type in a project's own source wins over the framework's, so this file is compiled
-' into the one project that names these types (002).
+' from the server's subschema entry, a class's possible superiors from its classSchema entry. The enums
+' (DirectoryContextType, ActiveDirectorySyntax) stay the framework's. A type in a project's own source
+' wins over the framework's, so this file is compiled into the one project that names these types (002).
 Imports System.Text.RegularExpressions
 
 Namespace Global.System.DirectoryServices.ActiveDirectory
@@ -220,6 +220,8 @@ Namespace Global.System.DirectoryServices.ActiveDirectory
         Private ReadOnly m_enmType As SchemaClassType
         Private ReadOnly m_colMandatory As New ActiveDirectorySchemaPropertyCollection
         Private ReadOnly m_colOptional As New ActiveDirectorySchemaPropertyCollection
+        Private m_objContext As DirectoryContext
+        Private m_objSchema As ActiveDirectorySchema
 
         Private Sub New(ByVal strName As String, ByVal strDescription As String)
             m_strName = strName
@@ -239,7 +241,7 @@ Namespace Global.System.DirectoryServices.ActiveDirectory
             Dim strDescription As String = objSchema.FindClassDescription(ldapDisplayName)
 
             If strDescription Is Nothing Then Return Nothing
-            objClass = New ActiveDirectorySchemaClass(ldapDisplayName, strDescription)
+            objClass = New ActiveDirectorySchemaClass(ldapDisplayName, strDescription) With {.m_objContext = context, .m_objSchema = objSchema}
             Do While strDescription IsNot Nothing
                 objClass.AddProperties(objSchema, objClass.m_colMandatory, ActiveDirectorySchema.DescriptionList(strDescription, "MUST"))
                 objClass.AddProperties(objSchema, objClass.m_colOptional, ActiveDirectorySchema.DescriptionList(strDescription, "MAY"))
@@ -267,10 +269,20 @@ Namespace Global.System.DirectoryServices.ActiveDirectory
             End Get
         End Property
 
-        ''' <summary>The subschema holds no possible superiors (AD's possSuperiors), so there are none.</summary>
+        ''' <summary>The classes that may hold an object of this class: the systemPossSuperiors of its classSchema entry in the schema partition.</summary>
         Public ReadOnly Property PossibleSuperiors As ActiveDirectorySchemaClassCollection
             Get
-                Return New ActiveDirectorySchemaClassCollection
+                Dim colSuperiors As New ActiveDirectorySchemaClassCollection
+                Using objSearcher As New DirectorySearcher(m_objContext.OpenEntry(m_objContext.Name, CStr(m_objContext.OpenRootDSE().Properties("schemaNamingContext").Value)), _
+                                                           "(&(objectClass=classSchema)(lDAPDisplayName=" & m_strName & "))", New String() {"systemPossSuperiors"}, SearchScope.OneLevel)
+                    Dim objResult As SearchResult = objSearcher.FindOne()
+                    If objResult IsNot Nothing AndAlso objResult.Properties.Contains("systemPossSuperiors") Then
+                        For Each strName As String In objResult.Properties("systemPossSuperiors")
+                            colSuperiors.Add(New ActiveDirectorySchemaClass(strName, If(m_objSchema.FindClassDescription(strName), String.Empty)))
+                        Next
+                    End If
+                End Using
+                Return colSuperiors
             End Get
         End Property
 
@@ -292,6 +304,10 @@ Namespace Global.System.DirectoryServices.ActiveDirectory
 
     Public Class ActiveDirectorySchemaClassCollection
         Inherits CollectionBase
+
+        Friend Sub Add(ByVal objClass As ActiveDirectorySchemaClass)
+            InnerList.Add(objClass)
+        End Sub
     End Class
 
     Public Class ActiveDirectorySchemaPropertyCollection
