@@ -165,6 +165,17 @@ Public Class StartupTests
                       End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Help › Readme shows readme.txt from the program's folder: the build puts it beside EVRENO.exe,
+    ''' naming the version as the main window does. (In the test host the program's folder is the
+    ''' host's own, so the menu itself can't find it here.)
+    ''' </summary>
+    <Fact>
+    Public Sub ReadmeShipsBesideTheProgramWithItsVersion()
+        Dim strReadme As String = Path.Combine(Path.GetDirectoryName(GetType(Reporting.MainForm).Assembly.Location), "readme.txt")
+        Assert.Contains("ARK for Active Directory (EVRENO) v9.0", File.ReadAllText(strReadme))
+    End Sub
+
     <Fact>
     Public Sub EachMenuItemOfTheMainWindowReachesItsJob()
         ' The items that are not listed act on the active report window, or on the main window.
@@ -263,8 +274,9 @@ Public Class StartupTests
     End Sub
 
     ''' <summary>
-    ''' File › New › Object Reports after a new start: the first start adds the test domain's
-    ''' server in the connection dialog, and the program keeps it in its settings. After the next
+    ''' File › New › Object Reports after a new start: the first start adds in the connection dialog
+    ''' a server that doesn't answer, which the program refuses with its message, then in the same
+    ''' dialog the test domain's server, and the program keeps it in its settings. After the next
     ''' start the dialog lists the server "Not Connected", and Connect on it opens the report,
     ''' whose Users node gives the domain's users, as it does for the server just added.
     ''' </summary>
@@ -277,7 +289,7 @@ Public Class StartupTests
                               MoreReportJobsTests.StartBehindLicenceCheck()
                               Dim frmMain As Reporting.MainForm = WindowJobsTests.ShowMainWindow()
                               Dim lstAnswered As New List(Of Form)
-                              Dim strStatus As String = String.Empty
+                              Dim strStatus As String = String.Empty, strMessage As String = Nothing
                               Using objTimer As New System.Windows.Forms.Timer With {.Interval = 200}
                                   AddHandler objTimer.Tick,
                                       Sub()
@@ -287,9 +299,9 @@ Public Class StartupTests
                                               lstAnswered.Add(frmOpen)
                                               ' The clicks run after the timer's tick, so that it ticks on in the dialogs they open.
                                               If frmAdd IsNot Nothing Then
-                                                  ' Add: the server's name, connected as the current user.
+                                                  ' Add: the server's name, connected as the current user; first a wrong one.
                                                   frmAdd.optBindOption1.Checked = True
-                                                  frmAdd.txtSpecifiedDCName.Text = strServer
+                                                  frmAdd.txtSpecifiedDCName.Text = If(strMessage Is Nothing, "dc99.corp.test", strServer)
                                                   frmAdd.chkConnectAs.Checked = True
                                                   frmAdd.BeginInvoke(New MethodInvoker(AddressOf frmAdd.cmdOK.PerformClick))
                                               ElseIf frmConnections IsNot Nothing Then
@@ -301,6 +313,11 @@ Public Class StartupTests
                                                           objRow.Selected = True
                                                           frmConnections.cmdConnect.PerformClick()
                                                       End Sub))
+                                              ElseIf frmOpen.GetType().Name = "MessageBoxForm" Then
+                                                  ' The user reads the refusal, clicks OK and corrects the name in the same dialog.
+                                                  strMessage = CStr(frmOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(frmOpen))
+                                                  frmOpen.Close()
+                                                  lstAnswered.RemoveAll(Function(f) TypeOf f Is Reporting.DomainSelectionForm)
                                               End If
                                           Next
                                       End Sub
@@ -308,6 +325,7 @@ Public Class StartupTests
                                   frmMain.mnuFileNewReport.PerformClick()
                               End Using
                               Assert.Equal(If(blnFirstStart, "Connected", "Not Connected"), strStatus)
+                              If blnFirstStart Then Assert.StartsWith("The following error occurred connecting to dc99.corp.test:", strMessage)
                               Dim objForm As Reporting.ADReportsForm = frmMain.MdiChildren.OfType(Of Reporting.ADReportsForm)().Single()
                               objForm.tvwEnterprise.SelectedNode = objForm.tvwEnterprise.Nodes(0).Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = "Users")
                               Assert.Equal(5, objForm.grdReportData.RowCount)

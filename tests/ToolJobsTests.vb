@@ -80,54 +80,52 @@ Public Class ToolJobsTests
     End Sub
 
     ''' <summary>
-    ''' Connect As (mnuFileConnectAs): the dialog on the active report's connection binds the
-    ''' domain account typed as CORP\name. A wrong password gets the directory's refusal and leaves
-    ''' the connection as it was; the right one reconnects it under that account.
+    ''' Connect As (mnuFileConnectAs) on each of two report windows, one on the test domain's server
+    ''' and one on localhost: the dialog lists just the window's DC and binds the domain account typed
+    ''' as CORP\name. A wrong password gets the directory's refusal; the right one reconnects the
+    ''' window's connection under that account, on its own DC.
     ''' </summary>
     <Fact>
-    Public Sub ConnectAsStoresTheAccountOnTheReportsConnection()
-        Dim objConnection As ReportPropertyStore = Nothing
-        Dim lstMessages As New List(Of String)
-        Dim strConnectionID As String = ConnectToTestDomain()
-        Assert.True(ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionID, objConnection))
-        objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus, ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected)
-
-        ' The user reads the program's message and clicks OK.
-        Using objTimer As New Timer With {.Interval = 100}
-            AddHandler objTimer.Tick, Sub()
-                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              If objOpen.Visible AndAlso objOpen.GetType().Name = "MessageBoxForm" Then
-                                                  lstMessages.Add(CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen)))
-                                                  objOpen.Close()
-                                              End If
-                                          Next
-                                      End Sub
-            objTimer.Start()
-            Using objForm As New ConnectAsForm
-                objForm.gUserContextInfoEx = objConnection
-                objForm.Show()
-                ' The form fills its fields when the window manager activates it.
-                Dim dtmEnd As Date = Now.AddSeconds(10)
-                While objForm.cboDCName.Items.Count = 0 AndAlso Now < dtmEnd
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(50)
-                End While
-                Assert.Equal(Server, objForm.cboDCName.Text)
-                objForm.txtUserName.Text = "CORP\alice"
-                objForm.txtPassword.Text = "wrong"
-                objForm.cmdSave.PerformClick()
-                Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
-
-                objForm.txtPassword.Text = "Passw0rd!"
-                objForm.cmdSave.PerformClick()
+    Public Sub ConnectAsStoresTheAccountOnEachReportsConnection()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
+        For Each strDC As String In New String() {Server, "localhost"}
+            Dim objConnection As ReportPropertyStore = Nothing
+            Dim lstMessages As New List(Of String), lstDCs As New List(Of String), intStep As Integer = 0
+            Dim strConnectionID As String = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", strDC, "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+            Assert.True(ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionID, objConnection))
+            Dim objForm As New ADReportsForm With {.CurrentDomainName = "corp.test", .CurrentHostName = strDC, .CurrentConnectionObjectID = strConnectionID, .ActionPaneNodeKey = "users|corp.test"}
+            objForm.Show()
+            objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus, ConnectionManager.ConnectionStatus.ConMGRConnectionStatusNotConnected)
+            ' The user reads the program's message and clicks OK; in the dialog, once it lists the
+            ' window's DC, types the account with a wrong password, then with the right one.
+            Using objTimer As New Timer With {.Interval = 100}
+                AddHandler objTimer.Tick, Sub()
+                                              For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                                  Dim frmConnectAs As ConnectAsForm = TryCast(objOpen, ConnectAsForm)
+                                                  If objOpen.Visible AndAlso objOpen.GetType().Name = "MessageBoxForm" Then
+                                                      lstMessages.Add(CStr(objOpen.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(objOpen)))
+                                                      objOpen.Close()
+                                                  ElseIf frmConnectAs IsNot Nothing AndAlso frmConnectAs.cboDCName.Items.Contains(strDC) AndAlso intStep = lstMessages.Count AndAlso intStep < 2 Then
+                                                      If intStep = 0 Then lstDCs.AddRange(frmConnectAs.cboDCName.Items.Cast(Of String))
+                                                      frmConnectAs.txtUserName.Text = "CORP\alice"
+                                                      frmConnectAs.txtPassword.Text = If(intStep = 0, "wrong", "Passw0rd!")
+                                                      intStep += 1
+                                                      frmConnectAs.BeginInvoke(New MethodInvoker(AddressOf frmConnectAs.cmdSave.PerformClick))
+                                                  End If
+                                              Next
+                                          End Sub
+                objTimer.Start()
+                frmMain.mnuFileConnectAs.PerformClick()
             End Using
-        End Using
 
-        Assert.Equal(1, lstMessages.Count)
-        Assert.Contains("Invalid Credentials", lstMessages(0), StringComparison.OrdinalIgnoreCase)
-        Assert.Equal("CORP\alice", objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
-        Assert.Equal(1, CInt(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption)))
-        Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
+            Assert.Equal(New String() {strDC}, lstDCs.ToArray())
+            Assert.Equal(1, lstMessages.Count)
+            Assert.Contains("Invalid Credentials", lstMessages(0), StringComparison.OrdinalIgnoreCase)
+            Assert.Equal(strDC, objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName))
+            Assert.Equal("CORP\alice", objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
+            Assert.Equal(ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected, CType(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus), ConnectionManager.ConnectionStatus))
+        Next
     End Sub
 
     ''' <summary>

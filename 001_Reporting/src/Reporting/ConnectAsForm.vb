@@ -181,6 +181,7 @@ Friend Class ConnectAsForm
         sDNSDomainName = poUserContextInfoEx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName)
         ' The stored DC becomes the only entry. The list is a DropDownList, so cboDCName.Text is
         ' this selected item when OK is pressed.
+        cboDCName.Items.Clear()
         cboDCName.Items.Add(sDCName)
         If Not cboDCName.Items.Count = 0 Then cboDCName.SelectedIndex = 0
         iConnectOption = CType(poUserContextInfoEx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption), ConnectionManager.ConnectionOption)

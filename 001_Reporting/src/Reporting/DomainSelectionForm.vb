@@ -209,6 +209,7 @@ handler:
                         ' has finished collecting the DC list for this domain.
                         DomainListStatusForm.DomainSelectionObject = domainSelection
                         DomainListStatusForm.ShowDialog()
+                        DomainListStatusForm = Nothing
                         domainSelection = Nothing
                         ' Need to populate the subordinate combo box
                         Call LoadDCList(cboDomain.Text)
@@ -362,6 +363,9 @@ handler:
         ' read only after it closes.
         DomainListStatusForm.DomainSelectionObject = selectionObject
         DomainListStatusForm.ShowDialog()
+        ' A new status form for each showing: Mono raises no second Activated for a form that
+        ' closed while active, so the one shown again would never run its action.
+        DomainListStatusForm = Nothing
 
         Me.Refresh()
 
@@ -399,6 +403,7 @@ ErrorHandler:
         domainSelection.ActionToPerform = DomainSelectionInfo.DomainSelectionAction.ActionTypeCollectDomainList
         DomainListStatusForm.DomainSelectionObject = domainSelection
         DomainListStatusForm.ShowDialog()
+        DomainListStatusForm = Nothing
         domainSelection = Nothing
         ' Refresh the combo boxes.
         Call LoadDomainList()

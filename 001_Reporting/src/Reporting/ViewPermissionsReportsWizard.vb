@@ -449,6 +449,7 @@ SubError:
 
                     My.Forms.DomainListStatusForm.DomainSelectionObject = conSelectedDomain
                     My.Forms.DomainListStatusForm.ShowDialog()
+                    My.Forms.DomainListStatusForm = Nothing
 
                     If conSelectedDomain.IsDomainSelectionValid Then
                         If Not (Me.mobjReportSelectionInfo Is Nothing) Then

@@ -336,6 +336,7 @@ Partial Friend Class frmConnectionManager
                             'Custom:AL5022
                             My.Forms.DomainListStatusForm.DomainSelectionObject = objTempDomainSelectionInfo
                             My.Forms.DomainListStatusForm.ShowDialog()
+                            My.Forms.DomainListStatusForm = Nothing
                             'End:AL5022
 
                         End If
