@@ -113,6 +113,11 @@ Namespace GPMGMTLib
         Friend Shared Function DomainDN(ByVal dnsName As String) As String
             Return String.Join(",", dnsName.Split("."c).Select(Function(p) "DC=" & p))
         End Function
+
+        ''' <summary>The domain of a DN, from its DC= parts: "CN=x,DC=corp,DC=test" gives "corp.test".</summary>
+        Friend Shared Function DnsName(ByVal dn As String) As String
+            Return String.Join(".", dn.Split(","c).Where(Function(p) p.Trim().StartsWith("DC=", StringComparison.OrdinalIgnoreCase)).Select(Function(p) p.Trim().Substring(3)))
+        End Function
     End Class
 
     ''' <summary>The LDAP reads that the GPM objects share.</summary>
@@ -266,7 +271,7 @@ Namespace GPMGMTLib
             ID = Value(result, "cn")
             DisplayName = Value(result, "displayName")
             Path = Value(result, "distinguishedName")
-            DomainName = String.Join(".", Path.Split(","c).Where(Function(p) p.Trim().StartsWith("DC=", StringComparison.OrdinalIgnoreCase)).Select(Function(p) p.Trim().Substring(3)))
+            DomainName = GPM.DnsName(Path)
             ' whenCreated and whenChanged are UTC generalized times; GPMC gives local times.
             CreationTime = Date.ParseExact(Value(result, "whenCreated"), "yyyyMMddHHmmss'.0Z'", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal)
             ModificationTime = Date.ParseExact(Value(result, "whenChanged"), "yyyyMMddHHmmss'.0Z'", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal)
@@ -329,7 +334,7 @@ Namespace GPMGMTLib
                 If dn.StartsWith("LDAP://", StringComparison.OrdinalIgnoreCase) Then dn = dn.Substring(7)
                 Dim flags As Integer = CInt(Val(parts(i).Substring(semicolon + 1)))
                 Dim rdn As String = dn.Split(","c)(0)
-                Dim domain As String = String.Join(".", dn.Split(","c).Where(Function(p) p.Trim().StartsWith("DC=", StringComparison.OrdinalIgnoreCase)).Select(Function(p) p.Trim().Substring(3)))
+                Dim domain As String = GPM.DnsName(dn)
                 links.Add(New GPMGPOLink(rdn.Substring(rdn.IndexOf("="c) + 1), domain, (flags And 1) = 0, (flags And 2) = 2, parts.Length - i))
             Next
             Return links
