@@ -231,6 +231,34 @@ Public Class AzureTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SavedAuditLogReportOfAPeriodSearchesThatPeriodFromTodayAndBetweenItsOwnDates()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        SignedInTenant()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
+        ' A "Last 7 Days" report saved a month ago, with the dates the wizard saved then, and a
+        ' "Between" report of 45 to 35 days back; each with its operations and, on Refresh, the
+        ' operation it finds and one it must not: Eve was deleted 5 days ago, Megan updated 33
+        ' days ago and Dan's password reset 40 days ago.
+        Dim dtSaved As Date = Today.AddMonths(-1)
+        For Each objSaved As Object() In {New Object() {"Last 7 Days", dtSaved.AddDays(-7), dtSaved, "Delete user", "Update user"},
+                                          New Object() {"Between " & Today.AddDays(-45).ToShortDateString() & " - " & Today.AddDays(-35).ToShortDateString(), Today.AddDays(-45), Today.AddDays(-35), "Reset user password", "Update user"}}
+            Dim objReport As New EVRENO.AuditLogReports With {.ReportName = "Period " & Guid.NewGuid().ToString("N").Substring(0, 8), .DayRangeFilterType = objSaved(0), .FromDate = objSaved(1), .ToDate = objSaved(2), .saveReport = True}
+            objReport.SelectedEvents.AddRange({"Deleted User/Delete user", "Updated User/Update user", "Reset Password/Reset user password"})
+            ReportFunctions.WriteAuditLogReportToXML(EVRENOManager60.Support.Common.CurrentPath("ServerSettings.XML"), Nothing, objReport, False)
+            frmMain.UpdateAzureTvwActionStandard()
+            Dim frmReport As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, frmMain.AzureTvwActionStandard.Nodes("AuditLog").Nodes.Cast(Of TreeNode).Single(Function(n) n.Text = objReport.ReportName))
+            Try
+                frmReport.refreshdata.PerformClick()
+                Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmReport.grdReportData)
+                Assert.True(lstCells.Contains(CStr(objSaved(3))), objSaved(0) & ": " & String.Join(",", lstCells))
+                Assert.DoesNotContain(CStr(objSaved(4)), lstCells)
+            Finally
+                frmReport.Close()
+            End Try
+        Next
+    End Sub
+
     ''' <summary>
     ''' The CSV that EVRENOSchedule exports for an Azure AD users task, saved as the Power Export
     ''' wizard saves it: its report type and export settings in the settings database, its report,

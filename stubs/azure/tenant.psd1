@@ -1,6 +1,7 @@
 # Stand-in data: one small Azure AD / Exchange Online tenant, read by the MSOnline and
 # ExchangeOnline stand-in modules beside this file. Dates are given as days before now
-# (DaysAgo), so that the reports of a period ("Today", "Last 7 Days", ...) find them.
+# (DaysAgo), so that the reports of a period ("Today", "Last 7 Days", ...) find them. Today's
+# audit records lie a moment before now, as a search of a period ends now.
 @{
     Accounts = @(
         @{ UserName = 'admin@contoso.onmicrosoft.com'; Password = 'Tenant#Pass1' }
@@ -59,11 +60,12 @@
     )
     # Unified audit log records; Operations as the audit log names them.
     AuditRecords = @(
-        @{ DaysAgo = 0; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Reset user password'; RecordType = 'AzureActiveDirectory'; Target = 'megan@contoso.test' }
-        @{ DaysAgo = 0; UserIds = 'megan@contoso.test'; Operations = 'UserLoggedIn'; RecordType = 'AzureActiveDirectoryStsLogon'; Target = 'megan@contoso.test' }
+        @{ DaysAgo = 0.001; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Reset user password'; RecordType = 'AzureActiveDirectory'; Target = 'megan@contoso.test' }
+        @{ DaysAgo = 0.001; UserIds = 'megan@contoso.test'; Operations = 'UserLoggedIn'; RecordType = 'AzureActiveDirectoryStsLogon'; Target = 'megan@contoso.test' }
         @{ DaysAgo = 3; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Add user'; RecordType = 'AzureActiveDirectory'; Target = 'lee@contoso.test' }
         @{ DaysAgo = 4; UserIds = 'megan@contoso.test'; Operations = 'Add member to group'; RecordType = 'AzureActiveDirectory'; Target = 'Sales Leads' }
         @{ DaysAgo = 5; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Delete user'; RecordType = 'AzureActiveDirectory'; Target = 'eve@contoso.test' }
+        @{ DaysAgo = 33; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Update user'; RecordType = 'AzureActiveDirectory'; Target = 'megan@contoso.test' }
         @{ DaysAgo = 40; UserIds = 'admin@contoso.onmicrosoft.com'; Operations = 'Reset user password'; RecordType = 'AzureActiveDirectory'; Target = 'dan@contoso.test' }
     )
 }

@@ -223,9 +223,13 @@ Public Class AzureReportCollection
         For Each Row As DataRow In dtSettings.Rows
             If Row("Report Name").ToString() = ReportNodeValue Then
                 Dim Script As New StringBuilder("Search-UnifiedAuditLog -ResultSize 5000")
-                ' The dates are whole days: the search ends at the midnight after the To Date.
-                Script.Append(" -StartDate ([datetime]'" & CDate(Row("From Date")).Date.ToString("o") & "')")
-                Script.Append(" -EndDate ([datetime]'" & CDate(Row("To Date")).Date.AddDays(1).ToString("o") & "')")
+                ' The saved dates of On and Between are whole days: the search ends at the midnight
+                ' after the To Date. Any other period is worked out again from today's date.
+                Dim FromDate As DateTime = CDate(Row("From Date")).Date
+                Dim ToDate As DateTime = CDate(Row("To Date")).Date.AddDays(1)
+                If Not Row("DateRange FilterName").ToString().StartsWith("On") AndAlso Not Row("DateRange FilterName").ToString().StartsWith("Between") Then GetFromDateandToDate(Row("DateRange FilterName").ToString(), FromDate, ToDate)
+                Script.Append(" -StartDate ([datetime]'" & FromDate.ToString("o") & "')")
+                Script.Append(" -EndDate ([datetime]'" & ToDate.ToString("o") & "')")
                 ' Each event is stored as "Text/Tag"; the Tag is the operation name that the log records.
                 Script.Append(" -Operations " & Quote(System.Text.RegularExpressions.Regex.Replace(Row("Selected Events").ToString(), "[^?/]*/", "")))
                 If Row("User FilterName").ToString() <> Boolean.TrueString AndAlso Row("Selected Users").ToString().Length > 0 Then
