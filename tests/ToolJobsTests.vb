@@ -51,14 +51,18 @@ Public Class ToolJobsTests
 
     ''' <summary>
     ''' AD Summary (mnuFileNewADSummary): the window opens on the last connection, as
-    ''' OpenADSummaryReport opens it, and the Domain node gives the counts of the domain.
+    ''' OpenADSummaryReport opens it, and the Domain node gives the counts of the domain. The Users
+    ''' and the Groups counts link to the details window, which lists each such object with its GUID,
+    ''' SID, created and modified time as the directory holds them, the times plus the window's
+    ''' Win32_TimeZone biases (none here: Mono has no WMI).
     ''' </summary>
     <Fact>
     Public Sub ADSummaryOfTheDomainCountsItsUsersAndGroups()
         Dim strDomain As String = String.Empty
         Dim strHost As String = String.Empty
         Dim strConnectionID As String = String.Empty
-        ConnectToTestDomain()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
         ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
 
         Using objForm As New EVRENO.frmADSummary
@@ -72,6 +76,18 @@ Public Class ToolJobsTests
             Dim lstRows = GridCells(objForm.grdReportData)
             Assert.Contains("Total number of Users|5", lstRows)
             Assert.Contains("Total number of Groups|8", lstRows)
+            For Each strCount As String() In {New String() {"Total number of Users", "(&(objectCategory=person)(objectClass=user))"}, New String() {"Total number of Groups", "(objectCategory=group)"}}
+                Dim objCell As DataGridViewCell = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = strCount(0)).Cells(1)
+                objForm.grdReportData.CurrentCell = objCell
+                GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellEventArgs(1, objCell.RowIndex)})
+                Dim frmDetails As EVRENO.ADSummaryDetails = frmMain.MdiChildren.OfType(Of EVRENO.ADSummaryDetails).Last()
+                Dim lstShown = frmDetails.grdReportData.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Format("{0}|{1}|{2}|{3:yyyyMMddHHmmss}|{4:yyyyMMddHHmmss}", r.Cells(0).Value, r.Cells(2).Value, r.Cells(3).Value, r.Cells(4).Value, r.Cells(5).Value)).ToList()
+                frmDetails.Close()
+                Using objSearcher As New System.DirectoryServices.DirectorySearcher(New System.DirectoryServices.DirectoryEntry("LDAP://" & Server & "/DC=corp,DC=test"), strCount(1))
+                    Dim lstHeld = objSearcher.FindAll().Cast(Of System.DirectoryServices.SearchResult).Select(Function(r) String.Join("|", r.Properties("cn")(0), r.Properties("objectGUID")(0), r.Properties("objectSid")(0), Left(r.Properties("whenCreated")(0), 14), Left(r.Properties("whenChanged")(0), 14)))
+                    Assert.Equal(lstHeld.OrderBy(Function(x) x), lstShown.OrderBy(Function(x) x))
+                End Using
+            Next
             ' The grid paints its link cells (blue, underlined) without an exception.
             Using bmp As New Drawing.Bitmap(objForm.grdReportData.Width, objForm.grdReportData.Height)
                 objForm.grdReportData.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))

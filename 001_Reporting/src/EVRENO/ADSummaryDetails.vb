@@ -684,6 +684,7 @@ Public Class ADSummaryDetails
                                 dirResults(intSearchResultLoopOuter).Properties.Item("ObjectGUID")(0).CopyTo(arrInfo, 0)
                                 arrInfo.CopyTo(arrByte, 0)
                                 guidID = New Guid(arrByte)
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("ObjectGUID")(0) Is String Then guidID = New Guid(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("ObjectGUID")(0)))
                                 strObjectGUID = guidID.ToString
                             End If
 
@@ -699,12 +700,14 @@ Public Class ADSummaryDetails
                                 dirResults(intSearchResultLoopOuter).Properties.Item("ObjectSID")(0).CopyTo(ObjInfoArr, 0)
                                 ObjInfoArr.CopyTo(sidValue, 0)
                                 sid = New SecurityIdentifier(sidValue, 0)
+                                If TypeOf objObject Is String Then sid = New SecurityIdentifier(CStr(objObject))
                                 strObjectSID = sid.ToString
                             End If
 
                             dtCreatedDate = #1/1/1601#
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenCreated") Then
                                 dtCreatedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0))
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0) Is String Then dtCreatedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     ' Example with Bias 330 and DaylightBias 0: a whenCreated of
                                     ' 10:00 becomes 15:30. Both biases are always added. The
@@ -718,6 +721,7 @@ Public Class ADSummaryDetails
                             dtModifiedDate = #1/1/1601#
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenChanged") Then
                                 dtModifiedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0))
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0) Is String Then dtModifiedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtModifiedDate)
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
@@ -778,6 +782,7 @@ Public Class ADSummaryDetails
                                 arrInfo.CopyTo(arrByte, 0)
 
                                 guidID = New Guid(arrByte)
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("ObjectGUID")(0) Is String Then guidID = New Guid(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("ObjectGUID")(0)))
                                 strObjectGUID = guidID.ToString
                             End If
 
@@ -790,12 +795,14 @@ Public Class ADSummaryDetails
                                 dirResults(intSearchResultLoopOuter).Properties.Item("ObjectSID")(0).CopyTo(ObjInfoArr, 0)
                                 ObjInfoArr.CopyTo(sidValue, 0)
                                 sid = New SecurityIdentifier(sidValue, 0)
+                                If TypeOf objObject Is String Then sid = New SecurityIdentifier(CStr(objObject))
                                 strObjectSID = sid.ToString
                             End If
 
                             dtCreatedDate = #1/1/1601#
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenCreated") Then
                                 dtCreatedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0))
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0) Is String Then dtCreatedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     dtCreatedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtCreatedDate)
                                     dtCreatedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtCreatedDate)
@@ -805,6 +812,7 @@ Public Class ADSummaryDetails
                             dtModifiedDate = #1/1/1601#
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenChanged") Then
                                 dtModifiedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0))
+                                If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0) Is String Then dtModifiedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtModifiedDate)
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
