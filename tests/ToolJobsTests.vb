@@ -54,7 +54,8 @@ Public Class ToolJobsTests
     ''' OpenADSummaryReport opens it, and the Domain node gives the counts of the domain. The Users
     ''' and the Groups counts link to the details window, which lists each such object with its GUID,
     ''' SID, created and modified time as the directory holds them, the times plus the window's
-    ''' Win32_TimeZone biases (none here: Mono has no WMI).
+    ''' Win32_TimeZone biases (none here: Mono has no WMI). A group's count of members, on the Group
+    ''' node's Members tab, links to the group's members.
     ''' </summary>
     <Fact>
     Public Sub ADSummaryOfTheDomainCountsItsUsersAndGroups()
@@ -92,6 +93,15 @@ Public Class ToolJobsTests
             Using bmp As New Drawing.Bitmap(objForm.grdReportData.Width, objForm.grdReportData.Height)
                 objForm.grdReportData.DrawToBitmap(bmp, New Drawing.Rectangle(0, 0, bmp.Width, bmp.Height))
             End Using
+            ' The Group node's Members tab: Sales Team's count of members lists its members (seed.ldif).
+            objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("group")
+            objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupMembersSummary")
+            Dim objTotal As DataGridViewCell = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Sales Team").Cells(3)
+            objForm.grdReportData.CurrentCell = objTotal
+            GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellEventArgs(3, objTotal.RowIndex)})
+            Dim frmMembers As EVRENO.ADSummaryDetails = frmMain.MdiChildren.OfType(Of EVRENO.ADSummaryDetails).Last()
+            Assert.Equal({"Alice Archer", "Bob Baker"}, frmMembers.grdReportData.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(6).Value)).OrderBy(Function(x) x))
+            frmMembers.Close()
         End Using
     End Sub
 

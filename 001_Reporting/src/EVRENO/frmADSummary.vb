@@ -1031,7 +1031,7 @@ Public Class frmADSummary
                             If strADSPath.Contains("*") = True Then
                                 strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & "))"
                             Else
-                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ") (distinguishedname=" & strADSPath & "))"
+                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ")(distinguishedname=" & strADSPath & "))"
                             End If
                             strFilterDescription = "Total number of members"
                             strGroupMemberType = "All"
@@ -1040,7 +1040,7 @@ Public Class frmADSummary
                             If strADSPath.Contains("*") = True Then
                                 strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & "))"
                             Else
-                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ") (distinguishedname=" & strADSPath & "))"
+                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ")(distinguishedname=" & strADSPath & "))"
                             End If
                             strFilterDescription = "Total number of User members"
                             strGroupMemberType = "user"
@@ -1049,7 +1049,7 @@ Public Class frmADSummary
                             If strADSPath.Contains("*") = True Then
                                 strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & "))"
                             Else
-                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ") (distinguishedname=" & strADSPath & "))"
+                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ")(distinguishedname=" & strADSPath & "))"
                             End If
                             strFilterDescription = "Total number of Group members"
                             strGroupMemberType = "group"
@@ -1059,7 +1059,7 @@ Public Class frmADSummary
                             If strADSPath.Contains("*") = True Then
                                 strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & "))"
                             Else
-                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ") (distinguishedname=" & strADSPath & "))"
+                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ")(distinguishedname=" & strADSPath & "))"
                             End If
                             strFilterDescription = "Total number of Computer members"
                             strGroupMemberType = "computer"
@@ -1069,7 +1069,7 @@ Public Class frmADSummary
                             If strADSPath.Contains("*") = True Then
                                 strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & "))"
                             Else
-                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ") (distinguishedname=" & strADSPath & "))"
+                                strFilterString = "(&(Objectcategory=group)(name=" & Trim(strADObjectName) & ")(distinguishedname=" & strADSPath & "))"
                             End If
                             strFilterDescription = "Total number of Contact members"
                             strGroupMemberType = "contact"
