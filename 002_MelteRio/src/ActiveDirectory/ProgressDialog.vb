@@ -2,7 +2,7 @@ Namespace ActiveDirectory
 Friend Class ProgressDialog
 	Inherits MelteRio.frmMySettings
 	'ProgressDialog is used to show progress while data is collected.
-	'When the form is first activated, the call back procedure of the data
+	'When the form is first shown, the call back procedure of the data
 	'collector object is called using CallByName function.
 	'When the OverallProcess and the CurrentProcess text boxes change, their
 	'strings are placed into appropriate labels in the window.
@@ -17,10 +17,10 @@ Friend Class ProgressDialog
 		Me.txtCurrentProcessDescription.Enabled = False
 		RaiseEvent OnCancelClicked()
 	End Sub
-	Private Sub frmProgressDialog_Activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Activated
+	Private Sub frmProgressDialog_Shown(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Shown
 
-		' Activated fires whenever the form regains focus; this flag makes the callback run only
-		' once per Load.
+		' Shown fires within Show, so a modeless dialog has collected before Show returns, whether
+		' or when the window manager activates it; this flag makes the callback run only once per Load.
 		If mAlreadyActivated = True Then
 			Exit Sub
 		End If
@@ -36,7 +36,7 @@ Friend Class ProgressDialog
 		System.Windows.Forms.Application.DoEvents()
 
 		Dim ProcName As String = gProcessingInfo.CallBackProcedureName
-		' Runs synchronously inside Activated, so the dialog redraws and Cancel can fire only
+		' Runs synchronously inside Shown, so the dialog redraws and Cancel can fire only
 		' through DoEvents calls made meanwhile.
 		Call CallByName(gProcessingInfo.DataCollectorObject, ProcName, Microsoft.VisualBasic.CallType.Method)
 		'Calls back to ProcName procedure of the object DataCollectorObject

@@ -46,7 +46,7 @@ Namespace ActiveDirectory
                     objProgressDlg.Show()
                 Else
                     ' Modal: blocks here until the form closes. Schedule mode uses Show, which
-                    ' returns at once.
+                    ' returns once the dialog's Shown handler has run the collection.
                     objProgressDlg.ShowDialog()
                 End If
                 ' Lets the modeless form paint before the caller continues.
