@@ -77,11 +77,15 @@ Public Class ToolJobsTests
             Dim lstRows = GridCells(objForm.grdReportData)
             Assert.Contains("Total number of Users|5", lstRows)
             Assert.Contains("Total number of Groups|8", lstRows)
+            ' Clicks the count's link in the row whose first cell is strRow, and gives the details window it opens.
+            Dim OpenDetails = Function(strRow As String, intColumn As Integer) As EVRENO.ADSummaryDetails
+                                  Dim objCell As DataGridViewCell = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = strRow).Cells(intColumn)
+                                  objForm.grdReportData.CurrentCell = objCell
+                                  GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellEventArgs(intColumn, objCell.RowIndex)})
+                                  Return frmMain.MdiChildren.OfType(Of EVRENO.ADSummaryDetails).Last()
+                              End Function
             For Each strCount As String() In {New String() {"Total number of Users", "(&(objectCategory=person)(objectClass=user))"}, New String() {"Total number of Groups", "(objectCategory=group)"}}
-                Dim objCell As DataGridViewCell = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = strCount(0)).Cells(1)
-                objForm.grdReportData.CurrentCell = objCell
-                GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellEventArgs(1, objCell.RowIndex)})
-                Dim frmDetails As EVRENO.ADSummaryDetails = frmMain.MdiChildren.OfType(Of EVRENO.ADSummaryDetails).Last()
+                Dim frmDetails As EVRENO.ADSummaryDetails = OpenDetails(strCount(0), 1)
                 Dim lstShown = frmDetails.grdReportData.Rows.Cast(Of DataGridViewRow).Select(Function(r) String.Format("{0}|{1}|{2}|{3:yyyyMMddHHmmss}|{4:yyyyMMddHHmmss}", r.Cells(0).Value, r.Cells(2).Value, r.Cells(3).Value, r.Cells(4).Value, r.Cells(5).Value)).ToList()
                 frmDetails.Close()
                 Using objSearcher As New System.DirectoryServices.DirectorySearcher(New System.DirectoryServices.DirectoryEntry("LDAP://" & Server & "/DC=corp,DC=test"), strCount(1))
@@ -96,10 +100,7 @@ Public Class ToolJobsTests
             ' The Group node's Members tab: Sales Team's count of members lists its members (seed.ldif).
             objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("group")
             objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupMembersSummary")
-            Dim objTotal As DataGridViewCell = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Sales Team").Cells(3)
-            objForm.grdReportData.CurrentCell = objTotal
-            GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellEventArgs(3, objTotal.RowIndex)})
-            Dim frmMembers As EVRENO.ADSummaryDetails = frmMain.MdiChildren.OfType(Of EVRENO.ADSummaryDetails).Last()
+            Dim frmMembers As EVRENO.ADSummaryDetails = OpenDetails("Sales Team", 3)
             Assert.Equal({"Alice Archer", "Bob Baker"}, frmMembers.grdReportData.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(6).Value)).OrderBy(Function(x) x))
             frmMembers.Close()
         End Using
