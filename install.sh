@@ -5,7 +5,7 @@ cd "$(dirname "$0")"
 export DEBIAN_FRONTEND=noninteractive
 apt-get update
 apt-get install -y --no-install-recommends mono-complete libgdiplus xvfb xauth fonts-dejavu-core \
-    libsqlite3-0 slapd ldap-utils matchbox-window-manager gcc libc6-dev
+    libsqlite3-0 slapd ldap-utils matchbox-window-manager gcc libc6-dev libx11-dev xdotool
 dotnet restore EVRENO.sln
 # PowerShell for the Azure AD and Exchange Online stand-ins (stubs/azure), at the path where
 # stubs/Framework/PowerShell runs it; installed once, with a second try where the registry fails to answer.

@@ -11,7 +11,8 @@ if [ ! -e "/tmp/.X11-unix/X${DISPLAY#:}" ]; then
     Xvfb "$DISPLAY" -screen 0 1280x1024x24 -nolisten tcp >/dev/null 2>&1 & pids+=($!)
     for _ in $(seq 50); do [ -e "/tmp/.X11-unix/X${DISPLAY#:}" ] && break; sleep 0.2; done
 fi
-# Without a window manager Mono never raises a form's Activated event, which starts the collectors.
+# Without a window manager Mono never raises a form's Activated event: Power Search's progress dialog
+# (ProgressDialog2) starts its worker from it; the other progress dialog starts the collectors from Shown.
 # (Where the display has one already, this one exits at once.)
 matchbox-window-manager -use_titlebar no >/dev/null 2>&1 & pids+=($!)
 # The AD stand-in (slapd with the test domain corp.test); the tests connect to the server name it prints.

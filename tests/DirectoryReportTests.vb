@@ -207,4 +207,59 @@ Public Class DirectoryReportTests
         End Using
         Assert.Contains(lstErrors, Function(s) s.Contains("corp.test/Engineering/WS02"))
     End Sub
+
+    ''' <summary>Runs an LDAP tool of ldap-utils against the AD stand-in as the directory's root account, the LDIF or DNs on its input.</summary>
+    Private Shared Sub RunLdapTool(ByVal strTool As String, ByVal strInput As String)
+        Dim objInfo As New ProcessStartInfo(strTool, "-x -c -H ldap://" & Server & " -D ""CN=Administrator,CN=Users,DC=corp,DC=test"" -w Passw0rd!") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using objTool As Process = Process.Start(objInfo)
+            objTool.StandardInput.Write(strInput)
+            objTool.StandardInput.Close()
+            objTool.StandardOutput.ReadToEnd()
+            objTool.WaitForExit()
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Object Reports, Users › General, collected anew (as Refresh does) over 300 more users: Cancel,
+    ''' clicked through the X server as the user clicks it (press, a moment, release) while the
+    ''' collection processes the users, stops it; the report is left Canceled with fewer rows than
+    ''' the directory holds. Once the users are gone, the report is collected anew.
+    ''' </summary>
+    <Fact>
+    Public Sub UsersGeneralCollectionStopsWhenCancelIsClicked()
+        Dim lstDNs As List(Of String) = Enumerable.Range(1, 300).Select(Function(i) $"CN=Load User {i},CN=Users,DC=corp,DC=test").ToList()
+        Using objForm As ADReportsForm = ShowObjectReport("users|corp.test", "UserReport1")
+            Try
+                RunLdapTool("ldapadd", String.Concat(lstDNs.Select(Function(d, i) $"dn: {d}{vbLf}objectClass: top{vbLf}objectClass: person{vbLf}objectClass: organizationalPerson{vbLf}objectClass: user{vbLf}objectCategory: person{vbLf}cn: Load User {i + 1}{vbLf}sn: User{vbLf}sAMAccountName: load{i + 1}{vbLf}userAccountControl: 512{vbLf}{vbLf}")))
+                ' Once the dialog processes the users with Cancel enabled, the pointer clicks the button.
+                Dim objClick As New Threading.Thread(
+                    Sub()
+                        Dim btnCancel As Button = Nothing
+                        Dim dtmEnd As Date = Now.AddSeconds(60)
+                        While btnCancel Is Nothing AndAlso Now < dtmEnd
+                            Threading.Thread.Sleep(20)
+                            Try
+                                btnCancel = Application.OpenForms.OfType(Of ActiveDirectory.ProgressDialog)().Where(Function(f) f.lblCurrentProcessDescription.Text.StartsWith("Processing: ")).Select(Function(f) f.cmdCancel).FirstOrDefault(Function(b) b.Enabled)
+                            Catch ex As InvalidOperationException
+                            End Try
+                        End While
+                        If btnCancel IsNot Nothing Then Process.Start("xdotool", $"mousemove --sync --window {btnCancel.Handle} 20 10 mousedown 1 sleep 0.2 mouseup 1").WaitForExit()
+                    End Sub)
+                objClick.Start()
+                Using objClose As Timer = CloseDialogs(New List(Of String))
+                    objForm.CollectData(True)
+                End Using
+                objClick.Join()
+                Dim objInfo As ReportInfo = Nothing
+                Assert.True(ReportConstants.gobjReportInfoMGR.GetReportInfoObject(Server & "-UserReport1", objInfo))
+                Assert.Equal("Canceled", objInfo.ReportCollectionStatus)
+                Assert.InRange(objForm.grdReportData.RowCount, 0, 304)
+            Finally
+                RunLdapTool("ldapdelete", String.Join(vbLf, lstDNs) & vbLf)
+                Using objClose As Timer = CloseDialogs(New List(Of String))
+                    objForm.CollectData(True)
+                End Using
+            End Try
+        End Using
+    End Sub
 End Class
