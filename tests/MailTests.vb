@@ -31,8 +31,7 @@ Public Class MailTests
                 objForm.CurrentConnectionObjectID = strConnectionID
                 objForm.CurrentHostName = strHost
                 objForm.CurrentDomainName = strDomain
-                objForm.Show()
-                Application.DoEvents()
+                WindowJobsTests.ShowActivated(objForm)
                 objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
                 Application.DoEvents()
                 objForm.ExportOrEmailCurrentReport("email")

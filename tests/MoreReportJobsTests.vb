@@ -167,8 +167,7 @@ Public Class MoreReportJobsTests
         ' The custom reports window, opened again, lists it.
         Using frmReports As New CustomReportsWizardForm
             frmReports.ReportSelectionInfoObject = New ReportSelectionInfo
-            frmReports.Show()
-            Application.DoEvents()
+            WindowJobsTests.ShowActivated(frmReports)
             Assert.True(frmReports.lvwCustomReports.Items.ContainsKey("user\engineers"))
         End Using
         ' As NewCustomReportWizard opens the report chosen in the custom reports window; the window

@@ -70,8 +70,7 @@ Public Class ToolJobsTests
             objForm.CurrentConnectionObjectID = strConnectionID
             objForm.CurrentHostName = strHost
             objForm.CurrentDomainName = strDomain
-            objForm.Show()
-            Application.DoEvents()
+            WindowJobsTests.ShowActivated(objForm)
             objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("domain")
 
             Dim lstRows = GridCells(objForm.grdReportData)
@@ -328,8 +327,7 @@ Public Class ToolJobsTests
                 objForm.CurrentConnectionObjectID = strConnectionID
                 objForm.CurrentHostName = strHost
                 objForm.CurrentDomainName = strDomain
-                objForm.Show()
-                Application.DoEvents()
+                WindowJobsTests.ShowActivated(objForm)
                 objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
                 Assert.True(objForm.grdReportData.RowCount > 0)
                 ' The user picks Export later, after the window has handled its pending messages.

@@ -18,6 +18,21 @@ Public Class WindowJobsTests
         Return frmMain
     End Function
 
+    ''' <summary>
+    ''' Shows the window and handles its messages until the window manager has activated it, as
+    ''' the user sees it: a window that fills itself on Activated is then filled.
+    ''' </summary>
+    Friend Shared Sub ShowActivated(ByVal objForm As Form)
+        Dim blnActivated As Boolean = False
+        AddHandler objForm.Activated, Sub() blnActivated = True
+        objForm.Show()
+        Dim dtmEnd As Date = Now.AddSeconds(30)
+        While Not blnActivated AndAlso Now < dtmEnd
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+    End Sub
+
     ''' <summary>Object Reports, Users › General, as mnuFileNewReport_Click opens it.</summary>
     Private Shared Function ShowUsersReport(ByVal strConnectionID As String) As ADReportsForm
         Dim objForm As New ADReportsForm
