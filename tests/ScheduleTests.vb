@@ -87,12 +87,13 @@ Public Class ScheduleTests
     ''' <summary>
     ''' A task with e-mail set mails its report, attached in the task's format, to the task's
     ''' recipient through the SMTP server of its settings: the mail stand-in on this machine, which
-    ''' keeps each message in the folder EVR_SMTP_MAIL.
+    ''' keeps each message in the folder EVR_SMTP_MAIL. Like a task that the wizard saves, it keeps an
+    ''' Export Path (the default Export folder): the run collects into that folder even when it only mails.
     ''' </summary>
     <Fact>
     Public Sub SavedUserReportTaskWithEmailMailsTheReportToTheRecipient()
         Dim subject As String = "Users " & Guid.NewGuid().ToString("N")
-        RunUsersGeneralTask(New Dictionary(Of String, Object) From {{"Export", False}, {"Create time stamp folder", "No"}, {"E-mail", True}, {"E-mail Format", "CSV"}, {"To Address", "boss@corp.test"}, {"From Address", "admin@corp.test"}, {"Mail Subject", subject}, {"Mail Body Text", "The users."}, {"SMTP Server", "127.0.0.1"}, {"Is Zip Format", False}})
+        RunUsersGeneralTask(New Dictionary(Of String, Object) From {{"Export", False}, {"Export Path", EVRENOManager60.Support.Common.CurrentPath("Export")}, {"Create time stamp folder", "No"}, {"E-mail", True}, {"E-mail Format", "CSV"}, {"To Address", "boss@corp.test"}, {"From Address", "admin@corp.test"}, {"Mail Subject", subject}, {"Mail Body Text", "The users."}, {"SMTP Server", "127.0.0.1"}, {"Is Zip Format", False}})
 
         Dim message As String = Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf File.ReadAllText).Single(Function(text) text.Contains(subject))
         Assert.Contains("To: boss@corp.test", message)
