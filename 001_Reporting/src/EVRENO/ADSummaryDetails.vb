@@ -263,10 +263,12 @@ Public Class ADSummaryDetails
             ' query.
             If sReportQuery.Contains("ORDER BY") = False AndAlso sReportQuery.Contains("order by") = False Then
 
-                ' The sort column is the grid's current sort header text. With no sort the query
-                ' orders by "Object Name".
+                ' The sort column is the cache column matching the grid's current sort header
+                ' text. With no sort the query orders by "Object Name".
                 If (Not IsNothing(grdReportData.SortedColumn)) Then
                     strSortColumn = grdReportData.SortedColumn.HeaderText.Trim
+                    If strSortColumn = "Objecft GUID" Then strSortColumn = "Object GUID"
+                    If strSortColumn = "Fully Qualified Domain Name" Then strSortColumn = "Fully qualified domain name of object"
                     sReportQuery = sReportQuery & Space(1) & "ORDER BY [" & strSortColumn & "]"
                 Else
                     sReportQuery = sReportQuery & Space(1) & "ORDER BY [" & "Object Name" & "]"
@@ -710,11 +712,12 @@ Public Class ADSummaryDetails
                                 If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0) Is String Then dtCreatedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     ' Example with Bias 330 and DaylightBias 0: a whenCreated of
-                                    ' 10:00 becomes 15:30. Both biases are always added. The
+                                    ' 10:00 becomes 15:30. The daylight bias is only added for
+                                    ' dates in daylight time. The
                                     ' 1601-01-01 sentinel is left unshifted so it can still be
                                     ' recognised as "no date".
                                     dtCreatedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtCreatedDate)
-                                    dtCreatedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtCreatedDate)
+                                    If TimeZone.CurrentTimeZone.IsDaylightSavingTime(dtCreatedDate) Then dtCreatedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtCreatedDate)
                                 End If
                             End If
 
@@ -722,9 +725,9 @@ Public Class ADSummaryDetails
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenChanged") Then
                                 dtModifiedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0))
                                 If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0) Is String Then dtModifiedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
-                                If dtCreatedDate <> #1/1/1601# Then
+                                If dtModifiedDate <> #1/1/1601# Then
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtModifiedDate)
-                                    dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
+                                    If TimeZone.CurrentTimeZone.IsDaylightSavingTime(dtModifiedDate) Then dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
                                 End If
                             End If
 
@@ -733,6 +736,7 @@ Public Class ADSummaryDetails
                             objTable.Rows.Add(strObjectName, strCanonicalName, strObjectGUID, strObjectSID, IIf(dtCreatedDate <> #1/1/1601#, dtCreatedDate, Nothing), IIf(dtModifiedDate <> #1/1/1601#, dtModifiedDate, Nothing))
                         Next intSearchResultLoopOuter
                     End If
+                    dirResults.Dispose()
                     objDirSearcher.Dispose()
                 End If
                 ' Group Members
@@ -805,7 +809,7 @@ Public Class ADSummaryDetails
                                 If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0) Is String Then dtCreatedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenCreated")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
                                 If dtCreatedDate <> #1/1/1601# Then
                                     dtCreatedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtCreatedDate)
-                                    dtCreatedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtCreatedDate)
+                                    If TimeZone.CurrentTimeZone.IsDaylightSavingTime(dtCreatedDate) Then dtCreatedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtCreatedDate)
                                 End If
                             End If
 
@@ -813,9 +817,9 @@ Public Class ADSummaryDetails
                             If dirResults(intSearchResultLoopOuter).Properties.Contains("whenChanged") Then
                                 dtModifiedDate = CDate(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0))
                                 If TypeOf dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0) Is String Then dtModifiedDate = Date.ParseExact(CStr(dirResults(intSearchResultLoopOuter).Properties.Item("whenChanged")(0)).Substring(0, 14), "yyyyMMddHHmmss", Globalization.CultureInfo.InvariantCulture)
-                                If dtCreatedDate <> #1/1/1601# Then
+                                If dtModifiedDate <> #1/1/1601# Then
                                     dtModifiedDate = DateAdd(DateInterval.Minute, nTimeBiasInMinutes, dtModifiedDate)
-                                    dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
+                                    If TimeZone.CurrentTimeZone.IsDaylightSavingTime(dtModifiedDate) Then dtModifiedDate = DateAdd(DateInterval.Minute, nDaylightBiasInMinutes, dtModifiedDate)
                                 End If
                             End If
 
@@ -842,6 +846,7 @@ Public Class ADSummaryDetails
                                             sMemberCN = objallObj.Get("name")
                                         End If
                                         ProcessStatus.OnProcessStatusUpdate("Processing: " & sMemberCN, (nCounter / nTotalCount) * 100)
+                                        nCounter = nCounter + 1
                                         Err.Clear()
                                         sMemberName = ""
                                         sMemberName = objallObj.Get("canonicalname")
@@ -881,6 +886,7 @@ Public Class ADSummaryDetails
 
                         Next intSearchResultLoopOuter
                     End If
+                    dirResults.Dispose()
                     objDirSearcher.Dispose()
                 End If
             End If
@@ -928,7 +934,7 @@ Public Class ADSummaryDetails
         End With
 
         objPrimaryGroupResults = objDirSearcher.FindAll
-        nCounter = 1
+        nCounter = 0
         nTotalCount = objPrimaryGroupResults.Count
         For Each objPrimaryGroupResult In objPrimaryGroupResults
             ' Display summary of objects found in search
@@ -966,6 +972,8 @@ Public Class ADSummaryDetails
                 objallObj.Dispose()
             End If
         Next
+        objPrimaryGroupResults.Dispose()
+        objDirSearcher.Dispose()
         objPrimaryGroupResults = Nothing
     End Sub
 
@@ -1106,6 +1114,9 @@ Public Class ADSummaryDetails
         Finally
             If rsData IsNot Nothing AndAlso rsData.state Then
                 rsData.Close()
+            End If
+            If Not objConn Is Nothing Then
+                ReportFunctions.CloseConnection(objConn)
             End If
             strSQL = ""
         End Try
@@ -1355,7 +1366,7 @@ Public Class ADSummaryDetails
     End Sub
 
     Private Sub FindValueBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FindValueBox.KeyPress
-        Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
+        Dim KeyAscii As Integer = AscW(e.KeyChar)
         ' Enter runs the search. Focus moves to the grid for the search and returns to the box
         ' afterwards.
         If KeyAscii = 13 Then
@@ -1363,7 +1374,7 @@ Public Class ADSummaryDetails
             FindButtonItem_Click(FindButtonItem, New System.EventArgs())
             FindValueBox.Focus()
         End If
-        e.KeyChar = Chr(KeyAscii)
+        e.KeyChar = ChrW(KeyAscii)
         ' A zero key code marks the key as handled so it is not typed.
         If KeyAscii = 0 Then
             e.Handled = True
