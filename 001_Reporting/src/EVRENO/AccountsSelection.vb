@@ -260,9 +260,9 @@ Public Partial Class AccountsSelection
                     ' Column 2 holds the account type, but it is stored in DomainName. FillView
                     ' puts DomainName back into column 2, so both sides must keep this mapping.
                     objContainerInfo.DomainName = lvitem.SubItems(2).Text
-                    ' Add throws on a repeated key. The catch then logs and returns Nothing for
-                    ' the whole selection.
-                    strAccountsInfo.Add(CStr(lvitem.Tag), objContainerInfo)
+                    ' A repeated key keeps the later row, so one shared key does not lose the
+                    ' whole selection.
+                    strAccountsInfo(CStr(lvitem.Tag)) = objContainerInfo
                     objContainerInfo = Nothing
                 Next
                 If strAccountsInfo.Count <= 0 Then
@@ -323,7 +323,7 @@ Public Partial Class AccountsSelection
                 If objAccountList.Count > 0 Then
 
                     For Each strAccount As KeyValuePair(Of String, ContainerInfo) In objAccountList
-                        AccountsList = lvwAccountsSelection.Items.Add(strAccount.Value.ObjectName)
+                        AccountsList = lvwAccountsSelection.Items.Add(strAccount.Value.DistinguishedName, strAccount.Value.ObjectName, "")
                         AccountsList.SubItems.Add(strAccount.Value.DistinguishedName)
                         AccountsList.SubItems.Add(strAccount.Value.DomainName)
                         AccountsList.Tag = strAccount.Key
