@@ -512,36 +512,45 @@ Public Class AzureAuditLogReportWizard
                 MyDomainManager.SelectedNode = "AzureADReport"
                 MyDomainManager.TvwADReportConfiguration.Select()
                 MyDomainManager.ShowDialog()
+                MyDomainManager.Dispose()
                 If (String.IsNullOrEmpty(ReportFunctions.AzureUserName) = True) Or (String.IsNullOrEmpty(ReportFunctions.AzureTenantName) = True) Then
                     Exit Sub
                 Else
                     Dim AzureFilter As New AzureFilterCriteria
+                    Try
+                        AzureFilter.UserName = ReportFunctions.AzureUserName
+                        Me.Cursor = Cursors.WaitCursor
+                        ' DisplayDialog runs before CheckSelectedUser, which reads the
+                        ' GrdUserSelection rows. The wait cursor covers both calls.
+                        AzureFilter.DisplayDialog()
+                        CheckSelectedUser(AzureFilter)
+                        Me.Cursor = Cursors.Default
+                        AzureFilter.ShowDialog()
+                        ' An empty selection leaves the earlier Report.SelectedUsers unchanged.
+                        If AzureFilter.ListofSelectedUser.Count > 0 Then
+                            Report.SelectedUsers = AzureFilter.ListofSelectedUser
+                        End If
+                    Finally
+                        Me.Cursor = Cursors.Default
+                        AzureFilter.Dispose()
+                    End Try
+                End If
+            Else
+                Dim AzureFilter As New AzureFilterCriteria
+                Try
                     AzureFilter.UserName = ReportFunctions.AzureUserName
                     Me.Cursor = Cursors.WaitCursor
-                    ' DisplayDialog runs before CheckSelectedUser, which reads the
-                    ' GrdUserSelection rows. The wait cursor covers both calls.
                     AzureFilter.DisplayDialog()
                     CheckSelectedUser(AzureFilter)
                     Me.Cursor = Cursors.Default
                     AzureFilter.ShowDialog()
-                    ' An empty selection leaves the earlier Report.SelectedUsers unchanged.
                     If AzureFilter.ListofSelectedUser.Count > 0 Then
                         Report.SelectedUsers = AzureFilter.ListofSelectedUser
                     End If
+                Finally
+                    Me.Cursor = Cursors.Default
                     AzureFilter.Dispose()
-                End If
-            Else
-                Dim AzureFilter As New AzureFilterCriteria
-                AzureFilter.UserName = ReportFunctions.AzureUserName
-                Me.Cursor = Cursors.WaitCursor
-                AzureFilter.DisplayDialog()
-                CheckSelectedUser(AzureFilter)
-                Me.Cursor = Cursors.Default
-                AzureFilter.ShowDialog()
-                If AzureFilter.ListofSelectedUser.Count > 0 Then
-                    Report.SelectedUsers = AzureFilter.ListofSelectedUser
-                End If
-                AzureFilter.Dispose()
+                End Try
             End If
         Catch ex As Exception
             StartupHelpers.WriteToLog(0, ex.Message, "Azure Audit Log Report Wizard", "BtnShow_Click", "")
