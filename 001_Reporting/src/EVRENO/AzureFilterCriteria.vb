@@ -85,6 +85,7 @@ Public Class AzureFilterCriteria
 
     Private Sub btnOk_Click(sender As Object, e As EventArgs) Handles BtnOk.Click
         Dim Index = 0
+        ListofSelectedUser.Clear()
         For Index = 0 To GrdUserSelection.Rows.Count - 1
             If GrdUserSelection.Rows(Index).Cells(0).Value = True Then
                 ListofSelectedUser.Add(GrdUserSelection.Rows(Index).Cells("MailAddressColumn").Value)
@@ -100,6 +101,7 @@ Public Class AzureFilterCriteria
     ''' </summary>
     Private Sub GrdUserSelection_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles GrdUserSelection.CellContentClick
         Dim count = 0
+        If e.ColumnIndex <> 0 OrElse e.RowIndex < 0 Then Exit Sub
         If e.ColumnIndex = 0 Then
             If CBool(GrdUserSelection.Rows(e.RowIndex).Cells(0).Value) = True Then
                 GrdUserSelection.Rows(e.RowIndex).Cells(0).Value = False
