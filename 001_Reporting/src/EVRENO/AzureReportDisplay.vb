@@ -33,7 +33,7 @@ Public Class AzureReportDisplay
     Public TenantName As String = Nothing
     Public IsCustomReport As Boolean = False
     ''' <summary>
-    ''' The condition from the advanced filter dialog, reused by RefreshView while isfilterApplied
+    ''' The condition of the advanced or quick filter, reused by RefreshView while isfilterApplied
     ''' is True.
     ''' </summary>
     Private strQuery As String = Nothing
@@ -373,7 +373,7 @@ Public Class AzureReportDisplay
                         Me.grdReportData.Columns.Clear()
                         ' Rows outside the period are hidden through the table's DefaultView
                         ' rather than removed, and the grid is bound to that view.
-                        TempTable.DefaultView.RowFilter = "[Deletion DateTime] >= #" & Fromdatetime & "# and [Deletion DateTime] <= #" & TODateTime & "#"
+                        TempTable.DefaultView.RowFilter = "[Deletion DateTime] >= #" & Fromdatetime.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "# and [Deletion DateTime] <= #" & TODateTime.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"
                         If TempTable Is Nothing = True Then
                             Me.FraDescription.BringToFront()
                             Me.FraDescription.Dock = DockStyle.Fill
@@ -495,7 +495,7 @@ Public Class AzureReportDisplay
             Dim Selecteditem As String
             Selecteditem = Me.NumberOfDaysCombo.SelectedItem.ToString
             MelteRio.AzureReportCollection.GetFromDateandToDate(Selecteditem, Fromdatetime, TODateTime)
-            strQuery = "Select " & qfields & " from [" + Me.SelectedReportTablename & "] where [Deletion DateTime] > #" & Fromdatetime & "# and [Deletion DateTime] < #" & TODateTime & "#"
+            strQuery = "Select " & qfields & " from [" + Me.SelectedReportTablename & "] where [Deletion DateTime] > #" & Fromdatetime.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "# and [Deletion DateTime] < #" & TODateTime.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture) & "#"
         ElseIf Me.isfilterApplied = True Then
             If Me.strQuery IsNot Nothing Then
                 ' The local strQuery shadows the field. Me. is needed to reuse the saved
@@ -795,6 +795,7 @@ Public Class AzureReportDisplay
                 Dim FilteredData As DataTable = New DataTable
                 Dim query As String = Nothing
                 Dim strEndDate As String = Nothing
+                Dim condition As String = Nothing
                 Dim selectedColumnName As String = ColumnCombo.SelectedItem.ToString()
                 Dim collection As MelteRio.AzureReportCollection = New MelteRio.AzureReportCollection()
                 collection.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
@@ -803,12 +804,14 @@ Public Class AzureReportDisplay
                     Modified_Date = ValuesCombo.SelectedItem
                     ' Date columns are compared as date literals wrapped in #, not as quoted
                     ' strings.
-                    query = "Select * from [" + Me.SelectedReportTablename + "] where [" + ColumnCombo.SelectedItem.ToString + "] = #" & ValuesCombo.SelectedItem & "#"
+                    condition = "[" + ColumnCombo.SelectedItem.ToString + "] = #" & ValuesCombo.SelectedItem & "#"
+                    query = "Select * from [" + Me.SelectedReportTablename + "] where " + condition
                     Modified_Date = Nothing
                 Else
                     ' Embedded single quotes are doubled so the value stays one string literal,
                     ' e.g. it's becomes 'it''s'.
-                    query = "Select * from [" + Me.SelectedReportTablename + "] where [" + ColumnCombo.SelectedItem.ToString + "] = '" + ValuesCombo.SelectedItem.ToString().Replace("'", "''") + "'"
+                    condition = "[" + ColumnCombo.SelectedItem.ToString + "] = '" + ValuesCombo.SelectedItem.ToString().Replace("'", "''") + "'"
+                    query = "Select * from [" + Me.SelectedReportTablename + "] where " + condition
                 End If
                 collection.GetTableUsingQuery(Me.SelectedReportTablename, query, FilteredData)
                 If Not FilteredData Is Nothing AndAlso FilteredData.Rows.Count > 0 Then
@@ -820,6 +823,7 @@ Public Class AzureReportDisplay
                     Me.grdReportData.DataSource = FilteredData
                     ' The quick filter selects every column, so the column marker is reset.
                     Me.customize.Text = "Add/Remove columns"
+                    Me.strQuery = condition
                     Me.isfilterApplied = True
 
                 Else
