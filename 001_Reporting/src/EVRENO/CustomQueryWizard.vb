@@ -93,7 +93,7 @@ Public Class CustomQueryWizard
         ' Steps are zero-based. CurrentStep 0 with MaxStep 3 gives "Step 1 of 4: ".
         strStepNum = "Step " & e.CurrentStep + 1 & " of " & e.MaxStep + 1 & ": "
 
-        BannerTitleLabel.Text = strStepNum & Space(1) & MyFormView.Title
+        If MyFormView IsNot Nothing Then BannerTitleLabel.Text = strStepNum & Space(1) & MyFormView.Title
 
         BannerDescriptionLabel.Text = e.BannerDescription
 
@@ -131,6 +131,7 @@ Public Class CustomQueryWizard
         Dim ManualQuerybyUser As String = String.Empty
         Dim strReportName As String = String.Empty
         Dim strObjectClassName As String = String.Empty
+        Dim blnSaved As Boolean = False
 
         Try
             ' When the current view refuses to finish, nothing is saved and the dialog stays open.
@@ -184,6 +185,7 @@ Public Class CustomQueryWizard
 
                         MsgBox("Custom query created successfully.", MsgBoxStyle.Information, "EVRENO")
                         RaiseEvent OnCustomReportSave(strObjectClassName, strObjectDisplayName, strReportName)
+                        blnSaved = True
                     End If
 
                 End If
@@ -208,11 +210,16 @@ Public Class CustomQueryWizard
 
                     MsgBox(Reporting.ReportFunctions.Quotes(strReportName) + " has been updated.", MsgBoxStyle.Information, "EVRENO")
                     RaiseEvent OnCustomReportSave(strObjectClassName, strObjectDisplayName, strReportName)
+                    blnSaved = True
                 End If
 
             End If
-            ' This is reached whenever no exception occurs, even when a save call returned False.
-            Me.DialogResult = Windows.Forms.DialogResult.OK
+            ' The dialog closes with OK only when the save calls succeeded; otherwise it stays open.
+            If blnSaved Then
+                Me.DialogResult = Windows.Forms.DialogResult.OK
+            Else
+                MsgBox("The custom query could not be saved.", MsgBoxStyle.Exclamation, "EVRENO")
+            End If
 
         Catch ex As Exception
             ' An exception skips setting DialogResult, so the form stays open after the error is
