@@ -379,11 +379,11 @@ Public Class PowerSearchSettings
     Public Property AccountsInfo() As Dictionary(Of String, ContainerInfo)
         Get
             ' Reading this property while the selection type is anything other than Specific
-            ' discards the stored dictionary for good. If the type later changes back to Specific,
-            ' the getter returns Nothing, not the earlier accounts. Callers must handle Nothing
+            ' returns Nothing. The stored dictionary is kept, so if the type later changes back to
+            ' Specific, the getter returns the earlier accounts. Callers must handle Nothing
             ' here, and must set AccountSelectionType before reading.
             If (Me._AccountSelectionType <> AccountsSelectionEnum.Specific) Then
-                _AccountsInfo = Nothing
+                Return Nothing
             End If
             Return _AccountsInfo
         End Get
