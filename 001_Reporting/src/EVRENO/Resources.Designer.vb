@@ -423,7 +423,7 @@ Namespace EVRENO
         '''</summary>
         Friend Shared ReadOnly Property Spinner() As System.Drawing.Bitmap
             Get
-                Dim obj As Object = ResourceManager.GetObject("s", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("Spinner", resourceCulture)
                 Return CType(obj,System.Drawing.Bitmap)
             End Get
         End Property
