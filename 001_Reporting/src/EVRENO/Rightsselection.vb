@@ -249,6 +249,7 @@ Public Class Rightsselection
         poWizardInit.PermissionAssignmentType = shortPermissionAssialmentType
         poWizardInit.SelectedPermissionsInfo = pCategorizedPermissionList
         poWizardInit.SelectedAceTypeInfo = pAceTypeList
+        LoadSettings()
         poWizardInit.strDCName = vstrDCName
         ' The connection values are written back from the fields that LoadSettings or FillView
         ' filled.
@@ -471,8 +472,8 @@ Public Class Rightsselection
             treBasicPermissions.Nodes.Clear()
             'Refresh and show the current general permissions
             If AdvancedRadioButton.Checked Or ExtendedRadioButton.Checked Or BasicRadioButton.Checked Then
-                BasicRadioButton.Checked = True
                 LoadSettings()
+                BasicRadioButton.Checked = True
                 ' If Basic was already checked, setting Checked does not raise CheckedChanged, so
                 ' the handler is called directly after LoadSettings has picked up the new DC and
                 ' database name.
