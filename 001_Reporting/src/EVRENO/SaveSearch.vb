@@ -117,9 +117,9 @@ Public Class SaveSearch
     ''' Set Search Params
     ''' </summary>
     Private Sub SetSearchParam()
-        ' Saving follows whether either box holds text, not the check box state. With both boxes
-        ' empty the search is marked unsaved and given a placeholder name.
-        If (SearchNameBox.Text <> String.Empty) OrElse (DescriptionBox.Text <> String.Empty) Then
+        ' Saving follows the check box state. With the box unticked the search is marked unsaved
+        ' and given a placeholder name.
+        If SaveCheckBox.Checked Then
             mIsSave = True
             mSearchName = SearchNameBox.Text.Trim
             mSearchDescription = DescriptionBox.Text.Trim
