@@ -354,6 +354,7 @@ ErrorHandler:
         Catch ex As Exception
             WriteToLog(strModuleName, "btnaddalll", ex.Message)
         Finally
+            Cursor = Cursors.Default
             objContainerInfo = Nothing
             objContainerInfoRetrievedObject = Nothing
 
