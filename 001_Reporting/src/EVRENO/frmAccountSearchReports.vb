@@ -13,6 +13,8 @@ Public Class frmAccountSearchReports
 
     Private CurrentClassName As String = "frmAccountSearchReports"
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     Private mstrUserName As String
     Private mstrPassWord As String
     Private mstrConnectionID As String
@@ -169,7 +171,9 @@ Public Class frmAccountSearchReports
         MyBase.OnLoad(e)
         mblnIsWindowDirty = False
         Me.Size = New System.Drawing.Size(750, 365)
-        Me.Icon = System.Drawing.Icon.FromHandle(CType(My.Forms.MainForm.img16by16.Images.Item("reportwindow"), System.Drawing.Bitmap).GetHicon)
+        Dim hIcon As IntPtr = CType(My.Forms.MainForm.img16by16.Images.Item("reportwindow"), System.Drawing.Bitmap).GetHicon
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
         Me.grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
         Me.ReportTextBox.Text = SelectedAccount.ToString
         Me.Text = "Accounts Search - " & mstrDomainName
@@ -492,7 +496,7 @@ Public Class frmAccountSearchReports
     Public Sub OpenCustomizeDialog()
         Dim objAccSearch As EVRENOManager60.AccountSearch
         Dim oCustomViewSelectionInfo As CustomSelectionInfo
-        Dim frmCustomizeView As frmCustomView
+        Dim frmCustomizeView As frmCustomView = Nothing
         Dim strReportID As String
         Dim strCustomSelectFieldSQL As String
         Dim strQueryFieldPart As String
@@ -559,6 +563,7 @@ Public Class frmAccountSearchReports
             StartupHelpers.WriteToLog(CurrentClassName, "OpenCustomizeDialog", ex.Message, 0, "", "")
             Exit Sub
         Finally
+            If frmCustomizeView IsNot Nothing Then frmCustomizeView.Dispose()
             oCustomViewSelectionInfo = Nothing
             objAccSearch = Nothing
         End Try
@@ -610,7 +615,7 @@ Public Class frmAccountSearchReports
     End Sub
 
     Private Sub FindValueBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FindValueBox.KeyPress
-        Dim KeyAscii As Short = CShort(Asc(e.KeyChar))
+        Dim KeyAscii As Integer = AscW(e.KeyChar)
         ' Enter (13) runs the find. Focus goes to the grid for the search and then back, so the
         ' user can type the next value at once.
         If KeyAscii = 13 Then
@@ -618,7 +623,7 @@ Public Class frmAccountSearchReports
             FindDataButton_Click(Me.FindDataButton, New System.EventArgs())
             FindValueBox.Focus()
         End If
-        e.KeyChar = Chr(KeyAscii)
+        e.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             e.Handled = True
         End If
