@@ -383,17 +383,17 @@ SetErrorHandler:
                     If row.Cells(0).Value.ToString.Contains("Modified") Then
                         strModifiedLabel = row.Cells(0).Value.ToString.Trim(New Char() {"]"c})
                         ' Drops the first 10 characters, the length of a "Modified [" prefix,
-                        ' which leaves the field list. For example, "Modified [Title,Phone]"
-                        ' becomes "Modified [Title,Phone" after the trim and then "Title,Phone".
+                        ' which leaves the field list. For example, "Modified [Title], [Phone]"
+                        ' becomes "Modified [Title], [Phone" after the trim and then "Title], [Phone",
+                        ' whose names are split at the commas and stripped of spaces and brackets.
                         strModifiedLabel = strModifiedLabel.Remove(0, 10)
-                        modifiedFields = strModifiedLabel.Split(",")
+                        modifiedFields = Array.ConvertAll(strModifiedLabel.Split(","c), Function(f As String) f.Trim().Trim(arrSplitBy))
 
                         For i = 1 To grdReportData.Columns.Count - 1
 
-                            ' This tests whether the header text occurs anywhere in the remaining
-                            ' list, so a header that is part of a longer field name is also
-                            ' coloured. Column 0 is never coloured because the loop starts at 1.
-                            If strModifiedLabel.Contains(grdReportData.Columns(i).HeaderText.ToString) Then
+                            ' This tests whether the header text equals one of the listed field
+                            ' names. Column 0 is never coloured because the loop starts at 1.
+                            If Array.IndexOf(modifiedFields, grdReportData.Columns(i).HeaderText.ToString) >= 0 Then
                                 row.Cells(grdReportData.Columns(i).HeaderText).Style.BackColor = Color.Pink
                             End If
                         Next
@@ -508,13 +508,13 @@ SetErrorHandler:
     End Sub
 
     Private Sub tbrfindvalue_Keypress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles FindValueTextBox.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         If KeyAscii = System.Windows.Forms.Keys.Return Then
             grdReportData.Focus()
             FindData_Click(FindDataButton, New System.EventArgs)
             FindValueTextBox.Focus()
         End If
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
