@@ -224,12 +224,12 @@ Public Class frmCustomPowerSearch
                         If lblnValueReturned2 Then
                             ' Containers are fetched for every scope except "Entire domain",
                             ' compared without regard to case. Accounts are fetched only for
-                            ' account selection mode 2. The account result overwrites the
-                            ' container result in lblnValueReturned2.
+                            ' account selection mode 2, and only while the container result in
+                            ' lblnValueReturned2 is still True.
                             If String.Compare(m_newStrBaseInfo, "Entire domain", True) <> 0 Then
                                 lblnValueReturned2 = GetContainerInfo(strReportName, lcolContainsInfo)
                             End If
-                            If accountMode = CType(2, AccountsSelectionEnum) Then
+                            If lblnValueReturned2 AndAlso accountMode = CType(2, AccountsSelectionEnum) Then
                                 lblnValueReturned2 = GetAccountInfo(strReportName, lDic_SelectedAccounts)
                             End If
                         End If
@@ -758,6 +758,7 @@ Public Class frmCustomPowerSearch
                                 objFrmPowerSearch.WizardMode = CType(1, WizardEditModeEnum)
                                 objFrmPowerSearch.ReportNameoForEditMode = strReportName
                                 objFrmPowerSearch.ShowDialog()
+                                objFrmPowerSearch.Dispose()
                                 objFrmPowerSearch = Nothing
                                 objCustomPS = Nothing
                                 ' The report is reselected by its list key, which is the report
