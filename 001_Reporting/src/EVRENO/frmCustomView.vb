@@ -60,7 +60,7 @@ Partial Public Class frmCustomView
 
         index1 = 0
 
-        ' Each saved field, in saved order, is moved to position a and checked, so saved fields
+        ' Each saved field found, in saved order, is moved to the next position and checked, so saved fields
         ' lead the list in their saved order and the rest follow unchecked. Names match
         ' case-insensitively.
         For a = index1 To UBound(val)
@@ -69,8 +69,9 @@ Partial Public Class frmCustomView
                 If tmpstrval = LCase(dd.Items.Item(s).ToString()) Then
                     objValue = dd.Items.Item(s)
                     LstFields.Items.RemoveAt(s)
-                    LstFields.Items.Insert(a, objValue)
-                    dd.SetItemChecked(a, True)
+                    LstFields.Items.Insert(index1, objValue)
+                    dd.SetItemChecked(index1, True)
+                    index1 = index1 + 1
                 End If
             Next 'for AllFields collections
         Next 'for selected fields
