@@ -119,6 +119,10 @@ Public Class frmLastLogonThresh
                 Dim defaultDurationValue As Integer
                 Dim defaultDurationDenomination As Common.DurationEnum
                 PopulateDurationValue(defaultDurationValue, defaultDurationDenomination)
+                If defaultDurationValue = 0 Then
+                    Global.System.Windows.Forms.MessageBox.Show("Select a threshold value.", "EVRENO", MessageBoxButtons.OK, MessageBoxIcon.Information)
+                    Return False
+                End If
                 RaiseEvent OkButtonPressed(defaultDurationValue, defaultDurationDenomination)
                 Return True
             End If
