@@ -135,9 +135,10 @@ Public Class frmPermissiondlg
             Worker.WorkerReportsProgress = True
             CollectPermission()
         Catch objException
-            ' The exception is logged and swallowed, so mblnResult stays False and e.Error in
-            ' RunWorkerCompleted is Nothing.
+            ' The exception is logged and rethrown, so mblnResult stays False and e.Error in
+            ' RunWorkerCompleted carries it.
             WriteToLog(mstrModuleName, strSubName, objException.Message, 0, "", "")
+            Throw
         End Try
     End Sub
     ''' <summary>
