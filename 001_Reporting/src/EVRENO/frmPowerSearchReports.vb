@@ -7,6 +7,7 @@ Public Class frmPowerSearchReports
 
 #Region "Module Level Variables"
     Private MODULE_NAME As String = "frmPowerSearchReports"
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
     Private m_strUserName As String
     Private m_strPassWord As String
     Private m_strDomainName As String
@@ -77,7 +78,7 @@ Public Class frmPowerSearchReports
 
         End Get
         Set(ByVal value As String)
-            If String.IsNullOrEmpty(m_ReportName) Then m_ReportName = "New search(unsaved)"
+            If String.IsNullOrEmpty(value) Then value = "New search(unsaved)"
 
             m_ReportName = value
 
@@ -317,7 +318,9 @@ Public Class frmPowerSearchReports
         m_blnIsReportsLoaded = False
         Me.Size = New Size(750, 365)
         Reportpicture = CType(MyServices.Forms.MainForm.img16by16.Images.Item("reportwindow"), Bitmap)
-        Me.Icon = System.Drawing.Icon.FromHandle(Reportpicture.GetHicon)
+        Dim hIcon As IntPtr = Reportpicture.GetHicon
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
         grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
 
         ReportNameBox.Text = CurrentReportName
@@ -475,6 +478,7 @@ Public Class frmPowerSearchReports
 
         'If the Advanced Filter panel is not used, then remove the previously executed filters
         If Not AdvancedFilterPanel.Visible Then Call CleanupReportInfoCollection(m_colReportInfoItems)
+        If m_colReportInfoItems Is Nothing Then m_colReportInfoItems = New Collection
 
         'INVALIDATE THE MDI TOOLBAR SO THAT ALL ITS BUTTONS ARE IN A
         'STATE OF [DISTURBANCE]
@@ -1790,7 +1794,7 @@ Public Class frmPowerSearchReports
     End Sub
 
     Private Sub FindValueBox_KeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles FindValueBox.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         ' Enter is 13 in both KeyAscii and Keys. Focus goes to the grid for the search and then
         ' back to the box for the next entry.
         If KeyAscii = System.Windows.Forms.Keys.Enter Then
@@ -1800,7 +1804,7 @@ Public Class frmPowerSearchReports
             FindValueBox.Focus()
         End If
 
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
@@ -1927,9 +1931,9 @@ Public Class frmPowerSearchReports
                 Call ReportFunctions.FillDGridEx(grdReportData, strQuery, ReportDataBasePath, "PowerSearch", DataGridViewColumnSortMode.Automatic, False)
 
                 ' Captured before the combos are cleared so the quick filter selections can be put
-                ' back after the reload.
-                selFieldcombItemTxt = cboField.Items.Item(cboField.SelectedIndex).ToString
-                selFieldOperatorItemTxt = cboOperator.Items.Item(cboOperator.SelectedIndex).ToString
+                ' back after the reload. A combo with no selected item gives an empty string.
+                selFieldcombItemTxt = If(cboField.SelectedIndex >= 0, cboField.Items.Item(cboField.SelectedIndex).ToString, String.Empty)
+                selFieldOperatorItemTxt = If(cboOperator.SelectedIndex >= 0, cboOperator.Items.Item(cboOperator.SelectedIndex).ToString, String.Empty)
                 selFieldValueTxt = txtValue.Text
 
                 cboField.Items.Clear()
@@ -1949,7 +1953,7 @@ Public Class frmPowerSearchReports
 
                 If cboField.Items.Count > 0 AndAlso Not String.IsNullOrEmpty(selFieldcombItemTxt) Then
                     cboField.Text = selFieldcombItemTxt
-                    cboOperator.SelectedText = selFieldOperatorItemTxt
+                    cboOperator.Text = selFieldOperatorItemTxt
                     txtValue.Text = selFieldValueTxt
                 End If
 
