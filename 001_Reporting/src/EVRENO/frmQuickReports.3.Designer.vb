@@ -117,7 +117,7 @@ Partial Class frmQuickReports
             Return filterName
         End Get
         Set(ByVal value As String)
-            _reportFolderPath = value
+            cboAdvancedFilters.Text = value
         End Set
     End Property
 
