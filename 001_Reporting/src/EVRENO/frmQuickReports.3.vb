@@ -55,6 +55,7 @@ Partial Public Class frmQuickReports
         objForm = New frmCustomView
         objForm.CustomViewSelectionInfo = objCustomViewInfo
         objForm.ShowDialog(My.Forms.MainForm)
+        objForm.Dispose()
 
         If objCustomViewInfo.IsDirty Then
             strOrignialQuery = ReportViewerSQLQuery
@@ -83,10 +84,9 @@ Partial Public Class frmQuickReports
             FillDGridEx(grdReportData, strNewQuery, GridSortKey, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
 
             ' The filter choice is read before the combos are cleared and reloaded, so it can be
-            ' put back afterwards. Both combos must have a selected item here, because a
-            ' SelectedIndex of -1 would throw.
-            Dim strTempFieldText As String = cboField.Items(cboField.SelectedIndex).ToString()
-            Dim strTempOperatorText As String = cboOperator.Items(cboOperator.SelectedIndex).ToString()
+            ' put back afterwards. A combo with no selected item gives an empty string.
+            Dim strTempFieldText As String = If(cboField.SelectedIndex >= 0, cboField.Items(cboField.SelectedIndex).ToString(), String.Empty)
+            Dim strTempOperatorText As String = If(cboOperator.SelectedIndex >= 0, cboOperator.Items(cboOperator.SelectedIndex).ToString(), String.Empty)
             Dim strTempValueText As String = txtValue.Text
 
             cboField.Items.Clear()
@@ -102,7 +102,7 @@ Partial Public Class frmQuickReports
             UpdateAdvancedFilterState(Not IsDataLocked)
             If cboField.Items.Count > 0 AndAlso Not String.IsNullOrEmpty(strTempFieldText) Then
                 cboField.Text = strTempFieldText
-                cboOperator.SelectedText = strTempOperatorText
+                cboOperator.Text = strTempOperatorText
                 txtValue.Text = strTempValueText
             End If
 
@@ -170,15 +170,15 @@ Partial Public Class frmQuickReports
     End Sub
 
     Private Sub HandleFindKeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles QuickFilterTextBox.KeyPress
-        Dim ikey As Short
-        ikey = Asc(e.KeyChar)
+        Dim ikey As Integer
+        ikey = AscW(e.KeyChar)
         ' 13 is Enter. Focus moves to the grid for the search and then returns to the text box.
         If ikey = 13 Then
             grdReportData.Focus()
             HandleFindButtonClick(Me.OptionsButton, New System.EventArgs())
             QuickFilterTextBox.Focus()
         End If
-        e.KeyChar = Chr(ikey)
+        e.KeyChar = ChrW(ikey)
         ' A NUL character is marked handled so it does not reach the box.
         If ikey = 0 Then
             e.Handled = True
@@ -236,8 +236,8 @@ Partial Public Class frmQuickReports
                 newQueryNode.ContextMenuStrip = GridContextMenu
             End If
 
-            frmCusomQueryWizard.Dispose()
         End If
+        frmCusomQueryWizard.Dispose()
 
 
     End Sub
@@ -305,6 +305,10 @@ Partial Public Class frmQuickReports
 
         Catch ex As Exception
             ' Errors are shown to the user here, while the rename writes them to the log instead.
+            If Not oDB Is Nothing Then
+                If oDB.State Then oDB.Close()
+                oDB = Nothing
+            End If
             MsgBox(ex.Message)
             DeleteCustomQueryFromDB = False
         End Try
