@@ -136,7 +136,7 @@ Public Class frmSelectObjects
 				blnIsValid = ReportFunctions.IsValidInput(Me.UserNameBox.Text)
 				If blnIsValid = True Then
 					m_UserName = Me.UserNameBox.Text.Trim
-					m_Password = Me.PasswordBox.Text.Trim
+					m_Password = Me.PasswordBox.Text
 				Else
 					MessageBox.Show("Enter a valid user name in Domain\User format.")
                     Exit Sub
@@ -251,8 +251,18 @@ Public Class frmSelectObjects
     ''' <summary>
     ''' OK is enabled only while at least one object type is checked.
     ''' </summary>
-    Private Sub chklstboxObjects_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ObjectsListBox.SelectedIndexChanged
-        If ObjectsListBox.CheckedItems.Count = 0 Then
+    Private Sub chklstboxObjects_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ObjectsListBox.SelectedIndexChanged, ObjectsListBox.ItemCheck
+        Dim intCheckedCount As Integer = ObjectsListBox.CheckedItems.Count
+        ' ItemCheck is raised before the new state is applied, so count it here.
+        If TypeOf e Is ItemCheckEventArgs Then
+            Dim itemArgs As ItemCheckEventArgs = DirectCast(e, ItemCheckEventArgs)
+            If itemArgs.CurrentValue = CheckState.Unchecked AndAlso itemArgs.NewValue <> CheckState.Unchecked Then
+                intCheckedCount += 1
+            ElseIf itemArgs.CurrentValue <> CheckState.Unchecked AndAlso itemArgs.NewValue = CheckState.Unchecked Then
+                intCheckedCount -= 1
+            End If
+        End If
+        If intCheckedCount = 0 Then
             btnOK.Enabled = False
         Else
             btnOK.Enabled = True
