@@ -67,8 +67,8 @@ Public Class frmUserProfile
             'If function returns TRUE, Get UserName and Password, from Respective TextBoxes 
             '
             Str_UserName = UserNameBox.Text.Trim
-            ' The password is trimmed, so leading and trailing spaces are never stored.
-            Str_Password = PasswordBox.Text.Trim
+            ' The password is stored exactly as typed, including leading and trailing spaces.
+            Str_Password = PasswordBox.Text
             Try
                 ' Only domain-password entries are checked, so a stored credential of another type
                 ' with this name does not block the add.
@@ -88,8 +88,10 @@ Public Class frmUserProfile
                     Exit Sub
                 End If
             Catch objErr
-                ' Failures are only logged; no message is shown and the dialog stays open.
+                ' Failures are logged and reported to the user; the dialog stays open.
                 Reporting.StartupHelpers.WriteToLog(Err.Number, objErr.Message, strModName, "cmdOK_Click", "")
+                MessageBox.Show(String.Concat("Unable to add new profile: ", objErr.Message), "New Profile", _
+                                     MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         Else
             Exit Sub
@@ -122,9 +124,9 @@ Public Class frmUserProfile
             End If
             Return False
         Else
-            ' The trimmed texts are compared case-sensitively, so "Pass1" and "pass1" count as
+            ' The texts are compared as typed and case-sensitively, so "Pass1" and "pass1" count as
             ' different.
-            If String.Compare(PasswordBox.Text.Trim, ConfirmPasswordBox.Text.Trim, False, CultureInfo.InvariantCulture) <> 0 Then
+            If String.Compare(PasswordBox.Text, ConfirmPasswordBox.Text, False, CultureInfo.InvariantCulture) <> 0 Then
                 MessageBox.Show("Password and confirm password must be same", "New Profile", _
                          MessageBoxButtons.OK, MessageBoxIcon.Information)
                 If PasswordBox.CanFocus Then
