@@ -508,7 +508,7 @@ Public Class frmViewBuiltinReport
 
         End If
 
-        If mstrSelectedAccountName = cstrStep5Title Then
+        If mintCurrentStep = mintTotalSteps Then
             objSelectedItem = Nothing
             objSelectedItem = lvwSelectedFields.Items.Item(LCase(strMandatoryObjFieldName))
 
@@ -1433,7 +1433,7 @@ GoToBrowseContainerClickError:
 
                             shtSelectedDomain = True
 
-                        ElseIf Not (LCase(mstrSelectedDcName) = LCase(objDomainSelectionInfo.UserName)) Then
+                        ElseIf Not (LCase(mstrLocalUserName) = LCase(objDomainSelectionInfo.UserName)) Then
 
                             shtSelectedDomain = True
 
