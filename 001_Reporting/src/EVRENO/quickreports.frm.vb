@@ -121,6 +121,7 @@ Partial Public Class frmQuickReports
                     polFilter = New FilterEditorForm
                     polFilter.gAdvFilterInfo = udUserDefinedFilterInfoClass
                     polFilter.ShowDialog()
+                    polFilter.Dispose()
                     If udUserDefinedFilterInfoClass.IsDirty Then
                         If LCase(udUserDefinedFilterInfoClass.FilterName) <> LCase("__@EVRENOVolatileFilter@__") Then
                             LoadSavedFilters(cboAdvancedFilters)
@@ -147,6 +148,7 @@ Partial Public Class frmQuickReports
                                 polFilter = New FilterEditorForm
                                 polFilter.gAdvFilterInfo = udUserDefinedFilterInfoClass
                                 polFilter.ShowDialog()
+                                polFilter.Dispose()
                                 If udUserDefinedFilterInfoClass.IsDirty Then
                                     If LCase(cboAdvancedFilters.Text) <> LCase(udUserDefinedFilterInfoClass.FilterName) Then
                                         LoadSavedFilters(cboAdvancedFilters)
@@ -165,7 +167,7 @@ Partial Public Class frmQuickReports
 
             Case "deletefilter"
                 Cursor.Current = Cursors.Default
-                If GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
+                If cboAdvancedFilters.Items.Count > 0 AndAlso GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objSavedFilter = New SavedFilterManager
                     objSavedFilter.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
                     objSavedFilter.GetSavedFilterType(cboAdvancedFilters.Text, udUserDefinedFilterInfoClass.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, ReportTypeEnum.ReportTypeObjectQuickReports, udObjectFilterType)
@@ -303,13 +305,13 @@ Partial Public Class frmQuickReports
     End Sub
 
     Private Sub OnFilterKeyPress(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtValue.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         If KeyAscii = 13 Then
             grdReportData.Focus()
             ApplyQuickFilter(cmdApplyQuickFilter, New System.EventArgs())
             txtValue.Focus()
         End If
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
@@ -330,6 +332,9 @@ Partial Public Class frmQuickReports
             Case "Refreshdata"
 
                 CollectData(True)
+
+            Case "Preview"
+                ExportOrPrintCurrentReport(tsButton.Name)
 
             Case "Export"
                 ExportOrEmailCurrentReport(tsButton.Name)
