@@ -150,7 +150,7 @@ Partial Class ObjectSelectionView
         End If
 
 
-        If String.IsNullOrEmpty(txtReportName.Text) Then
+        If String.IsNullOrEmpty(Trim(txtReportName.Text)) Then
             ShowToolTip("The custom query name cannot be empty", txtReportName, "EVRENO", ToolTipIcon.Warning)
             ShowToolTip("The custom query name cannot be empty", txtReportName, "EVRENO", ToolTipIcon.Warning)
             Return False
@@ -354,6 +354,15 @@ Partial Class ObjectSelectionView
         Catch ex As Exception
 
             StartupHelpers.WriteToLog(Err.Number, Err.Description, ModuleName, "LoadSelectedValues", "")
+        Finally
+            If Not objRecordset Is Nothing Then
+                If objRecordset.State Then objRecordset.Close()
+                objRecordset = Nothing
+            End If
+            If Not objConnection Is Nothing Then
+                If objConnection.State Then objConnection.Close()
+                objConnection = Nothing
+            End If
         End Try
     End Sub
 
