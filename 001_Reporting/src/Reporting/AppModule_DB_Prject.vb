@@ -322,7 +322,7 @@ Friend Class ReportDataSource
             Call ReportFunctions.CloseConnection(objCon)
         End If
         fields = Nothing
-        blnRetVal = True
+        blnRetVal = blnStatus
         If Not (objReport Is Nothing) Then
             Call ReportFunctions.CloseConnection(objReport)
         End If
