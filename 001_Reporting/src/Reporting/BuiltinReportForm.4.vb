@@ -247,7 +247,7 @@ Partial Friend Class BuiltinReportForm
 
                 Cursor.Current = Cursors.Default
                 Dim filterManager As SavedFilterManager
-                If (Compatibility.VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0) Then
+                If cboAdvancedFilters.Items.Count > 0 AndAlso (Compatibility.VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0) Then
                     filterManager = New SavedFilterManager()
                     filterManager.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, EVRENOManager60.Support.Common.CurrentPath(""))
 
