@@ -447,7 +447,7 @@ eH_Error:
 
                     If lngTreeviewIndex = 0 Then
                         If (String.IsNullOrEmpty(strLowerFieldName)) = False Then
-                            lngTreeviewIndex = CShort(lngTreeviewIndex = tvwAvailableFields.Nodes.Find("tab-" & LCase(strTabName), True)(0).Nodes(LCase(strLowerFieldName)).Index)
+                            lngTreeviewIndex = CShort(tvwAvailableFields.Nodes.Find("tab-" & LCase(strTabName), True)(0).Nodes(LCase(strLowerFieldName)).Index)
                             If Not (lngTreeviewIndex < 0) Then
                                 lngTreeviewIndex = lngTreeviewIndex - 1
                             End If
