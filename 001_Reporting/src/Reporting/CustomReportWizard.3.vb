@@ -21,6 +21,7 @@ Partial Friend Class CustomReportWizard
         Dim vADTableNames As Object
         Dim asFields As List(Of AttributeInfo)
         Dim sFilterCriteriaName As String
+        Dim bSaved As Boolean
 
         On Error GoTo ErrProcess
 
@@ -105,6 +106,7 @@ Partial Friend Class CustomReportWizard
                             ReportFunctions.SaveReportCriteria(_connectionSettings)
                         End If
                         ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
+                        bSaved = True
                         MsgBox("Custom report created successfully.", 64, "EVRENO")
                         RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                     End If
@@ -120,12 +122,17 @@ Partial Friend Class CustomReportWizard
                     ' happens after the criteria were already saved above.
                     If String.IsNullOrEmpty(txtReportCriteria.Text) Then sFilterCriteriaName = String.Empty
                     ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
+                    bSaved = True
                     MsgBox(ReportFunctions.Quotes(sReportName) & " has been updated.", 64, "EVRENO")
                     RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                 End If
             End If
             Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
             ReportConstants.LockWindowUpdate(0)
+            If Not bSaved Then
+                MsgBox("The custom report could not be saved.", 48, "EVRENO")
+                Exit Sub
+            End If
             ' The form only closes from here. Every validation failure above exits earlier and
             ' leaves the wizard open for correction.
             Me.Close()
