@@ -36,8 +36,8 @@ Partial Friend Class CustomReportWizard
                 Dim objFieldInfo As ObjectSelectionInfo
 
                 ' Same lowercase "object-tab" key that AddTabInfoToCollection stores under. The
-                ' parts are not trimmed here, so padded names will not find the entry.
-                strKey = LCase(strADObjectName & "-" & strTabName)
+                ' parts are trimmed the same way, so padded names find the entry.
+                strKey = LCase(strADObjectName.Trim & "-" & strTabName.Trim)
 
                 Err.Clear()
                 ' Collection.Item raises an error for an unknown key, so Err.Number stands in for
@@ -180,8 +180,9 @@ ErrHandler:
                         objFieldInfo.TabName = strTabName
                         objFieldInfo.TabID = strTabID
                         objFieldInfo.TableName = strTableName
+                        Err.Clear()
                         Call colFieldsInfo.Add(objFieldInfo, strKey)
-                        bIsRecordAdded = True
+                        bIsRecordAdded = (Err.Number = 0)
                     End If
                 End If
 
@@ -220,7 +221,7 @@ ErrHandler:
             Dim strKey As String
             Dim objTabInfo As TableSelectionInfo
 
-            strKey = LCase(strADObjectName & "-" & strTabName)
+            strKey = LCase(strADObjectName.Trim & "-" & strTabName.Trim)
 
             Err.Clear()
             objTabInfo = colTabsInfo.Item(strKey)
@@ -421,6 +422,7 @@ ErrHandler:
                     End If
 
 
+                    Dim bIsFieldsListSaved As Boolean = bIsSaved
                     If Not colDynamicReports Is Nothing Then
                         ' Reset so the result also depends on the dynamic attributes being
                         ' written.
@@ -442,13 +444,13 @@ ErrHandler:
                             Next
 
                             Call ReportFunctions.CloseRecordset(objRS, True)
-                            bIsSaved = True
+                            bIsSaved = bIsFieldsListSaved
 
                         End If
                     Else
-                        ' With no dynamic attributes, the result is True even when the fields-list
-                        ' row was not written.
-                        bIsSaved = True
+                        ' With no dynamic attributes, the result is whether the fields-list row
+                        ' was written.
+                        bIsSaved = bIsFieldsListSaved
                     End If
                     Call ReportFunctions.CloseConnection(objConn)
 
