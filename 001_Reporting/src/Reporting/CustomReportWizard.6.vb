@@ -139,6 +139,7 @@ Partial Friend Class CustomReportWizard
         frmDomainSelection.TvwADReportConfiguration.Nodes.Remove(frmDomainSelection.TvwADReportConfiguration.Nodes("ProfileManager"))
 
         frmDomainSelection.ShowDialog()
+        frmDomainSelection.Dispose()
 
         frmDomainSelection = Nothing
         ctlDomain = Nothing
@@ -612,9 +613,9 @@ Partial Friend Class CustomReportWizard
             ' field's. When it is Nothing, no later field is left, so the field is appended at the
             ' end.
             If nodNewNode IsNot Nothing Then
-                'Changed the index of inserting the node from current node index to current node index - 1,insert before the next 
+                'Insert at the index of the next node, so the field goes just before the next
                 'node index which is greater than the deleted node index in the treenode
-                nodCurrentParentNode.Nodes.Insert(nodNewNode.Index - 1, objAttributeField.LDAPName, lstLvwItem.Text, "field", "field")
+                nodCurrentParentNode.Nodes.Insert(nodNewNode.Index, objAttributeField.LDAPName, lstLvwItem.Text, "field", "field")
             Else
                 'First node to be inserted in the parent Node as a child Node
                 nodCurrentParentNode.Nodes.Add(objAttributeField.LDAPName, lstLvwItem.Text, "field", "field")
