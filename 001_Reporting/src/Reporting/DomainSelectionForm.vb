@@ -2,6 +2,8 @@ Namespace Reporting
 Friend Class DomainSelectionForm
     Inherits System.Windows.Forms.Form
 
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
+
 #Region "Constants"
 
     Private Const FORM_SIZE_MAX As Short = 4020
@@ -338,9 +340,8 @@ handler:
                 'Note: ProfileManager control handles the domain-username parsing, so no validity check is required here.
                 account = account & "\" & Mid(Trim(UserNameComboBox.Text), (InStr(Trim(UserNameComboBox.Text), "\") + 1))
             End If
-            ' Leading and trailing spaces are removed from the password before it is stored in the
-            ' selection object and saved.
-            password = Trim(txtPassword.Text)
+            ' The password is stored in the selection object and saved exactly as typed.
+            password = txtPassword.Text
             selectionObject.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser
         Else
             selectionObject.UserName = String.Empty
@@ -373,7 +374,7 @@ handler:
         ' and return the object through the object variable.
         If selectionObject.IsDomainSelectionValid Then
             ' Credentials are saved only after the selection proved valid, using the trimmed user
-            ' name and password stored on selectionObject.
+            ' name and the password stored on selectionObject.
             If SaveCheckBox.Checked Then SaveCredentials(selectionObject.UserName, selectionObject.AuthInfo)
             domainName = selectionObject.DomainName
             ' All DC names come with a domain name except when the DC name is
@@ -467,7 +468,7 @@ ErrorHandler:
             End If
             ' This relies on LoadDomainList having selected index 0 whenever the domain combo has
             ' items.
-            If (String.Compare(SELECT_DOMAIN, cboDomain.SelectedItem.ToString) = 0) AndAlso String.IsNullOrEmpty(txtSpecifiedDCName.Text) Then
+            If (cboDomain.SelectedItem Is Nothing OrElse String.Compare(SELECT_DOMAIN, cboDomain.SelectedItem.ToString) = 0) AndAlso String.IsNullOrEmpty(txtSpecifiedDCName.Text) Then
                 cmdOK.Enabled = False
             Else
                 cmdOK.Enabled = True
@@ -531,7 +532,9 @@ ErrorHandler:
 
     Private Sub frmDomainSelection_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim UsrFrmIcon As System.Drawing.Bitmap = MainForm.img16by16.Images("computers")
-        Me.Icon = System.Drawing.Icon.FromHandle(UsrFrmIcon.GetHicon)
+        Dim hIcon As IntPtr = UsrFrmIcon.GetHicon
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
+        DestroyIcon(hIcon)
 
         ' Initialize 
         isActivated = False
