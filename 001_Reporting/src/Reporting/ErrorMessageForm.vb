@@ -148,21 +148,21 @@ err_Renamed:
                         lbltext.Height = VB6.TwipsToPixelsY(15)
                         grdError.RowCount = grdError.RowCount + 1
                         grdError.Rows(grdError.RowCount - 1).Cells(0).Value = objSrc("TargetHost").value
-                        lbltext.Width = VB6.TwipsToPixelsX(grdError.Columns(0).Width)
+                        lbltext.Width = grdError.Columns(0).Width
                         lbltext.Text = objSrc("TargetHost").value
                         ' strNewLen is reset to 0 for each row, so the first cell sets it and each
                         ' later cell can only raise it. With label heights of 240, 240 and 480,
-                        ' the row gets 480 + 17 = 497.
+                        ' the row gets 480 twips in pixels + 17.
                         strNewLen = IIf(strNewLen = 0, VB6.PixelsToTwipsY(lbltext.Height), IIf(strNewLen < VB6.PixelsToTwipsY(lbltext.Height), VB6.PixelsToTwipsY(lbltext.Height), strNewLen))
                         grdError.Rows(grdError.RowCount - 1).Cells(1).Value = objSrc("ErrorItemName").value
-                        lbltext.Width = VB6.TwipsToPixelsX(grdError.Columns(1).Width)
+                        lbltext.Width = grdError.Columns(1).Width
                         lbltext.Text = objSrc("ErrorItemName").value
                         strNewLen = IIf(strNewLen = 0, VB6.PixelsToTwipsY(lbltext.Height), IIf(strNewLen < VB6.PixelsToTwipsY(lbltext.Height), VB6.PixelsToTwipsY(lbltext.Height), strNewLen))
                         grdError.Rows(grdError.RowCount - 1).Cells(2).Value = objSrc("ErrorMessage").value
-                        lbltext.Width = VB6.TwipsToPixelsX(grdError.Columns(2).Width)
+                        lbltext.Width = grdError.Columns(2).Width
                         lbltext.Text = objSrc("ErrorMessage").value
                         strNewLen = IIf(strNewLen = 0, VB6.PixelsToTwipsY(lbltext.Height), IIf(strNewLen < VB6.PixelsToTwipsY(lbltext.Height), VB6.PixelsToTwipsY(lbltext.Height), strNewLen))
-                        grdError.Rows(grdError.RowCount - 1).Height = strNewLen + 13 + 4
+                        grdError.Rows(grdError.RowCount - 1).Height = CInt(VB6.TwipsToPixelsY(strNewLen)) + 13 + 4
                         objSrc.MoveNext()
                     Loop
                 End If
@@ -258,8 +258,9 @@ err_Renamed:
                 LoadErrorInfo(gobjReportInfo.HostName, strReportID, gobjReportInfo.ReportDatabaseName, blnDONotDeleteTheExistingRows, gobjReportInfo.DomainName)
             Next
             strReportID = gobjReportInfo.ReportID
-            ' This final call for the report's own ID passes no domain name and reuses the flag
-            ' left by the loop.
+            blnDONotDeleteTheExistingRows = blnRowsLoaded
+            ' This final call for the report's own ID passes no domain name and keeps any rows
+            ' already loaded.
             LoadErrorInfo(gobjReportInfo.HostName, strReportID, gobjReportInfo.ReportDatabaseName, blnDONotDeleteTheExistingRows)
         End If
     End Sub
