@@ -343,7 +343,7 @@ Friend Class FieldSelectionView
                     Me.lvwSelectedFields.Items.RemoveAt(iRemovedFieldListViewPosZBO)
                     If Me.lvwSelectedFields.Items.Count <> 0 Then
                         'Select appropriate field and ensure that item is visible
-                        If Me.lvwSelectedFields.Items.Count > 1 And (iRemovedFieldListViewPosZBO - 1) >= 0 And iRemovedFieldListViewPosZBO <= Me.lvwSelectedFields.Items.Count Then
+                        If Me.lvwSelectedFields.Items.Count >= 1 And (iRemovedFieldListViewPosZBO - 1) >= 0 And iRemovedFieldListViewPosZBO <= Me.lvwSelectedFields.Items.Count Then
                             Me.lvwSelectedFields.Items.Item(iRemovedFieldListViewPosZBO - 1).Selected = True
                             Me.lvwSelectedFields.SelectedItems.Item(0).EnsureVisible()
                         Else
@@ -484,6 +484,7 @@ ErrorHandler:
                     If (ReportFunctions.OpenRecordSet(varRsMain, "SELECT [Custom Query Name], [Tab Name], [Field Name] FROM [tblCustomQueryDetails] WHERE [Custom Query Name] = " & ReportFunctions.Quotes(strCustomReportName) & " ORDER BY [Sno]", iniConn, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True)) Then
 
                         While Not varRsMain.EOF
+                          Try
                             Err.Clear()
                             ' The tab node is only looked up again when the tab changes between
                             ' rows.
@@ -504,6 +505,9 @@ ErrorHandler:
                                 ' selectedFieldsCollection.
                                 If (Err.Number = 0) Then cmdAddField_Click(AddFieldButton, New System.EventArgs())
                             End If
+                          Catch ex As System.Exception
+                            StartupHelpers.WriteToLog(Err.Number, Err.Description, "FieldSelection", "LoadCustomReportFields", "")
+                          End Try
                             varRsMain.MoveNext()
                         End While
                         ' Close database...
