@@ -21,6 +21,7 @@ Friend Class FilterEditorForm
     ''' </summary>
     Private mObjectIsDirty As Boolean
     Private mTableChanging As Boolean
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
 	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
 		MyBase.New()
@@ -206,7 +207,9 @@ LocalError:
         ' The icon is taken from the "filter" image of the main MDI form, so that form's image
         ' list must already exist.
         p = CType(My.Forms.MainForm.img16by16.Images.Item("filter"), Bitmap)
-        Me.Icon = System.Drawing.Icon.FromHandle(p.GetHicon())
+        Dim hIcon As IntPtr = p.GetHicon()
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
+        DestroyIcon(hIcon)
         lblBanner.Text = BannerText
         mLoaded = False
         If gAdvFilterInfo.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit Then
@@ -406,7 +409,7 @@ LocalError:
     ''' <summary>
     ''' Counts only the brackets that lead a condition (after its joiner) or close it, and compares
     ''' the totals, not their order. An empty list passes. A condition whose text, after the joiner
-    ''' and leading brackets, starts with AND or OR fails the check, and scanning stops at the first
+    ''' and leading brackets, starts with an AND or OR joiner fails the check, and scanning stops at the first
     ''' such line.
     ''' </summary>
     Public Function IsValidFilter() As Boolean
@@ -426,9 +429,9 @@ LocalError:
                     sCriteria = Mid(sCriteria, 2)
                 Loop
 
-                If Strings.Left(sCriteria, 3) = "AND" Then
+                If Strings.Left(sCriteria, 4) = "AND " Then
                     bOrANDFound = True
-                ElseIf Strings.Left(sCriteria, 2) = "OR" Then
+                ElseIf Strings.Left(sCriteria, 3) = "OR " Then
                     bOrANDFound = True
                 End If
 
@@ -453,10 +456,10 @@ LocalError:
 
     Private Sub txtFilterName_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtFilterName.KeyPress
         'The "|" character is not allowed in a filter name.
-        Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         ' Setting the character to Chr(0) and marking it handled swallows the keystroke.
         If KeyAscii = 124 Then KeyAscii = 0
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then eventArgs.Handled = True
     End Sub
 
