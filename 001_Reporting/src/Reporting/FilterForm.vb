@@ -78,7 +78,7 @@ Partial Friend Class FilterForm
                         If Not String.IsNullOrEmpty(Trim(ValueBox.Text)) Then
                             ValueText = IsDate(Trim(ValueBox.Text))
                             If ValueText = True Then
-                                strCondition = strCondition & "#" & ValueBox.Text & "#"
+                                strCondition = strCondition & "#" & CDate(Trim(ValueBox.Text)).ToString("MM/dd/yyyy HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture) & "#"
                             Else
                                 MsgBox("Select a valid date.", MsgBoxStyle.Exclamation, "EVRENO")
                             End If
@@ -104,7 +104,7 @@ Partial Friend Class FilterForm
                         If cboColumnField.Text.ToLower.Contains("date") Then
                             strCondition = strCondition & "#" & ValueBox.Text & "#"
                         Else
-                            strCondition = strCondition & "'" & ValueBox.Text & "'"
+                            strCondition = strCondition & "'" & ValueBox.Text.Replace("'", "''") & "'"
                         End If
                 End Select
             End If
@@ -261,7 +261,7 @@ Partial Friend Class FilterForm
         Dim operand As String
 
         ' Parses each list item back into parts. The column sits between the first "[" and "]".
-        ' The value sits between the first pair of quotes or hashes. The operator is the text
+        ' The value sits between the first and last quote, or between the first pair of hashes. The operator is the text
         ' between "]" and that quote or hash, trimmed of spaces.
         For count As Integer = 0 To ConditionsList.Items.Count - 1
             operand = ConditionsList.Items(count).ToString
@@ -276,6 +276,7 @@ Partial Friend Class FilterForm
 
             End If
             value = listItem(1).ToString
+            If operand.Contains("'") AndAlso operand.LastIndexOf("'"c) > operand.IndexOf("'"c) Then value = operand.Substring(operand.IndexOf("'"c) + 1, operand.LastIndexOf("'"c) - operand.IndexOf("'"c) - 1)
             listItem = operand.Split("]"c)
 
             If operand.Contains("'") Then
@@ -316,6 +317,8 @@ Partial Friend Class FilterForm
                 Case "does not contain"
                     filterString = "not like '%" & value & "%'"
                     oper = oper & " '" & value & "'"
+                Case Else
+                    filterString = oper
             End Select
             operand = operand.Replace(oper, filterString)
             ' Each condition is prefixed with a space, so the finished expression starts with one.
