@@ -9,6 +9,8 @@ Inherits System.Windows.Forms.Form
 #Region "Constant Declaration"
     Private Const mcnsMAX_TOOLTIP_TEXTCONACTENATION As Short = 3
     Private Const mcnsMODULE_NAME As String = "frmForestReports"
+
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 #End Region
 
 #Region "Variable Definition"
@@ -643,9 +645,9 @@ Inherits System.Windows.Forms.Form
     End Sub
 
     Private Sub tbrFindValue_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tbrFindValue.KeyPress
-        Dim intKeyAscii As Short
+        Dim intKeyAscii As Integer
 
-        intKeyAscii = VB.Asc(eventArgs.KeyChar)
+        intKeyAscii = AscW(eventArgs.KeyChar)
         If intKeyAscii = 13 Then
             'When Enter is pressed on the find value box, focus is moved back to it only after the grid loads the found value,
             'so that the highlighted grid value is visible
@@ -653,16 +655,16 @@ Inherits System.Windows.Forms.Form
             Call FindData_Click(FindData, New System.EventArgs())
             tbrFindValue.Focus()
         End If
-        eventArgs.KeyChar = Chr(intKeyAscii)
+        eventArgs.KeyChar = ChrW(intKeyAscii)
         If intKeyAscii = 0 Then
             eventArgs.Handled = True
         End If
     End Sub
 
     Private Sub txtValue_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtValue.KeyPress
-        Dim intKeyAscii As Short
+        Dim intKeyAscii As Integer
 
-        intKeyAscii = VB.Asc(eventArgs.KeyChar)
+        intKeyAscii = AscW(eventArgs.KeyChar)
         If intKeyAscii = 13 Then
             'When Enter is pressed on the value box, focus is moved back to it only after the grid loads the filtered data,
             'so that the highlighted grid value is visible
@@ -670,7 +672,7 @@ Inherits System.Windows.Forms.Form
             Call cmdApplyQuickFilter_Click(cmdApplyQuickFilter, New EventArgs())
             txtValue.Focus()
         End If
-        eventArgs.KeyChar = Chr(intKeyAscii)
+        eventArgs.KeyChar = ChrW(intKeyAscii)
         If intKeyAscii = 0 Then
             eventArgs.Handled = True
         End If
@@ -833,7 +835,7 @@ Inherits System.Windows.Forms.Form
 
             Case "deletefilter"
                 System.Windows.Forms.Cursor.Current = Cursors.Default
-                If VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
+                If cboAdvancedFilters.Items.Count > 0 AndAlso VB6.GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objFilterHelper = New SavedFilterManager
                     objFilterHelper.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, CurrentPath(""))
                     ' objAdvFilterInfo exists here only because blnProceed was set. For delete,
@@ -917,7 +919,9 @@ ErrorHandler:
         giActiveWindowsCount = giActiveWindowsCount + 1
 
         objImage = MainForm.img16by16.Images.Item("reportwindow")
-        Icon = System.Drawing.Icon.FromHandle(objImage.GetHicon)
+        Dim hIcon As IntPtr = objImage.GetHicon
+        Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
+        DestroyIcon(hIcon)
 
         Size = New System.Drawing.Size(750, 365)
 
@@ -1104,6 +1108,8 @@ ErrorHandler:
                 Call ExportOrEmailCurrentReport(objButton.Name)
             Case "customize"
                 Call Me.OpenCustomizeDialog()
+            Case "preview"
+                Call ExportOrPrintCurrentReport(objButton.Name)
         End Select
 
     End Sub
@@ -1591,7 +1597,7 @@ ErrorHandler:
                     ' With rows, the description frame covers the whole tab area and the grid is
                     ' brought in front of it. Without rows, it covers exactly the grid area so
                     ' that "[No Data Available]" takes the grid's place.
-                    If (grdReportData.RowCount > 1) Then
+                    If (grdReportData.RowCount >= 1) Then
                         FraDescription.Top = .Top + .DisplayRectangle.Top
                         FraDescription.Height = .DisplayRectangle.Height
                         FraDescription.Left = .DisplayRectangle.Left
