@@ -407,6 +407,7 @@ ErrorHandler:
 
             objSelDomForm.ShowDialog()
             'Explicitly unload
+            objSelDomForm.Dispose()
             objSelDomForm = Nothing
 
             blnDetailsChanged = False
@@ -489,7 +490,8 @@ ErrorHandler:
                 strReportID = mobjReportSelectionInfoObject.ReportID
 
                 If Not String.IsNullOrEmpty(Trim(strReportID)) Then
-                    rptNode = Me.tvwReports.Nodes.Item(strReportID)
+                    Dim foundNodes() As System.Windows.Forms.TreeNode = Me.tvwReports.Nodes.Find(strReportID, True)
+                    If foundNodes.Length > 0 Then rptNode = foundNodes(0)
 
                     If Not rptNode Is Nothing Then
                         Me.tvwReports.SelectedNode = rptNode
