@@ -219,7 +219,10 @@ ErrorHandler:
 
             End If
         Else
-            gobjConnectionMGR.RemoveConnection(strConnectionObjectID)
+            DomainSelectionObject = frmPermissionReportsDetailsObj.DomainSelectionInfoObject
+            If Not DomainSelectionObject Is Nothing Then
+                gobjConnectionMGR.RemoveConnection(DomainSelectionObject.ConnectionObjectID)
+            End If
         End If
 
 ErrorHandlerBreak:
