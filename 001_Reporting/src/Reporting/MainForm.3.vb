@@ -75,6 +75,7 @@ Partial Friend Class MainForm
         objFrmPowerExport.ReportSelectionInfoObject = objReportSelectionInfo
         objFrmPowerExport.gTaskSettings = gTaskSettings
         objFrmPowerExport.ShowDialog()
+        objFrmPowerExport.Dispose()
         objFrmPowerExport = Nothing
     End Sub
     Public Sub mnuPowerExportObjectReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportObjectReports.Click
@@ -506,7 +507,9 @@ Partial Friend Class MainForm
             End If
         Else
             ''If user clicks cancel on report selection form, then remove the connection clicking on 'New Window' button.
-            ReportConstants.gobjConnectionMGR.RemoveConnection(strConnectionIDAdded)
+            If strConnectionIDAdded <> strConnectionObjectID Then
+                ReportConstants.gobjConnectionMGR.RemoveConnection(strConnectionIDAdded)
+            End If
         End If
 
 NewForestReport_Exit:
@@ -605,7 +608,7 @@ NewForestReport_Error:
             ' With Option Strict Off, the login-canceled property is converted to Boolean at run
             ' time. The DNS name is pushed to the window only when this flag is false and the name
             ' is not empty.
-            If Not objUserContextInfoEx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled) Then
+            If objUserContextInfoEx IsNot Nothing AndAlso Not objUserContextInfoEx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled) Then
                 strDNSDomainName = CStr(objUserContextInfoEx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName))
                 If Not String.IsNullOrEmpty(strDNSDomainName) Then
                     ' frmADSummary and ADSummaryDetails supply a connection ID above but have no
