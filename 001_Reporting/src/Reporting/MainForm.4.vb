@@ -210,8 +210,10 @@ Partial Class MainForm
 
                 End If
             Else
-                ' If user cancel the operation, remove the connection object
-                ReportConstants.gobjConnectionMGR.RemoveConnection(vConnectionObjectId)
+                ' If user cancel the operation, remove the connection object added for it
+                If vConnectionObjectId <> last_added_connection_GUID Then
+                    ReportConstants.gobjConnectionMGR.RemoveConnection(vConnectionObjectId)
+                End If
             End If
 
         Catch ex As Exception
@@ -356,8 +358,10 @@ Partial Class MainForm
 
                 End If
             Else
-                ' If user cancel the operation, remove the connection object
-                ReportConstants.gobjConnectionMGR.RemoveConnection(vConnectionObjectId)
+                ' If user cancel the operation, remove the connection object added for it
+                If vConnectionObjectId <> last_added_connection_GUID Then
+                    ReportConstants.gobjConnectionMGR.RemoveConnection(vConnectionObjectId)
+                End If
             End If
 
         Catch ex As Exception
@@ -385,7 +389,7 @@ Partial Class MainForm
 
 #Region "ActionPane :"
     Private Sub OnShowActionPaneChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuActionPane.Click
-        ReportFunctions.WriteApplicationStartUpSettingsValueToTable("ShowActionPane", True, ReportConstants.gdtStartUpTable)
+        ReportFunctions.WriteApplicationStartUpSettingsValueToTable("ShowActionPane", mnuActionPane.Checked, ReportConstants.gdtStartUpTable)
     End Sub
     Private Sub OnActionPaneToggleClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ActionToolbarButton.Click
         ' Clicks only take effect while the pane is in auto-hide mode. The click flips the target
@@ -587,6 +591,7 @@ Partial Class MainForm
                 End If
 
             Catch ex As Exception
+                StartupHelpers.WriteToLog(0, ex.Message, "mdiEVRENO", "OnActionTreeNodeSelected", "")
             End Try
         End If
     End Sub
@@ -647,6 +652,7 @@ Partial Class MainForm
         End If
 
         ADSelInfo.ShowDialog()
+        ADSelInfo.Dispose()
         ADSelInfo = Nothing
     End Sub
     Private Sub OnBuiltinObjectWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
@@ -807,6 +813,7 @@ ErrorHandler:
         dlgSel = New DomainSelectionForm
         dlgSel.DomainSelectionObject = activeDirObj
         dlgSel.ShowDialog()
+        dlgSel.Dispose()
     End Sub
 #End Region
 
