@@ -121,8 +121,8 @@ Friend Class MonthSelectionForm
 		' their designer default of checked.
 		On Error GoTo LoadSelectError
 		
-		If Not IsNothing(Trim(gTaskMonthsSel.SelectedMonths)) Then
-			arysMonthNames = ReportFunctions.GetMonthNames()
+		arysMonthNames = ReportFunctions.GetMonthNames()
+		If Len(Trim(gTaskMonthsSel.SelectedMonths)) > 0 Then
 			If Not IsNothing(arysMonthNames) Then
 				' Only indices 0 to 11 map to a check box. Any further entries are read but change
 				' nothing.
@@ -203,18 +203,18 @@ LoadSelectError:
 	
 	Private Sub CheckAllMonths()
 		
-		chkmonths0.CheckState = -1
-		chkmonths1.CheckState = -1
-		chkmonths2.CheckState = -1
-		chkmonths3.CheckState = -1
-		chkmonths4.CheckState = -1
-		chkmonths5.CheckState = -1
-		chkmonths6.CheckState = -1
-		chkmonths7.CheckState = -1
-		chkmonths8.CheckState = -1
-		chkmonths9.CheckState = -1
-		chkmonths10.CheckState = -1
-		chkmonths11.CheckState = -1
+		chkmonths0.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths1.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths2.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths3.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths4.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths5.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths6.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths7.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths8.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths9.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths10.CheckState = System.Windows.Forms.CheckState.Checked
+		chkmonths11.CheckState = System.Windows.Forms.CheckState.Checked
 	End Sub
 End Class
 End Namespace
