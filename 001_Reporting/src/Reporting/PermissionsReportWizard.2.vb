@@ -438,6 +438,7 @@ err_cmdBrowseContainer_Click:
         End If
 
         CSI = Nothing
+        objFrmConnection.Dispose()
         objFrmConnection = Nothing
 
         If Not IsNothing(lvntSchemaNamingContext) Then
