@@ -137,7 +137,7 @@ GetPermissionsReportDefaultFieldListError:
 
             If FirstOccurance Then
 
-                If NextIndex > 0 Then ' not the first item
+                If nSearchIndex > 0 Then ' not the first item
                     Key = ArrayList(NextIndex)
                 End If
                 RepositionIndex = nSearchIndex
@@ -243,7 +243,7 @@ GetRepositionDetailsError:
                     lvwSelectedFields.Items(nReplaceItemIndex).Selected = True
                     lvwSelectedFields.SelectedItems(0).EnsureVisible()
                 Else
-                    lvwSelectedFields.Items(nCurrentItemIndex).Selected = True
+                    lvwSelectedFields.Items(Math.Min(nCurrentItemIndex, lvwSelectedFields.Items.Count - 1)).Selected = True
                     lvwSelectedFields.SelectedItems(0).EnsureVisible()
                 End If
 
@@ -448,8 +448,8 @@ SavePermissionsReportFieldDetailsError:
                 Recordset("Domain Name") = myDomain
                 Recordset("Scan Option") = mnCheck
                 Recordset.Update()
+                SaveReportDomainScanOption = True
             End If
-            SaveReportDomainScanOption = True
         End If
 SavePermissionsReportDomainScanOptionExit:
         CloseRecordset(Recordset, True)
