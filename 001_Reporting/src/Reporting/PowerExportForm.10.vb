@@ -31,13 +31,13 @@ Partial Friend Class PowerExportForm
 						If reportTree.Nodes(j).GetNodeCount(False) = 0 And reportTree.Nodes(j).checked = True Then
 							sObjectName = reportTree.Nodes(j).Name
 							If reportType = EVRENOManager60.Support.Common.ReportTypeEnum.LicenseSummaryReport Or reportType = EVRENOManager60.Support.Common.ReportTypeEnum.ExchangeServerReports Or reportType = EVRENOManager60.Support.Common.ReportTypeEnum.ExchangeStoreSummary Or reportType = EVRENOManager60.Support.Common.ReportTypeEnum.OfficeCommunicatorReports Or reportType = EVRENOManager60.Support.Common.ReportTypeEnum.ExchangeUnifiedMessagingReports Then
-								sReportTitle = reportTree.Nodes(j).Parent.Text & "-" & reportTree.Nodes(j).Text
-							ElseIf (reportType = reportType) = EVRENOManager60.Support.Common.ReportTypeEnum.NewUserReport Then
+								sReportTitle = reportTree.Nodes(j).Text
+							ElseIf reportType = EVRENOManager60.Support.Common.ReportTypeEnum.NewUserReport Then
 								reportParams = _parameterCache.Item(reportTree.Nodes(j).Name)
 								If Not reportParams Is Nothing Then
-									sReportTitle = reportTree.Nodes(j).Parent.Text & "-" & reportTree.Nodes(j).Text & Space(1) & reportParams.ParameterInfo
+									sReportTitle = reportTree.Nodes(j).Text & Space(1) & reportParams.ParameterInfo
 								Else
-									sReportTitle = reportTree.Nodes(j).Parent.Text & "-" & reportTree.Nodes(j).Text
+									sReportTitle = reportTree.Nodes(j).Text
 								End If
 								' Cleared so a later node with no cached parameters cannot reuse
 								' this entry.
@@ -112,6 +112,8 @@ Partial Friend Class PowerExportForm
 		Catch ex As Exception
 			' Any failure stops the remaining inserts; rows already updated stay in the table.
 			StartupHelpers.WriteToLog(Err.Number, Err.Description, "frmPowerExport", "SaveSelectedReportsInDB", "")
+			If Not recordset Is Nothing Then ReportFunctions.CloseRecordset(recordset, True)
+			If Not connection Is Nothing Then ReportFunctions.CloseConnection(connection)
 		End Try
 	End Sub
 
