@@ -43,7 +43,7 @@ Partial Friend Class PowerExportForm
                         rs("Export Path") = EVRENOManager60.Support.Common.CurrentPath("Export")
                         rs("Export Format") = "HTML"
 
-                        rs("Print").Value = IIf(Export.ExportReport = True, 1, 0)
+                        rs("Print").Value = IIf(Export.PrintReport = True, 1, 0)
                         rs("Printer") = _printerName
                         rs("Create time stamp folder") = "Yes"
 
