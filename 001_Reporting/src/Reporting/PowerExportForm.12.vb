@@ -69,11 +69,13 @@ Partial Friend Class PowerExportForm
             End If
 
             ' Finally still runs after Exit Sub. It only drops the references; closing happens
-            ' only on the success path above.
+            ' on the success path above or in the Catch block.
             Exit Sub
         Catch excep As Exception
             ' Logged under the name SaveBrFieldsSettings, so search the log for that name.
             StartupHelpers.WriteToLog(Err.Number, excep.Message, "frmPowerExport", "SaveBrFieldsSettings", "")
+            If oRecordset IsNot Nothing Then Call ReportFunctions.CloseRecordset(oRecordset, True)
+            If oParentNode IsNot Nothing Then Call ReportFunctions.CloseConnection(oParentNode)
         Finally
             oRecordset = Nothing
             oParentNode = Nothing
@@ -234,6 +236,8 @@ Partial Friend Class PowerExportForm
         Catch ex As Exception
             ' Logged under the name SaveBRParametersSettingsInDB.
             StartupHelpers.WriteToLog(Err.Number, ex.Message, "frmPowerExport", "SaveBRParametersSettingsInDB", "")
+            If oRecordSet IsNot Nothing Then Call ReportFunctions.CloseRecordset(oRecordSet, True)
+            If oConnection IsNot Nothing Then Call ReportFunctions.CloseConnection(oConnection)
         Finally
             oRecordSet = Nothing
             oConnection = Nothing
