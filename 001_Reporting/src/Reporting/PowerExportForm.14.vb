@@ -26,8 +26,10 @@ Partial Friend Class PowerExportForm
                 If reportType = EVRENOManager60.Support.Common.ReportTypeEnum.GroupMembership Or reportType = EVRENOManager60.Support.Common.ReportTypeEnum.UserMembership Then
                     If Not reportTree.Nodes(nodeIndex).Parent Is Nothing Then
                         reportName = Trim(reportTree.Nodes(nodeIndex).Parent.Text) & "-" & Trim(reportTree.Nodes(nodeIndex).Text)
+                    Else
+                        reportName = Trim(reportTree.Nodes(nodeIndex).Text)
                     End If
-                ElseIf reportType = EVRENOManager60.Support.Common.ReportTypeEnum.CustomReport Then
+                Else
                     reportName = Trim(reportTree.Nodes(nodeIndex).Text)
                 End If
                 rowHeight = 0
@@ -49,6 +51,13 @@ Partial Friend Class PowerExportForm
                     Me.lblCaption.Text = exportFolder
                     rowHeight = IIf(rowHeight < Me.lblCaption.Height, Me.lblCaption.Height, rowHeight)
                     scheduleGrid.Rows(scheduleGrid.RowCount - 1).Cells(3).Value = exportFolder
+                End If
+                If _exportSettings.EmailReport Then
+                    Me.lblCaption.Height = 1
+                    Me.lblCaption.Width = scheduleGrid.Columns(4).Width
+                    Me.lblCaption.Text = _exportSettings.EMailToAddress
+                    rowHeight = IIf(rowHeight < Me.lblCaption.Height, Me.lblCaption.Height, rowHeight)
+                    scheduleGrid.Rows(scheduleGrid.RowCount - 1).Cells(4).Value = _exportSettings.EMailToAddress
                 End If
                 ' Padding of 4 + 13 on top of the tallest caption: a 26-pixel caption gives a
                 ' 43-pixel row.
