@@ -201,9 +201,10 @@ Partial Friend Class PowerExportForm
 
                         Me.lblSelected.Text = Me.lblSelected.Text & " from "
 
-                        Me.lblSelected.Text = Me.lblSelected.Text & Me.FormatTimeOfDay(Me.RunDatePicker.Value) & " for "
+                        Me.lblSelected.Text = Me.lblSelected.Text & Me.FormatTimeOfDay(Me.RunDatePicker.Value)
 
-                        If .RepeatCount <> 0 Then
+                        If .RepeatDuration <> 0 Then
+                            Me.lblSelected.Text = Me.lblSelected.Text & " for "
                             If .RepeatDuration Mod 60 = 0 Then
                                 Me.lblSelected.Text = Me.lblSelected.Text & .RepeatDuration / 60 & " hour(s)"
                             Else
