@@ -165,6 +165,7 @@ L1:
         Dim recordset As Object = Nothing
         Dim objectName As String
         Dim scheduleDbName As String = "EVRENOTmpScheduleInfo.ark"
+        Try
         If ReportFunctions.OpenConnection(connection, EVRENOManager60.Support.Common.CurrentPath(scheduleDbName)) Then
             ' Every existing row is removed first, so the table holds exactly one scheduled entry
             ' after this call.
@@ -191,6 +192,10 @@ L1:
             End If
             ReportFunctions.CloseConnection(connection)
         End If
+        Finally
+            If Not recordset Is Nothing Then ReportFunctions.CloseRecordset(recordset, True)
+            If Not connection Is Nothing Then Call ReportFunctions.CloseConnection(connection)
+        End Try
     End Sub
 
 
@@ -236,7 +241,7 @@ L1:
             End If
 
             If _exportSettings.EmailReport Then grid.Rows.Item(grid.RowCount - 1).Cells(4).Value = _exportSettings.EMailToAddress
-            grid.Rows.Item(grid.RowCount - 1).Height = CInt(rowHeight + 4 + 30)
+            grid.Rows.Item(grid.RowCount - 1).Height = CInt(VB6.TwipsToPixelsY(rowHeight) + 4 + 30)
         End If
     End Sub
 
