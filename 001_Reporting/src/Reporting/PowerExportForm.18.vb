@@ -107,6 +107,7 @@ Partial Friend Class PowerExportForm
                 End If
             Else
 
+                On Error GoTo ErrHandler
                 System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
                 grid.Parent.Refresh()
                 ' Repainting stays locked during the bulk add. RefreshCursor is reached by falling
@@ -353,10 +354,9 @@ ErrorHandler:
                     FolderTree.Nodes.Add(sParentNodeName, tvwReports.Nodes(i).Text, tvwReports.Nodes(i).Text.ToLower, tvwReports.Nodes(i).Text.ToLower)
 
                     'Add all the child nodes to the treeview
-                    For m = 0 To tvwReports.Nodes(i).GetNodeCount(True) - 1
-                        ' GetNodeCount(True) counts all descendants, while Nodes(m) indexes direct
-                        ' children only. The two agree only while report nodes have no children of
-                        ' their own.
+                    For m = 0 To tvwReports.Nodes(i).GetNodeCount(False) - 1
+                        ' GetNodeCount(False) counts direct children only, matching what Nodes(m)
+                        ' indexes.
                         FolderTree.Nodes(sParentNodeName).Nodes.Add(tvwReports.Nodes(i).Nodes(m).Name, tvwReports.Nodes(i).Nodes(m).Text, "BRReport", "BRReport")
                         objBuiltinReportobject = Nothing
 
@@ -468,6 +468,7 @@ ErrorHandler:
             objEditPar.TargetServerName = TargetServername
             objEditPar.BuiltinReporttype = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
             objEditPar.ShowDialog(Me)
+            objEditPar.Dispose()
             objEditPar = Nothing
 
             ' The text box is refreshed from the object after the dialog closes.
