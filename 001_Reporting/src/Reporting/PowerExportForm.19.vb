@@ -109,7 +109,7 @@ EH:
                 For lngTemp = 0 To UBound(arrFieldName)
                     If Not String.IsNullOrEmpty(arrFieldName(lngTemp)) Then
                         strFieldName = strFieldName & arrFieldName(lngTemp)
-                        If Not String.IsNullOrEmpty(strObjectName) And lngTemp < UBound(arrFieldName) Then
+                        If Not String.IsNullOrEmpty(strFieldName) And lngTemp < UBound(arrFieldName) Then
                             strFieldName = strFieldName & ","
                         End If
                     End If
@@ -329,6 +329,7 @@ EH:
             _containerManager = oSelObject.ContainerManagerObject
 
         End If
+        oSelObject.Dispose()
         oSelObject = Nothing
 
 
