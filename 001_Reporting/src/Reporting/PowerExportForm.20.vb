@@ -67,6 +67,8 @@ Partial Friend Class PowerExportForm
             End If
         Catch MyException As Exception
             WriteToLog(Err.Number, MyException.Message, "frmPowerExport", "SetBuiltinSecurityDetails", "")
+            CloseRecordset(oSourceRecordSet, True)
+            CloseConnection(oSourceConnection)
         Finally
             oSourceConnection = Nothing
             oSourceRecordSet = Nothing
