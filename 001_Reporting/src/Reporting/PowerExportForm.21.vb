@@ -37,6 +37,8 @@ Partial Friend Class PowerExportForm
             StartupHelpers.WriteToLog(Err.Number, ex.Message, "frmPowerExport", "StoreBuiltinReportItemParamValueInDB", "")
 
         Finally
+            If objRS IsNot Nothing Then ReportFunctions.CloseRecordset(objRS, True)
+            If objDBConn IsNot Nothing Then ReportFunctions.CloseConnection(objDBConn)
             objDBConn = Nothing
             objRS = Nothing
 
@@ -215,11 +217,13 @@ Partial Friend Class PowerExportForm
                 ' Closing the tenant dialog without connecting leaves the form as it was. In this
                 ' path the text box shows the connected user, not a server name.
                 If String.IsNullOrEmpty(frmConnectionManagerObjectForAzureAD.AzureConnectedUser) = True Then
+                    frmConnectionManagerObjectForAzureAD.Dispose()
                     Exit Sub
                 End If
                 txtServerName.Text = frmConnectionManagerObjectForAzureAD.AzureConnectedUser
                 _azureSelection.TenantName = frmConnectionManagerObjectForAzureAD.AzureConnectedTenant
                 _azureSelection.UserName = frmConnectionManagerObjectForAzureAD.AzureConnectedUser
+                frmConnectionManagerObjectForAzureAD.Dispose()
                 boolIsADdialoginitialized = True
                 cmdNext.Enabled = True
             Else
@@ -239,6 +243,7 @@ Partial Friend Class PowerExportForm
                 frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Remove(frmConnectionManagerObject.TvwADReportConfiguration.Nodes.Item("ProfileManager"))
                 frmConnectionManagerObject.ShowDialog()
                 My.Forms.frmConnectionManager = Nothing
+                frmConnectionManagerObject.Dispose()
                 bConDetailsModified = False
                 If objDomainSelectionDlg.IsDialogCanceled = False Then
                     cmdNext.Enabled = True
@@ -482,7 +487,7 @@ Partial Friend Class PowerExportForm
                 ' LDAPUser(0) is the display name and LDAPUser(1) the sAMAccountName. Rows that
                 ' come from a group are preselected only if the account is already in the selected
                 ' list. Other rows follow the select-all checkbox.
-                If ListofusersforPermissionreport.Contains(LDAPUser(1)) = True Then
+                If ListofusersforPermissionreport IsNot Nothing AndAlso ListofusersforPermissionreport.Contains(LDAPUser(1)) = True Then
                     Me.Invoke(myInvokerA, True, LDAPUser(0), LDAPUser(1), useraddedinGroup)
                 Else
                     Me.Invoke(myInvokerA, False, LDAPUser(0), LDAPUser(1), useraddedinGroup)
