@@ -296,7 +296,7 @@ Partial Friend Class PowerExportForm
 
         With SetPassword
 
-            .StartPosition = FormStartPosition.CenterScreen
+            .StartPosition = FormStartPosition.Manual
 
             .Top = Me.Top + lblScheduledTask.Top + lblScheduledTask.Height + fraBanner.Height + 5
             .Left = Me.Left + lblScheduledTask.Left
