@@ -39,7 +39,7 @@ Partial Friend Class PowerExportForm
                         Else
                             strDayselection = CStr(dt.Rows(i)("Day selection"))
                         End If
-                        If IsDBNull(dt.Rows(i)("From Date")) Then
+                        If IsDBNull(dt.Rows(i)("From Date")) OrElse CStr(dt.Rows(i)("From Date")) = "" Then
                             ' Nothing for a Date is 1/1/0001, the same value the writer treats as
                             ' an unset date.
                             dtmFrom = Nothing
@@ -47,7 +47,7 @@ Partial Friend Class PowerExportForm
                             dtmFrom = CDate(dt.Rows(i)("From Date"))
                         End If
 
-                        If IsDBNull(dt.Rows(i)("To Date")) Then
+                        If IsDBNull(dt.Rows(i)("To Date")) OrElse CStr(dt.Rows(i)("To Date")) = "" Then
                             dtmTo = Nothing
                         Else
                             dtmTo = CDate(dt.Rows(i)("To Date"))
@@ -60,8 +60,12 @@ Partial Friend Class PowerExportForm
                 ' sets the selected item and leaves the date pickers as they are.
                 If strDayselection = "On" Or strDayselection = "Between" Then
                     Me.FrequencyComboBox.SelectedItem = strDayselection
-                    StartDatePicker.Value = dtmFrom.Date
-                    EndDatePicker.Value = dtmTo.Date
+                    If dtmFrom <> Date.MinValue Then
+                        StartDatePicker.Value = dtmFrom.Date
+                    End If
+                    If dtmTo <> Date.MinValue Then
+                        EndDatePicker.Value = dtmTo.Date
+                    End If
 
                 Else
 
@@ -348,8 +352,9 @@ ExitProc:
         End If
         Exit Sub
 
-' Errors are not logged here; the handler only jumps to ExitProc, which closes the connection.
+' Errors are logged here; the handler then jumps to ExitProc, which closes the connection.
 ErrHandler:
+        WriteToLog(Err.Number, Err.Description, "frmPowerExport", "InsertScheduleTask", "")
         Resume ExitProc
     End Sub
 
