@@ -54,7 +54,7 @@ Partial Friend Class PowerExportForm
                     If currNode.Checked = True Then
                         _checkedNodeCount = _checkedNodeCount + 1
                     Else
-                        _checkedNodeCount = _checkedNodeCount + 1
+                        _checkedNodeCount = _checkedNodeCount - 1
                     End If
                 Next currNode
             Else
