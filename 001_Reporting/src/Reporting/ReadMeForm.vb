@@ -19,13 +19,19 @@ Friend Class ReadMeForm
 		' The box is writable only while its text is replaced, then made read-only again below.
 		tbReadMe.ReadOnly = False
 		tbReadMe.Text = ""
+		Err.Clear()
 		FileOpen(1, StartupHelpers.ProgramFilePath("readme.txt", True), OpenMode.Input)
-		Do Until EOF(1)
-			strLine = LineInput(1)
-			' Each line gets CRLF appended so the multiline box keeps the file's line breaks.
-			tbReadMe.Text = tbReadMe.Text & strLine & vbCrLf
-		Loop 
-		FileClose(1)
+		If Err.Number <> 0 Then
+			tbReadMe.Text = "The readme file could not be opened: " & Err.Description
+			Err.Clear()
+		Else
+			Do Until EOF(1)
+				strLine = LineInput(1)
+				' Each line gets CRLF appended so the multiline box keeps the file's line breaks.
+				tbReadMe.Text = tbReadMe.Text & strLine & vbCrLf
+			Loop 
+			FileClose(1)
+		End If
 		tbReadMe.ReadOnly = True
 		tbReadMe.BackColor = Me.BackColor
 		' Leaves no selection, with the caret at the top of the text.
