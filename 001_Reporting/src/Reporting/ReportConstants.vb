@@ -691,9 +691,9 @@ Friend Module ReportConstants
     ''' Appends strText at the end in the regular weight and the system ControlText colour.
     ''' </summary>
     Public Sub SetAsNormalText(ByRef TextBox As Object, strText As String)
+        TextBox.SelectionStart = Len(TextBox.Text)
         TextBox.SelectionFont = VB6.FontChangeBold(TextBox.SelectionFont, False)
         TextBox.SelectionColor = System.Drawing.SystemColors.ControlText
-        TextBox.SelectionStart = Len(TextBox.Text)
         TextBox.SelectedText = strText
         ' Leaves the caret after the appended text, so a following call appends after it.
         TextBox.SelectionStart = Len(TextBox.Text)
