@@ -793,9 +793,9 @@ Friend Class ReportCriteriaForm
                     End If
 
                 Next
-                m_objReportInfoObject.ContainerDN = arrDN
-                m_objReportInfoObject.ContainerLevel = arrContainerLevel
-                m_objReportInfoObject.IncludeSubContainers = arrIncludeSubContainer
+                Me.m_objBuiltinSecurityReportItem.ContainerDN = arrDN
+                Me.m_objBuiltinSecurityReportItem.ContainerLevel = arrContainerLevel
+                Me.m_objBuiltinSecurityReportItem.IncludeSubContainers = arrIncludeSubContainer
                 SaveBRSecurityReportContainerList = True
             End If
         Catch ex As System.Exception
@@ -807,12 +807,12 @@ Friend Class ReportCriteriaForm
 
 
     Private Sub txtAccountName_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtAccountName.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         If KeyAscii = System.Windows.Forms.Keys.Return Then
             ' Enter in the account box acts as a click on "Add to list".
             cmdAddAccount_Click(cmdAddAccount, New System.EventArgs())
         End If
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
