@@ -120,6 +120,7 @@ Namespace Reporting
 
                     'Show the selected fields
                     LoadSelFields()
+                    Me.mReportCriteriaModel.IsSelectedObjectChanged = False
 
                     'Set the report criteria component object to its value
                     SetReportCriteriaObjectInfo(mReportCriteriaInfo, False, mFilterCriteria, mReportCriteriaInfo.FilterCriteriaName, mReportCriteriaInfo.FieldList, mReportCriteriaInfo.FieldDataTypeList, mReportCriteriaInfo.ReportID, mReportCriteriaInfo.ReportDisplayName, mReportCriteriaInfo.ReportType)
@@ -301,6 +302,8 @@ Namespace Reporting
             Catch ex As Exception
                 'Err handling code here
                 StartupHelpers.WriteToLog(Err.Number, Err.Description, ViewKey, "Load Selected Fields", "")
+                If Not IsNothing(objVarTable) Then Call ReportFunctions.CloseRecordset(objVarTable, True)
+                If Not IsNothing(mcnADOConection) Then Call ReportFunctions.CloseConnection(mcnADOConection)
 
             End Try
 
@@ -594,7 +597,7 @@ Namespace Reporting
 
                 Case StrSelectObject
                     vntAvailAttObjDisplayName = New Object() {"Object Name", "Description", "E-mail", "Created", "Modified"}
-                    p_vntAvailAttObjDisplayAttObjName = New Object() {"name", "description", "mail", "whenCreated", "whenModified"}
+                    p_vntAvailAttObjDisplayAttObjName = New Object() {"name", "description", "mail", "whenCreated", "whenChanged"}
             End Select
             Return vntAvailAttObjDisplayName
         End Function
@@ -825,10 +828,10 @@ Namespace Reporting
             ElseIf strCondition.Contains("#") Then
                 strValue = strCondition.Substring(strCondition.IndexOf("#") + 1)
                 strValue = strValue.Replace("#", "")
-                ' A date between # marks is converted to DateTime on the way into FormatLdapDate,
-                ' using the current culture. It comes back as 14 digits in yyyyMMddHHmmss form,
-                ' and the fixed ".0+0530" suffix is added here.
-                strValue = FormatLdapDate(strValue, tsOffset) & ".0+0530"
+                ' A date between # marks is converted to DateTime using the current culture and
+                ' then to UTC. It comes back as 14 digits in yyyyMMddHHmmss form,
+                ' and the ".0Z" suffix is added here.
+                strValue = FormatLdapDate(CDate(strValue).ToUniversalTime(), tsOffset) & ".0Z"
                 strOperator = strCondition.Substring(intOperatorStart, intValueStart - 1 - intOperatorStart)
             Else
                 ' Without a quote or "#", the operator is one character and the value is the
@@ -851,7 +854,11 @@ Namespace Reporting
             Select Case strOperator
                 Case "="
                     If String.Equals(strAttribute, "groupType", StringComparison.CurrentCultureIgnoreCase) Then
-                        strAttribute = strAttribute & strValue
+                        If strValue.StartsWith("!") Then
+                            strAttribute = "!(" & strAttribute & strValue.Substring(1) & ")"
+                        Else
+                            strAttribute = strAttribute & strValue
+                        End If
                     ElseIf String.Equals(strValue, "w*", StringComparison.InvariantCultureIgnoreCase) Then
                         strAttribute = "|(msDS-Behavior-Version=0)(msDS-Behavior-Version=1)(msDS-Behavior-Version=2)(msDS-Behavior-Version=3)(msDS-Behavior-Version=4)(msDS-Behavior-Version=5)(msDS-Behavior-Version=6)"
                     Else
@@ -859,16 +866,20 @@ Namespace Reporting
                     End If
                 Case "<>"
                     If String.Equals(strAttribute, "groupType", StringComparison.CurrentCultureIgnoreCase) Then
-                        strAttribute = "!" & strAttribute & strValue
+                        If strValue.StartsWith("!") Then
+                            strAttribute = strAttribute & strValue.Substring(1)
+                        Else
+                            strAttribute = "!" & strAttribute & strValue
+                        End If
                     ElseIf String.Equals(strValue, "w*", StringComparison.InvariantCultureIgnoreCase) Then
-                        strAttribute = "!(|(msDS-Behavior-Version=0)(msDS-Behavior-Version=1)(msDS-Behavior-Version=2)(msDS-Behavior-Version=3))"
+                        strAttribute = "!(|(msDS-Behavior-Version=0)(msDS-Behavior-Version=1)(msDS-Behavior-Version=2)(msDS-Behavior-Version=3)(msDS-Behavior-Version=4)(msDS-Behavior-Version=5)(msDS-Behavior-Version=6))"
                     Else
                         strAttribute = "!" & strAttribute & "=" & strValue
                     End If
                 Case ">"
-                    strAttribute = strAttribute & ">" & strValue
+                    strAttribute = "&(" & strAttribute & ">=" & strValue & ")(!(" & strAttribute & "=" & strValue & "))"
                 Case "<"
-                    strAttribute = strAttribute & "<" & strValue
+                    strAttribute = "&(" & strAttribute & "<=" & strValue & ")(!(" & strAttribute & "=" & strValue & "))"
                 Case ">="
                     strAttribute = strAttribute & ">=" & strValue
                 Case "<="
@@ -1024,7 +1035,7 @@ Namespace Reporting
             ElseIf strValue.Contains("local") Then
                 strValue = ":1.2.840.113556.1.4.803:=4"
             ElseIf strValue.Contains("distribution") Then
-                strValue = ":1.2.840.113556.1.4.803:=2147483648"
+                strValue = "!:1.2.840.113556.1.4.803:=2147483648"
             ElseIf strValue.Contains("security") Then
                 strValue = ":1.2.840.113556.1.4.803:=2147483648"
             Else
