@@ -15,7 +15,9 @@ Partial Module ReportFunctions
         destinationConnection = Nothing
         records = Nothing
         If OpenConnection(sourceConnection, sourceConnectionString) Then
+            Try
             If OpenConnection(destinationConnection, destinationConnectionString) Then
+                Try
 
                 Dim targetTable As String
                 Dim selectQuery As String
@@ -35,6 +37,7 @@ Partial Module ReportFunctions
 
 
                 If OpenRecordSet(records, selectQuery, sourceConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True) Then
+                    Try
                     Do While Not records.EOF
                         If Not String.IsNullOrEmpty(taskName) Then
                             destinationConnection.Execute("Insert into " & targetTable & " ([Task Name],[Domain Name],[Host Name],[Host Input Option],[User Name]) " _
@@ -49,14 +52,20 @@ Partial Module ReportFunctions
                         records.MoveNext
                     Loop
 
+                    Finally
                     CloseRecordset(records, True)
+                    End Try
                 End If
 
+                Finally
                 CloseConnection(destinationConnection)
+                End Try
 
             End If
 
+            Finally
             CloseConnection(sourceConnection)
+            End Try
 
         End If
 
@@ -68,7 +77,6 @@ Partial Module ReportFunctions
     End Sub
 
     Private Sub CopyScheduledReports(ByVal target As ReportConstants.TaskDataMoveTarget, ByVal sourceConnectionString As String, ByVal destinationConnectionString As String, Optional ByVal taskName As String = "")
-        On Error Resume Next
 
         Dim destinationConnection As Object
         Dim records As Object
@@ -80,7 +88,9 @@ Partial Module ReportFunctions
         destinationConnection = Nothing
         records = Nothing
         If OpenConnection(sourceConnection, sourceConnectionString) Then
+            Try
             If OpenConnection(destinationConnection, destinationConnectionString) Then
+                Try
 
                 Dim targetTable As String
                 Dim selectQuery As String
@@ -99,6 +109,7 @@ Partial Module ReportFunctions
                 End If
 
                 If OpenRecordSet(records, selectQuery, sourceConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True) Then
+                    Try
 
                     Do While Not records.EOF
 
@@ -116,16 +127,22 @@ Partial Module ReportFunctions
 
                     Loop
 
+                    Finally
                     Dim lTrans As Boolean = True
                     CloseRecordset(records, lTrans)
+                    End Try
 
                 End If
 
+                Finally
                 CloseConnection(destinationConnection)
+                End Try
 
             End If
 
+            Finally
             CloseConnection(sourceConnection)
+            End Try
 
         End If
 
@@ -139,7 +156,6 @@ Partial Module ReportFunctions
 
 
     Private Sub CopyBuiltinReportSettings(ByVal target As ReportConstants.TaskDataMoveTarget, ByVal sourceConnectionString As String, ByVal destinationConnectionString As String, Optional ByVal taskName As String = "")
-        On Error Resume Next
 
         Dim destinationConnection As Object
         Dim records As Object
@@ -151,7 +167,9 @@ Partial Module ReportFunctions
         destinationConnection = Nothing
         records = Nothing
         If OpenConnection(sourceConnection, sourceConnectionString) Then
+            Try
             If OpenConnection(destinationConnection, destinationConnectionString) Then
+                Try
 
 
                 Dim targetTable As String
@@ -172,6 +190,7 @@ Partial Module ReportFunctions
 
 
                 If OpenRecordSet(records, selectQuery, sourceConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True) Then
+                    Try
                     Do While Not records.EOF
                         If Not String.IsNullOrEmpty(taskName) Then
                             destinationConnection.Execute("Insert into " & targetTable & " ([Task Name],[Object Name],[Report Index],[Report ID],[Parameter Name], [Parameter Type], [Parameter Value] ) " _
@@ -186,14 +205,20 @@ Partial Module ReportFunctions
                         records.MoveNext
                     Loop
 
+                    Finally
                     CloseRecordset(records, True)
+                    End Try
                 End If
 
+                Finally
                 CloseConnection(destinationConnection)
+                End Try
 
             End If
 
+            Finally
             CloseConnection(sourceConnection)
+            End Try
 
         End If
 
