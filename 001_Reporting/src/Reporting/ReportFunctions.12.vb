@@ -10,9 +10,8 @@ Namespace Reporting
                                               ByVal strSourceDBName As String, _
                                               ByVal strobjDBName As String, _
                                               Optional ByVal strTaskName As String = "")
-            ' Every failing statement is skipped and nothing reaches the caller, so a failed
-            ' delete or insert leaves the target partly copied with no sign of it.
-            On Error Resume Next
+            ' A failing statement closes whatever is open and passes the error to the caller.
+            On Error GoTo Err_Proc
             Dim connSource As Object = Nothing
             Dim connTarget As Object = Nothing
             Dim rs As Object = Nothing
@@ -69,6 +68,13 @@ Namespace Reporting
             rs = Nothing
             connSource = Nothing
             connTarget = Nothing
+            Exit Sub
+Err_Proc:
+            Dim exCopy As Exception = Err.GetException()
+            If rs IsNot Nothing Then CloseRecordset(rs, True)
+            If connTarget IsNot Nothing Then CloseConnection(connTarget)
+            If connSource IsNot Nothing Then CloseConnection(connSource)
+            Throw exCopy
         End Sub
 
         Public Sub EnableTreeviewTooltips(ByRef ATreeview As System.Windows.Forms.TreeView)
@@ -339,6 +345,7 @@ Err_Proc:
                             ReportConstants.LockType.adLockOptimistic, _
                             ReportConstants.CursorLocation.adUseServer, _
                             True) Then
+                    Try
                     rsReportParameters.AddNew()
                     rsReportParameters("Report ID") = strInsightReportItemID
                     rsReportParameters("DomainName") = strDomainName
@@ -347,6 +354,11 @@ Err_Proc:
                     rsReportParameters("Parameter Value") = varParameterValue
 
                     rsReportParameters.Update()
+                    Catch
+                        CloseRecordset(rsReportParameters, True)
+                        CloseConnection(connTarget)
+                        Throw
+                    End Try
 
                     CloseRecordset(rsReportParameters, True)
                 End If
