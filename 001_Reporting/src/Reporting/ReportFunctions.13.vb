@@ -309,6 +309,7 @@ PROC_ERR:
                             objFrm.SetCustomized(False)
                             objFrm.InvalidateToolBar(False)
                             objFrm.lblDescription.Text = "The operation was canceled by the user."
+                            Call LockWindowUpdate(0)
 
                             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
                             Exit Sub
@@ -429,6 +430,7 @@ PROC_ERR:
                 Call SetGridPropertiesForTabType(strReportType, objFrm.grdReportData)
 
 
+                objFrm.Tag = String.Empty
                 If ISCustomized(strReportID, strReportType) Then
 
                     If GetCustomViewSelectedFields(strReportID, strReportType, strCustomFiledValues) = True Then
@@ -451,10 +453,10 @@ PROC_ERR:
                                 ' must be set only when the custom select list was really applied.
                                 objFrm.Tag = "C"
                                 ' Everything from the first "From" onward is kept, matched
-                                ' case-sensitively because InStr compares in binary here. Only the
+                                ' case-insensitively because InStr compares as text here. Only the
                                 ' select list is replaced by the saved fields, so the table and
                                 ' any conditions stay as the report defines them.
-                                Dim StrQuery As String = Mid(strSQLQuery, VB.InStr(strSQLQuery, "From"))
+                                Dim StrQuery As String = Mid(strSQLQuery, VB.InStr(1, strSQLQuery, "From", CompareMethod.Text))
                                 strSQLQuery = "Select " & strCustomFiledValues & VB.Space(1) & StrQuery
                             Else
                                 objFrm.Tag = String.Empty
