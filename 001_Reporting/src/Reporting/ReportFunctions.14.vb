@@ -143,7 +143,7 @@ Namespace Reporting
 
                     ' This centres the label above the tab area. For example, Y = 21 and height =
                     ' 14 give 3.5, which CInt rounds to 4, the even integer.
-                    objFrm.lblDescription.Top = CInt((objFrm.tabReportTabs1.ClientRectangle.Y - objFrm.lblDescription.Height) / 2)
+                    objFrm.lblDescription.Top = CInt((objFrm.tabReportTabs1.DisplayRectangle.Y - objFrm.lblDescription.Height) / 2)
                     objFrm.lblDescription.Text = "Generating report..."
                     objFrm.FraDescription.BringToFront()
                     objFrm.FraDescription.Refresh()
@@ -294,12 +294,12 @@ IsReservedReportNameErr:
             On Error GoTo IsWindowsReservedReportNameErr
 
             Dim arrIllegalNames As New List(Of String)
-            ' The array has 11 entries, from index 0 to 10.
-            arrIllegalNames.AddRange(New String(10) {"con", "lpt0", "lpt1", "lpt2", "lpt3", "lpt4", "lpt5", "lpt6", "lpt7", "lpt8", "lpt9"})
+            ' The array has 23 entries, from index 0 to 22.
+            arrIllegalNames.AddRange(New String(22) {"con", "lpt0", "lpt1", "lpt2", "lpt3", "lpt4", "lpt5", "lpt6", "lpt7", "lpt8", "lpt9", "prn", "aux", "nul", "com1", "com2", "com3", "com4", "com5", "com6", "com7", "com8", "com9"})
             If Not String.IsNullOrEmpty(strReportName) Then
-                ' List.Contains matches exactly and is case-sensitive, so only these lower-case
-                ' spellings return True.
-                If arrIllegalNames.Contains(strReportName) Then
+                ' The name is lower-cased before the exact match, so any casing of these
+                ' names returns True.
+                If arrIllegalNames.Contains(LCase(strReportName)) Then
                     IsWindowsReservedReportName = True
                 Else
                     IsWindowsReservedReportName = False
