@@ -92,9 +92,9 @@ Err_Handler:
                     objADORecordset("Filter Criteria Name") = strFilterCriteriaName
                     'Update the recordset
                     objADORecordset.Update()
+                    blnResult = True
                 End If
             End If
-            blnResult = True
 
         Else
             blnResult = True
