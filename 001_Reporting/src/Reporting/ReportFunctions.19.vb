@@ -20,13 +20,13 @@ Partial Module ReportFunctions
 
             grid.CurrentCell = grid.Item(1, grid.RowCount - 1)
             grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, IIf(isBold, FontStyle.Bold, FontStyle.Regular))
-            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, IIf(isUnderline, FontStyle.Underline, FontStyle.Regular))
+            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, If(isBold, FontStyle.Bold, FontStyle.Regular) Or If(isUnderline, FontStyle.Underline, FontStyle.Regular))
             grid.CurrentCell.Style.ForeColor = Color.Blue
             grid.CurrentCell.Style.Alignment = alignment
 
             grid.CurrentCell = grid.Item(2, grid.RowCount - 1)
             grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, IIf(isBold, FontStyle.Bold, FontStyle.Regular))
-            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, FontStyle.Underline)
+            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, If(isBold, FontStyle.Bold, FontStyle.Regular) Or FontStyle.Underline)
             grid.CurrentCell.Style.ForeColor = Color.Blue
             grid.CurrentCell.Style.Alignment = alignment
 
@@ -314,14 +314,14 @@ ErrorHandler:
 
             ' The delete and the insert below both key on the same report ID and parameter name,
             ' so each pair ends with a single stored row.
-            Call Zap("tblBuiltinReportSettings", CurrentPath("ARKADBRRpt.ark"), "[Report ID] = " & Quotes(strBRReportItemID) & " AND [Parameter Name] = " & Quotes(strParameterName))
-
             ' If the connection cannot be opened, nothing is written and nothing is logged.
             If OpenConnection(oConn, CurrentPath("ARKADBRRpt.ark")) Then
 
                 ' The WHERE 1=2 filter returns no rows; the recordset is opened only to get an
                 ' updatable cursor over the table's columns for AddNew.
                 If OpenRecordSet(oRs, "SELECT * FROM [tblBuiltinReportSettings] WHERE 1=2", oConn, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockOptimistic, ReportConstants.CursorLocation.adUseServer, True) Then
+
+                    Call Zap("tblBuiltinReportSettings", CurrentPath("ARKADBRRpt.ark"), "[Report ID] = " & Quotes(strBRReportItemID) & " AND [Parameter Name] = " & Quotes(strParameterName))
 
                     oRs.AddNew()
 
