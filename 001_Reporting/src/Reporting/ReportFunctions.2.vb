@@ -161,7 +161,7 @@ ErrorHandler:
         ' GetNodeCount(False) counts only direct children, so the loop ends once the domain has no
         ' child nodes left.
         While objDomainNode.GetNodeCount(False) > 0
-            objTreeView.Nodes.Remove(objDomainNode.FirstNode.Index)
+            objDomainNode.Nodes.RemoveAt(0)
         End While
         objDomainNode.Collapse()
         ReportConstants.LockWindowUpdate(0)
@@ -173,7 +173,7 @@ ErrorHandler:
         Dim objADNode As System.Windows.Forms.TreeNode
         Dim conConnectionDB As Object = Nothing
         Dim rstRecordSetDB As Object = Nothing
-        ' The return value is set here and never changed, so callers always get True.
+        ' The return value is set here and becomes False if an error occurs.
         PopulateDomainNodes = True
         On Error GoTo ErrorHandler
 
@@ -217,9 +217,9 @@ ErrorHandler:
 
         Exit Function
 ErrorHandler:
-        ' Any failing statement is skipped and the next one runs, so a bad row does not stop the
-        ' loop, and the function still returns True.
-        Resume Next
+        ' The error is logged, no further domains are added, and the function returns False.
+        Call StartupHelpers.WriteToLog(Err.Number(), Err.Description(), "mFunctions", "PopulateDomainNodes", "")
+        PopulateDomainNodes = False
 
     End Function
     'function to check whether the query returns any rows
