@@ -273,9 +273,10 @@ Partial Module ReportFunctions
             If ISCustomized(objBRReportItemObject.ReportID, iReportType) Then
                ' The "C" in Tag is read at the end to set the form's customized state.
                objFrm.Tag = "C"
-               ' Keeps the text from the first "from" onward. It is appended again after the
-               ' custom field list.
+               ' Keeps the text from the first "from" onward and cuts it from the query. It is
+               ' appended again after the field list.
                strTmpString = strGridQuery.Substring(strGridQuery.IndexOf("from", StringComparison.OrdinalIgnoreCase))
+               strGridQuery = strGridQuery.Substring(0, strGridQuery.Length - strTmpString.Length)
                ' For these six report IDs, which are also listed under Constants, the custom
                ' fields are qualified with the bracketed table name. Other reports use the stored
                ' field list as it is.
