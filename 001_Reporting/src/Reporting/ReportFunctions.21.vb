@@ -173,6 +173,7 @@ Partial Module ReportFunctions
 
                 ' Collect always runs, and its result replaces the earlier success flag. Only a
                 ' successful collection stores report info and can show the error dialog.
+                blnsucess = False
                 blnsucess = objBuiltinReports.Collect(strStatus, strReportID, 4, strADEnumDatabaseName, lngFormHandle, blnRefreshData, False)
 
                 ' Centres the description label vertically in the tab area. For example, a display
