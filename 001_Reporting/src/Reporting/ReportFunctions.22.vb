@@ -359,7 +359,7 @@ Partial Module ReportFunctions
                     ' Keeps the query from "From" onward, including any ORDER BY, and swaps in the
                     ' saved column list. "Select a, b From T Order By a" with saved "a" becomes
                     ' "Select a From T Order By a".
-                    strSortBy = Mid(strQuery, InStr(strQuery, "From"))
+                    strSortBy = Mid(strQuery, InStr(1, strQuery, "From", vbTextCompare))
                     Dim hColumnHeadersforISCust As String
                     If GetCustomViewSelectedFields(strReportID, iType, hColumnHeadersforISCust) = True Then
                         strQuery = "Select " & hColumnHeadersforISCust & Space(1) & strSortBy
