@@ -17,9 +17,9 @@ Namespace Reporting
       ''Description	: Generates the AD Summary report
       ''****************************************************************************
       Public Sub PrepareADSummaryReport(ByRef strReportID As String, ByRef strProgIDClassName As String, ByRef objFrm As frmADSummary, ByVal blnRefreshData As Boolean, ByVal blnShowWarningMessages As Boolean)
-         ' Any failing statement from here on is skipped and the next one runs. If Collect throws,
-         ' blnCollectResult stays False, but the grid is still filled from the query further down.
-         On Error Resume Next
+         ' Any failing statement from here on jumps to the handler at the end, which logs the error
+         ' and leaves the grid unfilled.
+         On Error GoTo ErrHandler
 
          Dim strADDomainName As String
          Dim strDNSName As String
@@ -236,6 +236,10 @@ Namespace Reporting
          'set the cursor into default status 
          System.Windows.Forms.Cursor.Current = Cursors.Default
          Exit Sub
+ErrHandler:
+         StartupHelpers.WriteToLog("mFunctions", "PrepareADSummaryReport", Err.Description, 0L, "", "")
+         objFrm.ReportDescriptionPanel.Visible = False
+         System.Windows.Forms.Cursor.Current = Cursors.Default
       End Sub
 
       ''****************************************************************************
@@ -349,7 +353,7 @@ Namespace Reporting
                   ratResult = OpenDirectorySearcher(domainRoot, SearchScope.Subtree, New String(1) {"cn", "sAMAccountName"}, "(&(ObjectCategory=person)(objectclass=user)(sAMAccountName=" & strFilterValue & "))", prt)
                   If ratResult = True Then
 
-                     Dim oSearchResults As SearchResultCollection = prt.FindAll
+                     Using oSearchResults As SearchResultCollection = prt.FindAll
 
                      ' Make sure that we found at least one match.
                      If (oSearchResults.Count > 0) Then
@@ -359,13 +363,17 @@ Namespace Reporting
                            strResult1 = oSearchResult.Properties("cn")(0).ToString
                         Next
                      End If
+                     End Using
                   End If
+                  If prt IsNot Nothing Then prt.Dispose()
                End If
             End If
 
          Catch Excep As Exception
             StartupHelpers.WriteToLog("mFunctions", "CurrentlyLoggedonUserName", Excep.Message, 0L, "", "")
             strResult1 = String.Empty
+         Finally
+            If domainRoot IsNot Nothing Then domainRoot.Dispose()
          End Try
 
          Return strResult1
