@@ -508,10 +508,8 @@ Namespace Reporting
                             End If
                         Else
                             ' Without a GUID the Permission text is the key. A second checked node
-                            ' with the same Permission makes Add throw. The exception is logged,
-                            ' and the whole group is left out of the list because the add below is
-                            ' never reached.
-                            dicPermissions.Add(objAssembler.Permission, objPermission)
+                            ' with the same Permission is skipped, so the first entry is kept.
+                            If Not dicPermissions.ContainsKey(objAssembler.Permission) Then dicPermissions.Add(objAssembler.Permission, objPermission)
                         End If
                     End If
                 Next
