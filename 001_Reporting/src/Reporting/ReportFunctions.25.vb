@@ -114,6 +114,7 @@ Partial      Module ReportFunctions
                     dnPath = "LDAP://" + ServerName + "/" + DN
                     Return dnPath
                 End If
+                Return String.Empty
             Else
                 Return String.Empty
             End If
@@ -148,7 +149,7 @@ Partial      Module ReportFunctions
         Try
             strTemp = strWord
             If Not String.IsNullOrEmpty(strTemp) Then
-                strTemp.Trim()
+                strTemp = strTemp.Trim()
                 strTemp = strTemp.ToLower
                 tempchar = strTemp(0)
                 tempchar = Char.ToUpper(tempchar)
@@ -255,6 +256,8 @@ Partial      Module ReportFunctions
                 ' the caller's to dispose.
                 If Not DsearcherFindResult.Count = Nothing Then
                     Return DsearcherFindResult
+                Else
+                    DsearcherFindResult.Dispose()
                 End If
             End Using
             Return Nothing
@@ -291,6 +294,7 @@ Partial      Module ReportFunctions
             If GUID IsNot Nothing AndAlso ExtedndeRightsEntry IsNot Nothing Then
                 Dim strRightName As String = Nothing
                 Dim searcherForExtendedRights As DirectorySearcher = New DirectorySearcher(ExtedndeRightsEntry)
+                Using searcherForExtendedRights
                 ' rightsGUID is held in the directory as a string, so the GUID text goes into the
                 ' filter as is, with no byte escaping. GUID must be in the stored text form
                 ' without braces. The first match's cn is returned; Nothing is returned when
@@ -306,6 +310,7 @@ Partial      Module ReportFunctions
                 Else
                     Return Nothing
                 End If
+                End Using
 
             End If
         Catch ex As Exception
@@ -423,9 +428,11 @@ Partial      Module ReportFunctions
 
             Dim tempEntry As DirectoryEntry
             tempEntry = New DirectoryEntry("LDAP://" + strServerName + "/rootDSE", strUserName, strPassWord)
+            Using tempEntry
             Dim strDnsRootDomain As String = Nothing
             strDnsRootDomain = tempEntry.Properties("schemaNamingContext").Item(0)
             Return strDnsRootDomain
+            End Using
         Catch ex As Exception
             WriteToLog("mFunctions", "GetSchemaNamingContext", ex.Message, 0, "", "")
         End Try
@@ -443,9 +450,11 @@ Partial      Module ReportFunctions
 
             Dim tempEntry As DirectoryEntry
             tempEntry = New DirectoryEntry("LDAP://" + strServerName + "/rootDSE", strUserName, strPassWord)
+            Using tempEntry
             Dim strDnsRootDomain As String = Nothing
             strDnsRootDomain = tempEntry.Properties("configurationNamingContext").Item(0)
             Return strDnsRootDomain
+            End Using
         Catch ex As Exception
             WriteToLog("mFunctions", "GetConfigurationNamingContext", ex.Message, 0, "", "")
 
@@ -477,7 +486,7 @@ Partial      Module ReportFunctions
             WriteToLog("mFunctions", "GetFilterForGUID", ex.Message, 0, "", "")
 
         End Try
-        Return False
+        Return String.Empty
     End Function
 #End Region
 
