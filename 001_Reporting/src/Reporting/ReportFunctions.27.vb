@@ -222,7 +222,7 @@ Partial Module ReportFunctions
         Try
             ' For example, a DC name of "DC01" gives "DC01-powersearch.ark".
             strReportName = strDCName & "-powersearch.ark"
-            strReportName.Trim()
+            strReportName = strReportName.Trim()
             Return True
         Catch exp As Exception
             StartupHelpers.WriteToLog("mFunctions", "GetReportIDForPowerSearch", exp.Message, 0L, "", "")
@@ -269,7 +269,7 @@ Partial Module ReportFunctions
                     lvSubItems.Add(strTemp)
                 Next
             End If
-            If Not obj = Nothing Then
+            If obj IsNot Nothing Then
                 lvItem.Tag = obj
             End If
             ' Selecting the new item keeps the moved field highlighted in the list.
