@@ -71,12 +71,18 @@ hError:
 
             ' State 1 is adStateOpen; only an open recordset is closed, since closing a closed one
             ' raises an error.
+            On Error Resume Next
             objRecordset.Close()
 
             If Err.Number <> 0 Then
+                StartupHelpers.WriteToLog(Err.Number, Err.Description, "mFunctions", "CloseRecordset", "")
+                On Error GoTo ErrHandler
                 'in case of presence inconsistent data in recordset just to skip error
                 objRecordset.CancelUpdate()
+                objRecordset.Close()
             End If
+
+            On Error GoTo ErrHandler
 
         End If
 
@@ -150,6 +156,7 @@ ErrHandler:
         objFrm.ReportDBName = Nothing
         objFrm.ReportTableName = Nothing
         objFrm.ReportSQLQuery = Nothing
+        objFrm.Tag = String.Empty
 
         ' Check if the selectedItem is nothing or not
         ' The selectedItem can be nothing because of unhandled errors
@@ -382,7 +389,7 @@ ErrHandler:
                     ' Keeps everything from the first "From" onward, e.g. "Select a, b From tblX
                     ' Order By a" keeps "From tblX Order By a" and only the field list is
                     ' replaced.
-                    strAllFields = Mid(strSQL, InStr(strSQL, "From"))
+                    strAllFields = Mid(strSQL, InStr(1, strSQL, "From", vbTextCompare))
 
                     If GetCustomViewSelectedFields(strReportID, intReportType, varRequestedFields) Then
 
