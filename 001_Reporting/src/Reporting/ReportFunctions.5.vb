@@ -163,8 +163,7 @@ Partial Module ReportFunctions
             grid.CurrentCell.Style.ForeColor = foreColor
 
             '-- set the font style
-            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, IIf(booUnderline, FontStyle.Underline, FontStyle.Bold))
-            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, IIf(booUnderline, FontStyle.Underline, FontStyle.Regular))
+            grid.CurrentCell.Style.Font = New Font(Control.DefaultFont, If(booUnderline, FontStyle.Underline, FontStyle.Regular) Or If(booBold, FontStyle.Bold, FontStyle.Regular))
 
             '--- set the height
             If rowHeight > 0 Then
