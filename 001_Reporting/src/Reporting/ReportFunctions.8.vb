@@ -94,6 +94,14 @@ Partial Module ReportFunctions
             objSchedule.Parameters = ATaskInfo.TaskParameters
         End If
 
+        ' Stop if the task could not be opened or its account or program could not be set.
+        If Err.Number Then
+            WriteToLog(Err.Number, Err.Description, "ModGlob", "SaveTask", "")
+            System.Windows.Forms.Cursor.Current = Cursors.Default
+            bResult = False
+            Exit Function
+        End If
+
         'clear the Err object
         Err.Clear()
 
@@ -177,6 +185,14 @@ Partial Module ReportFunctions
                 vDateTime.SetRepeatTask(0, 0, 0)
         End Select
 
+        ' Stop before saving if the schedule could not be opened or set.
+        If Err.Number Then
+            WriteToLog(Err.Number, Err.Description, "ModGlob", "SaveTask", "")
+            System.Windows.Forms.Cursor.Current = Cursors.Default
+            bResult = False
+            Exit Function
+        End If
+
         'clear the Err object
         Err.Clear()
         'save schedule component instance
@@ -258,8 +274,9 @@ Partial Module ReportFunctions
         With ATaskInfo
             .RunAs = Environ("USERDOMAIN") + "\" + Environ("USERNAME")   'The User Name
             ' 300 seconds puts the start time five minutes from now.
-            .StartTime = CStr(DateAdd(DateInterval.Second, 300, Now))   'Five minutes from now
-            .StartDate = FormatDateTime(Today, DateFormat.GeneralDate)  'Now
+            Dim dtStart As Date = DateAdd(DateInterval.Second, 300, Now)
+            .StartTime = CStr(dtStart)   'Five minutes from now
+            .StartDate = FormatDateTime(dtStart.Date, DateFormat.GeneralDate)  'Date of the start time
 
             .EndDateSelected = False
             .RepeatTask = False
@@ -279,7 +296,10 @@ Partial Module ReportFunctions
                 Next
             End If
             '- Add December at last
-            .SelectedMonths = .SelectedMonths & UCase(MonthName(12))
+            If Not .SelectedMonths.EndsWith(UCase(MonthName(12))) Then
+                If Len(.SelectedMonths) > 0 Then .SelectedMonths = .SelectedMonths & " | "
+                .SelectedMonths = .SelectedMonths & UCase(MonthName(12))
+            End If
             .Password = .Password
         End With
 
