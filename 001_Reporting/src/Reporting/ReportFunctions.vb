@@ -108,6 +108,7 @@ Partial Module ReportFunctions
 ErrorHandler:
         Zap = False
         WriteToLog(Err.Number, Err.Description, ModuleName, "Zap", "")
+        CloseConnection(objConnection)
     End Function
     ''' <summary>
     ''' This function open database for a particular table
@@ -242,7 +243,7 @@ ErrorHandler:
         Loop
 
         If blnWithRoot Then
-            objTreeview.SelectedNode = objComputer
+            objTreeview.SelectedNode = objDomainNode
         End If
 
         objTreeview.FindForm.Enabled = True
@@ -272,10 +273,11 @@ ErrorHandler:
         PopulateDomainNodes(objTreeview, blnOnlyDomains, blnWithRoot, strSelPict, blnForced)
 
         objComputer = Nothing
-        ' Only the children of the second top-level node are walked, so PopulateDomainNodes must
-        ' leave at least two top-level nodes or this line throws.
-        If Not objTreeview.Nodes.Item(1).FirstNode Is Nothing Then
-            objComputer = objTreeview.Nodes.Item(1).FirstNode
+        ' With a root the root's children are walked. Without a root the top-level nodes are walked.
+        If blnWithRoot Then
+            objComputer = objRootNode.FirstNode
+        ElseIf objTreeview.Nodes.Count > 0 Then
+            objComputer = objTreeview.Nodes.Item(0)
         End If
 
         Do While Not objComputer Is Nothing
