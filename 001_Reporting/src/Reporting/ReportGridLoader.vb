@@ -42,6 +42,7 @@ Namespace Reporting
             mobjProcessingDialog.SetReportDescription("Generating report " & Quotes(strReportDisplayName) & ". Please wait... ")
             mobjProcessingDialog.EnableCancelButton(True)
 
+            mblnIsProcessDialogVisible = True
             bErrorOccured = FillGrid()
 
 ' Reached on both the normal and the error path, so the dialog is always closed. Errors here are
@@ -164,10 +165,9 @@ ErrorHandler:
                     ' ran but found no rows.
                     If Not coTemp.EOF Then
 
-                        ' The cancel event clears this flag, and the loop then stops after the
-                        ' current row. Rows read so far stay in the grid and True is still
-                        ' returned.
-                        mblnIsProcessDialogVisible = True
+                        ' The cancel event clears mblnIsProcessDialogVisible, and the loop then
+                        ' stops after the current row. Rows read so far stay in the grid and True
+                        ' is still returned.
 
                         Do While Not coTemp.EOF And mblnIsProcessDialogVisible
 
@@ -237,6 +237,8 @@ ErrorHandler:
                     For intCounter = 0 To UBound(varDatabaseName)
 
                         If GetInputState() <> 0 Then Application.DoEvents()
+
+                        If Not mblnIsProcessDialogVisible Then Exit For
 
                         ' The first database replaces the grid's columns and rows, and later ones
                         ' append. With three databases, the second and third add rows under the
