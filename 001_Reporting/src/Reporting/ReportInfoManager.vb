@@ -184,6 +184,7 @@ LogErrorAndReturn:
 
                 objTemp.OpenCount = iTempState
             End If
+            bFunctionSucceeded = True
 
         End If
         SetReportState = bFunctionSucceeded
