@@ -80,6 +80,10 @@ GenericErrorHandler:
         '==================================================================================
         ' When OK is clicked, we need to save the paramter setting for this report first.
         '==================================================================================
+        If IsNothing(moInsightReportObject) Then
+            Me.Close()
+            Exit Sub
+        End If
         bInpValChanged = CheckInputValueChanged(moInsightReportObject.ReportItemParameterType)
         ' The value is saved and the event is raised only when a control differs from the value
         ' loaded into its Tag. When nothing changed, the dialog just closes.
