@@ -84,7 +84,7 @@ Friend Class ReportSearcher
             intColumn = 0
             Dim strCellValue As String = Nothing
             Do While intColumn < mObjDG.ColumnCount And mblnContinueSearch
-                strCellValue = LCase(mObjDG.Rows(intRow).Cells(intColumn).Value.ToString())
+                strCellValue = LCase(Convert.ToString(mObjDG.Rows(intRow).Cells(intColumn).Value))
                 If ReportConstants.GetInputState() <> 0 Then
                     Application.DoEvents()
                 End If
