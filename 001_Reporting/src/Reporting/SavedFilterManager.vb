@@ -96,6 +96,8 @@ Namespace Reporting
                     lngRetVal = FilterPropertyFilterType
                 Case FilterProperty.FilterPropertyReportType
                     lngRetVal = FilterPropertyReportType
+                Case FilterProperty.FilterPropertyDefaultSQLQuery
+                    lngRetVal = strDefaultSQLQuery
                 Case Else
                     MsgBox("Invalid property name.", MsgBoxStyle.Exclamation, MODULE_NAME)
             End Select
@@ -379,6 +381,7 @@ LocalErrHandler:
 
 LocalErrHandler:
             blnRetVal = False
+            MsgBox(Err.Description, MsgBoxStyle.Exclamation, MODULE_NAME)
             Return False
         End Function
 
@@ -865,7 +868,7 @@ LocalErrHandler:
                         If LCase(Left(Trim(strSQLWhere), 5)) = "where" Then
                             strSQLQuery = strSQLQuery & Space(1) & strSQLWhere
                             If Len(Trim(strConditions)) > 0 Then strSQLQuery = strSQLQuery & " And " & strConditions
-                        ElseIf strSQLWhere.Substring(4, 6).ToLower() = "select" Then
+                        ElseIf strSQLWhere.Length >= 10 AndAlso strSQLWhere.Substring(4, 6).ToLower() = "select" Then
                             strSQLQuery = strSQLQuery & Space(1) & strSQLWhere
                             If Len(Trim(strConditions)) > 0 Then strSQLQuery = strSQLQuery & " And " & StartupHelpers.GetSQLConditionsWithTableAliasName(strConditions, strTableName)
                         Else
@@ -1239,8 +1242,8 @@ LocalErrHandler:
 
                             Next intLoop
                             ReportFunctions.CloseRecordset(objADORecordSet, True)
+                            blnRetVal = True
                         End If
-                        blnRetVal = True
                         ReportFunctions.CloseConnection(objADORecordSet)
                     End If
                 End If
@@ -2023,6 +2026,7 @@ LocalErrHandler:
             objADOConnection = Nothing
             objADORecordSet = Nothing
             objADOConnection = CreateObject("ADODB.Connection")
+            Try
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strSavedFilterDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
@@ -2043,12 +2047,8 @@ LocalErrHandler:
                 End If
                 objADOConnection.Close()
             End If
-            If Not (objADORecordSet Is Nothing) Then
-                If objADORecordSet.State Then
-                    objADORecordSet.Close()
-                End If
-                objADORecordSet = Nothing
-            End If
+            Finally
+            ReportFunctions.CloseRecordset(objADORecordSet, True)
 
             If Not (objADOConnection Is Nothing) Then
                 If objADOConnection.State Then
@@ -2056,6 +2056,7 @@ LocalErrHandler:
                 End If
                 objADOConnection = Nothing
             End If
+            End Try
         End Sub
 
         ''' <summary>
@@ -2163,7 +2164,7 @@ LocalErrHandler:
             End If
 
             If Not ReportFunctions.FieldExists(strDBName, "tblSavedFilters", "[Report Type]") Then
-                blnRetVal = CheckAndAlterTableSchema(GetSavedFilterDBPath(SAVED_FILTER_DATABASE_NAME))
+                blnRetVal = CheckAndAlterTableSchema(strDBName)
                 If blnRetVal Then
                     intValidReportType = 0
                     ReportFunctions.UpdateTableWithDefaultFieldValue(strDBName, "[tblSavedFilters]", "[Report Type]", intValidReportType, "")
