@@ -225,6 +225,12 @@ ErrRoutine:
         Dim strCurrentDomainInContext As String
         Dim strSQL As String
 
+        On Error GoTo ErrRoutine
+
+        objEx = Nothing
+        objCon = Nothing
+        objRS = Nothing
+
         ' Only a caller-supplied value turns on collecting the domain names.
         bRequiredContexSet = Not IsNothing(varDomainsForWhichContextSet)
         strLevelVal = CStr(0)
@@ -248,11 +254,11 @@ ErrRoutine:
                 If OpenConnection(objCon, strDBName) Then
 
                     Do While Not objRS.EOF
-                        objCon.Execute("Insert into tblConnDomainMaster ([Domain Name],[DC Name],[DC User Name],[Connect Option]) values(" & Quotes(objRS("Domain Name")) & "," & Quotes(objRS("DC Name")) & "," & Quotes(strCurrentDomainInContext) & "," & Quotes(strLevelVal) & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
+                        objCon.Execute("Insert into tblConnDomainMaster ([Domain Name],[DC Name],[DC User Name],[Connect Option]) values(" & Quotes(objRS("Domain Name").value) & "," & Quotes(objRS("DC Name").value) & "," & Quotes(strCurrentDomainInContext) & "," & Quotes(strLevelVal) & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
                         If bRequiredContexSet Then
                             ' Builds a comma-terminated list of quoted names. Any value the caller
                             ' passed in stays at the front.
-                            varDomainsForWhichContextSet = varDomainsForWhichContextSet & Quotes(objRS("Domain Name")) & ","
+                            varDomainsForWhichContextSet = varDomainsForWhichContextSet & Quotes(objRS("Domain Name").value) & ","
                         End If
                         objRS.MoveNext()
                     Loop
@@ -279,6 +285,16 @@ ErrRoutine:
             End If
 
         End If
+
+CleanExit:
+        If Not objRS Is Nothing Then CloseRecordset(objRS, True)
+        If Not objCon Is Nothing Then CloseConnection(objCon)
+        If Not objEx Is Nothing Then CloseConnection(objEx)
+        Exit Sub
+
+ErrRoutine:
+        WriteToLog(Err.Number, Err.Description, "mMain", "SetDefConnMgrUserContext")
+        Resume CleanExit
 
     End Sub
 
@@ -598,6 +614,7 @@ ErrRoutine:
         objTest = New EVRENOManager60.OrganizationalUnit
         If objTest Is Nothing Then
             strDllsMsg = strDllsMsg & "EVRENOManager60.dll - Automation Error " & vbCrLf
+            blReq = False
         Else
             objTest = Nothing
         End If
@@ -606,6 +623,7 @@ ErrRoutine:
         objTest = New EvreVik.RptFilterCriteria
         If objTest Is Nothing Then
             strDllsMsg = strDllsMsg & "EvreVik.dll - Automation Error " & vbCrLf
+            blReq = False
         Else
             objTest = Nothing
         End If
@@ -614,6 +632,7 @@ ErrRoutine:
         objTest = New MelteRio.OrganizationalUnit
         If objTest Is Nothing Then
             strDllsMsg = strDllsMsg & "MelteRio.dll - Automation Error " & vbCrLf
+            blReq = False
         Else
             objTest = Nothing
         End If
