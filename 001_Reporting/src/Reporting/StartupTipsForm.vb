@@ -24,7 +24,7 @@ Friend Class StartupTipsForm
 
         SetAsBoldText("You can create your own custom reports and schedule for offline generation." & Microsoft.VisualBasic.ChrW(13) & Microsoft.VisualBasic.ChrW(10))
 
-        SetAsText("The Custom Reports Wizard allows you to create your own reports with custom selected fields. Using the 'Power Export' tool wizard you can also schedule these custom reports. The Custom Reports Manager assists you to manage your custom reports (you can access the Custom Reports Manager from the Tools menu).")
+        SetAsText("The Custom Reports Wizard allows you to create your own reports with custom selected fields. Using the 'Power Export' tool wizard you can also schedule these custom reports. The Custom Reports Manager assists you to manage your custom reports (you can access the Custom Reports Manager from the Tools menu)." & Microsoft.VisualBasic.ChrW(13) & Microsoft.VisualBasic.ChrW(10))
 
         ' Space(64) with spaces replaced gives a rule of 64 underscores. Two CR/LF pairs follow
         ' it, leaving a blank line before the next heading.
