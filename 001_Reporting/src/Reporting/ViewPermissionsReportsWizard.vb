@@ -430,8 +430,9 @@ SubError:
 
                     Call cmdConnecttoServer_Click(Me.cmdConnecttoServer, New System.EventArgs())
 
-                    Exit Sub
                 End If
+
+                Exit Sub
             Else 'If no errors, update the connection object
                 ' Only the current-user path creates a connection through frmDomainListStatus. A
                 ' reused connection object already has one, so its ID stays on
@@ -461,6 +462,11 @@ SubError:
                             Me.mobjReportSelectionInfo.ConnectionObjectID = conSelectedDomain.ConnectionObjectID
                             Me.mobjReportSelectionInfo.TargetServerName = conSelectedDomain.DCName
                         End If
+                    Else
+                        Me.fraServerSelection.Visible = True
+                        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+                        ReportConstants.LockWindowUpdate(0)
+                        Exit Sub
                     End If
                 End If
             End If 'End of validation for selected domain controller.
@@ -635,6 +641,7 @@ SubError:
 
             conSelectionForm.ShowDialog()
 
+            conSelectionForm.Dispose()
             conSelectionForm = Nothing
 
 
@@ -902,7 +909,9 @@ SubError:
     'Handles the ItemClick Event of the lvwPermissionsReports control.
     '===============================================================================
     Private Sub lvwPermissionsReports_ItemClick(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles lvwPermissionsReports.Click
-        Call frmViewPermissionsReportsWizard_SelectReportFromList(Me.lvwPermissionsReports.SelectedItems.Item(0))
+        If (Me.lvwPermissionsReports.SelectedItems.Count > 0) Then
+            Call frmViewPermissionsReportsWizard_SelectReportFromList(Me.lvwPermissionsReports.SelectedItems.Item(0))
+        End If
     End Sub
 
     Private Sub frmViewPermissionsReportsWizard_SelectReportFromList(ByVal lviSelectedReport As System.Windows.Forms.ListViewItem)
