@@ -317,6 +317,7 @@ Partial Friend Class frmConnectionManager
                                     objTempDomainSelectionInfo.UserName = String.Empty
                                     objTempDomainSelectionInfo.Account = String.Empty
                                 End If
+                                objPasswordForm.Dispose()
                                 If Not String.IsNullOrEmpty(objTempDomainSelectionInfo.AuthInfo) Then
                                     objSelectedRow = dgvConnectionManager.SelectedRows(0)
                                     rowindex = objSelectedRow.Index
@@ -894,6 +895,7 @@ Partial Friend Class frmConnectionManager
                 GetSelectedobjectInDomainSelectionInfo(objDomainSelectionInfo)
                 objEntryProperties.DomainSelectionObject = objDomainSelectionInfo
                 objEntryProperties.ShowDialog()
+                objEntryProperties.Dispose()
 
             ElseIf strNodeName = cmdDeleteServer.Name Then
 
