@@ -306,7 +306,7 @@ ExitSub:
         End If
         Exit Sub
 SubError:
-        Call WriteToLog(Err.Number, Err.Description, "mGlob-DataCom", "SetErrorInfo")
+        Call WriteToLog(Err.Number, Err.Description, "mGlob-DataCom", "SetErrorInfoForPowerSearch")
         Resume ExitSub
 
     End Sub
