@@ -176,6 +176,7 @@ ErrorHandler:
 
 ErrorHandler:
         WriteToLog(Err.Number, Err.Description, "mGlob-DataCom", "Zap")
+        If Not objConnection Is Nothing Then CloseConnection(objConnection)
         DeleteTableRows = False
         Exit Function
     End Function
@@ -240,6 +241,7 @@ ErrorHandler:
         Dim DstromainDNSNAme As String = GetDomainDNSName(strHostName, strUserName, strPassword)
         If Not String.IsNullOrEmpty(DstromainDNSNAme) Then
             GetAccurateLastLogonValue(NonReplicatAttributeName, DirectoryFilterString, strUserName, strPassword, DstromainDNSNAme, dtDateTimeValue)
+            GetDateTimeValueOfNonReplicateProperty = True
         End If
     End Function
 
@@ -344,6 +346,7 @@ ErrorHandler:
             End If
             CloseConnection(objConnection)
         End If
+ErrorExit:
         If Not ISEmpty(strFetchedDCList) Then
             ' The list is built with a trailing "|" that is dropped before splitting. Example:
             ' "DC1|DC2|" becomes "DC1|DC2", which splits into two entries. When no controller is
@@ -352,7 +355,6 @@ ErrorHandler:
             strDCList = Split(strFetchedDCList, "|", , vbBinaryCompare)
         End If
 
-ErrorExit:
         varErr = Nothing
         GetValidDCListFromDBForDomain = intValidDCsFound
         If Not IsNothing(varErrorInfo) Then
@@ -363,6 +365,8 @@ ErrorExit:
 
 ErrorHandler:
         WriteToLog(Err.Number, Err.Description, "mGlob-DataCom", "GetValidDCListFromDBForDomain")
+        If Not objRecordSet Is Nothing Then CloseRecordset(objRecordSet, True)
+        If Not objConnection Is Nothing Then CloseConnection(objConnection)
         Resume ErrorExit
 
     End Function
