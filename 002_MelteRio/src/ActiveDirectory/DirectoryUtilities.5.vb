@@ -353,13 +353,13 @@ PROC_EXIT:
                     'e+7 --> convert to seconds
                     dblTempPasswordAge = dblPasswordAge * 0.0000001
 
-                    lngPasswordAgeDays = dblTempPasswordAge / 86400
+                    lngPasswordAgeDays = Int(dblTempPasswordAge / 86400)
                     dblTempPasswordAge = dblTempPasswordAge Mod 86400
 
-                    lngPasswordAgeHours = dblTempPasswordAge / 3600
+                    lngPasswordAgeHours = Int(dblTempPasswordAge / 3600)
                     dblTempPasswordAge = dblTempPasswordAge Mod 3600
 
-                    lngPasswordAgeMinutes = dblTempPasswordAge / 60
+                    lngPasswordAgeMinutes = Int(dblTempPasswordAge / 60)
                     dblTempPasswordAge = dblTempPasswordAge Mod 60
 
                     lngPasswordAgeSeconds = dblTempPasswordAge
