@@ -84,7 +84,7 @@ PrepareSearchCriteriaError:
 
         intErrorNumber = Err.Number
 
-        GetErrorMessage(intErrorNumber, strErrorDescription)
+        strErrorDescription = GetErrorMessage(intErrorNumber, strReportID)
 
         ReDim varErrorInfo(1)
 
@@ -540,7 +540,7 @@ ErrorHandler:
 
             End If
 
-            Ret1 = True
+            Ret1 = (lRet <> 0)
 
 
         Catch ex As Exception
