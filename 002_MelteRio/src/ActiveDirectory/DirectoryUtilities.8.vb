@@ -137,7 +137,7 @@ Partial Friend Module AdHelper
                         ByVal strEnumerationDBName As String, _
                         ByVal strReportID As String) As Boolean
 
-        ' Any failure is recorded through SetErrorInfo, and Resume Next continues at the following
+        ' Any failure outside a row write is recorded through SetErrorInfo, and Resume Next continues at the following
         ' statement. A failed bind, search or row therefore does not end the run, and the function
         ' still reaches Return True.
         On Error GoTo errHandler
@@ -258,6 +258,7 @@ Partial Friend Module AdHelper
                                     End If
 
                                     Err.Clear()
+                                    On Error Resume Next
 
                                     objRecordset.AddNew()
                                     objRecordset("HostName") = strHostName
@@ -277,6 +278,7 @@ Partial Friend Module AdHelper
                                         ' from a clean record.
                                         objRecordset.CancelUpdate()
                                     End If
+                                    On Error GoTo errHandler
                                 Next
                             End If
                         Else
@@ -290,6 +292,7 @@ Partial Friend Module AdHelper
                                          "mGlob-DataCom", _
                                          "EnumerateDirectoryStructure  ")
                         End If
+                        If Not objResultCollection Is Nothing Then objResultCollection.Dispose()
                         ' The searcher and entry are disposed before the recordset and connection
                         ' are closed.
                         objDirectorySearcher.Dispose()
@@ -381,6 +384,8 @@ errHandler:
                        ex.Message, _
                        "mGlob-DataCom", _
                        "GetCustomQueryDetailsFromDB")
+            If Not objRs Is Nothing Then CloseRecordset(objRs, True)
+            If Not objConnection Is Nothing Then CloseConnection(objConnection)
         End Try
     End Sub
  
@@ -585,6 +590,7 @@ errHandler:
             ' The schema context string is whatever the entry overload returns, so it can be
             ' Nothing while the function still returns True.
             strSchemaNamingContext = GetSchemaNamingContext(CType(rootEntry, DirectoryEntry))
+            If Not rootEntry Is Nothing Then rootEntry.Dispose()
 
             Return True
 
@@ -655,7 +661,9 @@ errHandler:
                                         objDirectoryEntry) Then
             Return String.Empty
         Else
-            Return GetConfigurationNamingContext(objDirectoryEntry)
+            Dim strContext As String = GetConfigurationNamingContext(objDirectoryEntry)
+            objDirectoryEntry.Dispose()
+            Return strContext
         End If
 
     End Function
