@@ -104,7 +104,7 @@ Partial Module AdHelper
             End If
         Catch ex As Exception
         End Try
-        Return False
+        Return String.Empty
     End Function
     'Function to get 128bit byte array to GUID string value
     Public Function GetGUIDForByteArray(ByVal bytArray() As Byte, Optional ByVal IsToUpper As Boolean = False) As String
@@ -142,6 +142,7 @@ Partial Module AdHelper
                 End If
             End If
         Catch ex As Exception
+            WriteToLog(Err.Number, ex.Message, "mGlob-DataCom", "GetExtendedRightNameForGUID")
         End Try
         Return Nothing
     End Function
@@ -313,7 +314,7 @@ Partial Module AdHelper
     ''' </summary>
     Public Function ConstructCombinedFilter(ByVal CombinedFilter As String) As String
         Try
-            CombinedFilter.Trim()
+            CombinedFilter = CombinedFilter.Trim()
             Dim strObjectClasses As String() = CombinedFilter.Split(New Char() {"|"c})
             Dim Objects As New List(Of String)()
             For Each str As String In strObjectClasses
@@ -376,7 +377,6 @@ Partial Module AdHelper
             Dim mDomainEntry As System.DirectoryServices.DirectoryEntry
             OpenDirectoryEntryObject(strSchemaPath, strUserName, strPassWord, System.DirectoryServices.AuthenticationTypes.Secure, mDomainEntry)
             Dim mDirectorySearcher As DirectorySearcher = New DirectorySearcher(mDomainEntry)
-            mDomainEntry.Dispose()
 
 
             Dim mDSearchResultCollection As SearchResultCollection = Nothing
@@ -388,6 +388,7 @@ Partial Module AdHelper
                     .Filter = String.Format("schemaIDGUID={0}", strGUIDForSearch)
 
                     Dim MDSearchResult As SearchResult = .FindOne()
+                    mDomainEntry.Dispose()
                     If Not MDSearchResult Is Nothing Then
                         strObject = MDSearchResult.Properties("ldapDisplayName")(0)
                         Return True
