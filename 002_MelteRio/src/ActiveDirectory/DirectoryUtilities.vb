@@ -205,7 +205,7 @@ err_Handler:
         'Purpose: Checks if any of the read permission applicable to object is available in IadsACE
 
         ' If read permissions are present return true
-        If (IadsACE.AccessMask And True) = True Then
+        If (IadsACE.AccessMask And &H80000000) = &H80000000 Then
             IsReadRight = True
         ElseIf IadsACE.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST Then
             IsReadRight = True
@@ -220,7 +220,7 @@ err_Handler:
         'Purpose: Checks if any of the write permission applicable to object is available in IadsACE
 
         ' If write permissions are present return true
-        If (IadsACE.AccessMask And True) = True Then
+        If (IadsACE.AccessMask And &H40000000) = &H40000000 Then
             IsWriteRight = True
         ElseIf IadsACE.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_WRITE_PROP Then
             IsWriteRight = True
@@ -307,6 +307,19 @@ err_Handler:
                         objExtRightCount.ExtendedRightPresent = True
                         objExtRightCount.UserName = IadsACE.Trustee
                         objExtRightCount.ExtendedRightCount = objExtRightCount.ExtendedRightCount + 1
+
+                        If IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
+                            ' increment create count
+                            objExtRightCount.CreateRightCount = objExtRightCount.CreateRightCount + 1
+                        ElseIf IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
+                            ' incerement delete count
+                            objExtRightCount.DeleteRightCount = objExtRightCount.DeleteRightCount + 1
+                        Else
+                            ' incerement create count
+                            objExtRightCount.CreateRightCount = objExtRightCount.CreateRightCount + 1
+                            ' incerement delete count
+                            objExtRightCount.DeleteRightCount = objExtRightCount.DeleteRightCount + 1
+                        End If
                     End If
 
                     ' reset the error
