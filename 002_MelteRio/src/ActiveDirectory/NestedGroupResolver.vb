@@ -32,7 +32,7 @@ Friend Class NestedGroupResolver
     Private mintEquationLinkerLen As Short
     ''' <summary>
     ''' Current path from the top-most direct group down to the group being examined;
-    ''' FormNestedGroupEquation empties it.
+    ''' FormNestedGroupEquation is given a copy of it.
     ''' </summary>
     Private mcolNestedGroupMembersEquation As List(Of String) = New List(Of String)
 
@@ -206,9 +206,9 @@ Friend Class NestedGroupResolver
                                     End If
                                     'member should be added first to have it at the end of the equation
                                     mcolNestedGroupMembersEquation.Add(tempNestedGroupEquation)
-                                    ' The list is passed by reference and comes back empty, so the
+                                    ' A copy of the list is passed, so the path stays intact and the
                                     ' equation holds the whole current path, ending in the target.
-                                    strTopMostGroupAddedtoColl = FormNestedGroupEquation(mcolNestedGroupMembersEquation)
+                                    strTopMostGroupAddedtoColl = FormNestedGroupEquation(New List(Of String)(mcolNestedGroupMembersEquation))
                                     mcolNestedGroupMembersEquation.Remove(tempNestedGroupEquation)
                                     mcolNestedGroupMembersEquation.Remove(memberName)
                                     ' One key per top-most direct group; each path found adds one
@@ -275,18 +275,18 @@ Friend Class NestedGroupResolver
             End If
             ' Each item goes in front of the text built so far, which reverses the order: [Top,
             ' Mid, Target] with linker "<" gives "Target < Mid < Top < " before trimming. The loop
-            ' empties colNestedGroups, which is the caller's list.
+            ' empties colNestedGroups, so the caller passes a copy.
             While Not colNestedGroups.Count = 0
                 strEquationForALineItem = colNestedGroups(0) & Space(1) & mstrEquationLinker & Space(1) & strEquationForALineItem
                 colNestedGroups.RemoveAt(0)
             End While
             ' Trim drops the final space and leaves the linker at the end. Cutting
-            ' mintEquationLinkerLen characters removes the linker but keeps the space before it,
-            ' so the example ends as "Target < Mid < Top ".
+            ' mintEquationLinkerLen characters removes the linker, and a second trim drops the
+            ' space before it, so the example ends as "Target < Mid < Top".
             strEquationForALineItem = Trim(strEquationForALineItem)
 
             If Not String.IsNullOrEmpty(strEquationForALineItem) Then
-                strEquationForALineItem = strEquationForALineItem.Remove(strEquationForALineItem.Length - mintEquationLinkerLen)
+                strEquationForALineItem = Trim(strEquationForALineItem.Remove(strEquationForALineItem.Length - mintEquationLinkerLen))
             End If
             Return (strEquationForALineItem)
         Catch ex As System.Exception
