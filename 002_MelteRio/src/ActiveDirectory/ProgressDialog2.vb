@@ -95,9 +95,10 @@ Namespace ActiveDirectory
                     e.Cancel = True
                 End If
             Catch ex As Exception
-                ' Every exception stops here, so RunWorkerCompleted never receives e.Error from
-                ' this method.
+                ' Every exception is logged here and passed on, so RunWorkerCompleted receives it
+                ' in e.Error.
                 DirectoryUtilities.WriteToLog(0, ex.Message, strModuleName, " backgroundWorker1_DoWork")
+                Throw
             End Try
 
         End Sub
