@@ -187,16 +187,17 @@ Public Class AccountSearch
             If Not m_IsCollectionCanceled Then
                 Call SetReportCollectionStatusForPowerSearch(m_DomainName, m_DCName, Me.DataBasePath, Me.ReportTableName, "D")
             End If
-            If Not (PrincipalContext Is Nothing) Then
-                ' The context is released once enumeration and the status update are done.
-                PrincipalContext.Dispose()
-                PrincipalContext = Nothing
-            End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, ex.Message, THIS_CLASS, "PrepareReport")
             ' Any exception that escapes the steps above marks the collection with "E" instead of
             ' "D".
             Call SetReportCollectionStatusForPowerSearch(m_DomainName, m_DCName, Me.DataBasePath, Me.ReportTableName, "E")
+        Finally
+            If Not (PrincipalContext Is Nothing) Then
+                ' The context is released once enumeration and the status update are done.
+                PrincipalContext.Dispose()
+                PrincipalContext = Nothing
+            End If
         End Try
     End Sub
     ''' <summary>
@@ -220,7 +221,7 @@ Public Class AccountSearch
                         objComputerPrincipal = New ComputerPrincipal(objPrincipalCtx)
                     End If
                     For Each singleFilterArray As String() In filterCollection
-                        AssignAppropriateFilter(singleFilterArray, objComputerPrincipal)
+                        If Not AssignAppropriateFilter(singleFilterArray, objComputerPrincipal) Then Return False
                     Next
                     objToSearch = objComputerPrincipal
                     Return True
@@ -229,7 +230,7 @@ Public Class AccountSearch
                         objUserPrincipal = New UserPrincipal(objPrincipalCtx)
                     End If
                     For Each singleFilterArray As String() In filterCollection
-                        AssignAppropriateFilter(singleFilterArray, objUserPrincipal)
+                        If Not AssignAppropriateFilter(singleFilterArray, objUserPrincipal) Then Return False
                     Next
                     objToSearch = objUserPrincipal
                     Return True
@@ -238,7 +239,7 @@ Public Class AccountSearch
                         objGroupPrincipal = New GroupPrincipal(objPrincipalCtx)
                     End If
                     For Each singleFilterArray As String() In filterCollection
-                        AssignAppropriateFilter(singleFilterArray, objGroupPrincipal)
+                        If Not AssignAppropriateFilter(singleFilterArray, objGroupPrincipal) Then Return False
                     Next
                     objToSearch = objGroupPrincipal
                     Return True
@@ -312,8 +313,8 @@ Public Class AccountSearch
                 Case "Enabled"
                     strValue = SetStringFilter(filterColl(1), filterColl(2))
                     ' Convert.ToBoolean accepts only "True" or "False", in any letter case. Any
-                    ' other text returned by SetStringFilter throws FormatException and drops this
-                    ' filter.
+                    ' other text returned by SetStringFilter throws FormatException, and no search
+                    ' is run.
                     objectToSearch.Enabled = Convert.ToBoolean(strValue)
                 Case "Password Never Expires"
                     strValue = SetStringFilter(filterColl(1), filterColl(2))
@@ -350,7 +351,7 @@ Public Class AccountSearch
                     strValue = Trim(filterColl(2).ToString)
                     ' Only Account Expiration Date treats an empty value as unset. The other date
                     ' fields and Bad Logon Count parse the value unconditionally, so an empty
-                    ' value there throws and that filter is skipped.
+                    ' value there throws and no search is run.
                     If String.IsNullOrEmpty(strValue) Then
                         objectToSearch.AccountExpirationDate = Nothing
                     Else
@@ -406,12 +407,15 @@ Public Class AccountSearch
             End If
         Catch ex As Exception
             Call WriteToLog(Err.Number, ex.Message, THIS_CLASS, "EnumerateAccountSearchResult")
+            Throw
+        Finally
+            '---------------------------------------
+            'Close the connection with the data base
+            '---------------------------------------
+            Call CloseConnection(assignValues)
+            Call CloseConnection(objConnection)
+            If Not searchPrincipals Is Nothing Then searchPrincipals.Dispose()
         End Try
-        '---------------------------------------
-        'Close the connection with the data base
-        '---------------------------------------
-        Call CloseConnection(assignValues)
-        Call CloseConnection(objConnection)
     End Sub
     ''' <summary>
     ''' Performs actual data export operation in the database
@@ -470,6 +474,8 @@ Public Class AccountSearch
                         Call UpdateBackGroundWorker(m_backGroundWorker, ProcessInfo, Percentage(TotalObjects, ProcessedObjects))
                     Catch ex As Exception
                         Call SetErrorInfo(Me.DataBasePath, m_DCName, m_DCName, Me.ReportTableName, singleResult.Name, Err.Number, ex.Message, THIS_CLASS, "PrepareReport")
+                    Finally
+                        singleResult.Dispose()
                     End Try
                 Next
             Case Support.Common.AccountType.User
@@ -527,6 +533,8 @@ Public Class AccountSearch
                         Call UpdateBackGroundWorker(m_backGroundWorker, ProcessInfo, Percentage(TotalObjects, ProcessedObjects))
                     Catch ex As Exception
                         Call SetErrorInfo(Me.DataBasePath, m_DCName, m_DCName, Me.ReportTableName, objUserPrincipal.Name, Err.Number, ex.Message, THIS_CLASS, "PrepareReport")
+                    Finally
+                        objUserPrincipal.Dispose()
                     End Try
                 Next
             Case Support.Common.AccountType.Group
@@ -549,6 +557,8 @@ Public Class AccountSearch
                         Call UpdateBackGroundWorker(m_backGroundWorker, ProcessInfo, Percentage(TotalObjects, ProcessedObjects))
                     Catch ex As Exception
                         Call SetErrorInfo(Me.DataBasePath, m_DCName, m_DCName, Me.ReportTableName, objGroupPrincipal.Name, Err.Number, ex.Message, THIS_CLASS, "PrepareReport")
+                    Finally
+                        objGroupPrincipal.Dispose()
                     End Try
                 Next
         End Select
