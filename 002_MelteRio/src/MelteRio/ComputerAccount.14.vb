@@ -23,7 +23,7 @@ Partial Public Class ComputerAccount
         ' each step whose error state matters.
         On Error Resume Next
         Dim blnFullControl As Boolean, blnRWAllowRestOfPermDeny As Boolean
-        Dim intNumberExtendedRights As Short, intMainRead As Integer = 0, intMainWrite As Integer = 0
+        Dim intNumberExtendedRights As Integer, intMainRead As Integer = 0, intMainWrite As Integer = 0
         Err.Clear()
         Dim objADRights As UserRightsEntry, strACCEType As String
 
@@ -70,15 +70,15 @@ Partial Public Class ComputerAccount
             strAppliesTo = "Full Control"
             DirectoryUtilities.AddSecurityInfoToCollection(strACCEType, strAppliesTo, strName.Trustee, strInheritType, strApplyOnto, lstAllowDenySecurity)
         ElseIf strName.AccessMask <> 0 Then
-            If (strName.AccessMask And True) = True Then
+            If (strName.AccessMask And &H80000000) = &H80000000 Then
                 blnRWAllowRestOfPermDeny = True
-                intMainRead = -1
+                intMainRead = &H80000000
                 strAppliesTo = "Read"
                 DirectoryUtilities.AddSecurityInfoToCollection(strACCEType, strAppliesTo, strName.Trustee, strInheritType, strApplyOnto, lstAllowDenySecurity)
             End If
-            If (strName.AccessMask And True) = True Then
+            If (strName.AccessMask And &H40000000) = &H40000000 Then
                 blnFullControl = True
-                intMainWrite = -1
+                intMainWrite = &H40000000
                 strAppliesTo = "Write"
                 DirectoryUtilities.AddSecurityInfoToCollection(strACCEType, strAppliesTo, strName.Trustee, strInheritType, strApplyOnto, lstAllowDenySecurity)
             End If
