@@ -167,12 +167,16 @@ Partial Public Class ComputerAccount
                             objRecordSet.MoveNext()
                         Loop
                     End If
+                Else
+                    ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "ComputerAccount", GetReportTitle(_reportName))
                 End If
                 objReportRS.Close()
                 If objRecordSet.state Then objRecordSet.Close()
             End If
             objReportsCnn.Close()
             If objConnection.state Then objConnection.Close()
+        Else
+            ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "ComputerAccount", GetReportTitle(_reportName))
         End If
 
         ' These repeat the closes above because an early failure can skip them.
