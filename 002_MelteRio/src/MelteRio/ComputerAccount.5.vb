@@ -39,6 +39,7 @@ Namespace MelteRio
             objMainConnection = CreateObject("ADODB.Connection")
             objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
             objProcessingDlg.EnableCancelButton(True)
+            Err.Clear()
             objMainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ADODBMemorySourceConnectionString)
             If objMainConnection.state Then
                 objMainSchemaRecordset = CreateObject("ADODB.Recordset")
@@ -49,6 +50,7 @@ Namespace MelteRio
                 objMainSchemaRecordset.Open(strSQL, objMainConnection, 0, 2)
 
                 If objMainSchemaRecordset.state Then
+                    Err.Clear()
                     objDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ADODBConnectionString)
                     If objDBConnection.state Then
                         objMainRecordset = CreateObject("ADODB.Recordset")
@@ -199,6 +201,8 @@ Namespace MelteRio
                                 objMainRecordset.MoveNext()
                             End While
                         End If
+                    Else
+                        MsgBox(Err.Description, MsgBoxStyle.OkOnly, "GetComputerMemberOfProp - Error")
                     End If
 
                     objMainSchemaRecordset.Close()
@@ -210,6 +214,8 @@ Namespace MelteRio
                 If objDBConnection.state Then
                     objDBConnection.Close()
                 End If
+            Else
+                MsgBox(Err.Description, MsgBoxStyle.OkOnly, "GetComputerMemberOfProp - Error")
             End If
 
             ' This second pass closes anything left open when an Open or state check failed
