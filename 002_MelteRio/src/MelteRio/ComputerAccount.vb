@@ -556,6 +556,8 @@ CleanExit:
                 Return True
             End If
         Catch exp As Exception
+            DirectoryUtilities.WriteToLog(-1, exp.Message, "ComputerAccount", "CollectQuickReportData")
+            _cancelRequested = True
             Return False
         End Try
     End Function
