@@ -84,8 +84,6 @@ Partial Public Class Contact
 
                             If Not objADContactRecordset Is Nothing Then
 
-                                objADContactRecordset = CreateObject("ADODB.Recordset")
-
                                 If objADContactRecordset.state Then
                                     ' Cancel is checked once per contact, so a contact already
                                     ' started is written out in full before the loop stops.
