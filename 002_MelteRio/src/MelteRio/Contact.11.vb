@@ -27,13 +27,13 @@ Partial Public Class Contact
         ElseIf aceObject.ACEType = DirectoryConstants.AceType.ADS_ACETYPE_ACCESS_DENIED_OBJECT Then
             aceKind = "Deny"
         ElseIf aceObject.ACEType = DirectoryConstants.AceType.ADS_ACETYPE_SYSTEM_AUDIT OrElse aceObject.ACEType = DirectoryConstants.AceType.ADS_ACETYPE_SYSTEM_AUDIT_OBJECT Then
-            ' Flags are compared for equality, so only these exact values match. An audit entry
-            ' that also carries other flag bits is labelled "Unknown".
-            If aceObject.AceFlags = (DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS Or DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS) Then
+            ' Only the success and failure bits are tested, so other flag bits are ignored. An
+            ' audit entry with neither bit is labelled "Unknown".
+            If (aceObject.AceFlags And (DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS Or DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS)) = (DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS Or DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS) Then
                 aceKind = "All"
-            ElseIf aceObject.AceFlags = DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS Then
+            ElseIf (aceObject.AceFlags And DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS) = DirectoryConstants.AceFlags.ADS_ACEFLAG_SUCCESSFUL_ACCESS Then
                 aceKind = "Success"
-            ElseIf aceObject.AceFlags = DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS Then
+            ElseIf (aceObject.AceFlags And DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS) = DirectoryConstants.AceFlags.ADS_ACEFLAG_FAILED_ACCESS Then
                 aceKind = "Fail"
             Else
                 aceKind = "Unknown"
@@ -64,12 +64,12 @@ Partial Public Class Contact
                 End If
                 If aceObject.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_WRITE_PROP Then
                     ' WRITE_PROP marks the whole entry as writable and skips the finer write rows
-                    ' in the Not writeGranted block. writeRights is set to -1, and that value
-                    ' enters the remainder sum below.
+                    ' in the Not writeGranted block. writeRights is set to the WRITE_PROP bit, so
+                    ' the remainder sum below leaves that bit out.
                     writeGranted = True
 
                     'Write
-                    writeRights = -1
+                    writeRights = DirectoryConstants.AccessRights.ADS_RIGHT_DS_WRITE_PROP
                     DirectoryUtilities.AddSecurityInfoToCollection(aceKind, "Write", aceObject.Trustee, aceInfo, aceExtraInfo, securityEntries)
                 End If
                 If Not readGranted Then
