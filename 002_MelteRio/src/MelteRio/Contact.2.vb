@@ -176,7 +176,7 @@ Partial Public Class Contact
                                 rsReport("HostName").Value = _hostName
                                 rsReport("Object Name").Value = strObjectGivenName
 
-                                rsReport("Fully qualified domain name of object") = strObjectName
+                                rsReport("Fully qualified domain name of object").Value = strObjectName
 
                                 rsReport("Display Name").Value = strObjectDisplayName
                                 rsReport("Street").Value = strObjectAddress
@@ -221,6 +221,8 @@ Partial Public Class Contact
                 End If
             End If
         End If
+        If Err.Number Then _
+            Call ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Contact", GetReportTitle(_reportName))
         If CBool(cnnSource.state) Then _
             cnnSource.Close()
         If CBool(rsSource.state) Then _
