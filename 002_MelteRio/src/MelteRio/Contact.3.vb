@@ -188,7 +188,7 @@ Partial Public Class Contact
                                         uInd2 = UBound(avOtherPhone)
                                     ElseIf UBound(avOtherPager) >= UBound(avOtherPhone) And UBound(avOtherPager) >= UBound(avOtherMobile) And UBound(avOtherPager) >= UBound(avOtherFax) And UBound(avOtherPager) >= UBound(avOtherIpPhone) Then
                                         uInd2 = UBound(avOtherPager)
-                                    ElseIf UBound(avOtherMobile) >= UBound(avOtherPhone) And UBound(avOtherMobile) > UBound(avOtherPager) And UBound(avOtherMobile) > UBound(avOtherFax) And UBound(avOtherMobile) >= UBound(avOtherIpPhone) Then
+                                    ElseIf UBound(avOtherMobile) >= UBound(avOtherPhone) And UBound(avOtherMobile) > UBound(avOtherPager) And UBound(avOtherMobile) >= UBound(avOtherFax) And UBound(avOtherMobile) >= UBound(avOtherIpPhone) Then
                                         uInd2 = UBound(avOtherMobile)
                                     ElseIf UBound(avOtherFax) >= UBound(avOtherPhone) And UBound(avOtherFax) > UBound(avOtherPager) And UBound(avOtherFax) > UBound(avOtherMobile) And UBound(avOtherFax) >= UBound(avOtherIpPhone) Then
                                         uInd2 = UBound(avOtherFax)
