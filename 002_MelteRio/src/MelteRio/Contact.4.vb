@@ -168,7 +168,7 @@ Partial Public Class Contact
                                     rsOrg("DomainName").Value = _domainName
                                     rsOrg("HostName").Value = _hostName
                                     rsOrg("Object Name").Value = strContactName
-                                    rsOrg("Fully qualified domain name of object") = strDomainNameCanonicalFmt
+                                    rsOrg("Fully qualified domain name of object").Value = strDomainNameCanonicalFmt
                                     rsOrg("Display Name").Value = strDisplayNameFmt
                                     rsOrg("Title").Value = title_contactfmt
                                     rsOrg("Department").Value = department_contactfmt
@@ -194,7 +194,7 @@ Partial Public Class Contact
                                     rsOrg("DomainName").Value = _domainName
                                     rsOrg("HostName").Value = _hostName
                                     rsOrg("Object Name").Value = strContactName
-                                    rsOrg("Fully qualified domain name of object") = strDomainNameCanonicalFmt
+                                    rsOrg("Fully qualified domain name of object").Value = strDomainNameCanonicalFmt
                                     rsOrg("Display Name").Value = strDisplayNameFmt
                                     rsOrg("Title").Value = title_contactfmt
                                     rsOrg("Department").Value = department_contactfmt
