@@ -257,6 +257,8 @@ Partial Public Class Contact
 
                                 End While
 
+                            End If
+
                                 If Not rsADO Is Nothing Then
 
                                     ' The enumeration recordset and connection are reopened for
@@ -272,7 +274,6 @@ Partial Public Class Contact
                                 End If
 
 
-                            End If
                         End If
 
 
