@@ -64,12 +64,12 @@ Partial Public Class Domain
         If EachAce.AccessMask = 983551 AndAlso String.IsNullOrEmpty(EachAce.ObjectType) Then
             AddSecurityInfoToCollection(ACETypeText, "Full Control", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
         ElseIf EachAce.AccessMask <> 0 Then
-            If (EachAce.AccessMask And True) = True Then
+            If (EachAce.AccessMask And &H80000000) <> 0 Then
                 FullControlStatus = True
                 ReadRightsCount = -1
                 AddSecurityInfoToCollection(ACETypeText, "Read", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
             End If
-            If (EachAce.AccessMask And True) = True Then
+            If (EachAce.AccessMask And &H40000000) <> 0 Then
                 WriteControlStatus = True
                 WriteRightsCount = -1
                 AddSecurityInfoToCollection(ACETypeText, "Write", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
