@@ -348,7 +348,7 @@ Partial Public Class Domain
                                                         ' two and empty IP Address in the rest.
                                                         If ArrayIndex >= 0 Then
                                                             If _
-                                                                UBound(FsmoRoleFlagValue) > ArrayIndex Then
+                                                                UBound(FsmoRoleFlagValue) >= ArrayIndex Then
                                                                 NumOfNumOfListedRoles = UBound(FsmoRoleFlagValue)
                                                             ElseIf ArrayIndex > UBound(FsmoRoleFlagValue) Then
                                                                 NumOfNumOfListedRoles = ArrayIndex
@@ -359,6 +359,7 @@ Partial Public Class Domain
 
                                                         For Role = 0 To NumOfNumOfListedRoles
                                                             'insert each row into "tblDomainDomainControllers" w/ gc property
+                                                            TempString = String.Empty
 
                                                             If ArrayIndex >= 0 Then
                                                                 If Role > ArrayIndex Then
