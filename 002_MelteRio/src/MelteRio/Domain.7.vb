@@ -210,6 +210,7 @@ errHandler:
 
                                     strStep_DC_DCName = Trim(dc.Parent)
                                     If ADsOpenObject(strStep_DC_DCName, user, domain, dcSiteObj, errinfo) Then
+                                        strDC_DCName = String.Empty
                                         dcSiteObj.GetInfoEx(New Object() {"dnsHostName"}, 0)
                                         strDC_DCName = Trim(dcSiteObj.Get("dnsHostName"))
 
