@@ -108,8 +108,7 @@ Partial Public Class Domain
 
                         ObjIADsSecurityDescriptor = ObjIADs.Get("ntSecurityDescriptor")
 
-                        ' Nothing is written or logged when the security descriptor cannot be
-                        ' read.
+                        ' The error is logged when the security descriptor cannot be read.
                         If Err.Number = 0 Then
                             Err.Clear()
 
@@ -180,6 +179,8 @@ Partial Public Class Domain
                                     aceArray.RemoveAt(0)
                                 Loop
                             Next
+                        Else
+                            AdHelper.WriteToLog(Err.Number, Err.Description, "Domain", GetReportName(_reportName))
                         End If
                     Else
                         AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & Path, ObjIADsPath(0), ObjIADsPath(1), "Domain", GetReportName(_reportName))
