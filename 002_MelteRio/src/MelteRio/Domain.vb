@@ -728,7 +728,7 @@ LOCAL_ERROR_HANDLER:
 
                         Else
 
-                            DirectoryUtilities.EnumerateDirectoryStructure(arrAttributeName(i), _hostName, _domainName, _connectAsUser, _password, Me.ClassName, strBaseDN, CType(iNonSelect, DirectoryServices.SearchScope), _adEnumerationDbName, _quickReportId)
+                            DirectoryUtilities.EnumerateDirectoryStructure(arrAttributeName(i), _targetHostName, _domainName, _connectAsUser, _password, Me.ClassName, strBaseDN, CType(iNonSelect, DirectoryServices.SearchScope), _adEnumerationDbName, _quickReportId)
                         End If
 
                     Next
