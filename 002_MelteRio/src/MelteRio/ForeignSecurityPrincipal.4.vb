@@ -38,7 +38,7 @@ Partial Public Class ForeignSecurityPrincipal
         objConnection_ReportDatabase = Nothing
         objRecordset_ComputerPermissions = Nothing
 
-        strSearchFilter = "(objectClass=msDS-PasswordSettings)"
+        strSearchFilter = "(objectClass=foreignSecurityPrincipal)"
 
         colTrustees = New List(Of AceEntry)
 
