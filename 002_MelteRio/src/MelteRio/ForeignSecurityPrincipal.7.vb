@@ -53,12 +53,12 @@ Partial Public Class ForeignSecurityPrincipal
         If (Ace.AccessMask = &HF01FF AndAlso String.IsNullOrEmpty(Ace.ObjectType)) Then
             Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Full Control", Ace.Trustee, sInhFrom, sInheritType, ResultList)
         ElseIf Ace.AccessMask <> 0 Then
-            If (Ace.AccessMask And True) = True Then
+            If (Ace.AccessMask And &H80000000) = &H80000000 Then
                 ReadFound = True
                 iRead = -1
                 Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Read", Ace.Trustee, sInhFrom, sInheritType, ResultList)
             End If
-            If (Ace.AccessMask And True) = True Then
+            If (Ace.AccessMask And &H40000000) = &H40000000 Then
                 WriteFound = True
                 iWrite = -1
                 Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Write", Ace.Trustee, sInhFrom, sInheritType, ResultList)
