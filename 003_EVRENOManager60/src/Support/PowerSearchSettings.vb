@@ -11,8 +11,8 @@ Imports EVRENOManager60.Data
 
 Namespace Support
 ''' <summary>
-''' Settings for one permission search. Two getters below do more than return a value: they
-''' overwrite their stored field, depending on AccountSelectionType.
+''' Settings for one permission search. Two getters below do more than return a value,
+''' depending on AccountSelectionType.
 ''' </summary>
 Public Class PowerSearchSettings
 
@@ -51,11 +51,11 @@ Public Class PowerSearchSettings
     Public Property AccountsInfo As Dictionary(Of String, ContainerInfo)
         Get
             ' Reading this while the selection type is anything other than SpecificAccounts
-            ' discards the stored dictionary. Switching back to SpecificAccounts afterwards still
-            ' returns Nothing until a new dictionary is assigned.
+            ' returns Nothing. The stored dictionary is kept, so switching back to SpecificAccounts
+            ' returns the earlier accounts.
             If Me.AccountSelectionType <> Common.AccountsSelectionEnum.SpecificAccounts Then
 
-                _AccountsInfo = Nothing
+                Return Nothing
             End If
 
             Return _AccountsInfo
