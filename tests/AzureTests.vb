@@ -178,6 +178,26 @@ Public Class AzureTests
         End Try
     End Sub
     <Fact>
+    Public Sub QuickFilterOfListOfUsersStaysWhenItsColumnsAreChosen()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        SignedInTenant()
+        Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
+        Dim objNode As TreeNode = frmMain.AzureTvwActionStandard.Nodes.Cast(Of TreeNode).SelectMany(Function(n) n.Nodes.Cast(Of TreeNode)).Single(Function(n) n.Name = "ListofUsers")
+        Dim frmUsers As EVRENO.AzureReportDisplay = ClickAzureNode(frmMain, objNode)
+        Try
+            frmUsers.ColumnCombo.SelectedItem = "Department"
+            frmUsers.ValuesCombo.SelectedItem = "Sales"
+            frmUsers.BasicFilterRefresh.PerformClick()
+            ' Add/Remove columns, as its dialog ends: the users of Sales with two of their columns.
+            frmUsers.RefreshView(New List(Of String) From {"Display Name", "Department"})
+            Dim lstCells As List(Of String) = MoreReportJobsTests.GridText(frmUsers.grdReportData)
+            Assert.Contains("Megan Bowen", lstCells)
+            Assert.DoesNotContain("Dan Disabled", lstCells)
+        Finally
+            frmUsers.Close()
+        End Try
+    End Sub
+    <Fact>
     Public Sub AuditLogReportListsOnlyTheRecordsOfItsOperationsUsersAndDays()
         MoreReportJobsTests.StartBehindLicenceCheck()
         SignedInTenant()
