@@ -383,7 +383,7 @@ Module DirectoryServicesHelper
         Dim Filter As String = String.Empty
         Try
 
-            CombinedFilter.Trim()
+            CombinedFilter = CombinedFilter.Trim()
 
             Dim filters() As String = CombinedFilter.Split("|"c)
 
@@ -465,7 +465,7 @@ Module DirectoryServicesHelper
         Try
             Dim strRemaingWord As String = strWord
             If Not String.IsNullOrEmpty(strRemaingWord) Then
-                strRemaingWord.Trim()
+                strRemaingWord = strRemaingWord.Trim()
                 ' The rest of the word is lowercased, not only the first letter raised.
                 strRemaingWord = strRemaingWord.ToLower()
                 strFirstLetter = strRemaingWord.Chars(0)
