@@ -60,13 +60,13 @@ Namespace MelteRio
                 AccessPermission = "Full Control"
                 DirectoryUtilities.AddSecurityInfoToCollection(AccessControl, AccessPermission, e.Trustee, InheritedAce, Inheritance, o)
             ElseIf e.AccessMask <> 0 Then
-                If (e.AccessMask And True) = True Then
+                If (e.AccessMask And &H80000000) = &H80000000 Then
                     RightDelete = True
                     intDeleteFlag = -1
                     AccessPermission = "Read"
                     DirectoryUtilities.AddSecurityInfoToCollection(AccessControl, AccessPermission, e.Trustee, InheritedAce, Inheritance, o)
                 End If
-                If (e.AccessMask And True) = True Then
+                If (e.AccessMask And &H40000000) = &H40000000 Then
                     RightWrite = True
                     intWriteFlag = -1
                     AccessPermission = "Write"
