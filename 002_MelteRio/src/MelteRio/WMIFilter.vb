@@ -1564,7 +1564,7 @@ Err_Handler:
                 listToKeepRecordsOfSeciurityInfoObjects)
         ElseIf objACE.AccessMask <> 0 Then
             'ACE is not 0
-            If ((objACE.AccessMask And True) = True) Then
+            If ((objACE.AccessMask And &H80000000) = &H80000000) Then
                 'Test for read permission
                 blnSaveWriteRecord = True
                 lngTotalWriteAccessMaskAgg = -1
@@ -1579,7 +1579,7 @@ Err_Handler:
                     listToKeepRecordsOfSeciurityInfoObjects)
             End If
 
-            If ((objACE.AccessMask And True) = True) Then
+            If ((objACE.AccessMask And &H40000000) = &H40000000) Then
                 'Test for write permission
                 blnSaveCreateDeleteRecord = True
                 lngTotalCreateDeleteAccessMaskAgg = -1
