@@ -73,7 +73,7 @@ Partial Public Class User
         ElseIf sddlAccessRule.AccessMask <> 0 Then
 
             'AD Right Read
-            If (sddlAccessRule.AccessMask And True) = True Then
+            If (sddlAccessRule.AccessMask And &H80000000) = &H80000000 Then
                 readRule = True
                 countEnum = -1
                 description = "Read"
@@ -81,7 +81,7 @@ Partial Public Class User
             End If
 
             'AD Right Write
-            If (sddlAccessRule.AccessMask And True) = True Then
+            If (sddlAccessRule.AccessMask And &H40000000) = &H40000000 Then
                 writeRule = True
                 countEnumWrite = -1
                 description = "Write"
