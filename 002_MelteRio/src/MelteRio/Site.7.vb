@@ -59,14 +59,14 @@ Partial Public Class Site
         If (rec.AccessMask = 983551) AndAlso (String.IsNullOrEmpty(rec.ObjectType)) Then
             Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Full Control", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
         ElseIf rec.AccessMask <> 0 Then
-            If (rec.AccessMask And True) = True Then
+            If (rec.AccessMask And &H80000000) = &H80000000 Then
                 bHasReadRight = True
                 ' -1 marks the read right as reported, and this value enters the remainder
                 ' arithmetic below.
                 iReadRights = -1
                 Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Read", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
             End If
-            If (rec.AccessMask And True) = True Then
+            If (rec.AccessMask And &H40000000) = &H40000000 Then
                 bHasWriteRight = True
                 iWriteRights = -1
                 Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Write", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
