@@ -73,14 +73,14 @@ Partial Public Class GroupPolicyObject
         Else
             ' A zero mask adds no rows at all.
             If Not ace.AccessMask = 0 Then
-                If (ace.AccessMask And True) = True Then
+                If (ace.AccessMask And &H80000000) = &H80000000 Then
                     FullControlSet = True
                     readMask = -1
                     aclRights = "Read"
                     Call DirectoryUtilities.AddSecurityInfoToCollection(acType, aclRights, ace.Trustee,
                                                                aclInheritance, aclPropagation, aceList)
                 End If
-                If (ace.AccessMask And True) = True Then
+                If (ace.AccessMask And &H40000000) = &H40000000 Then
                     WriteSet = True
                     writeMask = -1
                     aclRights = "Write"
