@@ -55,11 +55,11 @@ Partial Public Class OrganizationalUnit
             Call DirectoryUtilities.AddSecurityInfoToCollection(ACEStatus, "Full Control", objAce.Trustee, AceFlag, AceType, objList)
         Else
             If objAce.AccessMask <> 0 Then
-                If (objAce.AccessMask And True) = True Then
+                If (objAce.AccessMask And &H80000000) = &H80000000 Then
                     bolRead = True : RdMask = -1
                     Call DirectoryUtilities.AddSecurityInfoToCollection(ACEStatus, "Read", objAce.Trustee, AceFlag, AceType, objList)
                 End If
-                If (objAce.AccessMask And True) = True Then
+                If (objAce.AccessMask And &H40000000) = &H40000000 Then
                     bolWrite = True : WrMask = -1
                     Call DirectoryUtilities.AddSecurityInfoToCollection(ACEStatus, "Write", objAce.Trustee, AceFlag, AceType, objList)
                 End If
