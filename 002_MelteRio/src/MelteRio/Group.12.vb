@@ -67,14 +67,14 @@ Partial Public Class Group
             Dim ChangeTeller As Integer
             Dim ANDer As Short
 
-            If (AceDacl.AccessMask And True) = True Then
+            If (AceDacl.AccessMask And &H80000000) = &H80000000 Then
                 READ = True
                 AccessTeller = -1
                 X = "Read"
                 DirectoryUtilities.AddSecurityInfoToCollection(AllowDeny, X, AceDacl.Trustee, ISInherit, AppliesTo, AceArray)
             End If
 
-            If (AceDacl.AccessMask And True) = True Then
+            If (AceDacl.AccessMask And &H40000000) = &H40000000 Then
                 WRITE = True
                 ChangeTeller = -1
                 X = "Write"
