@@ -58,7 +58,7 @@ Partial Public Class ForeignSecurityPrincipal
                             intCount = 1
                         End If
 
-                        EnumerateDirectoryPersistAdoRecordset(strPath, _userName, _password, Nothing, CType(intCount, SearchScope2), "distinguishedName", objAdoConnection, objAdoRecordset, objAdors)
+                        EnumerateDirectoryPersistAdoRecordset(strPath, _userName, _password, "(objectClass=foreignSecurityPrincipal)", CType(intCount, SearchScope2), "distinguishedName", objAdoConnection, objAdoRecordset, objAdors)
 
                         If (Not IsNothing(objAdors)) Then
                             'Log the error occured due to the bad path or authentication.
