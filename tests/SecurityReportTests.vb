@@ -85,7 +85,7 @@ Public Class SecurityReportTests
     ''' opened as mnuFileNewPermissionsReport_Click opens it, lists the ACEs of the seed's
     ''' descriptors there: object, trustee, type, rights, inheritance and what they apply to.
     ''' </summary>
-    Private Shared Function SalesPermissionsReportRows(ByVal strCategory As String) As List(Of String)
+    Private Shared Function SalesPermissionsReportRows(ByVal strCategory As String, ParamArray objectTypes() As String) As List(Of String)
         MoreReportJobsTests.StartBehindLicenceCheck()
         Dim strReport As String = "Sales permissions " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim intType As Short
@@ -96,7 +96,7 @@ Public Class SecurityReportTests
             objWizard.tvwReportCategory.SelectedNode = objWizard.tvwReportCategory.Nodes.Cast(Of TreeNode).First(Function(n) n.Text = strCategory)
             ReportFunctions.GetPermissionsReportTypeFromCategoryId(objWizard.tvwReportCategory.SelectedNode.Name, intType)
             ClickNext(objWizard.cmdNext)
-            TickNodes(objWizard.tvwADObjects, "Organizational Units", "Users", "Groups")
+            TickNodes(objWizard.tvwADObjects, If(objectTypes.Length = 0, {"Organizational Units", "Users", "Groups"}, objectTypes))
             ClickNext(objWizard.cmdNext)
             objWizard.optScanOption1.Checked = True
             objWizard.cmdConnecttoServer.PerformClick()
@@ -145,6 +145,13 @@ Public Class SecurityReportTests
         Assert.Contains("Sales|CORP\Domain Users|Success|Write All Properties|Yes|This object and all child objects", lstRows)
         Assert.Contains("Alice Archer|CORP\Domain Users|Success|Write All Properties|Yes|This object and all child objects", lstRows)
         Assert.DoesNotContain(lstRows, Function(r) r.Contains("|Allow|"))
+    End Sub
+
+    ''' <summary>Ticking contacts instead, the Sales OU's contact lists the audit entry that it inherits from the domain, as a success audit.</summary>
+    <Fact>
+    Public Sub AuditingReportOfAnOUListsItsContactsInheritedAuditEntries()
+        Dim lstRows As List(Of String) = SalesPermissionsReportRows("Auditing Permissions", "Contacts")
+        Assert.Contains("Victor Vendor|CORP\Domain Users|Success|Write|Yes|This object and all child objects", lstRows)
     End Sub
 
     ''' <summary>
