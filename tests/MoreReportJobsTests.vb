@@ -208,20 +208,16 @@ Public Class MoreReportJobsTests
     End Sub
 
     ''' <summary>
-    ''' Custom LDAP queries, the Report Criteria step of the query wizard: Users chosen, Edit
-    ''' Criteria opens the criteria editor, and the condition made there (Department =
-    ''' Engineering) goes into the query's LDAP filter, which the query saves and then lists just
-    ''' the matching users with.
+    ''' The Report Criteria step of the query wizard: strObjects chosen, Edit Criteria opens the
+    ''' criteria editor, the user makes the one condition strField = strValue there and clicks OK,
+    ''' and the step is saved into objSettings.
     ''' </summary>
-    <Fact>
-    Public Sub CustomLdapQueryCriteriaFromEditCriteriaNarrowItsRows()
-        Dim strConnectionID As String = StartBehindLicenceCheck()
-        Dim objSettings As New ReportSettings2 With {.CustomQueryName = "Engineering users"}
+    Private Shared Sub SaveOneCriterion(objSettings As ReportSettings2, strObjects As String, strField As String, strValue As String)
         Using frmWizard As New Form, objView As New ReportCriteriaView("ReportCriteria", objSettings)
             frmWizard.Controls.Add(objView)
             frmWizard.Show()
             objView.Activate()
-            objView.AvailableObjectsCombo.SelectedItem = "Users"
+            objView.AvailableObjectsCombo.SelectedItem = strObjects
             ' The user makes the condition in the criteria editor and clicks OK.
             Using objUser As New Timer With {.Interval = 200}
                 AddHandler objUser.Tick,
@@ -230,10 +226,10 @@ Public Class MoreReportJobsTests
                         If frmTop Is Nothing OrElse frmTop.Name <> "frmReportCriteria" Then Return
                         objUser.Stop()
                         Dim cboField As ComboBox = frmTop.Controls.Find("cboField", True)(0)
-                        cboField.SelectedIndex = cboField.FindStringExact("[Department]")
+                        cboField.SelectedIndex = cboField.FindStringExact(strField)
                         Dim cboOperator As ComboBox = frmTop.Controls.Find("cboOperator", True)(0)
                         cboOperator.SelectedIndex = cboOperator.FindStringExact("=")
-                        frmTop.Controls.Find("txtValue", True)(0).Text = "Engineering"
+                        frmTop.Controls.Find("txtValue", True)(0).Text = strValue
                         CType(frmTop.Controls.Find("cmdAdd", True)(0), Button).PerformClick()
                         CType(frmTop.Controls.Find("cmdOK", True)(0), Button).PerformClick()
                     End Sub
@@ -243,11 +239,41 @@ Public Class MoreReportJobsTests
             Assert.Equal(1, objView.ConditionsListBox.Items.Count)
             objView.Save()
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Custom LDAP queries, the Report Criteria step of the query wizard: Users chosen, Edit
+    ''' Criteria opens the criteria editor, and the condition made there (Department =
+    ''' Engineering) goes into the query's LDAP filter, which the query saves and then lists just
+    ''' the matching users with.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomLdapQueryCriteriaFromEditCriteriaNarrowItsRows()
+        Dim strConnectionID As String = StartBehindLicenceCheck()
+        Dim objSettings As New ReportSettings2 With {.CustomQueryName = "Engineering users"}
+        SaveOneCriterion(objSettings, "Users", "[Department]", "Engineering")
         ' The query with the domain as its scope.
         Dim lstCells As List(Of String) = CustomQueryCells(strConnectionID, "Engineering users", objSettings.LDAPQuery, "DC=corp,DC=test")
         Assert.Contains("carol@corp.test", lstCells)
         Assert.Contains("bob@corp.test", lstCells)
         Assert.DoesNotContain("alice@corp.test", lstCells)
+    End Sub
+
+    ''' <summary>
+    ''' The Report Criteria step with Groups chosen and the condition Group Type = Distribution
+    ''' made in the criteria editor: the query's LDAP filter finds the distribution group
+    ''' (Engineers) and none of the security groups.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomLdapQueryCriteriaOfDistributionGroupTypeFindOnlyDistributionGroups()
+        StartBehindLicenceCheck()
+        Dim objSettings As New ReportSettings2 With {.CustomQueryName = "Distribution groups"}
+        SaveOneCriterion(objSettings, "Groups", "[Group Type]", "Distribution")
+        Using objSearcher As New DirectoryServices.DirectorySearcher(New DirectoryServices.DirectoryEntry("LDAP://" & Server & "/DC=corp,DC=test"), objSettings.LDAPQuery)
+            Dim lstNames As List(Of String) = objSearcher.FindAll().Cast(Of DirectoryServices.SearchResult)().Select(Function(r) CStr(r.Properties("name")(0))).ToList()
+            Assert.Contains("Engineers", lstNames)
+            Assert.DoesNotContain("Sales Team", lstNames)
+        End Using
     End Sub
 
     ''' <summary>
