@@ -91,7 +91,7 @@ Public Class DataUtilities
         If Not String.IsNullOrEmpty(strResetAttrib) Then
             Dim chr As Char
 
-            strResetAttrib.Trim()
+            strResetAttrib = strResetAttrib.Trim()
             ' Lowercases the rest of the word, so "hELLO" becomes "Hello".
             strResetAttrib = strResetAttrib.ToLower
             chr = strResetAttrib.Chars(0)
