@@ -185,4 +185,32 @@ Public Class WindowJobsTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Find in a report: "sales" in a row whose second cell is empty finds one cell, the first;
+    ''' the empty cell is neither counted nor highlighted.
+    ''' </summary>
+    <Fact>
+    Public Sub FindInAReportCountsOnlyTheCellsThatMatch()
+        Using frmReport As New Form, grid As New DataGridView With {.AllowUserToAddRows = False, .ColumnCount = 2}
+            frmReport.Controls.Add(grid)
+            frmReport.Show()
+            grid.Rows.Add("Sales", Nothing)
+            Dim strMessage As String = Nothing
+            Using objUser As New Timer With {.Interval = 200}
+                AddHandler objUser.Tick,
+                    Sub()
+                        Dim frmTop As Form = Application.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.Visible)
+                        If frmTop Is Nothing OrElse frmTop.GetType().Name <> "MessageBoxForm" Then Return
+                        objUser.Stop()
+                        strMessage = MoreReportJobsTests.MessageText(frmTop)
+                        frmTop.Controls.OfType(Of Button).First().PerformClick()
+                    End Sub
+                objUser.Start()
+                Call New ReportSearcher().FindDataInReport(grid, "sales")
+            End Using
+            Assert.StartsWith("1 occurrence(s) of ""sales"" found.", strMessage)
+            Assert.NotEqual(ReportConstants.CELL_HIGHLIGHT_BACK_COLOR, grid.Rows(0).Cells(1).Style.BackColor)
+        End Using
+    End Sub
+
 End Class
