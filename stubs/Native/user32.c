@@ -2,7 +2,7 @@
  * ("Declare Function ... Lib "user32""), which Mono cannot find on Linux. Built as libuser32.so
  * next to the program (Native.targets), where Mono looks for a library named "user32".
  * Only the functions on the program's paths are here: GetInputState, LockWindowUpdate,
- * SetActiveWindow, ReleaseCapture.
+ * SetActiveWindow, ReleaseCapture, DestroyIcon.
  * X11 has no redraw lock, so the window still paints; the lock itself keeps the Windows rules.
  * GetInputState answers from the X display, over a connection of its own (libX11): nonzero
  * while a pointer button or a key is held down, or was at the previous call; 0 without a display. */
@@ -73,4 +73,13 @@ int SetActiveWindow(int hwnd)
 int ReleaseCapture(void)
 {
     return 1;
+}
+
+/* DestroyIcon: destroys an icon handle made by Bitmap.GetHicon. Under Mono that handle is a
+ * libgdiplus image of its own (Icon.FromHandle copies it again), so it is freed as an image. */
+int GdipDisposeImage(void *image);
+
+int DestroyIcon(void *hicon)
+{
+    return GdipDisposeImage(hicon) == 0;
 }
