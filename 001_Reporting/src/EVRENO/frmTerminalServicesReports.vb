@@ -10,6 +10,7 @@ Public Class frmTerminalServicesReports
     Const c_ModuleName As String = "frmTerminalServicesReports"
     Const c_WindowCaption As String = "Terminal Services Reports"
 #End Region
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 #Region "Variables..."
     Private m_strHostName As String
     Private m_strDomainName As String
@@ -70,7 +71,9 @@ Public Class frmTerminalServicesReports
         m_blnWindowMaximized = False
         Me.Size = New Size(750, 365)
         Dim bm As Bitmap = CType(MyServices.Forms.MainForm.img16by16.Images("reportwindow"), Bitmap)
-        Me.Icon = System.Drawing.Icon.FromHandle(bm.GetHicon())
+        Dim hIcon As IntPtr = bm.GetHicon()
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
         grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
         ' DomainName must not be Nothing, or ToUpper throws.
         Me.Text = c_WindowCaption & " - " & m_strDomainName.ToUpper
@@ -961,14 +964,14 @@ Public Class frmTerminalServicesReports
     End Sub
 
     Private Sub FindTextBox_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles FindTextBox.KeyPress
-        Dim KeyAscii As Short = Asc(e.KeyChar)
+        Dim KeyAscii As Integer = AscW(e.KeyChar)
         ' Enter runs the search and returns focus to the box, so the user can keep typing.
         If KeyAscii = 13 Then
             Me.grdReportData.Focus()
             cmdFind_Click(Me.FindDataButton, New System.EventArgs())
             Me.FindTextBox.Focus()
         End If
-        e.KeyChar = Chr(KeyAscii)
+        e.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             e.Handled = True
         End If
@@ -1142,7 +1145,7 @@ Public Class frmTerminalServicesReports
             Case "deletefilter"
 
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
-                If VB6.GetItemData(Me.cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
+                If cboAdvancedFilters.Items.Count > 0 AndAlso VB6.GetItemData(Me.cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then
                     objAdvancedFilterControl = New SavedFilterManager
                     objAdvancedFilterControl.SetInfo(SavedFilterManager.FilterProperty.FilterPropertyAppPath, Common.CurrentPath(""))
                     objAdvancedFilterControl.GetSavedFilterType(cboAdvancedFilters.Text, objAdvancedFilterInfo.ReportID, SavedFilterManager.LookupField2.SavedFilterLookupFieldReportID, Common.ReportTypeEnum.ReportTypeTerminalServicesReport, enmFilterType)
