@@ -361,7 +361,7 @@ Partial Friend Class BuiltinReportForm
 
 
     Private Sub txtValue_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles txtValue.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         ' Enter applies the filter, and focus then returns to the text box so the user can edit
         ' the value.
         If KeyAscii = 13 Then
@@ -369,20 +369,20 @@ Partial Friend Class BuiltinReportForm
             cmdApplyQuickFilter_Click(cmdApplyQuickFilter, New System.EventArgs())
             txtValue.Focus()
         End If
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
     End Sub
     Private Sub Find_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles tbrFindValue.KeyPress
-        Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+        Dim KeyAscii As Integer = AscW(eventArgs.KeyChar)
         ' Enter runs the search, and focus then returns to the find box.
         If KeyAscii = 13 Then
             grdReportData.Focus()
             FindCmd_Click(FindData, New System.EventArgs())
             tbrFindValue.Focus()
         End If
-        eventArgs.KeyChar = Chr(KeyAscii)
+        eventArgs.KeyChar = ChrW(KeyAscii)
         If KeyAscii = 0 Then
             eventArgs.Handled = True
         End If
