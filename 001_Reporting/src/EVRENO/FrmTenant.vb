@@ -229,9 +229,9 @@ Public Class FrmTenant
                                                         _Success = True
                                                     End Sub))
 
-                        ' The saved values are trimmed, while the connection used the untrimmed
-                        ' text.
-                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
+                        ' The saved user name is trimmed; the password is saved as typed, as the
+                        ' connection used it.
+                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
 
                     Else
 
@@ -240,7 +240,7 @@ Public Class FrmTenant
 
                         Process = Nothing
                         _Success = True
-                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text.Trim())
+                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
 
                     End If
                 End If
