@@ -5,6 +5,7 @@ Imports EVRENOManager60.Support
 Namespace Reporting
 Friend Class ConnectAsForm
 	Inherits System.Windows.Forms.Form
+	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 	Public gUserContextInfoEx As ReportPropertyStore
 	Private mbLoading As Boolean
 	Private mbFormLoaded As Boolean
@@ -35,7 +36,7 @@ Friend Class ConnectAsForm
 		sTemp = String.Empty
 		sUserName = Mid(Trim(txtUserName.Text), InStr(Trim(txtUserName.Text), "\") + 1)
         sTemp = sDomainName + "\" + sUserName
-        sPassword = Trim(txtPassword.Text)
+        sPassword = txtPassword.Text
         sDCName = cboDCName.Text
 
         sCurUserName = String.Empty
@@ -109,7 +110,9 @@ Friend Class ConnectAsForm
         mbLoading = False
         mbFormLoaded = False
 		Dim bm As Bitmap = MainForm.img16by16.Images("password")
-		Me.Icon = Icon.FromHandle(bm.GetHicon)
+		Dim hIcon As IntPtr = bm.GetHicon
+		Me.Icon = CType(Icon.FromHandle(hIcon).Clone, Icon)
+		DestroyIcon(hIcon)
 		txtUserName.Text = Environ("USERDOMAIN") & "\" & Environ("USERNAME")
     End Sub
 	
@@ -253,7 +256,7 @@ Friend Class ConnectAsForm
 
     ''' <summary>
     ''' Connect option 1 and the Connected status are stored together with the DC, account and
-    ''' trimmed password.
+    ''' password as typed.
     ''' </summary>
     Private Sub SetPasswordContext(ByRef psDomainName As String, ByRef psDCName As String, ByRef psLogPath As String)
         Dim sUserName As String
@@ -268,7 +271,7 @@ Friend Class ConnectAsForm
         If Not gUserContextInfoEx Is Nothing Then
             gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName, psDCName)
             gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName, sUserName)
-            gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword, Trim(txtPassword.Text))
+            gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword, txtPassword.Text)
             gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption, iConnectOption)
             gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectionStatus, ConnectionManager.ConnectionStatus.ConMGRConnectionStatusConnected)
         End If
