@@ -11,6 +11,7 @@ Partial Friend MustInherit Class ReportWindowForm
     Protected mstrDNSDomainName As String
     Private mstrReportTableName As String
     Private mblnSetUp As Boolean
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
 #Region "Properties"
 
@@ -84,7 +85,9 @@ Partial Friend MustInherit Class ReportWindowForm
     Protected Function SetUpReportWindow() As Boolean
         If mblnSetUp Then Return False
         mblnSetUp = True
-        Me.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon)
+        Dim hIcon As IntPtr = New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon
+        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
         tbrReport.ImageList = MainForm.img16by16
         refreshdata.ImageKey = "Refreshdata"
