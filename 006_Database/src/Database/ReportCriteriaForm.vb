@@ -6,6 +6,7 @@ Imports EvreVik
 Namespace Database
 Partial Friend Class ReportCriteriaForm
     Inherits System.Windows.Forms.Form
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
     ' ReportCriteriaForm
 
@@ -754,7 +755,9 @@ Form_Activate_Error:
 
         pBitmap = ImgToolbar.Images("filter")
         ' The form icon is built from the "filter" image in ImgToolbar.
-        Icon = System.Drawing.Icon.FromHandle(pBitmap.GetHicon)
+        Dim hIcon As IntPtr = pBitmap.GetHicon
+        Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
 
         ResetVisibility()
 
