@@ -213,4 +213,40 @@ Public Class WindowJobsTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Add/Remove columns opened with saved columns of which only the last is still offered by
+    ''' the report: that column leads the list, ticked, and the report's other columns follow.
+    ''' </summary>
+    <Fact>
+    Public Sub AddRemoveColumnsTicksASavedColumnThatFollowsColumnsNoLongerOffered()
+        Dim objInfo As New EVRENO.CustomSelectionInfo
+        objInfo.DefaultFieldList = New Object() {"Object Name", "First Name", "E-mail"}
+        objInfo.SelectedFieldList = New Object() {"Fax", "Pager", "Office", "E-mail"}
+        Using frmView As New EVRENO.frmCustomView
+            frmView.CustomViewSelectionInfo = objInfo
+            ShowActivated(frmView)
+            Assert.Equal(New String() {"E-mail", "Object Name", "First Name"}, frmView.LstFields.Items.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray())
+            Assert.Equal(New String() {"E-mail"}, frmView.LstFields.CheckedItems.Cast(Of Object)().Select(Function(o) o.ToString()).ToArray())
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The compare window colours the cells of the fields that its "Modified [..]" label names,
+    ''' one or several, and no column whose name is only part of a named field.
+    ''' </summary>
+    <Fact>
+    Public Sub ComparisonColoursTheModifiedFieldsItNames()
+        Dim objTable As New DataTable
+        For Each strColumn As String In {"Change Type", "Title", "Job Title", "Phone"}
+            objTable.Columns.Add(strColumn)
+        Next
+        objTable.Rows.Add("Modified [Job Title]", "a", "b", "c")
+        objTable.Rows.Add("Modified [Title], [Phone]", "a", "b", "c")
+        Using frmCompare As New EVRENO.frmCompareReports
+            frmCompare.grdReportData.DataSource = objTable
+            Dim arrPink = frmCompare.grdReportData.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(",", r.Cells.Cast(Of DataGridViewCell)().Where(Function(c) c.Style.BackColor = Drawing.Color.Pink).Select(Function(c) c.OwningColumn.HeaderText))).ToArray()
+            Assert.Equal(New String() {"Job Title", "Title,Phone"}, arrPink)
+        End Using
+    End Sub
+
 End Class
