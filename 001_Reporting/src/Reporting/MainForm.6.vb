@@ -360,9 +360,12 @@ Partial Friend Class MainForm
 
         Else
 
-            ' Cancelling removes the connection prepared at the start under
-            ' lstrConnectionObjectID. The other paths never remove it.
-            ReportConstants.gobjConnectionMGR.RemoveConnection(lstrConnectionObjectID)
+            ' Cancelling removes the connection added at the start under
+            ' lstrConnectionObjectID, not the last connection it fell back to. The other paths
+            ' never remove it.
+            If lstrConnectionObjectID <> lstrLastConnectionID Then
+                ReportConstants.gobjConnectionMGR.RemoveConnection(lstrConnectionObjectID)
+            End If
 
         End If
 
