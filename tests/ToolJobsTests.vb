@@ -296,6 +296,26 @@ Public Class ToolJobsTests
     End Sub
 
     ''' <summary>
+    ''' Power Export's Select Months (cmdMonths) for a new monthly task, which has no months saved
+    ''' yet: the dialog opens with every month checked, and OK saves all twelve.
+    ''' </summary>
+    <Fact>
+    Public Sub SelectMonthsOfANewTaskChecksAndSavesEveryMonth()
+        Dim objTask As New TaskSchedule
+        Using objTimer As Timer = AnswerPowerExportPrompts()
+            Using objForm As New MonthSelectionForm
+                objForm.gTaskMonthsSel = objTask
+                AddHandler objForm.Shown, Sub() objForm.BeginInvoke(New Action(Sub()
+                                                                                   objForm.cmdOk.PerformClick()
+                                                                                   If objForm.Visible Then objForm.Close()
+                                                                               End Sub))
+                objForm.ShowDialog()
+            End Using
+        End Using
+        Assert.Equal(String.Join(" | ", Enumerable.Range(1, 12).Select(Function(i) UCase(MonthName(i)))), CStr(objTask.SelectedMonths))
+    End Sub
+
+    ''' <summary>
     ''' Export of the active report (mnuFileExport): the AD Summary window's Organizational Units
     ''' report is exported as mnuFileExport_Click has the window export it, to the file that the
     ''' user names in the save dialog.
