@@ -375,6 +375,7 @@ ErrorHandler:
 			selectionDialog.TvwADReportConfiguration.Nodes.Remove(selectionDialog.TvwADReportConfiguration.Nodes("EMailSettings"))
 			selectionDialog.TvwADReportConfiguration.Nodes.Remove(selectionDialog.TvwADReportConfiguration.Nodes("ProfileManager"))
 			selectionDialog.ShowDialog()
+			selectionDialog.Dispose()
 			selectionDialog = Nothing
 			settingsChanged = False
 			If Not domainSelection.IsDialogCanceled Then
