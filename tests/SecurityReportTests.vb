@@ -211,4 +211,21 @@ Public Class SecurityReportTests
         Assert.Contains("Carol Chen|CORP\Domain Users|Reset Password", BuiltinSecurityReportRows("BRSecurityReport2"))
     End Sub
 
+    ''' <summary>
+    ''' The parameters dialog of a built-in security report in Power Export (ReportCriteriaForm), confirmed
+    ''' with a selected container: the container goes to the security report's selection.
+    ''' </summary>
+    <Fact>
+    Public Sub BuiltinSecurityReportKeepsItsSelectedContainer()
+        Dim objSelection As New EVRENOManager60.BuiltinSecurityReportSelInfo()
+        Dim colContainers As New Collection
+        colContainers.Add(New EVRENOManager60.Support.ContainerInfo With {.DistinguishedName = "OU=Sales,DC=corp,DC=test", .DomainName = "corp.test", .IncludeSubContainers = True})
+        Using objForm As New ReportCriteriaForm
+            objForm.BuiltinSecurityReportItemObject = objSelection
+            Assert.True(objForm.SaveBRSecurityReportContainerList(colContainers))
+        End Using
+        Assert.Equal(New Object() {"OU=Sales,DC=corp,DC=test"}, CType(objSelection.ContainerDN, Object()))
+        Assert.Equal(New Object() {1}, CType(objSelection.IncludeSubContainers, Object()))
+    End Sub
+
 End Class
