@@ -6,7 +6,6 @@ Namespace EVRENO
 Public Class frmADSummary
 
     Private Const mstrModuleName As String = "frmADSummary"
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
     Private mblnFormLoaded As Boolean
 
@@ -182,9 +181,7 @@ Public Class frmADSummary
     Private Sub frmADSummary_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         mblnFormLoaded = False
         Me.Size = New System.Drawing.Size(750, 365)
-        Dim hIcon As IntPtr = New Bitmap(MainForm.img16by16.Images.Item("adsummary")).GetHicon
-        Me.Icon = CType(Drawing.Icon.FromHandle(hIcon).Clone, Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(New Bitmap(MainForm.img16by16.Images.Item("adsummary")))
         ' The designer sample text is cleared. InvalidateControls keeps the controls disabled
         ' while the DC box is empty.
         DomainControllerTextBox.Text = String.Empty

@@ -13,8 +13,6 @@ Public Class frmAccountSearchReports
 
     Private CurrentClassName As String = "frmAccountSearchReports"
 
-    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
-
     Private mstrUserName As String
     Private mstrPassWord As String
     Private mstrConnectionID As String
@@ -171,9 +169,7 @@ Public Class frmAccountSearchReports
         MyBase.OnLoad(e)
         mblnIsWindowDirty = False
         Me.Size = New System.Drawing.Size(750, 365)
-        Dim hIcon As IntPtr = CType(My.Forms.MainForm.img16by16.Images.Item("reportwindow"), System.Drawing.Bitmap).GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(CType(My.Forms.MainForm.img16by16.Images.Item("reportwindow"), System.Drawing.Bitmap))
         Me.grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
         Me.ReportTextBox.Text = SelectedAccount.ToString
         Me.Text = "Accounts Search - " & mstrDomainName

@@ -7,7 +7,6 @@ Public Class frmPowerSearchReports
 
 #Region "Module Level Variables"
     Private MODULE_NAME As String = "frmPowerSearchReports"
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
     Private m_strUserName As String
     Private m_strPassWord As String
     Private m_strDomainName As String
@@ -318,9 +317,7 @@ Public Class frmPowerSearchReports
         m_blnIsReportsLoaded = False
         Me.Size = New Size(750, 365)
         Reportpicture = CType(MyServices.Forms.MainForm.img16by16.Images.Item("reportwindow"), Bitmap)
-        Dim hIcon As IntPtr = Reportpicture.GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(Reportpicture)
         grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
 
         ReportNameBox.Text = CurrentReportName

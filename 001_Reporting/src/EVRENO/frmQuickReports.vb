@@ -9,7 +9,6 @@ Imports Reporting
 Namespace EVRENO
 Partial Public Class frmQuickReports
     Inherits System.Windows.Forms.Form
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
     '----Module level variables
     Private _reportType As ReportTypeEnum = ReportTypeEnum.QuickReport
@@ -74,14 +73,11 @@ Partial Public Class frmQuickReports
         Me.Size = New System.Drawing.Size(750, 365)
         Dim strDNSDomainName As String
         ''***** SET TOOLBAR BUTTON ATTRIBUTES AND OBJECT VISIBILITY
-        Dim hIcon As IntPtr
         If ShowCustomQueriesOnly Then
-            hIcon = New System.Drawing.Bitmap(MainForm.img16by16.Images("Custom")).GetHicon
+            Me.Icon = ReportFunctions.IconFromBitmap(New System.Drawing.Bitmap(MainForm.img16by16.Images("Custom")))
         Else
-            hIcon = New System.Drawing.Bitmap(MainForm.img16by16.Images("quickreport")).GetHicon
+            Me.Icon = ReportFunctions.IconFromBitmap(New System.Drawing.Bitmap(MainForm.img16by16.Images("quickreport")))
         End If
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
         ' Link the grid's right-click menu  to the grid control.
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
 

@@ -10,7 +10,6 @@ Public Class frmTerminalServicesReports
     Const c_ModuleName As String = "frmTerminalServicesReports"
     Const c_WindowCaption As String = "Terminal Services Reports"
 #End Region
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 #Region "Variables..."
     Private m_strHostName As String
     Private m_strDomainName As String
@@ -71,9 +70,7 @@ Public Class frmTerminalServicesReports
         m_blnWindowMaximized = False
         Me.Size = New Size(750, 365)
         Dim bm As Bitmap = CType(MyServices.Forms.MainForm.img16by16.Images("reportwindow"), Bitmap)
-        Dim hIcon As IntPtr = bm.GetHicon()
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(bm)
         grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
         ' DomainName must not be Nothing, or ToUpper throws.
         Me.Text = c_WindowCaption & " - " & m_strDomainName.ToUpper

@@ -13,8 +13,6 @@ Partial Friend Class BuiltinReportForm
     Public WithEvents _tbrReport_Button6 As System.Windows.Forms.ToolStripSeparator
     Public WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
 
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
 #Region " Form Load "
     Private Sub InitializeReportWindow(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         _isActivated = False
@@ -32,11 +30,7 @@ Partial Friend Class BuiltinReportForm
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
 
         objReportform = MainForm.img16by16.Images.Item("reportwindow")
-        Dim hIcon As IntPtr = objReportform.GetHicon
-        Using tmpIcon As System.Drawing.Icon = System.Drawing.Icon.FromHandle(hIcon)
-            Me.Icon = CType(tmpIcon.Clone(), System.Drawing.Icon)
-        End Using
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(objReportform)
         With Me
             szSize = New Size(750, 365)
             .Size = szSize

@@ -5,7 +5,6 @@ Imports EVRENOManager60.Support
 Namespace Reporting
 Friend Class ConnectAsForm
 	Inherits System.Windows.Forms.Form
-	Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 	Public gUserContextInfoEx As ReportPropertyStore
 	Private mbLoading As Boolean
 	Private mbFormLoaded As Boolean
@@ -110,9 +109,7 @@ Friend Class ConnectAsForm
         mbLoading = False
         mbFormLoaded = False
 		Dim bm As Bitmap = MainForm.img16by16.Images("password")
-		Dim hIcon As IntPtr = bm.GetHicon
-		Me.Icon = CType(Icon.FromHandle(hIcon).Clone, Icon)
-		DestroyIcon(hIcon)
+		Me.Icon = ReportFunctions.IconFromBitmap(bm)
 		txtUserName.Text = Environ("USERDOMAIN") & "\" & Environ("USERNAME")
     End Sub
 	

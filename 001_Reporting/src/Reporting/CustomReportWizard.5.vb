@@ -12,8 +12,6 @@ Namespace Reporting
 Partial Friend Class CustomReportWizard
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
     Public Function SaveCustomReport(ByVal strReportName As String, _
                                      ByVal strReportDesc As String, _
                                      ByVal strADObjectName As String, _
@@ -121,9 +119,7 @@ ErrHere:
         oBit = Picture1.Image
         ' The form icon is built from Picture1's image, so Picture1 must hold a bitmap before the
         ' form loads.
-        Dim hIcon As IntPtr = (oBit).GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(oBit)
         Picture1.BackColor = fraBanner.BackColor
         txtCustomReportName.MaxLength = 50
         txtCustomReportDesc.MaxLength = 200

@@ -2,8 +2,6 @@ Namespace Reporting
 Friend Class DomainSelectionForm
     Inherits System.Windows.Forms.Form
 
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
-
 #Region "Constants"
 
     Private Const FORM_SIZE_MAX As Short = 4020
@@ -532,9 +530,7 @@ ErrorHandler:
 
     Private Sub frmDomainSelection_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim UsrFrmIcon As System.Drawing.Bitmap = MainForm.img16by16.Images("computers")
-        Dim hIcon As IntPtr = UsrFrmIcon.GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(UsrFrmIcon)
 
         ' Initialize 
         isActivated = False

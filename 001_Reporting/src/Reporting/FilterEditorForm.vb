@@ -21,7 +21,6 @@ Friend Class FilterEditorForm
     ''' </summary>
     Private mObjectIsDirty As Boolean
     Private mTableChanging As Boolean
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
 	<System.Diagnostics.DebuggerNonUserCode()> Public Sub New()
 		MyBase.New()
@@ -207,9 +206,7 @@ LocalError:
         ' The icon is taken from the "filter" image of the main MDI form, so that form's image
         ' list must already exist.
         p = CType(My.Forms.MainForm.img16by16.Images.Item("filter"), Bitmap)
-        Dim hIcon As IntPtr = p.GetHicon()
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(p)
         lblBanner.Text = BannerText
         mLoaded = False
         If gAdvFilterInfo.Mode = SavedFilterManager.FilterEditMode.SavedFilterModeEdit Then

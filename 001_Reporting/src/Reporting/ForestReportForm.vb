@@ -9,8 +9,6 @@ Inherits System.Windows.Forms.Form
 #Region "Constant Declaration"
     Private Const mcnsMAX_TOOLTIP_TEXTCONACTENATION As Short = 3
     Private Const mcnsMODULE_NAME As String = "frmForestReports"
-
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 #End Region
 
 #Region "Variable Definition"
@@ -919,9 +917,7 @@ ErrorHandler:
         giActiveWindowsCount = giActiveWindowsCount + 1
 
         objImage = MainForm.img16by16.Images.Item("reportwindow")
-        Dim hIcon As IntPtr = objImage.GetHicon
-        Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone(), System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Icon = ReportFunctions.IconFromBitmap(objImage)
 
         Size = New System.Drawing.Size(750, 365)
 

@@ -5,7 +5,6 @@ Imports EVRENOManager60.Support.Common
 Namespace Reporting
 Partial Friend Class PermissionsReportWizard
     Inherits System.Windows.Forms.Form
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
     Private Sub InitializeWizard(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim strTemp As String = String.Empty
@@ -18,9 +17,7 @@ Partial Friend Class PermissionsReportWizard
         tvwReportCategory.ImageList = My.Forms.MainForm.img16by16
 
         Dim mybmp As Bitmap = Picture1.Image
-        Dim hIcon As IntPtr = mybmp.GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(mybmp)
         Picture1.BackColor = fraBanner.BackColor
 
         Me.txtPermissionsReportName.MaxLength = 50

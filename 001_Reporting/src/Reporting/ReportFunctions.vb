@@ -12,7 +12,18 @@ Partial Module ReportFunctions
     ''' The string that ptrSid receives is allocated by the system and must be freed with LocalFree.
     ''' </summary>
     Public Declare Auto Function ConvertSidToStringSid Lib "advapi32.dll" (ByVal pSID As IntPtr, ByRef ptrSid As IntPtr) As Boolean
+    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
     #End Region
+
+    ''' <summary>
+    ''' A window icon made from a bitmap. The icon handle that GetHicon creates is copied into the
+    ''' icon and then destroyed, so no handle is left behind each time a window loads.
+    ''' </summary>
+    Public Function IconFromBitmap(ByVal objBitmap As System.Drawing.Bitmap) As System.Drawing.Icon
+        Dim hIcon As IntPtr = objBitmap.GetHicon
+        IconFromBitmap = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
+        DestroyIcon(hIcon)
+    End Function
 
 #Region "Shared Variables"
 

@@ -11,7 +11,6 @@ Partial Friend MustInherit Class ReportWindowForm
     Protected mstrDNSDomainName As String
     Private mstrReportTableName As String
     Private mblnSetUp As Boolean
-    Private Declare Function DestroyIcon Lib "user32" (ByVal hIcon As IntPtr) As Boolean
 
 #Region "Properties"
 
@@ -85,9 +84,7 @@ Partial Friend MustInherit Class ReportWindowForm
     Protected Function SetUpReportWindow() As Boolean
         If mblnSetUp Then Return False
         mblnSetUp = True
-        Dim hIcon As IntPtr = New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")).GetHicon
-        Me.Icon = CType(System.Drawing.Icon.FromHandle(hIcon).Clone, System.Drawing.Icon)
-        DestroyIcon(hIcon)
+        Me.Icon = ReportFunctions.IconFromBitmap(New System.Drawing.Bitmap(MainForm.img16by16.Images("reportwindow")))
         Me.grdReportData.ContextMenuStrip = MainForm.mnuContextMenuGrid
         tbrReport.ImageList = MainForm.img16by16
         refreshdata.ImageKey = "Refreshdata"
