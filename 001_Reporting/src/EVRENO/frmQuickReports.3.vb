@@ -293,7 +293,11 @@ Partial Public Class frmQuickReports
 
             DeleteCustomQueryFromDB = True
 
-
+        Catch ex As Exception
+            ' Errors are shown to the user here, while the rename writes them to the log instead.
+            MsgBox(ex.Message)
+            DeleteCustomQueryFromDB = False
+        Finally
             If Not oRs Is Nothing Then
                 If oRs.State Then oRs.Close()
                 oRs = Nothing
@@ -302,15 +306,6 @@ Partial Public Class frmQuickReports
                 If oDB.State Then oDB.Close()
                 oDB = Nothing
             End If
-
-        Catch ex As Exception
-            ' Errors are shown to the user here, while the rename writes them to the log instead.
-            If Not oDB Is Nothing Then
-                If oDB.State Then oDB.Close()
-                oDB = Nothing
-            End If
-            MsgBox(ex.Message)
-            DeleteCustomQueryFromDB = False
         End Try
     End Function
 

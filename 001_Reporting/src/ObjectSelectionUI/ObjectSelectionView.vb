@@ -355,14 +355,8 @@ Partial Class ObjectSelectionView
 
             StartupHelpers.WriteToLog(Err.Number, Err.Description, ModuleName, "LoadSelectedValues", "")
         Finally
-            If Not objRecordset Is Nothing Then
-                If objRecordset.State Then objRecordset.Close()
-                objRecordset = Nothing
-            End If
-            If Not objConnection Is Nothing Then
-                If objConnection.State Then objConnection.Close()
-                objConnection = Nothing
-            End If
+            ReportFunctions.CloseRecordset(objRecordset, True)
+            ReportFunctions.CloseConnection(objConnection)
         End Try
     End Sub
 
