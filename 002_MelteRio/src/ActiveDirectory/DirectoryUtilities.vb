@@ -229,6 +229,24 @@ err_Handler:
         End If
     End Function
 
+    ''' <summary>
+    ''' Counts a create-child, delete-child or create-and-delete mask on a trustee's entry.
+    ''' </summary>
+    Private Sub CountCreateOrDeleteRight(ByVal objRights As UserRightsEntry, ByVal lngAccessMask As Integer)
+        If lngAccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
+            ' increment create count
+            objRights.CreateRightCount = objRights.CreateRightCount + 1
+        ElseIf lngAccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
+            ' incerement delete count
+            objRights.DeleteRightCount = objRights.DeleteRightCount + 1
+        Else
+            ' incerement create count
+            objRights.CreateRightCount = objRights.CreateRightCount + 1
+            ' incerement delete count
+            objRights.DeleteRightCount = objRights.DeleteRightCount + 1
+        End If
+    End Sub
+
     Public Function IsCreateOrDeleteRightPresentInACL(ByRef IadsACL As Object, _
                                             ByRef colExtendedRights As Generic.Dictionary(Of String, UserRightsEntry)) As Boolean
         'Purpose: Checks if any of the Create/Delete/Create or delete/Read permission is present in the ACL
@@ -281,18 +299,7 @@ err_Handler:
                         ' set username in extended right object
                         objPermissions.UserName = IadsACE.Trustee
 
-                        If IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
-                            ' increment create count
-                            objPermissions.CreateRightCount = objPermissions.CreateRightCount + 1
-                        ElseIf IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
-                            ' incerement delete count
-                            objPermissions.DeleteRightCount = objPermissions.DeleteRightCount + 1
-                        Else
-                            ' incerement create count
-                            objPermissions.CreateRightCount = objPermissions.CreateRightCount + 1
-                            ' incerement delete count
-                            objPermissions.DeleteRightCount = objPermissions.DeleteRightCount + 1
-                        End If
+                        CountCreateOrDeleteRight(objPermissions, IadsACE.AccessMask)
 
                         ' increment total extended right count
                         objPermissions.ExtendedRightCount = objPermissions.ExtendedRightCount + 1
@@ -307,19 +314,7 @@ err_Handler:
                         objExtRightCount.ExtendedRightPresent = True
                         objExtRightCount.UserName = IadsACE.Trustee
                         objExtRightCount.ExtendedRightCount = objExtRightCount.ExtendedRightCount + 1
-
-                        If IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
-                            ' increment create count
-                            objExtRightCount.CreateRightCount = objExtRightCount.CreateRightCount + 1
-                        ElseIf IadsACE.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
-                            ' incerement delete count
-                            objExtRightCount.DeleteRightCount = objExtRightCount.DeleteRightCount + 1
-                        Else
-                            ' incerement create count
-                            objExtRightCount.CreateRightCount = objExtRightCount.CreateRightCount + 1
-                            ' incerement delete count
-                            objExtRightCount.DeleteRightCount = objExtRightCount.DeleteRightCount + 1
-                        End If
+                        CountCreateOrDeleteRight(objExtRightCount, IadsACE.AccessMask)
                     End If
 
                     ' reset the error
