@@ -137,7 +137,7 @@ Partial Public Class ForeignSecurityPrincipal
 
     Public Sub CollectData(ByRef strReportID As String, ByRef iReportType As Short, ByRef strClassName As String, ByRef strADEnumerationDBName As String, ByRef strOUReportDBName As String, ByRef strReportTableName As String, ByRef lngWndHandle As Integer, ByVal blnRefreshData As Boolean, ByVal IsScheduleMode As Boolean, Optional ByRef strADObjectEnumerationDBName As String = "")
 
-        On Error Resume Next
+        On Error GoTo ErrorHandler
 
         _className = strClassName
         _reportName = strReportID
@@ -181,7 +181,7 @@ CleanUp:
         Exit Sub
 
 ErrorHandler:
-        MsgBox(Err.Description, MsgBoxStyle.OkOnly, "DataCOM CollecData - Error")
+        If IsScheduleMode Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "ForeignSecurityPrincipal", "CollectData") Else MsgBox(Err.Description, MsgBoxStyle.OkOnly, "DataCOM CollecData - Error")
         Resume CleanUp
 
     End Sub
@@ -313,7 +313,7 @@ ErrorHandler:
                         ' it is removed only when EstablishSession returned True. The export runs
                         ' in either case.
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName + "\" + _baseDn), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
                         End If
                         GenerateReport(_adEnumerationDbName, _objectClass, _userName)
                         If Not IsNothing(_baseDn) Then
@@ -323,7 +323,7 @@ ErrorHandler:
                         End If
                     Case AuditingReportId
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName + "\" + _baseDn), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
                         End If
                         WriteAclReport(_adEnumerationDbName, _objectClass, _userName)
                         If Not IsNothing(_baseDn) Then
@@ -339,7 +339,7 @@ ErrorHandler:
                 Select Case _permissionsReportType
                     Case 1
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName + "\" + _baseDn), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 
@@ -361,7 +361,7 @@ ErrorHandler:
                         End If
                     Case 2
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName + "\" + _baseDn), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 
@@ -389,6 +389,8 @@ ErrorHandler:
         ' succeeded.
         objProcessingDlg.CloseDialog()
 
+        ' The status reader takes "D" as Done and "C" as Canceled, so a run that was not cancelled
+        ' sets _reportIncomplete here and stores "D".
         If Not _cancelRequested Then
             _reportIncomplete = True
         End If
@@ -408,9 +410,8 @@ ErrorHandler:
         If _objectKind = 4 Then
             DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _objectClass)
         End If
-        ' The wait cursor is set when the run ends. The default cursor was set only when
-        ' preparation succeeded.
-        System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
+        ' The cursor is restored to the default once the work is finished.
+        System.Windows.Forms.Cursor.Current = Cursors.Default
 
     End Sub
 
