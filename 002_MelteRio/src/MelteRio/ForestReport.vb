@@ -326,7 +326,7 @@ ErrorHandler:
 
         Call DefineReportObject(strReportCollectionType, objReportObject)
 
-        If LCase("GroupPolicyObject") Then
+        If LCase(strReportCollectionType) = LCase("GroupPolicyObject") Then
             blnIsNTLDAPConnectError = True
         Else
             blnIsNTLDAPConnectError = False
