@@ -111,7 +111,7 @@ Partial Public Class Group
 
                                     Err.Clear()
 
-                                    If DirectoryUtilities.ADsOpenObject(strADsPath, pBaseDNForSearch, _password, ADsObject, arrSubRecordset) Then
+                                    If DirectoryUtilities.ADsOpenObject(strADsPath, _userName2, _password, ADsObject, arrSubRecordset) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & ADsObject.name)
 
