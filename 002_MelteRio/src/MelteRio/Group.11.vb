@@ -11,7 +11,7 @@ Partial Public Class Group
 	Private Sub CollectGroupInsight(ByRef strDatabaseName As String, ByRef strServerName As String)
 
 		' A failing statement is skipped and execution continues, so one bad item does not stop
-		' the remaining items.
+		' the remaining items. A failing row is logged.
 		On Error Resume Next
 		Dim NCounter As Short
 		Dim rs_Report As Object
@@ -53,7 +53,14 @@ Partial Public Class Group
 							Call objProcessingDlg.SetReportItemDescription("Collecting:" & strReportItemName)
 							If DirectoryUtilities.OpenConnection(cnSource, strSource) Then
 								If DirectoryUtilities.OpenRecordSet(rs_Report, strReportID, cnSource, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly, DirectoryConstants.CursorLocation.adUseServer) = True Then
+									Err.Clear()
 									Do While Not rs_Report.EOF
+										' A failing EOF test or MoveNext resumes here; it is logged
+										' and ends this item's rows.
+										If Err.Number <> 0 Then
+											DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
+											Exit Do
+										End If
 										rsTarget.AddNew()
 										rsTarget("DomainName") = _domainName
 										rsTarget("HostName") = _hostName
@@ -75,6 +82,11 @@ Partial Public Class Group
 												rsTarget("Property ValueText") = rs_Report.Fields("CountofItems").value
 										End Select
 										rsTarget.Update()
+										If Err.Number <> 0 Then
+											DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
+											rsTarget.CancelUpdate()
+										End If
+										Err.Clear()
 										rs_Report.MoveNext()
 									Loop
 									Call DirectoryUtilities.CloseRecordset(rs_Report, True)
