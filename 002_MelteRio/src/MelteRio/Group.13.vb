@@ -155,7 +155,7 @@ Partial Public Class Group
                                         ' than the raw DN.
                                         CurrentGroupHostCn = AdHelper.GetDisplayNameofDN(_targetHost, BindPedigreeAuthConstr, _password, GroupMemberOfDN)
 
-                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, _userName2, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, CurrentComputer, "", "", "")
+                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, BindPedigreeAuthConstr, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, CurrentComputer, "", "", "")
                                         ' Lookup errors arrive in CurrentComputer, not Err. It is
                                         ' cleared after logging so a stale error is not seen
                                         ' later.
