@@ -112,7 +112,7 @@ Partial Public Class Group
                 'Add to the list
                 _memberCache.AddMemberInfo(szAccountName, szTmp, memberOf, uSNChanged, uSNCreated, objectGUID, groupUSNChanged, groupUSNCreated, groupObjectGUID, szContainer, ParentMember, GroupMemberInfo.AccountState2.acctstateEnumerating, nAccountType, szEntryClass, pwdLastSet, lastLogon, disableDateTime)
 
-                If LCase(szClass = "group") Then
+                If LCase(szClass) = "group" Then
                     Call GetAccountRid(groupUSNChanged, primaryGroupId)
                     If uACValue = primaryGroupId Then
                         ' result becomes True only when the primary-group search returns at least
@@ -263,7 +263,7 @@ Partial Public Class Group
                                                     ' 0 the member's own values are used.
                                                     If nLevel >= 1 Then
                                                         ParentMember = szMember
-                                                        szTmp = szAccountName & "\" & parentGroup
+                                                        szTmp = If(nLevel > 1, parentGroup & "\" & szAccountName, szAccountName)
                                                         szMember = szAccountName
                                                         memberUSNChanged = uSNChanged
                                                         memberUSNCreated = uSNCreated
@@ -279,7 +279,7 @@ Partial Public Class Group
                                                     nAccountType = GroupMemberInfo.AccountKind.acctTypeUser
 
                                                     'Add to the list
-                                                    Call _memberCache.AddMemberInfo(szAccountName, szTmp, memberOf, memberUSNChanged, memberUSNCreated, memberObjectGUID, groupUSNChanged, groupUSNCreated, groupObjectGUID, szEntryDN, ParentMember, GroupMemberInfo.AccountState2.acctStateClosed, nAccountType, szEntryClass, pwdLastSet, lastLogon, disableDateTime)
+                                                    Call _memberCache.AddMemberInfo(szMember, szTmp, memberOf, memberUSNChanged, memberUSNCreated, memberObjectGUID, groupUSNChanged, groupUSNCreated, groupObjectGUID, szEntryDN, ParentMember, GroupMemberInfo.AccountState2.acctStateClosed, nAccountType, szEntryClass, pwdLastSet, lastLogon, disableDateTime)
                                                 End If
                                             Next
                                         End If
@@ -341,7 +341,7 @@ Partial Public Class Group
                                     memberUSNCreated = uSNCreated
                                     memberObjectGUID = objectGUID
                                     szEntryDN = szContainer
-                                    Call _memberCache.AddMemberInfo(szMember, szMember, memberOf, memberUSNChanged, memberUSNCreated, memberObjectGUID, groupUSNChanged, groupUSNCreated, groupObjectGUID, szEntryDN, ParentMember, GroupMemberInfo.AccountState2.acctStateClosed, GroupMemberInfo.AccountKind.acctTypeUser, szEntryClass, pwdLastSet, lastLogon, disableDateTime)
+                                    Call _memberCache.AddMemberInfo(szMember, szTmp, memberOf, memberUSNChanged, memberUSNCreated, memberObjectGUID, groupUSNChanged, groupUSNCreated, groupObjectGUID, szEntryDN, ParentMember, GroupMemberInfo.AccountState2.acctStateClosed, GroupMemberInfo.AccountKind.acctTypeUser, szEntryClass, pwdLastSet, lastLogon, disableDateTime)
                                 Else
                                     'Add to the list
                                     Call _memberCache.AddMemberInfo(szMember, szMember, memberOf, "", "", szMember, groupUSNChanged, groupUSNCreated, groupObjectGUID, szMember, "", GroupMemberInfo.AccountState2.acctStateClosed, GroupMemberInfo.AccountKind.acctTypeUser, "", pwdLastSet, lastLogon, disableDateTime)
@@ -358,7 +358,7 @@ Partial Public Class Group
                             Else
                                 szTmp = szAccountName
                             End If
-                            szEntryClass = szMemberClass
+                            szEntryClass = szClass
                             szMember = szAccountName
                             memberUSNChanged = uSNChanged
                             memberUSNCreated = uSNCreated
