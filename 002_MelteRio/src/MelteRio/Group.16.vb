@@ -62,6 +62,7 @@ Partial Public Class Group
                     rsMember("Member logon name (pre-Windows 2000)") = objMemberInfo.AccountPre2000LogonName
                     rsMember("Member Initials") = objMemberInfo.AccountInitials
                     rsMember("Sub-group members") = objMemberInfo.SubGroupMember
+                    On Error Resume Next
                     rsMember.Update()
                     ' A failed row is logged under the report name and cancelled, so no
                     ' half-filled row stays pending.
@@ -69,6 +70,7 @@ Partial Public Class Group
                         a.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
                         rsMember.CancelUpdate()
                     End If
+                    On Error GoTo ErrorHandler
                 End If
 
             End While
@@ -107,6 +109,7 @@ ErrorHandler:
         ' Get the last bit of the SID after the last '-'
         strBeginTrim = InStrRev(strSID, "-")
         strRid = CInt(Mid$(strSID, strBeginTrim + 1))
+        GetAccountRid = True
 
 EXIT_FUNCTION:
         Exit Function
@@ -247,8 +250,10 @@ ERROR_HANDLER:
                                                                                         SearchScope.Subtree, True), SearchResult)
                                     ' The primary group is added by its name attribute, whatever
                                     ' representation was requested for the memberOf entries.
-                                    Dim primaryGroupName As String = CStr(objDirectorySearchResult.Properties("name")(0))
-                                    colMemberOf.Add(primaryGroupName)
+                                    If objDirectorySearchResult IsNot Nothing Then
+                                        Dim primaryGroupName As String = CStr(objDirectorySearchResult.Properties("name")(0))
+                                        colMemberOf.Add(primaryGroupName)
+                                    End If
                                 End If
                             End If
                         End If
