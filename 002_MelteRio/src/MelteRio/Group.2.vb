@@ -336,6 +336,9 @@ ExitLoop:
                 If objGroupDirEntry IsNot Nothing Then
                     objGroupDirEntry.Dispose()
                 End If
+                If objMembersOf IsNot Nothing Then
+                    objMembersOf.Dispose()
+                End If
                 ' This runs on every exit path, including the early Exit Function calls and
                 ' exceptions. The recordset and connection may still be Nothing at this point.
                 DirectoryUtilities.CloseRecordset(objRecSetGroup, True)
@@ -349,6 +352,7 @@ ExitLoop:
                   ByVal strGroupSID As String, ByRef lstPrimaryMembers As List(Of String))
 
             Dim objMembers As SearchResultCollection = Nothing
+            Dim objDirEntry As DirectoryEntry = Nothing
             Try
                 'getting the current domain
                 Dim strCurrentDomain As String = String.Empty
@@ -357,7 +361,7 @@ ExitLoop:
                 'Getting the defaultnamingcontext.
                 If DirectoryFunctions.GetDefaultNamingContext(strServerName, strUserName, strPwd, strCurrentDomain, objOtherProps) Then
                     'to check whether LDAP path is valid
-                    Dim objDirEntry As DirectoryEntry = Nothing
+                    objDirEntry = Nothing
 
                     'Binding to root dse of the domain
                     If DirectoryUtilities.OpenDirectoryEntryObject(strCurrentDomain, strUserName, strPwd, AuthenticationTypes.Secure, objDirEntry) Then
@@ -406,6 +410,9 @@ ExitLoop:
             Finally
                 If Not objMembers Is Nothing Then
                     objMembers.Dispose()
+                End If
+                If objDirEntry IsNot Nothing Then
+                    objDirEntry.Dispose()
                 End If
             End Try
 
