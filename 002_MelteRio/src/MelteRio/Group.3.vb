@@ -143,10 +143,12 @@ Partial Public Class Group
             Next
 
         Catch ex As Exception
-            ' An exception stops the remaining objects from being written. The member name is
-            ' shown and the error is logged.
+            ' An exception stops the remaining objects of this member from being written. The
+            ' member name is shown, the error is logged and the unsaved row is discarded, so the
+            ' next member's AddNew does not save it half filled.
             MsgBox(MembersDictionary.AccountName)
             WriteToLog(Err.Number, ex.Message, "Group", "FillSecurityGroupsDetailsToDataBase")
+            RecordSet.CancelUpdate()
         End Try
 
     End Sub
@@ -324,7 +326,7 @@ L0:
             Dim distinguishedName As String = String.Empty
             Dim root As String = "LDAP://" & domainController & "/rootDSE"
 
-            Dim groupResults As SearchResultCollection
+            Dim groupResults As SearchResultCollection = Nothing
 
             ' RootDSE is read first to get defaultNamingContext. If that value is empty, root
             ' stays the RootDSE path, and the search below binds there.
@@ -340,6 +342,7 @@ L0:
 
             If OpenDirectoryEntryObject(root, userName, password, AuthenticationTypes.Secure, groupEntry) Then
 
+                Try
                 ' member=* limits the search to groups that have at least one member.
                 groupSearcher = New DirectorySearcher(groupEntry, "(&(objectcategory=group)(member=*))")
 
@@ -360,12 +363,14 @@ L0:
                         Dim RSH As Object = Nothing
 
                         If OpenConnection(cnValueH, Me._adEnumerationDbName) Then
+                            Try
                             Dim QueryH As String
                             ' WHERE 1=2 returns no rows; the recordset is opened only to get an
                             ' updatable cursor on tblADEnum for AddNew.
                             QueryH = "SELECT * FROM tblADEnum WHERE 1=2"
 
                             If OpenRecordSet(RSH, QueryH, cnValueH, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer) Then
+                                Try
                                 Err.Clear()
                                 Dim ObjectNamec As String = String.Empty
 
@@ -405,10 +410,17 @@ L0:
                                     RSH.CancelUpdate()
                                 End If
 
+                                Catch ex As Exception
+                                    WriteToLog(Err.Number, ex.Message, "Group", "EnumerateGroupsWithoutEmptyMembers")
+                                    RSH.CancelUpdate()
+                                Finally
                                 CloseRecordset(RSH, True)
+                                End Try
                             End If
 
+                            Finally
                             CloseConnection(cnValueH)
+                            End Try
                         End If
                     End If
 
@@ -418,7 +430,11 @@ L0:
                     _groupDistinguishedNames.Clear()
                 Next
 
+                Finally
+                If groupResults IsNot Nothing Then groupResults.Dispose()
+                If groupSearcher IsNot Nothing Then groupSearcher.Dispose()
                 groupEntry.Dispose()
+                End Try
 
             End If
 
@@ -439,10 +455,11 @@ L0:
         Try
 
             Dim groupEntry As DirectoryEntry
-            Dim groupSearcherc As DirectorySearcher
-            Dim groupResultsRes As SearchResultCollection
+            Dim groupSearcherc As DirectorySearcher = Nothing
+            Dim groupResultsRes As SearchResultCollection = Nothing
 
             If OpenDirectoryEntryObject(domainController, userName, password, AuthenticationTypes.Secure, groupEntry) Then
+                Try
 
                 ' The backslash is escaped first, because escaping it later would also re-escape
                 ' the backslashes added for the other characters. Example: "a(b*" becomes
@@ -464,6 +481,11 @@ L0:
                         Return True
                     End If
                 Next
+                Finally
+                If groupResultsRes IsNot Nothing Then groupResultsRes.Dispose()
+                If groupSearcherc IsNot Nothing Then groupSearcherc.Dispose()
+                groupEntry.Dispose()
+                End Try
             End If
 
         Catch ex As Exception
