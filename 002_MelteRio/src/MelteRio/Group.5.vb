@@ -143,13 +143,16 @@ Namespace MelteRio
                                     Err.Clear()
 
                                     sGroupType = ""
+                                    lGroupType = 0
                                     lGroupType = objADsObject.Get("groupType")
 
                                     'Determine the type of the group
-                                    If ((lGroupType And &H80000000) = &H80000000) Then
-                                        sGroupType = "Security Group"
-                                    Else
-                                        sGroupType = "Distribution Group"
+                                    If Err.Number = 0 Then
+                                        If ((lGroupType And &H80000000) = &H80000000) Then
+                                            sGroupType = "Security Group"
+                                        Else
+                                            sGroupType = "Distribution Group"
+                                        End If
                                     End If
 
                                     'Determine the scope of the group
