@@ -241,11 +241,11 @@ Err_Label:
         _includeChildContainers = varIncludeChildContainers
         _accessLevels = varContainerEnumLevel
 
-        ' This always sets _userName2 to domain plus backslash plus user name, replacing the value
-        ' chosen just above when both names are non-blank.
+        ' This sets _userName2 to domain plus backslash plus user name when the user name has no
+        ' backslash, matching the value chosen just above when both names are non-blank.
         If Len(Trim(_userName)) <> 0 And Len(Trim(_domainName)) <> 0 Then
 
-            _userName2 = _domainName + "\" + _userName
+            If Not _userName.Contains("\") Then _userName2 = _domainName + "\" + _userName
         End If
 
         objProcessingDlg = New ReportProgressController
@@ -367,7 +367,7 @@ Err_Label:
                         ' tries to connect.
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName + "\" + _userName), Trim(_password))
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
 
                         End If
 
@@ -385,7 +385,7 @@ Err_Label:
                     Case "GroupReport7"
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName + "\" + _userName), Trim(_password))
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
 
                         End If
 
@@ -410,7 +410,7 @@ Err_Label:
                     Case 1
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName + "\" + _userName), Trim(_password))
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
 
                         End If
 
@@ -438,7 +438,7 @@ Err_Label:
 
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName + "\" + _userName), Trim(_password))
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
 
                         End If
 
@@ -497,9 +497,8 @@ Err_Label:
         End If
 
 
-        ' The cursor is left as the wait cursor. It was set to the default only when enumeration
-        ' succeeded.
-        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+        ' The cursor is restored to the default once the work is finished.
+        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
 
     End Sub
 
