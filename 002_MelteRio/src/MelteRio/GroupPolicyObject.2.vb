@@ -94,10 +94,13 @@ ErrHandler:
                 GoTo ExitHere
             End If
 
+            ' A failure on one GPO is logged and its row cancelled, and the loop continues.
+            On Error Resume Next
             For Each objGPO In pobjGpoColl
                 ' Pending window messages are processed only when input is waiting, so the form
                 ' stays responsive during long enumerations.
                 If DirectoryConstants.GetInputState <> 0 Then Application.DoEvents()
+                Err.Clear()
                 objADOTempRecordset.AddNew()
                 objADOTempRecordset("HostName") = pstrHostName
                 ' The DistinguishedName column receives the GPO ID. GetGPOGeneralProperties reads
@@ -108,8 +111,13 @@ ErrHandler:
                 ' This value must match the [Enumerator ID] = 2 filter in GetGPOGeneralProperties,
                 ' or the stored rows will not be read back.
                 objADOTempRecordset("Enumerator Id") = 2S
-                objADOTempRecordset.Update()
+                If Err.Number = 0 Then objADOTempRecordset.Update()
+                If Err.Number <> 0 Then
+                    Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "GroupPolicyObject", "StoreGpoListInDatabase")
+                    objADOTempRecordset.CancelUpdate()
+                End If
             Next objGPO
+            On Error GoTo ErrHandler
         End If
 
 ' Cleanup runs on both the normal path and after an error, including when opening the connection
