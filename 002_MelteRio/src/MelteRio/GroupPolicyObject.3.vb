@@ -188,6 +188,7 @@ Partial Public Class GroupPolicyObject
 											Err.Clear()
 
 											'*** Find Sites by linked GPO
+											objSitesFound2 = Nothing
 											objSitesFound2 = objGpmSitesContainer.SearchSites(objSearchCriteria)
 
 											' A site search failure is logged and reported, but
@@ -288,7 +289,7 @@ Partial Public Class GroupPolicyObject
 															strTemp = objGpoLink.Path
 															' Converts the link's path to a canonical name for
 															' the report.
-															DirectoryUtilities.GetCanonicalName(strTemp, _hostName, p_foreignCredentialUserPath, OrganizationalUnit, xLinkFQDN, objGpmcConstants)
+															DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, OrganizationalUnit, xLinkFQDN, objGpmcConstants)
 															If Not IsNothing(objGpmcConstants) Then
 																DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-CanonicalName")
 																objGpmcConstants = Nothing
@@ -342,6 +343,8 @@ Partial Public Class GroupPolicyObject
 															' Enforced and Enabled belong to this GPO's link on
 															' the container, not to the container, so the
 															' matching link has to be looked up first.
+															xEnforcedString = String.Empty
+															xEnabledString = String.Empty
 															If FindGpoLinkByGpoId(objGpoLink, xGPOID, objGpoLink2, objGpmcConstants) Then
 
 																'*** Enable inline error handling
