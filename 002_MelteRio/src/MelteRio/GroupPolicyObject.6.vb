@@ -144,7 +144,7 @@ Partial Public Class GroupPolicyObject
                                                 Err.Clear()
                                                 sTrusteeName = aGPMTrustee.Trustee.TrusteeDSPath
                                                 'Get the trustee's canonical name
-                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _hostName, sDomSearchRoot, OrganizationalUnit, sAccName, oADParams)
+                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _targetHost, sDomSearchRoot, OrganizationalUnit, sAccName, oADParams)
                                                 If Not IsNothing(oADParams) Then
                                                     ActiveDirectory.AdHelper.WriteToLog(CInt(oADParams(0)), CStr(oADParams(1)), "GroupPolicyObject", "GetGPOSecurityFiltering-CanonicalName")
                                                     oADParams = Nothing
