@@ -159,6 +159,7 @@ Partial Public Class OrganizationalUnit
                                     strMemberDesc = String.Empty
 
                                     strMemberDesc = Trim(objMemberOU.Get("description"))
+                                    Err.Clear()
                                     objProcessingDlg.SetReportItemDescription("Processing: " & mrstADO("Name").Value & " - " & strMemberName)
 
                                     mrstADOWrite.AddNew()
@@ -171,7 +172,7 @@ Partial Public Class OrganizationalUnit
                                     mrstADOWrite("Member Description") = strMemberDesc
                                     mrstADOWrite.Update()
                                     ' Err.Number covers every statement since the last Err.Clear,
-                                    ' including the Get calls above, not only Update. A set value
+                                    ' that is the AddNew, field writes and Update. A set value
                                     ' logs the error and drops the pending row.
                                     If Err.Number Then
                                         ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "OrganizationalUnit", GetReportTitle(_reportName))
