@@ -72,7 +72,9 @@ Partial Public Class OrganizationalUnit
                             objProcessingDlg.SetReportItemDescription("Collecting:" & reportName)
                             If OpenConnection(sourceConnection, sourceDbName) = True Then
                                 If OpenRecordSet(sourceRecordset, sqlQuery, sourceConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer) = True Then
+                                    Err.Clear()
                                     Do While Not sourceRecordset.EOF
+                                        If Err.Number <> 0 Then Exit Do
                                         insightRecordset.AddNew()
 
                                         insightRecordset("DomainName") = _domainName
@@ -97,6 +99,7 @@ Partial Public Class OrganizationalUnit
                                         End Select
 
                                         insightRecordset.Update()
+                                        Err.Clear()
                                         sourceRecordset.MoveNext()
 
 
