@@ -76,6 +76,11 @@ Partial Public Class OrganizationalUnit
                             ' query.
                             distinguishedName = adoRsTemp!distinguishedName.Value
 
+                            ' Bind the container so its "ou" attribute can be read for each user row.
+                            objDirContainer = Nothing
+                            DirectoryUtilities.ADsOpenObject(adoRsTemp!adspath.Value, sUserName, _password, objDirContainer, vntErrInfo)
+                            Err.Clear()
+
                             ' The leading "%" matches any user whose DN ends with this container's
                             ' DN. For OU=Sales,DC=corp,DC=local, both CN=Ann,OU=Sales,... and
                             ' CN=Bob,OU=East,OU=Sales,... match, so users in nested OUs are
