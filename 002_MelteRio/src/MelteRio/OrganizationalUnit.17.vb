@@ -262,6 +262,17 @@ Partial Public Class OrganizationalUnit
         If pNodePerm.ObjectType = UCase("{9a0dc343-c100-11d1-bbc5-0080c76670c0}") Then
             ' (0x1) Create Child object
             If (pNodePerm.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
+                DirectoryUtilities.AddSecurityInfoToCollection(pNecessaryPermissions, "Create MSMQ Queue Objects", pNodePerm.Trustee, pAuditTrusteeName, pAuditTrusteeDomain, pAuditTrusteeType)
+            End If
+            ' (0x2) Delete Child object
+            If (pNodePerm.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
+                DirectoryUtilities.AddSecurityInfoToCollection(pNecessaryPermissions, "Delete MSMQ Queue Objects", pNodePerm.Trustee, pAuditTrusteeName, pAuditTrusteeDomain, pAuditTrusteeType)
+            End If
+        End If
+
+        If pNodePerm.ObjectType = UCase("{876d6817-35cc-436c-acea-5ef7174dd9be}") Then
+            ' (0x1) Create Child object
+            If (pNodePerm.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                 DirectoryUtilities.AddSecurityInfoToCollection(pNecessaryPermissions, "Create MSMQ Queue Alias Objects", pNodePerm.Trustee, pAuditTrusteeName, pAuditTrusteeDomain, pAuditTrusteeType)
             End If
             ' (0x2) Delete Child object
