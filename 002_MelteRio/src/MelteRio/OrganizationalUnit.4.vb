@@ -206,6 +206,8 @@ Partial Public Class OrganizationalUnit
                                             Call lAceCount.RemoveAt(0)
                                         End While
                                     Next
+                                Else
+                                    Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "OrganizationalUnit", GetReportTitle(_reportName))
                                 End If
                             Else
                                 ' Fail to bind to OU object.
