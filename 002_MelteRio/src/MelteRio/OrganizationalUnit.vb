@@ -208,10 +208,9 @@ ErrorHandler:
         _componentName = strReportErrorStatusInfoDbName
         _scanOption = iScanOption
 
-        ' Unlike CollectData, the domain is prefixed even when the user name already contains a
-        ' backslash.
+        ' As in CollectData, a user name that already contains a backslash is kept as given.
         If Not Len(Trim(_connectAsUser)) = 0 And Not Len(Trim(_domainName)) = 0 Then
-            _userName = _domainName & "\" & _connectAsUser
+            _userName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
         End If
 
         'Create the ProcessingDlg object        
@@ -243,6 +242,8 @@ ErrorHandler:
     Public Sub PrepareReport()
         Dim blnRetVal As Boolean
         Dim strCurrentTime As String
+
+        On Error GoTo ErrorHandler
 
         objProcessingDlg.EnableCancelButton(False)
         objProcessingDlg.SetReportDescription("Preparing to collect report...")
@@ -302,7 +303,7 @@ ErrorHandler:
                         ' removed afterwards only if this call reported opening it.
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = _domainName + "\" + _connectAsUser
+                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -318,7 +319,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = _domainName + "\" + _connectAsUser
+                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -335,7 +336,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = _domainName + "\" + _connectAsUser
+                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -364,7 +365,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = _domainName + "\" + _connectAsUser
+                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -394,7 +395,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = _domainName + "\" + _connectAsUser
+                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
                         If _scanOption = 1 Then       '' Selected containers   
@@ -422,6 +423,7 @@ ErrorHandler:
 
         ' ************************* Report processing done ************************************************
 HandleErrorConditions:
+        On Error GoTo 0
 
         objProcessingDlg.CloseDialog()
 
@@ -446,6 +448,13 @@ HandleErrorConditions:
         End If
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+
+        Exit Sub
+
+ErrorHandler:
+
+        DirectoryUtilities.WriteToLog(-1, Err.Description, "OrganizationalUnit", "PrepareReport")
+        Resume HandleErrorConditions
 
     End Sub
 
