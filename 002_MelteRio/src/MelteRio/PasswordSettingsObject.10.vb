@@ -150,7 +150,7 @@ Partial Public Class PasswordSettingsObject
 
                                         Else
 
-                                            Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & adsPath, errorInfo(0), errorInfo(1), "PasswordSettingsObject", GetReportTitle(_reportName))
+                                            Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & linkedPath, errorInfo(0), errorInfo(1), "PasswordSettingsObject", GetReportTitle(_reportName))
 
                                             ' A critical code leaves both this For loop and the
                                             ' outer Do loop, ending the whole report; otherwise
