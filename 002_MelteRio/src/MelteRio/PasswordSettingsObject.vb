@@ -226,10 +226,9 @@ Err_Handler:
 		_permissionsReportType = iPermissionsReportType
 		_tableName = strReportTableName
 		
-		' On this path the domain is always prefixed, with no check for a backslash already in the
-		' user name.
+		' As in CollectData, a user name that already contains a backslash is kept as given.
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
-			_bindUserName = _domainName & "\" & _connectAsUser
+			_bindUserName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
 		End If
 		
 		_computerNames = varContainerDNList
@@ -237,7 +236,7 @@ Err_Handler:
 		_containerEnumLevel = varContainerEnumLevel
 		
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
-			_bindUserName = _domainName & "\" & _connectAsUser
+			_bindUserName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
 		End If
 		
 		objProcessingDlg = New ReportProgressController
@@ -267,6 +266,8 @@ Err_Renamed:
 		Dim blnSessionEstablished As Boolean
 		Dim strTabCaption As String
 		Dim strDataRefreshed As String
+		
+		On Error GoTo Err_Renamed
 		
 		' Cancel stays disabled for the whole collection.
 		objProcessingDlg.EnableCancelButton(False)
@@ -324,7 +325,7 @@ Err_Renamed:
 						' The test is for Nothing only, so an empty user name still attempts a
 						' session. The session is removed only if it was actually established.
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _connectAsUser), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
 						End If
 						CollectPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
@@ -334,7 +335,7 @@ Err_Renamed:
 						End If
 					Case AuditingReportId
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _connectAsUser), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
 						End If
 						AuditPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
@@ -349,7 +350,7 @@ Err_Renamed:
 				Select Case _permissionsReportType
 					Case 1
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _connectAsUser), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
 						End If
 						If _scanOption = 1 Then
 							' All three container arguments must be present. Otherwise only a log
@@ -369,7 +370,7 @@ Err_Renamed:
 						End If
 					Case 2
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _connectAsUser), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
 						End If
 						If _scanOption = 1 Then
 							If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
@@ -389,8 +390,8 @@ Err_Renamed:
 			End If
 			
 		End If
-' Reached by falling through after every path, so the dialog is always closed and a status is
-' always recorded, even when enumeration failed.
+' Reached by falling through after every path and by any error, so the dialog is always closed
+' and a status is always recorded, even when enumeration failed.
 Err_Renamed: 
 		
 		objProcessingDlg.CloseDialog()
