@@ -198,7 +198,7 @@ Public Class QuickReports
 
         DirectoryUtilities.SetReportCollectionStatus(m_strDomainName, m_strHostname, m_strReportID, fullReportID, m_systemContext, reportCollectionStatus)
 
-        Cursor.Current = Cursors.WaitCursor
+        Cursor.Current = Cursors.Default
 
     End Sub
 
@@ -557,6 +557,8 @@ Public Class QuickReports
             End If
             Return True
         Catch objEx
+            DirectoryUtilities.WriteToLog(Err.Number, objEx.Message, MODULE_NAME, GetReportResultID(m_strClassName, m_strReportID))
+            m_blnUserCancel = True
             Return False
         End Try
     End Function
