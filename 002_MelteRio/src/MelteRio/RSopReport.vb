@@ -113,7 +113,7 @@ Namespace MelteRio
         ' IsNothing is False for an empty string. A ConnectAsUser set to "" still attempts a
         ' session; only a property that was never set skips it.
         If Not IsNothing(mstrConnectAsUser) Then
-            blnSetRSoPConnection = DirectoryUtilities.EstablishSession(mstrHostName, Trim(mstrDomainName + "\" + mstrConnectAsUser), Trim(mstrConnectAsPassword))
+            blnSetRSoPConnection = DirectoryUtilities.EstablishSession(mstrHostName, Trim(If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName + "\" + mstrConnectAsUser)), Trim(mstrConnectAsPassword))
         End If
 
         iOSVersion = DirectoryUtilities.GetOSVersion(mstrHostName, mlngWndHandle)
@@ -182,7 +182,7 @@ ErrorHandler:
         '////set last report type befoe collecting/////
         strLastReportType = GetLastReportType(mstrReportID)
         '////get WMI object connected to RSoP DB
-        Call ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator)
+        Call ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator)
 
         ' Without a bound service no collector runs, but the status is still written below.
         If Not IsNothing(objWMILocator) Then
@@ -337,7 +337,6 @@ ErrorHandler:
                 ' Precedence 1 is the winning value among all policy objects that set this item. A
                 ' failed read leaves TmpPrecedence at 0, so the instance is skipped.
                 If (TmpPrecedence = 1) Then
-                    TmpRSoPElement = objWMIRSoPObject
 
                     Err.Clear()
                     objRSoPValueName = String.Empty
@@ -388,6 +387,8 @@ ErrorHandler:
                                     End If
                                 End If
 
+                                TmpRSoPElement = objWMIRSoPObject
+
                                 ' Stops at the first match in enumeration order, so later
                                 ' instances with the same key are not examined.
                                 Exit For
@@ -398,6 +399,10 @@ ErrorHandler:
 
                 End If
             Next
+
+            If TmpRSoPElement Is Nothing AndAlso strSourceGPOName <> "Nothing" Then
+                strSourceGPOName = String.Empty
+            End If
 
         End If
 
@@ -632,7 +637,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 ' The -pwdpolicy1 and -pwdpolicy2 suffixes exist only to select a label set in
@@ -707,7 +712,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_SecuritySettingNumeric", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -817,7 +822,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 ' The suffix is spelled "kerberpspolicy" in both places and must stay identical
@@ -891,7 +896,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_AuditPolicy", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -928,13 +933,17 @@ ErrorHandler:
 
                             ' When no instance was returned, both strings are still empty at this
                             ' point.
-                            If CBool(strFailure) Then
+                            If DirectoryUtilities.ISEmpty(strFailure) Then
+                                strFailure = "Not Defined"
+                            ElseIf CBool(strFailure) Then
                                 strFailure = "Enabled"
                             ElseIf Not CBool(strFailure) Then
                                 strFailure = "Disabled"
                             End If
 
-                            If CBool(strSuccess) Then
+                            If DirectoryUtilities.ISEmpty(strSuccess) Then
+                                strSuccess = "Not Defined"
+                            ElseIf CBool(strSuccess) Then
                                 strSuccess = "Enabled"
                             ElseIf Not CBool(strSuccess) Then
                                 strSuccess = "Disabled"
@@ -1021,7 +1030,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_UserPrivilegeRight", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -1145,7 +1154,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID & "-eventlogpolicy1", "RSOP_SecurityEventLogSettingBoolean", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -1217,7 +1226,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1381,11 +1390,11 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             ' Second binding with an empty namespace, which WMI treats as its default namespace.
             ' It is used only to look up Win32_Service display names, and its result is not
             ' checked.
-            ConnectServer(mstrHostName, "", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocatorWin32)
+            ConnectServer(mstrHostName, "", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocatorWin32)
 
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
@@ -1409,6 +1418,7 @@ ErrorHandler:
                                 If Not DirectoryUtilities.ISEmpty(TmpServiceName) Then
                                     ' The report stores the display name read from Win32_Service
                                     ' rather than the short service name from RSoP.
+                                    objWin32Service = Nothing
                                     objWin32Service = objWMILocatorWin32.Get("Win32_Service.Name='" & TmpServiceName & "'")
                                     If Not objWin32Service Is Nothing Then
                                         TmpServiceDisplayName = objWin32Service.DisplayName
@@ -1525,7 +1535,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1655,7 +1665,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1781,7 +1791,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1908,7 +1918,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -2080,7 +2090,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", mstrDomainName & "\" & mstrConnectAsUser, mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -2458,7 +2468,7 @@ ErrorHandler:
                                 ' keys 0 and 1.
                                 If strReportID = mstrReportID & "-eventlogpolicy1" Then
                                     If strKeyName = strRSoPKeyName(0) Then
-                                        strTitle = strRSoPKeySettingsName(0) & strLogName & " (days)"
+                                        strTitle = strRSoPKeySettingsName(0) & strLogName
                                     End If
                                 ElseIf strKeyName = strRSoPKeyName(0) Then
                                     strTitle = strRSoPKeySettingsName(0) & strLogName & " size (kilobytes)"
