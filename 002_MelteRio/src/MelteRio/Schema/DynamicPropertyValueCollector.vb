@@ -278,6 +278,7 @@ Public Class DynamicPropertyValueCollector
                                                                     msPassWord, _
                                                                     AuthenticationTypes.Secure, _
                                                                     lobjDirectoryEntry) Then
+                              Using lobjDirectoryEntry
 
                                 Dim lobjResults As Dictionary(Of String, Object) = Nothing
 
@@ -312,6 +313,7 @@ Public Class DynamicPropertyValueCollector
                                         FillDataSetWithAttributeDetails(lobjTemporaryDataSet, lobjAttributeResults, lstrObjectName, strFullyQualifiedDomainName)
                                     End If
                                 End If
+                              End Using
                             End If
 
                             lobjRecordSet.MoveNext()
@@ -381,21 +383,20 @@ Public Class DynamicPropertyValueCollector
             Dim lstrObjectName As String = Nothing
             Dim lobjDirectoryEntry As DirectoryEntry = Nothing
             If DirectoryFunctions.GetDefaultNamingContext(msName, msUserName, msPassWord, lstrADsPath, lobjSearchResults) Then
-                Using lobjDirectoryEntry
-                    ' If the entry cannot be opened, lstrObjectName stays Nothing and the row
-                    ' below is inserted without a name.
-                    If DirectoryUtilities.OpenDirectoryEntryObject(lstrADsPath, _
-                                                msUserName, _
-                                                msPassWord, _
-                                                AuthenticationTypes.Secure, _
-                                                lobjDirectoryEntry) Then
-
+                ' If the entry cannot be opened, lstrObjectName stays Nothing and the row
+                ' below is inserted without a name.
+                If DirectoryUtilities.OpenDirectoryEntryObject(lstrADsPath, _
+                                            msUserName, _
+                                            msPassWord, _
+                                            AuthenticationTypes.Secure, _
+                                            lobjDirectoryEntry) Then
+                    Using lobjDirectoryEntry
                         DirectoryServiceUtilities.GetPropertyResultsForDirectoryEntry(lobjDirectoryEntry, New String() {"name"}, lstrObjectName, False)
-                    End If
-                End Using
+                    End Using
+                End If
 
                 'Cleanup the enumeration database just for this domain
-                DirectoryUtilities.DeleteTableRows("tblADEnum", mstrEnumDBPath, "")
+                DirectoryUtilities.DeleteTableRows("tblADEnum", mstrEnumDBPath, "[ClassName]=" & DirectoryUtilities.Quotes("domainDNS") & Space(1) & "And [HostName]=" & DirectoryUtilities.Quotes(msName))
 
                 If DirectoryUtilities.OpenConnection(lobjConnection, mstrEnumDBPath) Then
                     If DirectoryUtilities.OpenRecordSet(lobjRecordSet, "Select * from tblADEnum where 1=2", lobjConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockPessimistic, DirectoryConstants.CursorLocation.adUseServer) Then
@@ -616,6 +617,7 @@ Public Class DynamicPropertyValueCollector
             End If
         Catch ex As Exception
             DirectoryUtilities.WriteToLog(Err.Number, ex.Message, msModule, "StoreToDatabaseFromDataset")
+            Throw
         Finally
             DirectoryUtilities.CloseConnection(objConnection)
             DirectoryUtilities.CloseRecordset(objRecordset, True)
