@@ -233,9 +233,9 @@ Namespace MelteRio.Schema
                                 ' total.
                                 If Not mstrRestrictedAttributes.Contains(tempSchemaProperty.Name) Then
                                     dicAttributes.Add(tempSchemaProperty.Name, Support.AttributeInfo.GetObject(tempSchemaProperty, "Optional"))
-                                    'dispose all collected 'ActiveDirectorySchemaProperty' objects
-                                    tempSchemaProperty.Dispose()
                                 End If
+                                'dispose all collected 'ActiveDirectorySchemaProperty' objects
+                                tempSchemaProperty.Dispose()
 
                             Next
 
