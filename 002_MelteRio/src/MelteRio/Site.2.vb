@@ -34,7 +34,10 @@ Partial Public Class Site
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
+        Err.Clear()
         reportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & reportDbPath)
+        If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
+        Err.Clear()
 
         If (reportConnection.state) Then
             reportRecordset = CreateObject("ADODB.Recordset")
@@ -44,14 +47,20 @@ Partial Public Class Site
             ' lock 2 is pessimistic.
             sqlQuery = "Select * from " & _tableName & " where 1=2"
             reportRecordset.Open(sqlQuery, reportConnection, 0, 2)
+            If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
+            Err.Clear()
 
             If (reportRecordset.state) Then
                 enumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbPath)
+                If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
+                Err.Clear()
 
                 If (enumConnection.state) Then
                     enumRecordset = CreateObject("ADODB.Recordset")
                     ' Forward-only, read-only cursor (0, 1); the rows are read once in order.
                     enumRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), enumConnection, 0, 1)
+                    If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
+                    Err.Clear()
 
                     If (enumRecordset.state) Then
                         While Not _cancelRequested And Not enumRecordset.EOF
