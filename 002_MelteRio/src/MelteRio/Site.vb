@@ -138,9 +138,8 @@ Partial Public Class Site
     End Property
 
     Public Sub CollectData(ByRef strReportID As String, ByRef iReportType As Short, ByRef varClassName As Object, ByRef strADEnumerationDBName As String, ByRef strReportDBName As String, ByRef strReportTableName As String, ByRef lngWndHandle As Integer, ByVal blnRefreshData As Boolean, ByVal IsScheduleMode As Boolean)
-        ' With On Error Resume Next, a failing statement is skipped and execution continues with
-        ' the next one.
-        On Error Resume Next
+        ' A failing statement jumps to ErrorHandler, which reports the error and exits.
+        On Error GoTo ErrorHandler
 
         _classNameObject = varClassName
         _className = varClassName
@@ -195,13 +194,13 @@ ExitHere:
         Exit Sub
 
 ErrorHandler:
-        MsgBox(Err.Description, , "DataCOM CollecData - Error")
+        If IsScheduleMode Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", "CollectData") Else MsgBox(Err.Description, , "DataCOM CollecData - Error")
         Resume ExitHere
 
     End Sub
 
     Public Sub CollectPermissionsReportData(ByVal strReportID As String, ByVal iReportType As Short, ByVal iPermissionsReportType As Short, ByRef varClassName As Object, ByVal strADEnumerationDBName As String, ByVal strReportDBName As String, ByVal strReportTableName As String, ByVal strReportErrorStatusInfoDbName As Object, ByVal iScanOption As Short, ByVal varContainerDNList As Object, ByVal varIncludeChildContainers As Object, ByVal varContainerEnumLevel As Object, ByVal lngWndHandle As Integer, ByVal blnRefreshData As Boolean, ByVal IsScheduleMode As Boolean)
-        On Error Resume Next
+        On Error GoTo ErrorHandler
 
         'COMCOMPATIBLE - ordering of collectdata parameters/var changed to ensure compatibility with 5.x data coms.
         _className = varClassName
@@ -233,7 +232,7 @@ ErrorHandler:
         _includeChildContainers = varIncludeChildContainers
         _containerEnumLevel = varContainerEnumLevel
         'Convert the user's name into NTDomain\UserName
-        If Len(Trim(_userNameInput)) <> 0 And Len(Trim(_domainName)) <> 0 Then
+        If Len(Trim(_userNameInput)) <> 0 And Len(Trim(_domainName)) <> 0 AndAlso _userNameInput.Contains("\") = False Then
             _connectPath = _domainName & "\" & _userNameInput
         End If
 
@@ -252,7 +251,7 @@ ExitHere:
         Exit Sub
 
 ErrorHandler:
-        MsgBox(Err.Description, , "DataCOM CollecData - Error")
+        If IsScheduleMode Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", "CollectPermissionsReportData") Else MsgBox(Err.Description, , "DataCOM CollecData - Error")
         Resume ExitHere
 
     End Sub
@@ -283,8 +282,8 @@ ErrorHandler:
 
         If blnRetValue = True Then
 
-            ' The default cursor is restored while collectors run, and the wait cursor is set
-            ' again once the status is written.
+            ' The default cursor is restored while collectors run, and set again once the status
+            ' is written.
             Cursor.Current = Cursors.Default
 
             ' Object type 4 is the permissions path. It picks the collector by
@@ -306,36 +305,45 @@ ErrorHandler:
                         ' attempts a session. The session must be open before the collector runs
                         ' and is removed only if it was actually established.
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName & "\" & _userNameInput), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
                         End If
-                        CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
-                        If IsNothing(_userNameInput) = False Then
-                            If blnDoImpersonation = True Then
-                                DirectoryUtilities.RemoveSession(_targetHost)
+                        Try
+                            CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
+                        Finally
+                            If IsNothing(_userNameInput) = False Then
+                                If blnDoImpersonation = True Then
+                                    DirectoryUtilities.RemoveSession(_targetHost)
+                                End If
                             End If
-                        End If
+                        End Try
                     Case "SiteReport5"
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName & "\" & _userNameInput), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
                         End If
-                        CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
-                        If IsNothing(_userNameInput) = False Then
-                            If blnDoImpersonation = True Then
-                                DirectoryUtilities.RemoveSession(_targetHost)
+                        Try
+                            CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
+                        Finally
+                            If IsNothing(_userNameInput) = False Then
+                                If blnDoImpersonation = True Then
+                                    DirectoryUtilities.RemoveSession(_targetHost)
+                                End If
                             End If
-                        End If
+                        End Try
                     Case "SiteReport6"
                         CollectGpoLinks(_adEnumDbName, _reportDbName, _connectPath)
                     Case "SiteReport7"
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(_domainName & "\" & _userNameInput), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
                         End If
-                        ExportSiteSecurity(_adEnumDbName, _reportDbName, _connectPath)
-                        If IsNothing(_userNameInput) = False Then
-                            If blnDoImpersonation = True Then
-                                DirectoryUtilities.RemoveSession(_targetHost)
+                        Try
+                            ExportSiteSecurity(_adEnumDbName, _reportDbName, _connectPath)
+                        Finally
+                            If IsNothing(_userNameInput) = False Then
+                                If blnDoImpersonation = True Then
+                                    DirectoryUtilities.RemoveSession(_targetHost)
+                                End If
                             End If
-                        End If
+                        End Try
                 End Select
 
             Else
@@ -344,24 +352,30 @@ ErrorHandler:
                 Select Case _permissionsReportType
                     Case 1
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _userNameInput), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
                         End If
-                        CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
-                        If IsNothing(_userNameInput) = False Then
-                            If blnDoImpersonation = True Then
-                                DirectoryUtilities.RemoveSession(_hostName)
+                        Try
+                            CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
+                        Finally
+                            If IsNothing(_userNameInput) = False Then
+                                If blnDoImpersonation = True Then
+                                    DirectoryUtilities.RemoveSession(_hostName)
+                                End If
                             End If
-                        End If
+                        End Try
                     Case 2
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(_domainName & "\" & _userNameInput), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
                         End If
-                        CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
-                        If IsNothing(_userNameInput) = False Then
-                            If blnDoImpersonation = True Then
-                                DirectoryUtilities.RemoveSession(_hostName)
+                        Try
+                            CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
+                        Finally
+                            If IsNothing(_userNameInput) = False Then
+                                If blnDoImpersonation = True Then
+                                    DirectoryUtilities.RemoveSession(_hostName)
+                                End If
                             End If
-                        End If
+                        End Try
                 End Select
             End If 'REPORT BLOCK
         End If
@@ -390,7 +404,7 @@ ErrorHandler:
             DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _targetHost, _reportName, _reportDbName)
         End If
 
-        Cursor.Current = Cursors.WaitCursor
+        Cursor.Current = Cursors.Default
 
 
     End Sub
@@ -533,7 +547,7 @@ DoEnumerationsErr:
                 GetReportName = "Site-Delegated Permissions"
             Case "BRSecurityReport1", "BRSecurityReport2", "BRSecurityReport3", "BRSecurityReport4"
                 GetReportName = "Site-Security Reports"
-            Case "BRAuditingReport1", "BRAuditingReport4", "BRAuditingReport3", "BRAuditingReport4"
+            Case "BRAuditingReport1", "BRAuditingReport2", "BRAuditingReport3", "BRAuditingReport4"
                 GetReportName = "Site-Auditing Reports"
             Case Else
                 GetReportName = "Site-" & strReportID
