@@ -218,14 +218,15 @@ Namespace MelteRio
             'This problem is resolved by not passing the user name
             'or full name in the NULL case.
 
+            m_strConnectAsFullUserName = Nothing
+
             If (Len(Trim$(m_strConnectAsUser)) <> 0) And _
             (Len(Trim$(m_strDomainName)) <> 0) Then
 
                 ' A user name that already contains a backslash is taken as qualified. For
                 ' example, "auditor" with domain "CORP" becomes "CORP\auditor", while
                 ' "CORP\auditor" is kept as is. If the user or the domain is blank,
-                ' m_strConnectAsFullUserName is not assigned and keeps its earlier value, which is
-                ' Nothing on the first run.
+                ' m_strConnectAsFullUserName stays Nothing for this run.
                 If m_strConnectAsUser.Contains("\") = False Then
 
                     m_strConnectAsFullUserName = String.Concat(m_strDomainName, "\", m_strConnectAsUser)
@@ -383,10 +384,22 @@ ErrorHandler:
 
                         Else
 
-                            ' PrepareSearchCriteria failed. The error is logged but not recorded
-                            ' as report error info, and blnSuccess stays True, so the report step
-                            ' below still runs against the unfilled tblADEnum.
+                            ' PrepareSearchCriteria failed. The error is recorded as report error
+                            ' info and logged, and blnSuccess is set to False, so the report step
+                            ' below does not run against the unfilled tblADEnum.
+                            blnSuccess = False
+
                             If Not IsNothing(varParam4) = True Then
+
+                                DirectoryUtilities.SetErrorInfo(m_strObjectName, _
+                                             m_strHostName, _
+                                             m_strTargetHostName, _
+                                             m_strReportID, _
+                                             "Starter GPO list", _
+                                             varParam4(0), _
+                                             varParam4(1), _
+                                             TEXT_ID_STRING, _
+                                             GetReportTextID(m_strReportID))
 
                                 DirectoryUtilities.WriteToLog(varParam4(0), varParam4(1), _
                                             TEXT_ID_STRING, "PrepareReport")
@@ -510,8 +523,8 @@ CleanUpCode:
 
             End If
 
-            ' The cursor is left as a wait cursor on return.
-            System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
+            ' The default cursor is restored on return.
+            System.Windows.Forms.Cursor.Current = Cursors.Default
         End Sub
 
         '/// Get the corresponding report title for each report ID.
@@ -1055,9 +1068,19 @@ ErrorHandler:
                                         objProcessingDlg.SetReportItemDescription("Processing: " & strDisplayName)
 
                                         '-Loop through the security entries of the starter GPO
+                                        Err.Clear()
                                         colSecurityDescriptor = objOUStarterGPO.GetSecurityInfo()
 
-                                        If colSecurityDescriptor.Count <> 0 Then
+                                        If Err.Number <> 0 Then
+
+                                            lErrNumber = Err.Number
+                                            strErrDescription = DirectoryUtilities.GetErrorMessage(lErrNumber, "Starter GPO")
+                                            DirectoryUtilities.SetErrorInfo(m_strObjectName, m_strHostName, _
+                                              m_strTargetHostName, _
+                                              m_strReportID, _
+                                              "Security info: " & strUniqueId, lErrNumber, strErrDescription, CLASS_TEXT_STRING, GetReportTextID(m_strReportID))
+
+                                        ElseIf colSecurityDescriptor.Count <> 0 Then
 
                                             ' One report row is written per access entry.
                                             For Each objAce In colSecurityDescriptor
@@ -1203,8 +1226,14 @@ ErrorHandler:
 
                                         Else
                                             ' Zero entries: one row is written, and its trustee
-                                            ' fields hold whatever values the method-level
-                                            ' variables have at this point.
+                                            ' fields are written empty.
+                                            strName = String.Empty
+                                            strTrusteeName = String.Empty
+                                            strAceSid = String.Empty
+                                            strApplication = String.Empty
+                                            strAccessType = String.Empty
+                                            strInherited = String.Empty
+                                            strApplyTo = String.Empty
                                             Err.Clear()
                                             objGPMAdoRecordSet.AddNew()
                                             objGPMAdoRecordSet("DomainName") = m_strDomainName
@@ -1220,13 +1249,13 @@ ErrorHandler:
 
                                             objGPMAdoRecordSet("Sid") = strAceSid
 
-                                            objGPMAdoRecordSet("strType") = strApplication
+                                            objGPMAdoRecordSet("Type") = strApplication
 
-                                            objGPMAdoRecordSet("strPermission") = strAccessType
+                                            objGPMAdoRecordSet("Permission") = strAccessType
 
-                                            objGPMAdoRecordSet("strInherited") = strInherited
+                                            objGPMAdoRecordSet("Inherited") = strInherited
 
-                                            objGPMAdoRecordSet("strApplyTo") = strApplyTo
+                                            objGPMAdoRecordSet("Apply To") = strApplyTo
 
                                             '-Write the processing data to the table
                                             objGPMAdoRecordSet.Update()
