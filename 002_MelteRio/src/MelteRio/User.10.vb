@@ -102,7 +102,7 @@ On Error Resume Next
                                 objProcessingDlg.SetReportItemDescription("Processing: " & adoRecordset("Name").Value)
 								VB.Err.Clear()
 
-								MemberUser.GetInfoEx(New Object(){"cn", "objectGUID", "objectSID", "canonicalName", "title", "department", "company", "manager"}, 0)
+								MemberUser.GetInfoEx(New Object(){"cn", "objectGUID", "objectSID", "canonicalName", "displayName", "title", "department", "company", "manager", "directReports"}, 0)
                                 VB.Err.Clear()
 
                                 ' When cn is missing or empty, the object's name is used instead.
@@ -282,9 +282,17 @@ On Error Resume Next
 
 						End While
 
+					Else
+						Call ActiveDirectory.AdHelper.WriteToLog(VB.Err.Number, VB.Err.Description, "User", GetReportCategory(_reportName))
 					End If
+				Else
+					Call ActiveDirectory.AdHelper.WriteToLog(VB.Err.Number, VB.Err.Description, "User", GetReportCategory(_reportName))
 				End If
+			Else
+				Call ActiveDirectory.AdHelper.WriteToLog(VB.Err.Number, VB.Err.Description, "User", GetReportCategory(_reportName))
 			End If
+		Else
+			Call ActiveDirectory.AdHelper.WriteToLog(VB.Err.Number, VB.Err.Description, "User", GetReportCategory(_reportName))
 		End If
 
 		' Closes whatever was opened, including after a connection failed to open.
