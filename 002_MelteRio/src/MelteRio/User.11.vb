@@ -197,7 +197,7 @@ Partial Public Class User
 
                                 dteWhenChanged = objGroup.Get("whenChanged")
 
-                                If dteWhenCreated <> #1/1/1601# Then
+                                If dteWhenChanged <> #1/1/1601# Then
                                     dteWhenChanged = DateAdd(DateInterval.Minute, lngOffset, dteWhenChanged)
                                     dteWhenChanged = DateAdd(DateInterval.Minute, lngTimeZone, dteWhenChanged)
                                 End If
