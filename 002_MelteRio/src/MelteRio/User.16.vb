@@ -265,6 +265,9 @@ Partial Public Class User
 
                                             Next
 
+                                        Else
+                                            ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "User", "GetUserAuditingPermissions: " & vpLDAP)
+                                            Err.Clear()
                                         End If
                                     Else
                                         'cannot bind to object -- most likely depreciated object.
