@@ -56,7 +56,12 @@ Partial Public Class User
                             objProcessingDlg.SetReportItemDescription("Collecting:" & reportName)
                             If DirectoryUtilities.OpenConnection(sourceConnection, sourceDbName) Then
                                 If DirectoryUtilities.OpenRecordSet(sourceRecordset, sourceQuery, sourceConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly, DirectoryConstants.CursorLocation.adUseServer) Then
+                                    Err.Clear()
                                     Do While Not sourceRecordset.EOF
+                                        If Err.Number <> 0 Then
+                                            DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "User", GetReportCategory(_reportName))
+                                            Exit Do
+                                        End If
                                         ' This clears Err so the check after Update sees only this
                                         ' row's failures.
                                         Err.Clear()
