@@ -15,6 +15,7 @@ Partial Public Class User
         Dim blnIsAccntExpProperty As Boolean
         Dim blnAbortEnum As Boolean
         Dim blnIsPasswdNotExpired As Boolean
+        Dim blnIsUserDataRead As Boolean
         Dim dtLastLogon_LastLogon As Date
         Dim dtlastLogon_LastLogoff As Date
         Dim dtPwdExpirationDate As Date
@@ -154,10 +155,10 @@ Partial Public Class User
                             ' lastLogon and badPasswordTime are kept separately by each domain
                             ' controller, so every DC is asked and the newest value across all of
                             ' them is kept.
+                            blnIsUserDataRead = False
                             For i = 0 To UBound(varDCList)
-                                ' Both flags are reset for each DC. A row is written only when the
-                                ' last DC in the list did not fail to bind, including DCs skipped
-                                ' through NexttDC.
+                                ' Both flags are reset for each DC. A row is written only when at
+                                ' least one DC bound and supplied the user's identity.
                                 blnIsPropertyNotAvailable = False
                                 blnAbortEnum = False
                                 If aDCAvailableList(i) = True Then
@@ -171,8 +172,8 @@ Partial Public Class User
 
                                 If ADsOpenObject(strTarget, strUserName, _password, objRSTemp, varTimeZone) = True Then
                                     ' Name, GUID, SID, canonical name, password last set and
-                                    ' account control are read only from the first DC in the list.
-                                    If i = 0 Then
+                                    ' account control are read only from the first DC that binds.
+                                    If blnIsUserDataRead = False Then
                                         ' Loads all listed attributes into the property cache in
                                         ' one request before the individual Get calls below.
                                         objRSTemp.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "useraccountcontrol"}, 0) 'To further improve performance
@@ -237,6 +238,7 @@ Partial Public Class User
                                                 End If
                                             End If
                                         End If
+                                        blnIsUserDataRead = True
                                     End If
                                     'Lastlogon value
                                     Err.Clear()
@@ -306,7 +308,7 @@ Partial Public Class User
 NexttDC:
                             Next
 
-                            If blnIsPropertyNotAvailable = False Then
+                            If blnIsUserDataRead = True Then
 
                                 Err.Clear()
                                 objRSLogADAccts.AddNew()
