@@ -125,6 +125,7 @@ Partial Public Class User
                                 Call Err.Clear()
                                 ' If cn cannot be read, strName is checked as empty and falls back
                                 ' to the object's Name.
+                                strName = String.Empty
                                 strName = _
                                     Trim(vADsPath.Get("cn"))
 
@@ -233,7 +234,7 @@ Partial Public Class User
                                                         _hostName, _
                                                         _hostName, _
                                                         _reportName, _
-                                                        "Bind to: " & strADsPath, _
+                                                        "Bind to: " & strPSOPath, _
                                                         vntError(0), _
                                                         vntError(1), _
                                                         "User", _
