@@ -19,8 +19,7 @@ Partial Public Class User
         On Error Resume Next
 
         Dim readRule, writeRule As Boolean
-        ' Short holds -32768 to 32767. A larger residue overflows, the assignment is skipped under
-        ' Resume Next, and the previous value is kept.
+        ' Holds only the create-child (1) and delete-child (2) bits of the mask, so 0 to 3.
         Dim controlSDDLAce As Short
         Dim countEnum As Integer = 0
         Dim countEnumWrite As Integer = 0
@@ -92,8 +91,8 @@ Partial Public Class User
             If Not readRule Then
 
                 If sddlAccessRule.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST Then
-                    ' Each increment is the amount later subtracted from the mask to find the
-                    ' child-object residue. Keep the values in step with the rights they count.
+                    ' Each increment is the value of the right it counts. Below, a nonzero count
+                    ' tells that one of these rights was found.
                     countEnum += 4
                     description = "List Contents"
                     DirectoryUtilities.AddSecurityInfoToCollection(accesType, description, sddlAccessRule.Trustee, expires, inherited, ruleColl)
@@ -270,11 +269,10 @@ Partial Public Class User
             ' key.
             extendedRightCount = extendedRights.Item(sddlAccessRule.Trustee)
             If Err.Number <> 0 Then
-                ' The residue is the mask minus the values counted for List, Read All Properties,
-                ' Read Permissions, Write All Properties and All Validated Writes. For example, an
-                ' untyped mask of 21 with readRule and writeRule False counts 4 + 16 = 20, leaving
-                ' 1, which is reported as Create All Child Objects.
-                controlSDDLAce = sddlAccessRule.AccessMask - (countEnum + countEnumWrite)
+                ' Only the create-child and delete-child bits of the mask count here, whatever other
+                ' bits it holds. For example, an untyped mask of 21 (List Contents, Read All
+                ' Properties and create child) gives 1, which is reported as Create All Child Objects.
+                controlSDDLAce = sddlAccessRule.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If controlSDDLAce = 0 Then
                 Else
                     If IsNothing(sddlAccessRule.ObjectType) Then
@@ -326,9 +324,9 @@ Partial Public Class User
                 End If
 
             ElseIf Err.Number = 0 And extendedRightCount.ExtendedRightCount = 0 Then   'Explicit permissions
-                ' A trustee with zero extended rights gets the residue rule whether or not
+                ' A trustee with zero extended rights gets the child-object rule whether or not
                 ' ObjectType is set.
-                controlSDDLAce = sddlAccessRule.AccessMask - (countEnum + countEnumWrite)
+                controlSDDLAce = sddlAccessRule.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If controlSDDLAce = 0 Then
                 ElseIf controlSDDLAce = 1 Then
                     description = "Create All Child Objects"
@@ -364,7 +362,7 @@ Partial Public Class User
 
                     ElseIf countEnum <> 0 Or countEnumWrite <> 0 Then
 
-                        controlSDDLAce = sddlAccessRule.AccessMask - (countEnum + countEnumWrite)
+                        controlSDDLAce = sddlAccessRule.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
 
                         If controlSDDLAce = 0 Then
                         ElseIf controlSDDLAce = 1 Then
