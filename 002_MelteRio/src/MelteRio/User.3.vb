@@ -57,7 +57,11 @@ Partial Public Class User
         objProcessingDlg.EnableCancelButton(True)
 
         '-- Open REPORT Database
+        Err().Clear()
         RE.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportLogFn)
+        If Err().Number <> 0 Then
+            ActiveDirectory.AdHelper.WriteToLog(Err().Number, Err().Description, "User", GetReportCategory(_reportName))
+        End If
 
         If CBool(RE.state) = True Then
 
@@ -71,7 +75,11 @@ Partial Public Class User
             If CBool(cRe.state) = True Then
 
                 '-- Open Source database
+                Err().Clear()
                 AD.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & DestinationsFn)
+                If Err().Number <> 0 Then
+                    ActiveDirectory.AdHelper.WriteToLog(Err().Number, Err().Description, "User", GetReportCategory(_reportName))
+                End If
 
                 If CBool(AD.state) = True Then
 
