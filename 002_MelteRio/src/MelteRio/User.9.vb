@@ -376,6 +376,12 @@ Partial Public Class User
                                     IReturn = -1
                                 Else
 
+                                    If IsNothing(vCurrentGroupVALUEOtherHomePhone) Then vCurrentGroupVALUEOtherHomePhone = New Object() {}
+                                    If IsNothing(vCurrentGroupVALUEOtherPager) Then vCurrentGroupVALUEOtherPager = New Object() {}
+                                    If IsNothing(vCurrentGroupVALUEOtherMobile) Then vCurrentGroupVALUEOtherMobile = New Object() {}
+                                    If IsNothing(vCurrentGroupVALUEOtherFacsimileTelephoneNumber) Then vCurrentGroupVALUEOtherFacsimileTelephoneNumber = New Object() {}
+                                    If IsNothing(vCurrentGroupVALUEOtherIpPhone) Then vCurrentGroupVALUEOtherIpPhone = New Object() {}
+
                                     'Initialize Arrays indexes
                                     If (UBound(vCurrentGroupVALUEOtherHomePhone) >= UBound(vCurrentGroupVALUEOtherPager)) And (UBound(vCurrentGroupVALUEOtherHomePhone) >= UBound(vCurrentGroupVALUEOtherMobile)) And (UBound(vCurrentGroupVALUEOtherHomePhone) >= UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber)) And (UBound(vCurrentGroupVALUEOtherHomePhone) >= UBound(vCurrentGroupVALUEOtherIpPhone)) Then
                                         ' The loop bound is the upper bound of one of the "Others"
@@ -386,7 +392,7 @@ Partial Public Class User
                                         IReturn = UBound(vCurrentGroupVALUEOtherHomePhone)
                                     ElseIf (UBound(vCurrentGroupVALUEOtherPager) >= UBound(vCurrentGroupVALUEOtherHomePhone)) And (UBound(vCurrentGroupVALUEOtherPager) >= UBound(vCurrentGroupVALUEOtherMobile)) And (UBound(vCurrentGroupVALUEOtherPager) >= UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber)) And (UBound(vCurrentGroupVALUEOtherPager) >= UBound(vCurrentGroupVALUEOtherIpPhone)) Then
                                         IReturn = UBound(vCurrentGroupVALUEOtherPager)
-                                    ElseIf (UBound(vCurrentGroupVALUEOtherMobile) >= UBound(vCurrentGroupVALUEOtherHomePhone)) And (UBound(vCurrentGroupVALUEOtherMobile) > UBound(vCurrentGroupVALUEOtherPager)) And (UBound(vCurrentGroupVALUEOtherMobile) > UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber)) And (UBound(vCurrentGroupVALUEOtherMobile) >= UBound(vCurrentGroupVALUEOtherIpPhone)) Then
+                                    ElseIf (UBound(vCurrentGroupVALUEOtherMobile) >= UBound(vCurrentGroupVALUEOtherHomePhone)) And (UBound(vCurrentGroupVALUEOtherMobile) > UBound(vCurrentGroupVALUEOtherPager)) And (UBound(vCurrentGroupVALUEOtherMobile) >= UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber)) And (UBound(vCurrentGroupVALUEOtherMobile) >= UBound(vCurrentGroupVALUEOtherIpPhone)) Then
                                         IReturn = UBound(vCurrentGroupVALUEOtherMobile)
                                     ElseIf (UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber) >= UBound(vCurrentGroupVALUEOtherHomePhone)) And (UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber) > UBound(vCurrentGroupVALUEOtherPager)) And (UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber) > UBound(vCurrentGroupVALUEOtherMobile)) And (UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber) >= UBound(vCurrentGroupVALUEOtherIpPhone)) Then
                                         IReturn = UBound(vCurrentGroupVALUEOtherFacsimileTelephoneNumber)
