@@ -194,6 +194,9 @@ PROC_ERR:
         End If
 		
 PROC_EXIT: 
+		On Error Resume Next
+		If Not IsNothing(oRs) Then Call CloseRecordset(oRs, True)
+		If Not IsNothing(adoConnection) Then Call CloseConnection(adoConnection)
 		adoConnection = Nothing
 		GetValidDCListFromDB = shDCCount
 		If Not IsNothing(varErrorInfo) Then
@@ -464,7 +467,7 @@ PROC_ERR:
         If blnData Then
 
             'ActiveDirectory - Record the data in its native state in the database.
-            Cursor.Current = Cursors.Default
+            Cursor.Current = Cursors.WaitCursor
 
             If _objectKind <> PermissionsReportTypeCode Then
 
@@ -502,7 +505,7 @@ PROC_ERR:
                         ' A session is set up only when an account was given. It is removed only
                         ' if EstablishSession returned True for this call.
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(_domainName & "\" & Account),
+                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)),
                                 Trim(_password))
                         End If
                         Call ExportPermissions(DatabasePath, DefaultNamingContext, UserName)
@@ -515,7 +518,7 @@ PROC_ERR:
 
                     Case "UserReport10"
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(_domainName & "\" & Account),
+                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)),
                                 Trim(_password))
                         End If
                         Call ExportAclReport(DatabasePath, DefaultNamingContext, UserName)
@@ -545,7 +548,7 @@ PROC_ERR:
 
                     Case 1
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(_domainName & "\" & Account), Trim(_password))
+                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
                             ' If any of the container, level or child-container values is missing,
@@ -567,7 +570,7 @@ PROC_ERR:
 
                     Case 2
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(_domainName & "\" & Account), Trim(_password))
+                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
                             If Not (IsNothing(TargetNames) = True) And Not (IsNothing(ScopeLevels) = True) And Not (IsNothing(_includeChildContainers) = True) Then
@@ -620,8 +623,8 @@ PROC_ERR:
             Call DeleteTableRows("tblADEnum", CurrentPath(DatabasePath), "[ClassName]=" & Quotes(_className))
         End If
 
-        ' The wait cursor is left set when this method returns.
-        Cursor.Current = Cursors.WaitCursor
+        ' The default cursor is restored when this method returns.
+        Cursor.Current = Cursors.Default
 		
 	End Sub
 	
