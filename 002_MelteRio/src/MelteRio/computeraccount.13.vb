@@ -14,7 +14,7 @@ Partial Public Class ComputerAccount
     ''' </summary>
     Private Sub CollectInsight(ByRef strServer As String, ByRef strDBName As String, ByRef strComputerName As String)
         ' Errors do not stop the run; each failing statement is skipped and execution continues,
-        ' so one bad report or row does not end the loop.
+        ' so one bad report or row does not end the loop. A failing row is logged.
         On Error Resume Next
         ' Declaration
         Dim lCounter As Short
@@ -63,8 +63,15 @@ Partial Public Class ComputerAccount
                             If ActiveDirectory.AdHelper.OpenConnection(oAccountConn, strSourceDBName) Then
                                 'Open a recordset 
                                 If ActiveDirectory.AdHelper.OpenRecordSet(oRS, strSourceTableSubQuery, oAccountConn, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
+                                    Err.Clear()
                                     ' Add a row for each source record
                                     Do While Not oRS.EOF
+                                        ' A failing EOF test or MoveNext resumes here; it is logged
+                                        ' and ends this report's rows.
+                                        If Err.Number <> 0 Then
+                                            ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "ComputerAccount", GetReportTitle(_reportName))
+                                            Exit Do
+                                        End If
                                         ' The target recordset was opened with a condition that
                                         ' matches no rows, so it serves only to insert new rows.
                                         oAccountRS.AddNew()
@@ -91,6 +98,11 @@ Partial Public Class ComputerAccount
                                                 oAccountRS("Property ValueText") = oRS.Fields("CountofItems").value
                                         End Select
                                         oAccountRS.Update()
+                                        If Err.Number <> 0 Then
+                                            ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "ComputerAccount", GetReportTitle(_reportName))
+                                            oAccountRS.CancelUpdate()
+                                        End If
+                                        Err.Clear()
                                         ' Without this the loop never reaches EOF.
                                         oRS.MoveNext()
 
