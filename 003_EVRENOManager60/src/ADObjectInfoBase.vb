@@ -522,6 +522,8 @@ NextIteration:
 
         End If
 
+ErrLbl:
+
         If Not cnDB Is Nothing Then
             CloseConnection(cnDB)
         End If
@@ -532,6 +534,7 @@ NextIteration:
 ' this run.
 HandleErr:
         WriteToLog(Err.Number, Err.Description, "ADObjectInfoBase", "CheckAndCreateNewTables")
+        Resume ErrLbl
 
     End Sub
 
