@@ -344,7 +344,7 @@ ErrorHandler:
 
             arrFields = GetAllFields(strReportID)
 
-            If Not IsNothing(arrFields) Then
+            If IsArray(arrFields) Then
                 endCnt = UBound(arrFields)
 
                 For stCnt = 0 To endCnt
