@@ -215,6 +215,7 @@ RefreshData:
             objAccount.CollectData(strReportStatus, lngWndHandle, blnRefreshData, IsScheduleMode)
             ' Re-read from the database, replacing whatever CollectData put into strReportStatus.
             strReportStatus = EvrenoReporting.ReportDatabaseUtilities.GetReportStatusForPowerSearch(strTableHopper, CurrentPath, strDomainName, strDCName)
+            Collect = True
         Catch ex As Exception
             EvrenoReporting.ReportDatabaseUtilities.WriteToLog(Err.Number, ex.Message, StrModuleName, "Collect")
         End Try
