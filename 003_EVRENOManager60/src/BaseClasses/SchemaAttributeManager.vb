@@ -102,6 +102,8 @@ Namespace BaseClasses
                 ReportDatabaseUtilities.CreateDefaultTables(adoDBConn)
             End If
 
+            ReportDatabaseUtilities.CloseConnection(adoDBConn)
+
         End Function
 
         Private Sub CreateTableToAppropriateClassIfNeeded(ByVal strObjectClassName As String, ByVal strDBPath As String, ByVal strTableName As String)
