@@ -94,11 +94,11 @@ Public Class BuiltinReport
             If Not ReportDatabaseUtilities.ISEmpty(ADObjectClassName) Then
                 objClass = ReportDatabaseUtilities.CreateAppropriteClassObject(ADObjectClassName)
 
-                ' initialize the class object members
-                objClass.AppPath = AppPath
-                objClass.AppInstallFolderPath = AppInstallFolderPath
-
                 If Not objClass Is Nothing Then
+                    ' initialize the class object members
+                    objClass.AppPath = AppPath
+                    objClass.AppInstallFolderPath = AppInstallFolderPath
+
                     objClass.GetBRItemObjectForSelectedBRReport(ReportID, objBRItemObject)
                 End If
             End If
