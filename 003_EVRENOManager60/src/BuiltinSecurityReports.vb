@@ -493,6 +493,7 @@ CreateFieldListErr:
 
         Try
             CheckDB = True
+            bRetval = True
             If Len(Trim$(Dir$(strDBName, FileAttribute.Hidden + FileAttribute.ReadOnly + FileAttribute.System))) = 0 Then
                 'Can't find DB1, try create it
                 bRetval = False
@@ -529,6 +530,7 @@ CreateFieldListErr:
 
         Try
             CreateADObjectReportDatabase = True
+            bRetval = True
 
             If Len(Trim$(Dir$(strDBName, FileAttribute.Hidden + FileAttribute.ReadOnly + FileAttribute.System))) = 0 Then
                 'Can't find DB1, try create it
@@ -794,7 +796,7 @@ ErrFields:
                             strFilterExpression = ReportFilterExpression("[Name]", strFilterAttribute, strFilterValue)
 
                             If ISEmpty(strFilterExpression) = False Then
-                                If i > 0 Then
+                                If ISEmpty(strAccountListFilterExp) = False Then
                                     strAccountListFilterExp = strAccountListFilterExp & (Space(1)) & "OR " & strFilterExpression
                                 Else
                                     strAccountListFilterExp = strFilterExpression
