@@ -179,8 +179,7 @@ errHandler:
     ''' example, Item13 follows Item3, and Item15 comes before Item14.
     ''' </summary>
     Public Function GetInsightReportItemNames() As String()
-        ' The array always has 16 slots (0 to 15). In the object-based branch slot 15 is never
-        ' filled, so callers must skip a Nothing entry.
+        ' The array always has 16 slots (0 to 15). Both branches fill every slot.
         Dim arrReportItemNames(15) As String
         If Not ReportType = Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
             arrReportItemNames(0) = "Total number of Computer Accounts;ComputerAccountInsightReportItem1"
@@ -215,6 +214,7 @@ errHandler:
             arrReportItemNames(12) = "Computers running Windows 2000 Server;ComputerAccountInsightReportItem10"
             arrReportItemNames(13) = "Computers running Windows 2000 Professional;ComputerAccountInsightReportItem11"
             arrReportItemNames(14) = "Computers running Windows NT;ComputerAccountInsightReportItem12"
+            arrReportItemNames(15) = "Computers running Windows 7;ComputerAccountInsightReportItem16"
         End If
         GetInsightReportItemNames = arrReportItemNames
     End Function
