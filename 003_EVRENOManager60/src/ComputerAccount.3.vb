@@ -259,8 +259,8 @@ Partial Public Class ComputerAccount
                             ElseIf strReportCollectionStatus = "Done" Then
                                 If intCollectionStatus <> 0 Then
                                     If bLogContinueDataCollection = False Then
-                                        bLogContinueDataCollection = True
                                         If hasDataModeling = True Then
+                                            bLogContinueDataCollection = True
                                             If ReportType = Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                                                 intMbResponse = DialogResult.Yes
                                             Else
@@ -270,6 +270,8 @@ Partial Public Class ComputerAccount
                                             intMbResponse = DialogResult.No
                                         End If
                                     End If
+                                Else
+                                    intMbResponse = DialogResult.Yes
                                 End If
                                 If intMbResponse = DialogResult.Yes Then
                                     blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, hasDataModeling, blnIsReportItemPrimaryForAllParent, Nothing, False)
