@@ -253,7 +253,7 @@ Partial Public Class ComputerAccount
                 dateCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(dbName, reportId, domain, dateColumn)
 
                 whereClause = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(domain) & _
-                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_currentHostName)
+                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(host)
                 If Not ReportDatabaseUtilities.ISEmpty(dateCondition) Then
                     whereClause = whereClause & " AND (" & dateCondition & ")"
                 End If
