@@ -738,6 +738,9 @@ PROC_EXIT:
 
 ERROR_Renamed:
         WriteToLog(Err.Number, Err.Description, "Computer Account", "Collect")
+        If strReportID = InsightReportId Then
+            IsInsightCollecting = False : IsInsightPrimaryCollected = False
+        End If
         bIsSuccess = False
         Resume PROC_EXIT
     End Function
