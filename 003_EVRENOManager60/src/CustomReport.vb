@@ -510,7 +510,7 @@ gerror:
         Dim objEnumConn As Object, objEnumRec As Object
         objDynamicInfo = Nothing
         strCollectionStatus = "Not collected"
-        If ReportDatabaseUtilities.ISEmpty(strDatabaseName) Then
+        If Not ReportDatabaseUtilities.ISEmpty(strDatabaseName) Then
             SetDatabaseName(strDatabaseName)
         End If
         blnRefreshAfterCancel = False
@@ -1117,7 +1117,7 @@ gerror:
         If ReportDatabaseUtilities.ISEmpty(Trim(cstrDBPath)) AndAlso ReportDatabaseUtilities.GetReportDatabaseName(cstrHostName, Common.ReportTypeEnum.ReportTypeObjectBasedCustomReport, String.Empty, strReportID, strActualDBName) Then
             cstrDBPath = strActualDBName
         End If
-        If Not ReportDatabaseUtilities.ISEmpty(strActualDBName) Then
+        If Not ReportDatabaseUtilities.ISEmpty(Trim(cstrDBPath)) Then
             strTempDBName = GetAnalysisDBName(cstrDBPath)
         End If
         Return strTempDBName
