@@ -781,7 +781,7 @@ Err_Handler:
         If ReportDatabaseUtilities.OpenConnection(objAdoConnection, strDBName) Then
 
             If ReportDatabaseUtilities.CheckCurrentDBVersion(objAdoConnection, DB_INFO_EVRENO_COMPACT_DATABASE_REQD) Then
-                If IsNothing(m_strDBName) Then
+                If IsNothing(m_strDBName) OrElse Not Path.IsPathRooted(m_strDBName) Then
                     ReportDatabaseUtilities.CompactAccessDB(strDBName)
                 Else
                     ReportDatabaseUtilities.CompactAccessDB(m_strDBName)
@@ -1288,6 +1288,7 @@ End Function
                 objTableNames(iIndex) = GetTableName(objReportIDs(iIndex))(0)
             Next
         Catch ex As Exception
+            ReportDatabaseUtilities.WriteToLog(0, ex.Message, MODULE_NAME, "GetTableNamesForIDs")
         End Try
     End Sub
 
