@@ -152,6 +152,8 @@ E0:
         End If
         Exit Function
 E0:
+        WriteToLog(Err.Number, Err.Description, FILENAME, "Zap")
+        CloseConnection(objCn)
         Zap = False
     End Function
 
@@ -164,6 +166,7 @@ E0:
         objCon = CreateObject("ADODB.Connection")
 
         ' Open the database connectiona and get the recordset for the status of the report
+        Try
         If OpenConnection(objCon, strReportDBName) Then
             objReportStatusRecordSet = objCon.execute("Select [ReportStatus] from tblStatus where [DomainName] = " & Quotes(strDomainName) & " and [ReportID] = " & Quotes(strReportID) & " And [HostName] = " & Quotes(strHostName))
             ' Check whether there is atleast any record is there
@@ -201,6 +204,10 @@ E0:
             ' close the database connectiona
             CloseConnection(objCon)
         End If
+        Finally
+            CloseRecordset(objReportStatusRecordSet)
+            CloseConnection(objCon)
+        End Try
 
     End Function
     Public Function GetReportStatusForPowerSearch(ByRef strReportTableName As String, ByRef strReportDBName As String, ByRef strDomainName As String, ByRef strHostName As String) As String
@@ -451,6 +458,7 @@ E0:
         objCon = Nothing
         objValueSet = Nothing
 
+        Try
         If (OpenConnection(objCon, strDatabaseName)) Then
             ' "WHERE 1=2" opens an empty recordset that still carries the table schema, so AddNew
             ' can run without reading any existing rows. Existing rows are not deleted first,
@@ -467,6 +475,10 @@ E0:
             End If
             Call CloseConnection(objCon)
         End If
+        Finally
+            CloseRecordset(objValueSet)
+            CloseConnection(objCon)
+        End Try
     End Sub
     Public Sub StoreBuiltinReportItemParamValueInDB(ByVal strDBName As String, ByVal strReportID As String, ByVal strADObjectClassName As String, ByVal strParamName As Object, ByVal iParameterType As Object, ByVal objParamVal As Object)
         Dim objCon As Object = Nothing
@@ -493,8 +505,8 @@ E0:
         Catch ex As Exception
             WriteToLog(Err.Number, ex.Message, FILENAME, "StoreBuiltinReportItemParamValueInDB")
         Finally
-            objCon = Nothing
-            objValueSet = Nothing
+            CloseRecordset(objValueSet)
+            CloseConnection(objCon)
         End Try
 
     End Sub
@@ -520,8 +532,8 @@ E0:
         Catch ex As Exception
             WriteToLog(Err.Number, ex.Message, FILENAME, "StoreBuiltinReportItemParamValueInDB")
         Finally
-            objCon = Nothing
-            objValueSet = Nothing
+            CloseRecordset(objValueSet)
+            CloseConnection(objCon)
         End Try
 
     End Sub
@@ -937,6 +949,7 @@ E0:
                         If ISEmpty(Trim(strProgIDClassNameOfObject)) Then
                             If Not (ISEmpty(Trim(strReportID))) Then
                                 strReportDBName = strHostName & "-" & strReportIDPrefix & "-" & strReportID & ".ark"
+                                blnSuccess = True
                             Else
                                 WriteToLog(-1, "Builtin security report name is empty", FILENAME, "GetReportDatabaseName")
                             End If
@@ -967,6 +980,7 @@ E0:
                         If ISEmpty(Trim(strProgIDClassNameOfObject)) Then
                             If Not (ISEmpty(Trim(strReportID))) Then
                                 strReportDBName = strHostName & "-" & strReportIDPrefix & "-" & strReportID & ".ark"
+                                blnSuccess = True
                             Else
                                 WriteToLog(-1, "permissions report name is empty", FILENAME, "GetReportDatabaseName")
                             End If
