@@ -262,7 +262,7 @@ eR0010:
         FileOpen(hWndFile, sFilename, OpenMode.Output)
         PrintLine(hWndFile, "<?xml version='1.0'?>")
         ' The root element opened here is closed by CloseExport.
-        PrintLine(hWndFile, "<EVRENO" & " Version=" & Quotes("8.5") & " ReportDate = " & Quotes(Now) & " ReportName = " & Quotes(m_sSelectedTab) & ">")
+        PrintLine(hWndFile, "<EVRENO" & " Version=" & Quotes("8.5") & " ReportDate = " & Quotes(Now) & " ReportName = " & Quotes(System.Security.SecurityElement.Escape(m_sSelectedTab)) & ">")
 CleanUp:
         ' If an error happens before FreeFile runs, the handle is still 0 and nothing is closed.
         If hWndFile Then
@@ -565,7 +565,7 @@ CleanUp:
                     For i = iStart To iReccounter
                         PrintLine(iFileID, "   <Properties>")
                         For j = 0 To m_oSourceGrid.Cols - 1
-                            Print(iFileID, "       <Property Name=" & Quotes(m_oSourceGrid.Get_TextMatrix(0, j)) & ">")
+                            Print(iFileID, "       <Property Name=" & Quotes(System.Security.SecurityElement.Escape(CStr(m_oSourceGrid.Get_TextMatrix(0, j)))) & ">")
                             ' "&" is escaped first so the entities added for "<" and ">" are not
                             ' escaped again. For example, a<b&c becomes a&lt;b&amp;c.
                             PrintLine(iFileID, Replace(Replace(Replace(m_oSourceGrid.TextMatrix(i, j), "&", "&amp;"), "<", "&lt;"), ">", "&gt;") & "</Property>")
