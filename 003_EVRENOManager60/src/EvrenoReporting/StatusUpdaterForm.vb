@@ -185,8 +185,15 @@ Friend Class StatusUpdaterForm
         ' The name is looked up among public methods of the collector's type, and ArgParams must
         ' match its parameters. Exceptions from the method arrive wrapped in a
         ' TargetInvocationException.
-        objMethodCallBack = objType.GetMethod(StatusUpdaterInfo.CallBackProcedureName)
-        objMethodCallBack.Invoke(Me.StatusUpdaterInfo.DataCollectorObject, StatusUpdaterInfo.ArgParams)
+        Try
+            objMethodCallBack = objType.GetMethod(StatusUpdaterInfo.CallBackProcedureName)
+            objMethodCallBack.Invoke(Me.StatusUpdaterInfo.DataCollectorObject, StatusUpdaterInfo.ArgParams)
+        Catch ex As Exception
+            ReportDatabaseUtilities.WriteToLog(Err.Number, ex.Message, "frmstatusUpdater", "CallDataCollectorMethod")
+            If Not Me.IsDisposed Then
+                CompleteProcess()
+            End If
+        End Try
 
     End Sub
 #End Region
