@@ -286,7 +286,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
             strFields = ""
             varFields = GetAllFields(strReportID)
 
-            If Not IsNothing(varFields) Then
+            If IsArray(varFields) Then
                 intUpper = UBound(varFields)
                 For i = 0 To intUpper
                     strFields = strFields & "[" & varFields(i) & "]"
