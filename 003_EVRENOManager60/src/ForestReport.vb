@@ -94,6 +94,7 @@ Imports EvrenoReporting
         Get
             Dim vTabNames As Object
             Dim objCls As Object = Nothing
+            On Error GoTo ErrorHandler
             ' For an unknown class name objCls stays Nothing, and the property returns Nothing.
             CreateObjectOfStructureType(strObjectClassName, objCls)
             If Not objCls Is Nothing Then
@@ -115,6 +116,7 @@ ErrorHandler:
         Get
             Dim objCls As Object = Nothing
             Dim strDefaultQuery As String = ""
+            On Error GoTo ErrorHandler
 
             ' Domain, host and target host are handed to the structure object before the query is
             ' requested, so the same values must be set on this object first.
@@ -251,6 +253,7 @@ ErrorHandler:
         Get
             Dim objCls As Object = Nothing
             Dim strQuery As String = ""
+            On Error GoTo ErrorHandler
             Query = String.Empty
             CreateObjectOfStructureType(strObjectClassName, objCls)
             If Not objCls Is Nothing Then
@@ -277,6 +280,7 @@ ErrorHandler:
         Get
             Dim objCls As Object = Nothing
             Dim strTableName As Object = Nothing
+            On Error GoTo ErrorHandler
 
             GetTableName = Nothing
             CreateObjectOfStructureType(strObjectClassName, objCls)
