@@ -286,12 +286,13 @@ Partial Public Class Group
                                     End If
 
                                 ' Reports already done are collected again only when bRecollect is
-                                ' set. Otherwise the answer is No and this item's loop ends.
+                                ' set. Otherwise the answer is No and this item's loop ends; without
+                                ' confirmation Collect is called and keeps the stored data.
                                 Case "Done"
                                     If iCollectDataIfUncollected Then
                                         If Not bUserRespRecd Then
-                                            bUserRespRecd = True
                                             If bRecollect Then
+                                                bUserRespRecd = True
                                                 If ReportType = ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                                                     iUserResp = DialogResult.Yes
                                                 Else
@@ -301,6 +302,8 @@ Partial Public Class Group
                                                 iUserResp = DialogResult.No
                                             End If
                                         End If
+                                    Else
+                                        iUserResp = DialogResult.Yes
                                     End If
 
                                     If iUserResp = DialogResult.Yes Then
