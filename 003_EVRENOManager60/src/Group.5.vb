@@ -184,6 +184,7 @@ Partial Public Class Group
                     Next iCounter
                 End If
             End If
+            RefreshData = True
         End If
 
 PROC_EXIT:
