@@ -85,7 +85,7 @@ Partial Public Class Group
             '*Find reports for which parameters need to be allowed, fill
             '*the parameter(s) and its type
             If Not (objBRItem Is Nothing) Then
-                ' IDs 4 and 7 match no case here, so they keep the defaults: not parameterized,
+                ' IDs that match no case here keep the defaults: not parameterized,
                 ' parameter type 0 and report type 0.
                 Select Case szBRItemID
                     Case "BRGroupReportItem1", "BRGroupReportItem2", "BRGroupReportItem3"
@@ -107,7 +107,7 @@ Partial Public Class Group
                         bIsContainerSelectionBRItem = True
                         iReportItemParameterType = 3
                         iReportType = 2
-                    Case "BRGroupReportItem6", "BRGroupReportItem8", "BRGroupReportItem9", "BRGroupReportItem10", "BRGroupReportItem11", "BRGroupReportItem12", "BRGroupReportItem13", "BRGroupReportItem15", "BRGroupReportItem16"
+                    Case "BRGroupReportItem4", "BRGroupReportItem7", "BRGroupReportItem9", "BRGroupReportItem10", "BRGroupReportItem11", "BRGroupReportItem12", "BRGroupReportItem13", "BRGroupReportItem15", "BRGroupReportItem16"
                         bIsParameterized = False
                         bIsContainerSelectionBRItem = False
                         iReportType = 2
