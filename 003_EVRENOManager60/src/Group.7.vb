@@ -31,11 +31,10 @@ Partial Public Class Group
 
             strReportID = objParam.ReportID
 
-            ' If FillAllFields could not build the array, objDefaultfields stays Nothing and
-            ' UBound throws. The Catch below then logs the error and the store call is skipped.
+            ' If FillAllFields or FillTableNames fails, the error reaches the Catch below, which
+            ' logs it, and the store call is skipped.
             For k = 0 To UBound(objDefaultfields)
-                ' An entry can be Nothing when GetAllFields failed partway through FillAllFields,
-                ' so each entry is checked before use.
+                ' An entry can be Nothing, so each entry is checked before use.
                 Dim objAllfieldsForParamIndex As Object = objDefaultfields(k)
 
                 'AllFields
@@ -85,6 +84,7 @@ Partial Public Class Group
                 objParamNewFields(i) = GetTableName(CStr(objParamFieldsFromOM(i)))(0)
             Next i
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -96,13 +96,14 @@ Partial Public Class Group
         Dim i As Integer
         Try
             ' The output array has one slot per primary report ID, with matching indexes. A
-            ' failure partway leaves the later slots Nothing.
+            ' failure partway is passed on to the caller, which stores nothing.
             ReDim objParamNewFields(UBound(objParamFieldsFromOM))
 
             For i = 0 To UBound(objParamFieldsFromOM)
                 objParamNewFields(i) = GetAllFields(CStr(objParamFieldsFromOM(i)), -1)
             Next i
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
