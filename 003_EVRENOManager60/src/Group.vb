@@ -263,7 +263,7 @@ Partial Public Class Group
             strFields = ""
             aFields = GetAllFields(strReportID)
 
-            If Not IsNothing(aFields) Then
+            If Not IsNothing(aFields) AndAlso IsArray(aFields) Then
                 iUBound = UBound(aFields)
                 For iCnt = 0 To iUBound
                     strFields = strFields & "[" & aFields(iCnt) & "]"
@@ -687,6 +687,10 @@ exit_collect:
 error_handler:
         Call ReportDatabaseUtilities.WriteToLog(Err.Number, Err.Description, LogSourceName, "Collect")
         blnCollected = False
+        If strReportID = InsightReportId Then
+            InsightCollecting = False
+            InsightCollectionCompleted = False
+        End If
         Resume exit_collect
 
     End Function
