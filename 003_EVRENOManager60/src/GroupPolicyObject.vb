@@ -436,6 +436,7 @@ Imports EVRENOManager60.Support
                                                             " and [ClassName] = " & Quotes(varFilterClassName(iIndex)))
                 Next iIndex
             End If
+            RefreshData = True
 
         End If
 
@@ -883,6 +884,9 @@ CheckDB_Exit:
 
             CloseConnection(cnn)
         End If
+        If Not StatusOfCheckTable Then
+            DeleteIncompleteDB(strDBName)
+        End If
         CheckDB = StatusOfCheckTable
         Exit Function
 
@@ -893,6 +897,13 @@ CheckDB_Err:
         Resume CheckDB_Exit
 
     End Function
+
+    Private Sub DeleteIncompleteDB(ByVal strDBName As String)
+        Try
+            If File.Exists(strDBName) Then File.Delete(strDBName)
+        Catch
+        End Try
+    End Sub
 
     Public Function GetDbName() As String
         Dim strDbName As String = ""
