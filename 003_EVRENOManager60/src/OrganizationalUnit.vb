@@ -376,7 +376,7 @@ Imports EvrenoReporting
         Get
             Dim strFields As String = ""
             Dim arrFields As Object = GetAllFields(strReportID)
-            If Not IsNothing(arrFields) Then
+            If IsArray(arrFields) Then
                 Dim Count As Short
                 Dim iIndex As Short = UBound(arrFields)
                 For Count = 0 To iIndex
@@ -906,6 +906,7 @@ ErrHandler:
 exitHandler:
         ' The connection is closed on both the success path and the error path.
         If Not objDB Is Nothing Then ReportDatabaseUtilities.CloseConnection(objDB)
+        If Not bolRet Then ReportDatabaseUtilities.DeleteFile(strDBName)
         CheckDB = bolRet
         Exit Function
 ErrHandler:
@@ -1926,7 +1927,7 @@ ErrHandler:
 
             Case "organizationalUnitInsightReportItem4"
                 ' Item 4 lists fields of the Object report (index 1) for OUs that have a null
-                ' member name in the Members table (index 0).
+                ' or empty member name in the Members table (index 0).
                 strCompleteClassName = CStr(objPrimaryReportID(1))
 
                 strFields = Me.Fields(strCompleteClassName)
@@ -1947,7 +1948,7 @@ ErrHandler:
                                                     ReportDatabaseUtilities.Quotes(strDomain) & _
                                                     " AND [HostName] = " & _
                                                     ReportDatabaseUtilities.Quotes(strHost) & _
-                                                    " AND [Member Name] IS NULL)"
+                                                    " AND ([Member Name] IS NULL OR [Member Name] =''))"
 
             Case "organizationalUnitInsightReportItem5"
                 strTabName = "T1"
@@ -1980,7 +1981,7 @@ ErrHandler:
                      " Group By [Fully qualified domain name of object]" & _
                     " HAVING COUNT([Member name]) > " & objMaxNum & ") " & _
                      strTabName & _
-                    " WHERE " & strArrayBoundItems(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]"
+                    " WHERE " & strArrayBoundItems(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]" & " AND " & strArrayBoundItems(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & strArrayBoundItems(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "organizationalUnitInsightReportItem6"
                 strTabName = "T1"
@@ -2006,7 +2007,7 @@ ErrHandler:
                         " Group By [Fully qualified domain name of object]" & _
                         " HAVING COUNT([Member name]) < " & objMaxNum & ") " & _
                          strTabName & _
-                        " WHERE " & strArrayBoundItems(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]"
+                        " WHERE " & strArrayBoundItems(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]" & " AND " & strArrayBoundItems(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & strArrayBoundItems(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "organizationalUnitInsightReportItem7"
                 strCompleteClassName = CStr(objPrimaryReportID(0))
@@ -2498,7 +2499,7 @@ ErrHandler:
 
 #Region "GetTableNamesForBRItemPrimaryReports : Get tablenames for the PrimaryReports for a BR Item object"
     ''' <summary>
-    ''' Maps each primary report ID to its one table. Errors are swallowed, leaving arrTables filled
+    ''' Maps each primary report ID to its one table. Errors are logged, leaving arrTables filled
     ''' only up to the failing element.
     ''' </summary>
     Private Sub GetTableNamesForBRItemPrimaryReports(ByVal objBRItemPrimaryReportId As Object, ByRef arrTables As Object)
@@ -2515,7 +2516,7 @@ ErrHandler:
             Next
 
         Catch ex As Exception
-
+            ReportDatabaseUtilities.WriteToLog(0, ex.Message, CLASS_NAME_STR, "GetTableNamesForBRItemPrimaryReports")
         End Try
     End Sub
 #End Region
@@ -2539,7 +2540,7 @@ ErrHandler:
             Next
 
         Catch ex As Exception
-
+            ReportDatabaseUtilities.WriteToLog(0, ex.Message, CLASS_NAME_STR, "GetAllFieldsForBRItemPrimaryReports")
         End Try
     End Sub
 #End Region
@@ -2793,7 +2794,7 @@ ErrHandler:
                            " Group By [Fully qualified domain name of object]" & _
                            " HAVING COUNT([Member name]) > " & objMaxNum & ") " & _
                             strTabName & _
-                           " WHERE " & objPrimaryReportID(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]"
+                           " WHERE " & objPrimaryReportID(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]" & " AND " & objPrimaryReportID(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & objPrimaryReportID(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "BRorganizationalUnitReportItem6"
                 Dim strTabName As String
@@ -2819,7 +2820,7 @@ ErrHandler:
                        " Group By [Fully qualified domain name of object]" & _
                        " HAVING COUNT([Member name]) < " & objMaxNum & ") " & _
                         strTabName & _
-                        " WHERE " & objPrimaryReportID(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]"
+                        " WHERE " & objPrimaryReportID(0) & ".[Fully qualified domain name of object]" & " = " & strTabName & ".[Fully qualified domain name of object]" & " AND " & objPrimaryReportID(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & objPrimaryReportID(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "BRorganizationalUnitReportItem3"
 
