@@ -323,7 +323,7 @@ Imports EvrenoReporting
             strAllFields = GetAllFields(strReportID)
 
 
-            If Not IsNothing(strAllFields) Then
+            If IsArray(strAllFields) Then
 
                 lngFields = UBound(strAllFields)
                 For lngField = 0 To lngFields
@@ -667,11 +667,12 @@ PROC_ERR:
 PROC_EXIT:
         ' This runs on the error path too, so the connection is closed however the function ends.
         If Not rsCommon Is Nothing Then ReportDatabaseUtilities.CloseConnection(rsCommon)
+        If Not CheckDB Then ReportDatabaseUtilities.DeleteFile(strDBName)
         Exit Function
 
 
-' A database file created before the failure stays on disk, so the next call finds it at the
-' existence check and returns True.
+' A database file created before the failure is deleted at PROC_EXIT, so the next call creates
+' it again.
 PROC_ERR:
         CheckDB = False
         Resume PROC_EXIT
