@@ -854,6 +854,7 @@ L2:
         If Not cnTemp Is Nothing Then
             Call CloseConnection(cnTemp)
         End If
+        If Not retVal Then ReportDatabaseUtilities.DeleteFile(strDBName)
         CheckDB = retVal
         Exit Function
 LocalError:
@@ -911,7 +912,7 @@ LocalError:
             End If
         End If
         
-        If Not ReportDatabaseUtilities.ISEmpty(strName) Then
+        If Not ReportDatabaseUtilities.ISEmpty(Trim(gstrDatabasePathName)) Then
             GetDbName = GetInstallFolderAbsolutePath(gstrDatabasePathName)
         End If
     End Function
@@ -1158,7 +1159,11 @@ LocalError:
                     ReDim varAccountNameList(rsAccountList.RecordCount - 1)
                     ReDim varAccountSIDList(rsAccountList.RecordCount - 1)
                     Do While Not rsAccountList.EOF
-                        varAccountNameList(shCount) = Nvl(CStr(rsAccountList("Account Name").Value), "")
+                        If Not IsDBNull(rsAccountList("Account Name").Value) Then
+                            varAccountNameList(shCount) = Nvl(CStr(rsAccountList("Account Name").Value), "")
+                        Else
+                            varAccountNameList(shCount) = ""
+                        End If
                         ' A null SID becomes an empty string, so the two lists stay the same
                         ' length.
                         If Not IsDBNull(rsAccountList("Account Sid").Value) Then
@@ -1213,7 +1218,7 @@ LocalError:
                         strFinalStr = FilterConObject(strColumnName, strFirstPart, strSecondPart)
                         If Not ReportDatabaseUtilities.ISEmpty(strFinalStr) Then
                             
-                            If shCounter > 0 Then
+                            If Not ReportDatabaseUtilities.ISEmpty(strCurrentFilter) Then
                                 strCurrentFilter = strCurrentFilter & Space(1) & "OR " & strFinalStr
                             Else
                                 strCurrentFilter = strFinalStr
