@@ -282,7 +282,7 @@ PROC_ERR:
         End If
 
 
-        If Not IsEmpty(strDBname) Then
+        If Not IsEmpty(Trim(mstrCustomReportDBPath)) Then
             GetDbName = CurrentPath(mstrCustomReportDBPath)
         End If
     End Function
@@ -676,11 +676,11 @@ PROC_ERR:
                     End If
 
                     ' The status is read back from the database after delegating, rather than
-                    ' taken from the status the delegated call returned.
+                    ' taken from the status the delegated call returned. A report whose data was
+                    ' collected before is still shown as collected; a failed collection is not.
                     strCollectionStatus = GetReportStatus(strPrimaryReportID, CurrentPath(strDatabaseName), mstrDomainName, mstrHostName)
+                    If strCollectionStatus = "Done" Then Collect = True
 
-
-                    Collect = True
                 End If
             Else
                 strPrimaryReportID = String.Empty
