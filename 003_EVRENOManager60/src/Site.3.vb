@@ -337,6 +337,7 @@ Partial Public Class Site
             ' Entries in EVRENOEnum.ark for this host and class name are removed too; Collect
             ' passes strClassNAME as varFilterClassName.
             ReportDatabaseUtilities.Zap("tblADEnum", GetFilePath("EVRENOEnum.ark"), "[HostName] =" & Quotes(strTargetHost) & " and [ClassName] = " & Quotes(varFilterClassName))
+            RefreshData = True
         End If
 
 PROC_EXIT:
