@@ -366,10 +366,11 @@ Partial Public Class Site
       ReDim varTableNames(UBound(varPrimaryReportID))
       For intCnt = 0 To UBound(varPrimaryReportID)
         ' Only the first table of each primary report is used, for example SiteReport2 gives
-        ' tblSiteLocation. Exceptions are swallowed, which can leave the array partly filled.
+        ' tblSiteLocation. Exceptions are logged, which can leave the array partly filled.
         varTableNames(intCnt) = GetTableName(CStr(varPrimaryReportID(intCnt)))(0)
       Next
     Catch ex As Exception
+      WriteToLog(0, ex.Message, strClassNAME, "GetPrimaryReportTableNames")
     End Try
   End Sub
 
@@ -386,6 +387,7 @@ Partial Public Class Site
         varDefaultFields(intCnt) = GetAllFields(CStr(varPrimaryReportID(intCnt)))
       Next
     Catch ex As Exception
+      WriteToLog(0, ex.Message, strClassNAME, "GetPrimaryReportDefaultFields")
     End Try
   End Sub
 
