@@ -199,7 +199,7 @@ Public Class StarterGPO
             Dim strFields As String = ""
 
             ReportFields = GetAllFields(strReportID)
-            If Not IsNothing(ReportFields) Then
+            If IsArray(ReportFields) Then
                 lngArrayEndValue = UBound(ReportFields) '* Get the Array End Value
                 For iLoop = 0 To lngArrayEndValue
                     '* A Field Name Should be With in Square Brackets
@@ -494,11 +494,11 @@ Err_:
 
         '*** Map the ADO Object to the Database Object ***
         If ReportDatabaseUtilities.OpenConnection(m_adoDB, strDBName) Then
-            ' DomainName is Text(25), so it holds at most 25 characters, while HostName and Object
-            ' Name hold up to 255.
-            m_adoDB.Execute("Create table [tblStarterGPOGeneral] ([DomainName] Text(25), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Domain] String, [Starter GPO type] String, [Created] Date, [Modified] Date, [Author] String, [Product] String, [Version] String)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
-            m_adoDB.Execute("Create table [tblStarterGPOComment] ([DomainName] Text(25), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Comment] Memo)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
-            m_adoDB.Execute("Create table [tblStarterGPODelegation] ([DomainName] Text(25), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Name] String, [SID] String, [Class] String, [Type] String, [Permission] String, [Inherited] String, [Apply To] String)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
+            ' DomainName, HostName and Object Name are Text(255), so each holds up to 255
+            ' characters.
+            m_adoDB.Execute("Create table [tblStarterGPOGeneral] ([DomainName] Text(255), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Domain] String, [Starter GPO type] String, [Created] Date, [Modified] Date, [Author] String, [Product] String, [Version] String)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
+            m_adoDB.Execute("Create table [tblStarterGPOComment] ([DomainName] Text(255), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Comment] Memo)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
+            m_adoDB.Execute("Create table [tblStarterGPODelegation] ([DomainName] Text(255), [HostName] Text(255), [Object Name] Text(255), [Unique ID] String, [Name] String, [SID] String, [Class] String, [Type] String, [Permission] String, [Inherited] String, [Apply To] String)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
             '*** Need to zap off any junk data in the Default Table
             Call ReportDatabaseUtilities.CreateDefaultTables(m_adoDB)
             blnResult = True
@@ -511,6 +511,7 @@ Exit_:
             Call ReportDatabaseUtilities.CloseConnection(m_adoDB)
 
         End If
+        If Not blnResult Then ReportDatabaseUtilities.DeleteFile(strDBName)
 
         CheckDB = blnResult
         Exit Function
