@@ -250,7 +250,7 @@ Namespace Support
         Public Function Parse(ByVal UnParsedAttributeResults As Dictionary(Of String, Object), ByVal IsCommonNameToBeReturnedAsKey As Boolean) As Dictionary(Of String, Object)
             Dim ParsedAttributeResult As Dictionary(Of String, Object) = Nothing
             Try
-                If _IndexedAttributeInfo Is Nothing AndAlso _IndexedAttributeInfo.Count < 1 Then
+                If _IndexedAttributeInfo Is Nothing OrElse _IndexedAttributeInfo.Count < 1 Then
                     Throw New ArgumentNullException("_IndexedAttributeInfo Should not be null")
                 End If
 
