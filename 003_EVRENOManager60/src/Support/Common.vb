@@ -734,7 +734,7 @@ Public Class Common
         WMIOpenObject = blnSuccess
         objNewWMIObject = CreateObject("WbemScripting.SWbemLocator")
         If objNewWMIObject Is Nothing Then
-
+            WMIOpenObject = False
             Exit Function
         End If
         ' Clears any error left from CreateObject, so the checks below see only the ConnectServer
