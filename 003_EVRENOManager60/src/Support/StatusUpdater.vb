@@ -18,14 +18,18 @@ Public Class StatusUpdater
 
 
     ''' <summary>
-    ''' Creates a new form on every call. Because the field is WithEvents, the cancel handler moves
-    ''' to the new form, and progress or count calls made before this went to the form being
-    ''' replaced.
+    ''' Creates a new form on every call and disposes the one it replaces. Because the field is
+    ''' WithEvents, the cancel handler moves to the new form. The item count, once set, is passed
+    ''' on to the new form; progress calls made before this went to the form being replaced.
     ''' </summary>
     Public Sub ShowDialog()
+        If objfrmStatusUpdater IsNot Nothing Then
+            objfrmStatusUpdater.Dispose()
+        End If
         objfrmStatusUpdater = New StatusUpdaterForm
 
         objfrmStatusUpdater.StatusUpdaterInfo = _StatusUpdaterInfo
+        If _TotalItemsCount > 0 Then objfrmStatusUpdater.TotalCallBackFromCollector(_TotalItemsCount)
         If Me.StatusUpdaterInfo.ISSynchronousMode Then
             objfrmStatusUpdater.Show()
             ' Windows raises Activated, which runs the collector, within Show; Mono raises it later
@@ -68,8 +72,8 @@ Public Class StatusUpdater
             Return _TotalItemsCount
         End Get
         Set(ByVal value As Integer)
-            ' The count reaches only the form that exists at the time of assignment. A later
-            ' ShowDialog replaces that form and the new one does not receive it.
+            ' The count reaches the form that exists at the time of assignment. A later
+            ' ShowDialog replaces that form and passes the stored count to the new one.
             _TotalItemsCount = value
             If objfrmStatusUpdater IsNot Nothing Then
                 objfrmStatusUpdater.TotalCallBackFromCollector(_TotalItemsCount)
