@@ -172,11 +172,15 @@ Public Class TerminalServices
                         '*** If Already Collection, Return to the Caller without Refreshing Data ***
 
                     Case "Canceled"
-                        ' This prompt is shown whatever IsScheduleMode is. No returns without
-                        ' setting CollectionStatus.
-                        DialogResult = MessageBox.Show("The previous data collection was canceled." & Chr(13) & Chr(10) & "Do you want to refresh data?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                        ' In schedule mode no prompt is shown and data is collected again.
+                        If IsScheduleMode Then
+                            DialogResult = System.Windows.Forms.DialogResult.Yes
+                        Else
+                            DialogResult = MessageBox.Show("The previous data collection was canceled." & Chr(13) & Chr(10) & "Do you want to refresh data?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Information)
+                        End If
 
                         If DialogResult = DialogResult.No Then
+                            CollectionStatus = strReportStatus
                             Return
                         Else
                             blnCollectData = True
@@ -194,12 +198,13 @@ Public Class TerminalServices
                 CollectViaADSI(IsScheduleMode)
             End If
 
-            ' Not reached when an exception is caught, so CollectionStatus keeps its earlier value
-            ' in that case.
+            ' Not reached when an exception is caught; CollectionStatus is set to "Error" in that
+            ' case.
             CollectionStatus = ReportDatabaseUtilities.GetReportStatus(m_reportID, DBPath, m_domainName, m_hostName)
 
         Catch ex As Exception
             Call ReportDatabaseUtilities.WriteToLog(Err.Number, ex.Message, "Arkadmanager.TerminalServices", "CollectData")
+            CollectionStatus = "Error"
         End Try
     End Sub
 
