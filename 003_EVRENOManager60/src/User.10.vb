@@ -190,7 +190,9 @@ Partial Public Class User
                                          & ".[Fully qualified domain name of object]" _
                                         & " = " _
                                         & strTempGroupCountCondition _
-                                        & ".[Fully qualified domain name of object]"
+                                        & ".[Fully qualified domain name of object]" _
+                                        & " AND " & strCompareTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) _
+                                        & " AND " & strCompareTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case Is = "BRUserReportItem19"
                 strCompareColumnName = strCompareID(0)
