@@ -482,6 +482,7 @@ Partial Public Class User
                     Next
                 End If
             End If
+            RefreshData = True
         Catch ex As Exception
             ' Any failure is logged under this class's source name and not rethrown. Deletes
             ' after the failing one are skipped, and those already run are not undone.
