@@ -382,7 +382,7 @@ Partial Public Class User
                          "BRUserReportItem19", _
                          "BRUserReportItem20", _
                          "BRUserReportItem7", _
-                         "BRUserReportItem17"
+                         "BRUserReportItem11"
 
                         ' New Object(1) {} gives two elements, indices 0 and 1, for the "From" and
                         ' "To" controls.
