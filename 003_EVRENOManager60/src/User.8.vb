@@ -70,7 +70,7 @@ Partial Public Class User
                                 Select Case strDisplayName
                                     ' Parameter type 3 stores an empty container name and includes
                                     ' subcontainers.
-                                    Case "BRUserReportItem127"
+                                    Case "BRUserReportItem27"
                                         strContainerName = ""
                                         strIncludeSubContainers = "True"
                                 End Select
@@ -233,7 +233,7 @@ Partial Public Class User
             'In the arkdefault file for each table a set of default fields are defined 
             FillAllFields(e.PrimaryReportID, ListOfDefaultFields)
             ' PrimaryReportID must already be set by InitPrimaryReportInfoForBRItem. If it is
-            ' Nothing, FillAllFields swallows the error and leaves the list Nothing. The UBound
+            ' Nothing, FillAllFields logs the error and leaves the list Nothing. The UBound
             ' below then throws, the error is logged, and no default fields are stored.
             e.DefaultFields = ListOfDefaultFields
             'According to spec there should not be a provision for the user to add default fields.
@@ -286,7 +286,7 @@ Partial Public Class User
         If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(o) Then o = Nothing
 
         Try
-            ' Errors below are swallowed, so o can be left partly filled or holding Nothing
+            ' Errors below are logged, and o can be left partly filled or holding Nothing
             ' entries.
             ReDim o(0 To UBound(e))
 
@@ -295,7 +295,7 @@ Partial Public Class User
                 o(lngCnt) = GetTableName(e(lngCnt))(0)
             Next
         Catch ex As Exception
-
+            EvrenoReporting.ReportDatabaseUtilities.WriteToLog(0, ex.Message, LogSourceName, "FillTableNames")
         End Try
     End Sub
 
@@ -311,14 +311,14 @@ Partial Public Class User
         If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(o) Then o = Nothing
 
         Try
-            ' Errors below are swallowed. The caller then sees o as Nothing or only partly filled.
+            ' Errors below are logged. The caller then sees o as Nothing or only partly filled.
             ReDim o(0 To UBound(e))
             For lngCnt2 = 0 To UBound(e)
                 o(lngCnt2) = GetAllFields(e(lngCnt2), -1)
             Next
 
         Catch ex As Exception
-
+            EvrenoReporting.ReportDatabaseUtilities.WriteToLog(0, ex.Message, LogSourceName, "FillAllFields")
         End Try
     End Sub
 
