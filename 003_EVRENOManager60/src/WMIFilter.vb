@@ -365,9 +365,8 @@ Public Class WMIFilter
             Dim strFields, strFrom, strOrderBy As String
             strFields = Fields(strReportID, iReportType)
             strFrom = From(strReportID, iReportType)
-            ' No report type is passed here, so the query always takes the default ordering
-            ' without the [Domain Name] prefix.
-            strOrderBy = OrderBy(strReportID)
+            ' The report type is passed on, so type 3 orders by [Domain Name] first.
+            strOrderBy = OrderBy(strReportID, iReportType)
             ' An empty query comes back when the report ID is unknown, because both Fields and
             ' From are then empty. For Security a result looks like "Select [Object
             ' Name],...,[Apply To] From [tblWMIFilterSecurity] where [HostName] = ... AND
@@ -470,6 +469,7 @@ Public Class WMIFilter
             ' Cached enumeration rows live in EVRENOEnum.ark, a separate file from the report
             ' database. They are cleared per host and class, so they are enumerated again.
             ReportDatabaseUtilities.Zap("tblADEnum", GetDBFullPath("EVRENOEnum.ark"), "[HostName] =" & ReportDatabaseUtilities.Quotes(strTargetHost) & " and [ClassName] = " & ReportDatabaseUtilities.Quotes(varFilterClassName))
+            blnBoolean = True
         End If
 ErrHandler:
         If Not IsNothing(strTableNames) Then
@@ -682,10 +682,11 @@ ErrHandler1:
         blnBoolean = True
 ErrHandler:
         ' The connection is closed on both the success and the error path. Any failure after the
-        ' file is created returns False, even though the file remains.
+        ' file is created returns False, and the incomplete file is deleted.
         If Not dbEvreno Is Nothing Then
             ReportDatabaseUtilities.CloseConnection(dbEvreno)
         End If
+        If Not blnBoolean Then ReportDatabaseUtilities.DeleteFile(strDBName)
         CheckDB = blnBoolean
         Exit Function
 ErrHandler1:
@@ -701,7 +702,7 @@ ErrHandler1:
         Dim strDomainName As String
         strDomainName = ""
 
-        If IsNothing(Trim(m_DBName)) Then
+        If String.IsNullOrEmpty(Trim(m_DBName)) Then
             'Get Report DB name.
             ReportDatabaseUtilities.GetReportDatabaseName(mHostName, Me.m_ReportType1, strWMIFilterClassName, String.Empty, strDomainName)
             m_DBName = strDomainName
