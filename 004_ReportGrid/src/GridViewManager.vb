@@ -167,6 +167,7 @@ Error_Handler:
         Dim strReportSqlQuery As String
         Dim boolIsSubReport As Boolean
         Dim boolFunctionError As Boolean
+        Dim boolColumnsBuilt As Boolean
 
         Try
             LoadData = False
@@ -180,7 +181,7 @@ Error_Handler:
 
                         If GetInputState() Then Application.DoEvents()
 
-                        If intIndex = 0 Then
+                        If Not boolColumnsBuilt Then
                             boolIsSubReport = False
                         Else
                             boolIsSubReport = True
@@ -203,6 +204,7 @@ Error_Handler:
                             If Not FillGrid(m_objDataGridView, strReportSqlQuery, m_varReportDatabaseNameList(intIndex), boolIsSubReport) Then
                                 boolFunctionError = True
                             End If
+                            boolColumnsBuilt = True
                         End If
                     Next intIndex
 
