@@ -7,7 +7,12 @@ Partial Class MyApplication
 
         ScheduleHelpers.gblnEvalPeriodExpired = False
         ' Index 0 is the executable path, so the task name is the first real argument; starting
-        ' with no argument throws here.
+        ' with no argument ends the application here.
+        If Environment.GetCommandLineArgs().Length < 2 Then
+            Call ScheduleHelpers.WriteToLog(0, "No task name was given on the command line.", "SCHEDULE", "Main", "")
+            e.Cancel = True
+            Exit Sub
+        End If
         ScheduleHelpers.gstrCurrentTaskName = Environment.GetCommandLineArgs(1)
 
         Call ScheduleHelpers.WriteToLog(0, "Schedule Start: " & ScheduleHelpers.gstrCurrentTaskName, "SCHEDULE", "Main", "")
