@@ -192,8 +192,7 @@ Partial Friend Class ReportExportForm
                 MkDir(strAllUsersAppDataADExportFolderName)
                 Err.Clear()
                 strAllUsersAppDataADExportFolderName = strAllUsersAppDataADExportFolderName & _
-                    "\" & DateTime.Now.Year.ToString("00") & "-" & DateTime.Now.Month.ToString("00") & "-" & DateTime.Now.Day.ToString("00") & _
-                    " " & DateTime.Now.Hour.ToString("00") & "." & DateTime.Now.Minute.ToString("00") & "." & DateTime.Now.Second.ToString("00")
+                    "\" & DateTime.Now.ToString("yyyy-MM-dd HH.mm.ss", System.Globalization.CultureInfo.InvariantCulture)
                 MkDir(strAllUsersAppDataADExportFolderName)
                 Err.Clear()
 
@@ -256,9 +255,9 @@ Partial Friend Class ReportExportForm
                                 End If
                             ElseIf varReportTypeEnum = 12 Then              'Terminal services reports
                                 ' This collector ignores the object name and runs every terminal
-                                ' services row of the task, once for each distinct object name
-                                ' read above.
+                                ' services row of the task, so it runs once and the loop ends here.
                                 CollectTerminalServicesReportInfo(varReportTypeEnum, strAllUsersAppDataADExportFolderName, objTaskInfo)
+                                Exit Do
                             End If
                             varRecordset.MoveNext()
                         Loop
@@ -278,7 +277,9 @@ ErrOut:
 
         ' Deletes every .ark working database in the output folder, including the enumeration
         ' file. Exported files in other formats stay.
-        Kill(strAllUsersAppDataADExportFolderName & "\" & "*.ark")
+        If Len(strAllUsersAppDataADExportFolderName) > 0 Then
+            Kill(strAllUsersAppDataADExportFolderName & "\" & "*.ark")
+        End If
         varADObjectClass = Nothing
         ' This is logged on every path, including when no report ran.
         WriteToLog(0, "Schedule End: " & gstrCurrentTaskName, "SCHEDULE", "CollectAllScheduledReports", "")
@@ -668,10 +669,6 @@ ErrOut:
                         varBuiltinSecurityReports.ConnectAsPassword = ""
                     End If
 
-                    varBuiltinSecurityReports.ConnectAsUser = String.Empty
-                    ''SET PASSWORD OF CONNECT AS PROPERTY
-                    varBuiltinSecurityReports.ConnectAsPassword = String.Empty
-
                     blnDataCollected = False
 
                     strReportQuery = String.Empty
@@ -693,8 +690,8 @@ ErrOut:
 
                     ' The path array is copied into a List(Of String) for ExportReportDetailsEx,
                     ' which exports each database with the same query.
+                    lstData = New List(Of String)
                     If varDatabasePathList IsNot Nothing Then
-                        lstData = New List(Of String)
                         For Each strDatabasePath As String In varDatabasePathList
                             lstData.Add(strDatabasePath)
                         Next
@@ -903,8 +900,14 @@ ErrOut:
             WriteToLog(Err.Number, ex.Message, "SCHEDULE", "SetBuiltinSecurityDetails", "")
 
         Finally
-            ' Only the references are dropped here; the recordset and connection are closed on the
-            ' normal path above.
+            ' The recordset and connection are closed here on every path, then the references are
+            ' dropped.
+            If varRecordset IsNot Nothing Then
+                CloseRecordset(varRecordset, True)
+            End If
+            If varConnection IsNot Nothing Then
+                CloseConnection(varConnection)
+            End If
             varConnection = Nothing
             varRecordset = Nothing
         End Try
