@@ -368,7 +368,10 @@ Partial Module ScheduleHelpers
 
          Err.Clear()
          If OpenRecordSet(objRecordSet, strQuery, objConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient) Then
-            Grd.DataSource = objRecordSet
+            Dim objTable As New DataTable()
+            Dim objAdapter As New OleDb.OleDbDataAdapter()
+            objAdapter.Fill(objTable, objRecordSet)
+            Grd.DataSource = objTable
             CloseRecordset(objRecordSet)
          End If
          CloseConnection(objConnection)
@@ -628,6 +631,7 @@ L1:
 
                      If Not ISEmpty(Trim(strReportID)) Then
                         strTmpDatabaseName = strHostName & "-" & strObjectClassName & "-" & strReportID & ".ark"
+                        blnReturnValue = True
                      Else
                         WriteToLog(-1, "Builtin security report name is empty", MODULE_NAME, "GetReportDatabaseName")
                      End If
@@ -657,6 +661,7 @@ L1:
 
                   If Not ISEmpty(Trim(strReportID)) Then
                      strTmpDatabaseName = strHostName & "-" & strObjectClassName & "-" & strReportID & ".ark"
+                     blnReturnValue = True
                   Else
                      WriteToLog(-1, "permissions report name is empty", MODULE_NAME, "GetReportDatabaseName")
                   End If
@@ -821,6 +826,7 @@ L1:
       With Grid
          ' A grid with no rows returns before the window is locked, so no unlock is needed.
          If .RowCount = 0 Then
+            g.Dispose()
             Exit Sub
          End If
 
@@ -834,6 +840,7 @@ L1:
 
          LockWindowUpdate(0)
          Cursor.Current = Cursors.Default
+         g.Dispose()
 
       End With
 

@@ -65,6 +65,29 @@ Namespace Global.System.Data.OleDb
             m_Connection = selectConnection
         End Sub
 
+        Public Sub New()
+        End Sub
+
+        ' Fills the table from an ADO recordset (the ADO stand-in's): a column for each field and a
+        ' row for each record from the current one to the end.
+        Public Function Fill(ByVal dataTable As DataTable, ByVal adodbRecordSet As Object) As Integer
+            Dim rs As Global.ADODB.Recordset = DirectCast(adodbRecordSet, Global.ADODB.Recordset)
+            For Each fld As Global.ADODB.Field In rs.Fields
+                If Not dataTable.Columns.Contains(fld.Name) Then dataTable.Columns.Add(fld.Name, GetType(Object))
+            Next
+            Dim intRows As Integer = 0
+            Do While Not rs.EOF
+                Dim dr As DataRow = dataTable.NewRow()
+                For Each fld As Global.ADODB.Field In rs.Fields
+                    dr(fld.Name) = If(fld.Value, DBNull.Value)
+                Next
+                dataTable.Rows.Add(dr)
+                intRows += 1
+                rs.MoveNext()
+            Loop
+            Return intRows
+        End Function
+
         ' Like a data adapter, it opens a closed connection for the fill and closes it again.
         Public Function Fill(ByVal dataSet As DataSet, ByVal srcTable As String) As Integer
             Dim blnOpened As Boolean = (m_Connection.State = ConnectionState.Closed)
