@@ -128,7 +128,7 @@ Friend Class CleanupProcessView
             Me.CleanTaskEntries()
          End If
       Catch ex As Exception
-         Throw New ApplicationException("Could not complete the cleanup process", ex)
+         ErrorLog.ActiveErrorLogWriter.WriteToLog("CleanupProcessView", "DoCleanup", "Could not complete the cleanup process: " & ex.Message)
       Finally
          ' Finish is re-enabled and the callback is called in Finally, so the workflow is notified
          ' whether or not the cleanup threw.
@@ -190,6 +190,10 @@ Friend Class CleanupProcessView
                   Next
                End If
             End If
+         ElseIf File.Exists(strSchedulerDB) Then
+            ' A missing database holds no tasks; one that exists but cannot be opened is a failure.
+            StatusOfCleanup = False
+            ErrorLog.ActiveErrorLogWriter.WriteToLog("TaskCleaner.Startup", "CleanScheduledTasks", "Could not open the scheduler database " & strSchedulerDB)
          End If
       Catch ex As Exception
          StatusOfCleanup = False
@@ -302,6 +306,10 @@ Friend Class CleanupProcessView
    Public Event ProcessStatusUpdate(ByVal sender As Object, ByVal e As ProcessStatusUpdateEventArgs) Implements IProcessStatusUpdatable.ProcessStatusUpdate
 
    Private Sub UpdateStatus(ByVal sender As Object, ByVal e As ProcessStatusUpdateEventArgs) Handles updatableObject.ProcessStatusUpdate
+      If Me.InvokeRequired Then
+         Me.Invoke(New Action(Of Object, ProcessStatusUpdateEventArgs)(AddressOf UpdateStatus), sender, e)
+         Return
+      End If
       Me.CleanupProcessLabel.Text = e.StatusText
       Me.CleanupProcessLabel.Refresh()
       ' With the Marquee style set in the designer, the bar animates whatever Value is.
