@@ -78,7 +78,7 @@ ExitHere:
 			CloseConnection(objConnection)
         End If
 
-        If Not objConnection Is Nothing Then
+        If Not objRS Is Nothing Then
             CloseRecordset(objRS)
         End If
 
