@@ -222,6 +222,7 @@ Namespace EvreVik
             ' the current-criteria fields, not from the form.
             pFrm.RptFilterCriteriaObject = Me
             pFrm.ShowDialog()
+            pFrm.Dispose()
             pFrm = Nothing
 
             If (mlDialogResult = ReportFilterCriteriaDialogResultEnum.rfcDialogResultOK) Then
