@@ -198,10 +198,10 @@ Public Class CustomCSVExport
 
     ''' <summary>
     ''' Wraps the value in double quotes, e.g. abc becomes "abc". Double quotes inside the value are
-    ''' written as they are.
+    ''' doubled.
     ''' </summary>
     Public Function DblQuotes(ByVal data As Object) As String
-        Dim result As String = """" & data.ToString & """"
+        Dim result As String = """" & Replace(data.ToString, """", """""") & """"
         Return result
     End Function
 
@@ -349,6 +349,7 @@ Public Class CustomCSVExport
             ' Errors are logged and not rethrown, so the caller gets no signal that rows were
             ' lost.
             WriteToLog(Err.Number, Err.Description, strsource, "AppendDataReaderforSQL")
+            If CSVWriter IsNot Nothing Then CSVWriter.Close()
         End Try
     End Sub
 
@@ -478,6 +479,7 @@ Public Class CustomCSVExport
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, strsource, "AppendDataReaderforMDB")
+            If CSVWriter IsNot Nothing Then CSVWriter.Close()
         End Try
     End Sub
 
@@ -531,7 +533,7 @@ Public Class CustomCSVExport
 
                     RptHeaderValue = String.Empty
                     ReportHeaders.TryGetValue(RptHeaderKey, RptHeaderValue)
-                    .WriteLine(DblQuotes(RptHeaderKey) & "," & DblQuotes(RptHeaderValue))
+                    .WriteLine(RptHeaderKey & "," & RptHeaderValue)
 
                 Next
 
@@ -598,14 +600,13 @@ Public Class CustomCSVExport
                         For i = 0 To grd.Columns.Count - 1
                             ' Fill the Line builder with row
                             If grd.Columns.Count >= 1 Then
-                                ' A cell whose Value is Nothing throws here, and the catch ends
-                                ' the whole call.
-                                If rw.Cells(i).Value.ToString().Contains(vbCrLf) Then
+                                ' A cell whose Value is Nothing is written as an empty field.
+                                If Convert.ToString(rw.Cells(i).Value).Contains(vbCrLf) Then
                                     cellValue = String.Empty
-                                    cellValue = rw.Cells(i).Value.ToString().Replace(vbCrLf, " ")
+                                    cellValue = Convert.ToString(rw.Cells(i).Value).Replace(vbCrLf, " ")
                                     lineBuilder.Append(DblQuotes(cellValue)).Append(",")
                                 Else
-                                    lineBuilder.Append(DblQuotes(rw.Cells(i).Value.ToString())).Append(",")
+                                    lineBuilder.Append(DblQuotes(Convert.ToString(rw.Cells(i).Value))).Append(",")
                                 End If
                             End If
                         Next
@@ -646,6 +647,7 @@ Public Class CustomCSVExport
 
         Catch ex As Exception
             WriteToLog(Err.Number, Err.Description, strsource, "AppendDataFromGridView")
+            If CSVWriter IsNot Nothing Then CSVWriter.Close()
         End Try
     End Sub
 
