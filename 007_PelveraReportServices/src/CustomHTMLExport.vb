@@ -29,6 +29,7 @@ Public Class CustomHTMLExport
     Private Property DataAvailable() As Boolean
     Private Property IsReportInitialized() As Boolean
     Private Property IsRecordSetAdded() As Boolean
+    Private Property IsCommentsColumnAdded() As Boolean
     ''' <summary>
     ''' Counts rows across every Append call on this instance, not per call. StartReportProcessing
     ''' does not reset it.
@@ -95,9 +96,11 @@ Public Class CustomHTMLExport
                     If IsHighlightNeeded = True And ItemstoHighlightwithColor Is Nothing Then
                         HTMLWriter.WriteLine("  <Th>Highlight Comments </Th>")
                         IsHighlightCommentsNeeded = True
+                        IsCommentsColumnAdded = True
                     End If
                     HTMLWriter.WriteLine("    </Tr>")
                 End If
+                IsHighlightCommentsNeeded = IsCommentsColumnAdded
                 ' The key order fixed here decides which colour wins when a value matches more
                 ' than one key: the first matching key is used.
                 If IsHighlightNeeded = True And Not IsNothing(ItemstoHighlightwithColor) Then
@@ -211,6 +214,7 @@ Public Class CustomHTMLExport
             HTMLWriter.Close()
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, sCheckStr, "AppendDataReaderforMDB")
+            If HTMLWriter IsNot Nothing Then HTMLWriter.Close()
         End Try
     End Sub
     ''' <summary>
@@ -233,7 +237,7 @@ Public Class CustomHTMLExport
         highlightcount = False
         Dim IsUserKey As Boolean = False
         Dim modifycount As Integer = 0
-        IsHighlightCommentsNeeded = True
+        IsHighlightCommentsNeeded = IsCommentsColumnAdded
         Try
             HTMLWriter = New StreamWriter(Me.InputFileName, True)
             With HTMLWriter
@@ -247,6 +251,7 @@ Public Class CustomHTMLExport
                     If IsHighlightNeeded = True And ItemstoHighlightwithColor Is Nothing Then
                         HTMLWriter.WriteLine("  <Th>Highlight Comments </Th>")
                         IsHighlightCommentsNeeded = True
+                        IsCommentsColumnAdded = True
                     End If
                     HTMLWriter.WriteLine("    </Tr>")
 
@@ -346,6 +351,7 @@ Public Class CustomHTMLExport
             HTMLWriter.Close()
         Catch ex As Exception
             mGlob.WriteToLog(Err.Number, Err.Description, sCheckStr, "AppendDataReaderforSql")
+            If HTMLWriter IsNot Nothing Then HTMLWriter.Close()
         End Try
     End Sub
     ''' <summary>
