@@ -160,6 +160,10 @@ Public Class ReportComparer
             If ObjReportSettings Is Nothing = False Then
                 objProcessingDlg = Nothing
             End If
+            If objSQLConn Is Nothing = False Then
+                objSQLConn.Close()
+                objSQLConn.Dispose()
+            End If
         End Try
     End Sub
     ''' <summary>
