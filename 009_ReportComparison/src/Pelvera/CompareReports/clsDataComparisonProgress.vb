@@ -126,6 +126,7 @@ Public Class clsDataComparisonProgress
                 mvarblnShowDialog = True
             Else
                 objProgressDlg.Close()
+                objProgressDlg.Dispose()
                 objProgressDlg = New ReportComparison.ProgressForm
             End If
             ' Links the form back to this object before it is shown.
