@@ -285,10 +285,9 @@ Public Module mGlob
                     ' ExecuteScalar gives Nothing when no row matches, and only the first row is
                     ' read. sys.tables covers every schema in the current database.
                     If Not String.IsNullOrEmpty(TblName) Then
-                        ' CompareTo is case-sensitive even when the server collation is not. For
-                        ' example, asking for "orders" when the table is "Orders" finds the row
-                        ' but still returns False.
-                        If tableName.CompareTo(TblName) = 0 Then DoesTableExistsInDatabase = True
+                        ' The comparison ignores case, so a row found under a case-insensitive
+                        ' collation, such as "Orders" for "orders", returns True.
+                        If String.Compare(tableName, CStr(TblName), StringComparison.OrdinalIgnoreCase) = 0 Then DoesTableExistsInDatabase = True
                     End If
                 End If
             End If
