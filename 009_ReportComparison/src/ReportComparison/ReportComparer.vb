@@ -159,12 +159,14 @@ Namespace ReportComparison
 						End If
 						' Only these types produce a column, and any other type is left out, so
 						' the created table then has fewer columns than the DataTable. Double and
-						' Decimal map to BigInt. Tables that already exist are reused as they are,
+						' Decimal map to float. Tables that already exist are reused as they are,
 						' without a check of their layout.
 						If Column.DataType.Name = "String" Then
 							strFields = String.Concat(strFields, ",[", QuoteSqlName(Column.ColumnName), "]", " nvarchar(max)")
-						ElseIf Column.DataType.Name = "Int32" Or Column.DataType.Name = "Int64" Or Column.DataType.Name = "Double" Or Column.DataType.Name = "Decimal" Then
+						ElseIf Column.DataType.Name = "Int32" Or Column.DataType.Name = "Int64" Then
 							strFields = String.Concat(strFields, ",[", QuoteSqlName(Column.ColumnName), "]", " BigInt")
+						ElseIf Column.DataType.Name = "Double" Or Column.DataType.Name = "Decimal" Then
+							strFields = String.Concat(strFields, ",[", QuoteSqlName(Column.ColumnName), "]", " float")
 						ElseIf Column.DataType.Name = "DateTime" Then
 							strFields = String.Concat(strFields, ",[", QuoteSqlName(Column.ColumnName), "]", " nvarChar(max)")
 						End If
@@ -239,9 +241,9 @@ Namespace ReportComparison
 						' Builds one DISTINCT list per column, CTemp0 for column 0 and so on. Each
 						' NOT IN below then reads the list with the same number, so the numbers
 						' must follow the column order of dSourceTable.
-						strTempSQLQuery = String.Format("SELECT DISTINCT [{0}] INTO CTemp{1} FROM [{2}] ;", QuoteSqlName(dSourceTable.Columns(tc).ColumnName), tc, strTargetTable)
+						strTempSQLQuery = String.Format("SELECT DISTINCT [{0}] INTO CTemp{1} FROM [{2}] WHERE [{0}] IS NOT NULL ;", QuoteSqlName(dSourceTable.Columns(tc).ColumnName), tc, strTargetTable)
 					Else
-						strTempSQLQuery = String.Concat(strTempSQLQuery, String.Format("SELECT DISTINCT [{0}] INTO CTemp{1} FROM [{2}] ;", QuoteSqlName(dSourceTable.Columns(tc).ColumnName), tc, strTargetTable))
+						strTempSQLQuery = String.Concat(strTempSQLQuery, String.Format("SELECT DISTINCT [{0}] INTO CTemp{1} FROM [{2}] WHERE [{0}] IS NOT NULL ;", QuoteSqlName(dSourceTable.Columns(tc).ColumnName), tc, strTargetTable))
 					End If
 				Next
 
@@ -272,18 +274,18 @@ Namespace ReportComparison
 				Else
 					For Each Column As DataColumn In dSourceTable.Columns
 						If String.IsNullOrEmpty(strSelectQuery) Then
-							strSelectQuery = String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", QuoteSqlName(Column.ColumnName), strTargetTable)
+							strSelectQuery = String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", QuoteSqlName(Column.ColumnName), strTargetTable)
 							Continue For
 						End If
 
 						If (String.Compare(Column.ColumnName, "Description", True, System.Globalization.CultureInfo.InvariantCulture) = 0) Then
-							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", QuoteSqlName(Column.ColumnName), strTargetTable)
+							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", QuoteSqlName(Column.ColumnName), strTargetTable)
 						ElseIf Column.ColumnName.StartsWith("Group") Then
-							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", QuoteSqlName(Column.ColumnName), strTargetTable)
+							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", QuoteSqlName(Column.ColumnName), strTargetTable)
 						ElseIf Column.DataType.Name = "Int32" Or Column.DataType.Name = "Int64" Or Column.DataType.Name = "Double" Then
-							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", QuoteSqlName(Column.ColumnName), strTargetTable)
+							strSelectQuery = strSelectQuery & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", QuoteSqlName(Column.ColumnName), strTargetTable)
 						Else
-							strSelectQuery = strSelectQuery & Space(1) & "OR" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", QuoteSqlName(Column.ColumnName), strTargetTable)
+							strSelectQuery = strSelectQuery & Space(1) & "OR" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", QuoteSqlName(Column.ColumnName), strTargetTable)
 						End If
 					Next
 				End If
@@ -787,17 +789,17 @@ Namespace ReportComparison
 							Continue For
 						End If
 						If String.IsNullOrEmpty(whereStmnt) Then
-							whereStmnt = String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", Column.ColumnName, strTargetTable)
+							whereStmnt = String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", Column.ColumnName, strTargetTable)
 							Continue For
 						End If
 						If (String.Compare(Column.ColumnName, "Description", True, System.Globalization.CultureInfo.InvariantCulture) = 0) Then
-							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", Column.ColumnName, strTargetTable)
+							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", Column.ColumnName, strTargetTable)
 						ElseIf Column.ColumnName.StartsWith("Group") Then
-							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", Column.ColumnName, strTargetTable)
+							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", Column.ColumnName, strTargetTable)
 						ElseIf Column.DataType.Name = "Int32" Or Column.DataType.Name = "Int64" Or Column.DataType.Name = "Double" Then
-							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", Column.ColumnName, strTargetTable)
+							whereStmnt = whereStmnt & Space(1) & "AND" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", Column.ColumnName, strTargetTable)
 						Else
-							whereStmnt = whereStmnt & Space(1) & "OR" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}])", Column.ColumnName, strTargetTable)
+							whereStmnt = whereStmnt & Space(1) & "OR" & Space(1) & String.Format("[{0}] NOT IN (Select [{0}] FROM [{1}] WHERE [{0}] IS NOT NULL)", Column.ColumnName, strTargetTable)
 						End If
 					Next
 
@@ -1134,8 +1136,8 @@ Namespace ReportComparison
 					Dim strHeader As String = String.Join(",", columnNames)
 					lstLines.Add(strHeader)
 					rowValues = dChangeTable.AsEnumerable().Select(Function(row) String.Join("|", row.ItemArray))
-					For Each strRow As String In rowValues
-						Dim fields() As String = strRow.Split("|"c).ToArray()
+					For Each dRow As DataRow In dChangeTable.Rows
+						Dim fields() As String = dRow.ItemArray.Select(Function(v) v.ToString()).ToArray()
 						strLine = ""
 						For Each strField As String In fields
 							' Line feeds are removed and double quotes become single quotes so a
@@ -1144,11 +1146,10 @@ Namespace ReportComparison
 							strField = strField.Replace(vbLf, "")
 							strField = strField.Replace("""", "'")
 							strField = strField.Replace("^^", ",")
-							' A field holding a comma is wrapped in double quotes, except when it
-							' is the first field of a line.
+							' A field holding a comma is wrapped in double quotes.
 							If strField.Contains(",") Then
 								If String.IsNullOrEmpty(strLine) Then
-									strLine = strField
+									strLine = """" & strField & """"
 								Else
 									strLine = strLine & ",""" & strField & """"
 								End If
@@ -1180,6 +1181,7 @@ Namespace ReportComparison
 				End If
 				Return Nothing
 			Catch ex As Exception
+				exceptionEvent.Invoke(ex.Message)
 				mGlob.WriteToLog(strFuncName, "UpdateOverAllChangeTable", ex.Message, 0)
 			Finally
 				If lstLines IsNot Nothing Then
