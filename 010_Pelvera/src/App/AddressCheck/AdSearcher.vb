@@ -110,12 +110,17 @@ Namespace App.AddressCheck
         ''' case, even after a stop or an error.
         ''' </summary>
         Public Sub StartSearch()
-            On Error Resume Next
-            doSearch(RootPath, FilterString)
-            ' The second path uses its own filter, AdditionalAdsPathFilter, and is skipped once
-            ' ISThreadStoped is True.
-            If Not String.IsNullOrEmpty(AdditionalAdsPath) And ISThreadStoped = False Then doSearch(AdditionalAdsPath, AdditionalAdsPathFilter)
-            RaiseEvent SearchCompleted()
+            Try
+                doSearch(RootPath, FilterString)
+                ' The second path uses its own filter, AdditionalAdsPathFilter, and is skipped once
+                ' ISThreadStoped is True.
+                If Not String.IsNullOrEmpty(AdditionalAdsPath) And ISThreadStoped = False Then doSearch(AdditionalAdsPath, AdditionalAdsPathFilter)
+                RaiseEvent SearchCompleted()
+            Catch ex As Exception
+                ' The search runs on a thread of its own, so an error is logged rather than thrown
+                ' out of the thread.
+                DirectoryServicesHelper.WriteToLogFile("AdSearcher", "StartSearch", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0L)
+            End Try
         End Sub
         ''' <summary>
         ''' m_RootPath is the parameter here and hides the field of the same name, so one routine
@@ -123,9 +128,11 @@ Namespace App.AddressCheck
         ''' </summary>
         Private Sub doSearch(ByVal m_RootPath As String, ByVal aFilter As String)
 
-            ' Errors are skipped statement by statement and never reach StartSearch.
-            On Error Resume Next
+            ' An error ends this path's search and is logged; StartSearch goes on.
             Dim m_DirectoryEntry As New DirectoryEntry(m_RootPath)
+            Dim m_DirSearcher As DirectorySearcher = Nothing
+            Dim m_Results As SearchResultCollection = Nothing
+            Try
 
 
             ' Credentials are set only when IntegratedAuthentication is True. Otherwise the entry
@@ -136,12 +143,12 @@ Namespace App.AddressCheck
                 m_DirectoryEntry.Password = Password
 
             End If
-            Dim m_DirSearcher As New DirectorySearcher(m_DirectoryEntry)
+            m_DirSearcher = New DirectorySearcher(m_DirectoryEntry)
             m_DirSearcher.PropertiesToLoad.AddRange(Me.PropertiesToLoad)
             ' A PageSize of 0 turns paging off, so the server's size limit caps the results.
             m_DirSearcher.PageSize = Me.PageSize
             m_DirSearcher.Filter = aFilter
-            Dim m_Results As SearchResultCollection = m_DirSearcher.FindAll()
+            m_Results = m_DirSearcher.FindAll()
             Dim m_ResultsEnumurator As IEnumerator = m_Results.GetEnumerator()
 
             Do While (m_ResultsEnumurator.MoveNext())
@@ -154,6 +161,13 @@ Namespace App.AddressCheck
                 End If
             Loop
             If TypeOf m_ResultsEnumurator Is IDisposable Then CType(m_ResultsEnumurator, IDisposable).Dispose()
+            Catch ex As Exception
+                DirectoryServicesHelper.WriteToLogFile("AdSearcher", "doSearch", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0L)
+            Finally
+                If m_Results IsNot Nothing Then m_Results.Dispose()
+                If m_DirSearcher IsNot Nothing Then m_DirSearcher.Dispose()
+                m_DirectoryEntry.Dispose()
+            End Try
 
         End Sub
     End Class
