@@ -180,6 +180,7 @@ Friend Class CheckNamesDialog
                 objFrmProperties.DisplayName = Me.SuggestionTree.SelectedNode.Name
                 objFrmProperties.EMail = CType(Me.SuggestionTree.SelectedNode.Tag, String)
                 objFrmProperties.ShowDialog()
+                objFrmProperties.Dispose()
                 objFrmProperties = Nothing
             End If
 
