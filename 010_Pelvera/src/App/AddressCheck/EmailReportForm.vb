@@ -274,7 +274,7 @@ Partial Class EmailReportForm
         Dim addresses() As String = New String() {}
         Try
             If Not String.IsNullOrEmpty(txtToAddress.Text.Trim) Then
-                addresses = txtToAddress.Text.Split(";"c)
+                addresses = txtToAddress.Text.Trim().TrimEnd(";"c).Split(";"c)
                 For IntCount = 0 To addresses.GetUpperBound(0)
                     If Not String.IsNullOrEmpty(addresses(IntCount)) Then
                         If addresses(IntCount).Contains("@") Then
@@ -373,10 +373,10 @@ Partial Class EmailReportForm
         Dim userCommonName As String = String.Empty
         Dim LDAPDomain As String = String.Empty
         Dim DNSDomain As String = String.Empty
+        Dim oADEntry As DirectoryEntry = Nothing
+        Dim ouUserSearch As DirectorySearcher = Nothing
+        Dim ouUserResults As SearchResultCollection = Nothing
         Try
-            Dim oADEntry As DirectoryEntry = Nothing
-            Dim ouUserSearch As DirectorySearcher = Nothing
-            Dim ouUserResults As SearchResultCollection
             Dim ouResult As SearchResult
             LDAPDomain = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If Not String.IsNullOrEmpty(LDAPDomain) Then
@@ -397,6 +397,9 @@ Partial Class EmailReportForm
             DirectoryServicesHelper.WriteToLogFile("E_MailWindow", "CurrentlyLoggedonUserName", ex.Message, logFileName, 0)
             userCommonName = String.Empty
         Finally
+            If ouUserResults IsNot Nothing Then ouUserResults.Dispose()
+            If ouUserSearch IsNot Nothing Then ouUserSearch.Dispose()
+            If oADEntry IsNot Nothing Then oADEntry.Dispose()
             CurrentlyLoggedonUserName = userCommonName
         End Try
     End Function
