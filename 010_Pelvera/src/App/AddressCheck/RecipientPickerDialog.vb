@@ -17,7 +17,7 @@ Namespace App.AddressCheck
         ''' it.
         ''' </summary>
         Private m_alFoundRecipients As Collection(Of RecipientSelectionInfo)
-        Private m_strLogFileName As String
+        Private m_strLogFileName As String = DirectoryServicesHelper.gErrorLogFileName
         Private m_blnFormIsLanding As Boolean
         Private m_strServerNameWithPortNo As String
         Private m_strOrganizationName As String
@@ -244,15 +244,18 @@ Namespace App.AddressCheck
                         strADsPath = String.Concat("LDAP://", m_strServerNameWithPortNo, "/", "rootDSE")
                         blnEnumerationResult = DirectoryServicesHelper.OpenDirectoryEntryObject(strADsPath, m_strUserName, m_strPassword, AuthenticationTypes.Secure, objDirecoryEntry)
                         If blnEnumerationResult Then
-                            ' Get the DefaultNamingContext from rootDSE
-                            strDefaultNamingContext = objDirecoryEntry.Properties("defaultNamingContext")(0).ToString
+                            Try
+                                ' Get the DefaultNamingContext from rootDSE
+                                strDefaultNamingContext = objDirecoryEntry.Properties("defaultNamingContext")(0).ToString
+                            Finally
+                                'Close ADSI parent entry
+                                objDirecoryEntry.Close()
+                                objDirecoryEntry = Nothing
+                            End Try
                             If Not String.IsNullOrEmpty(strDefaultNamingContext) Then
                                 ' Build the ADsPath
                                 ' LDAP://<Server Name or IP Address>/<Default Naming Context>
                                 strADsPath = String.Concat("LDAP://", m_strServerNameWithPortNo, "/", strDefaultNamingContext)
-                                'Close ADSI parent entry
-                                objDirecoryEntry.Close()
-                                objDirecoryEntry = Nothing
                                 With bkgSearch
                                     .RootPath = strADsPath
                                     .FilterString = strFilter
@@ -284,9 +287,11 @@ Namespace App.AddressCheck
                     End If
                 End If
             Catch ex As Exception
-                ' Any failure while building the filter or binding is only logged; no message is
-                ' shown to the user.
+                ' Any failure while building the filter or binding is logged, shown to the user,
+                ' and the search controls are restored.
                 DirectoryServicesHelper.WriteToLogFile("BrowseForReceipientsDialog", "EnumerateRecipients", ex.Message, m_strLogFileName, 0L)
+                SetSearchControlsEnable(True)
+                MessageBox.Show(ex.Message, "Recipient Picker", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Finally
             End Try
         End Sub
@@ -486,7 +491,7 @@ Namespace App.AddressCheck
             If Not String.IsNullOrEmpty(SearchTextBox.Text) Then
                 ' The search text becomes a prefix match, for example "smi" gives "(cn=smi*)".
                 ' Whitespace-only text passes the check and trims to "(cn=*)".
-                strSearch = "(" & "cn=" & SearchTextBox.Text.Trim & "*" & ")"
+                strSearch = "(" & "cn=" & EscapeLdapFilterValue(SearchTextBox.Text.Trim) & "*" & ")"
                 Me.ProgressBar.Visible = True
             End If
             EnumerateRecipients(strSearch)
@@ -532,6 +537,26 @@ Namespace App.AddressCheck
             'Stoping the thread
             bkgSearch.ISThreadStoped = True
         End Sub
+        Private Function EscapeLdapFilterValue(ByVal strValue As String) As String
+            Dim sbEscaped As New System.Text.StringBuilder
+            For Each chValue As Char In strValue
+                Select Case chValue
+                    Case "\"c
+                        sbEscaped.Append("\5c")
+                    Case "*"c
+                        sbEscaped.Append("\2a")
+                    Case "("c
+                        sbEscaped.Append("\28")
+                    Case ")"c
+                        sbEscaped.Append("\29")
+                    Case ChrW(0)
+                        sbEscaped.Append("\00")
+                    Case Else
+                        sbEscaped.Append(chValue)
+                End Select
+            Next
+            Return sbEscaped.ToString
+        End Function
         ''' <summary>
         ''' Delegate function to add an item to listview
         ''' </summary>
