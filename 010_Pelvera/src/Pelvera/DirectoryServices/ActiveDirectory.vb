@@ -42,14 +42,16 @@ Public Class ActiveDirectory
                 lastPostion = 0
                 For i = 0 To NamesSeperatedByColon.Length - 1
                     tempName = String.Empty
+                    ISDeleteThisList = False
+                    If String.IsNullOrEmpty(NamesSeperatedByColon(i).Trim()) Then Continue For
                     If Not IsValidMailSettingsGiven(NamesSeperatedByColon(i)) Then
                         ExchangeObj.ShowCheckNameDialog(NamesSeperatedByColon(i).Trim(), tempName, ISDeleteThisList)
                     Else
                         tempName = NamesSeperatedByColon(i)
                         isSuccess = True
                     End If
-                    ' ISDeleteThisList is passed ByRef and is not cleared before each entry, so
-                    ' the value left by one dialog also applies to the entries that follow.
+                    ' ISDeleteThisList is passed ByRef and is cleared before each entry, so
+                    ' the value left by one dialog does not apply to the entries that follow.
                     If ISDeleteThisList Then
                         AddressTextBox.Select(AddressTextBox.Text.IndexOf(NamesSeperatedByColon(i)), NamesSeperatedByColon(i).Length)
                         lastPostion = AddressTextBox.SelectionStart
@@ -63,7 +65,7 @@ Public Class ActiveDirectory
                             ' name.
                             lastPostion = AddressTextBox.SelectionStart + tempName.Length
                             AddressTextBox.SelectedText = tempName
-                            AddressTextBox.SelectionStart = AddressTextBox.Text.IndexOf(tempName)
+                            AddressTextBox.SelectionStart = lastPostion - tempName.Length
                             AddressTextBox.SelectionLength = tempName.Length
                             AddressTextBox.SelectionColor = SystemColors.WindowText
                             AddressTextBox.SelectionFont = NameFont
@@ -133,7 +135,9 @@ Public Class ActiveDirectory
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "ShowCheckNameDialog", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
         Finally
             ShowCheckNameDialog = isSuccess
+            If ObjDiaplayNames IsNot Nothing Then ObjDiaplayNames.Dispose()
             ObjDiaplayNames = Nothing
+            If objSearchDA IsNot Nothing Then objSearchDA.Dispose()
         End Try
     End Function
 
@@ -175,6 +179,8 @@ Public Class ActiveDirectory
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "SearchNames", ex.Message, ErrorLogFile, 0)
             isSearchSuccess = False
         Finally
+            If directorySearcher IsNot Nothing Then directorySearcher.Dispose()
+            If directoryEntry IsNot Nothing Then directoryEntry.Close()
             directorySearcher = Nothing
             directoryEntry = Nothing
             SearchNames = isSearchSuccess
@@ -201,6 +207,7 @@ Public Class ActiveDirectory
             Else
                 GetAddress = False
             End If
+            SelectRecipients.Dispose()
         Catch ex As Exception
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "ShowBrowseForReceipientsDialog", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
             GetAddress = False
@@ -234,6 +241,7 @@ Public Class ActiveDirectory
             Else
                 GetAddress = False
             End If
+            SelectRecipients.Dispose()
         Catch ex As Exception
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "ShowBrowseForReceipientsDialog", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
             GetAddress = False
@@ -346,6 +354,9 @@ Public Class ActiveDirectory
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "SearchNames", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
             isSuccess = False
         Finally
+            If objSearchDA IsNot Nothing Then objSearchDA.Dispose()
+            If directorySearcher IsNot Nothing Then directorySearcher.Dispose()
+            If directoryEntry IsNot Nothing Then directoryEntry.Close()
             directorySearcher = Nothing
             directoryEntry = Nothing
             objSearchDA = Nothing
@@ -445,6 +456,9 @@ Public Class ActiveDirectory
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "SearchNames", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
             isSuccess = False
         Finally
+            If objSearchDA IsNot Nothing Then objSearchDA.Dispose()
+            If directorySearcher IsNot Nothing Then directorySearcher.Dispose()
+            If directoryEntry IsNot Nothing Then directoryEntry.Close()
             directorySearcher = Nothing
             directoryEntry = Nothing
             objSearchDA = Nothing
@@ -480,6 +494,7 @@ Public Class ActiveDirectory
                 ObjFindNames.ShowDialog()
             End If
 
+            ObjFindNames.Dispose()
             ObjFindNames = Nothing
         Catch ex As Exception
             DirectoryServicesHelper.WriteToLogFile(gStrClassName, "ShowAddressBookDialog", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0)
