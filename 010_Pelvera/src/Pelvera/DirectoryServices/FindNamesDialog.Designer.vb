@@ -84,7 +84,7 @@ Partial Class FindNamesDialog
         Me.FindNamesInLabel.Location = New System.Drawing.Point(2, 15)
         Me.FindNamesInLabel.Name = "lblFindNames"
         Me.FindNamesInLabel.Size = New System.Drawing.Size(77, 13)
-        Me.FindNamesInLabel.TabIndex = 9
+        Me.FindNamesInLabel.TabIndex = 29
         Me.FindNamesInLabel.Text = "Find Na&mes in:"
         Me.FindNamesInLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -94,7 +94,7 @@ Partial Class FindNamesDialog
         Me.DisplayNameLabel.Location = New System.Drawing.Point(7, 47)
         Me.DisplayNameLabel.Name = "lblDisplayName"
         Me.DisplayNameLabel.Size = New System.Drawing.Size(72, 13)
-        Me.DisplayNameLabel.TabIndex = 10
+        Me.DisplayNameLabel.TabIndex = 11
         Me.DisplayNameLabel.Text = "&Display Name"
         Me.DisplayNameLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -114,7 +114,7 @@ Partial Class FindNamesDialog
         Me.TitleLabel.Location = New System.Drawing.Point(52, 106)
         Me.TitleLabel.Name = "lblTitle"
         Me.TitleLabel.Size = New System.Drawing.Size(27, 13)
-        Me.TitleLabel.TabIndex = 14
+        Me.TitleLabel.TabIndex = 15
         Me.TitleLabel.Text = "&Title"
         Me.TitleLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -124,7 +124,7 @@ Partial Class FindNamesDialog
         Me.CompanyLabel.Location = New System.Drawing.Point(28, 131)
         Me.CompanyLabel.Name = "Label7"
         Me.CompanyLabel.Size = New System.Drawing.Size(51, 13)
-        Me.CompanyLabel.TabIndex = 15
+        Me.CompanyLabel.TabIndex = 17
         Me.CompanyLabel.Text = "&Company"
         Me.CompanyLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -134,7 +134,7 @@ Partial Class FindNamesDialog
         Me.OfficeLabel.Location = New System.Drawing.Point(44, 161)
         Me.OfficeLabel.Name = "Label8"
         Me.OfficeLabel.Size = New System.Drawing.Size(35, 13)
-        Me.OfficeLabel.TabIndex = 16
+        Me.OfficeLabel.TabIndex = 19
         Me.OfficeLabel.Text = "&Office"
         Me.OfficeLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -144,7 +144,7 @@ Partial Class FindNamesDialog
         Me.FirstNameLabel.Location = New System.Drawing.Point(266, 77)
         Me.FirstNameLabel.Name = "Label9"
         Me.FirstNameLabel.Size = New System.Drawing.Size(55, 13)
-        Me.FirstNameLabel.TabIndex = 17
+        Me.FirstNameLabel.TabIndex = 21
         Me.FirstNameLabel.Text = "First &name"
         Me.FirstNameLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -154,7 +154,7 @@ Partial Class FindNamesDialog
         Me.AliasLabel.Location = New System.Drawing.Point(292, 104)
         Me.AliasLabel.Name = "Label10"
         Me.AliasLabel.Size = New System.Drawing.Size(29, 13)
-        Me.AliasLabel.TabIndex = 18
+        Me.AliasLabel.TabIndex = 23
         Me.AliasLabel.Text = "&Alias"
         Me.AliasLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -164,7 +164,7 @@ Partial Class FindNamesDialog
         Me.DepartmentLabel.Location = New System.Drawing.Point(260, 129)
         Me.DepartmentLabel.Name = "Label11"
         Me.DepartmentLabel.Size = New System.Drawing.Size(62, 13)
-        Me.DepartmentLabel.TabIndex = 19
+        Me.DepartmentLabel.TabIndex = 25
         Me.DepartmentLabel.Text = "De&partment"
         Me.DepartmentLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -174,7 +174,7 @@ Partial Class FindNamesDialog
         Me.CityLabel.Location = New System.Drawing.Point(297, 155)
         Me.CityLabel.Name = "Label12"
         Me.CityLabel.Size = New System.Drawing.Size(24, 13)
-        Me.CityLabel.TabIndex = 20
+        Me.CityLabel.TabIndex = 27
         Me.CityLabel.Text = "C&ity"
         Me.CityLabel.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
@@ -183,63 +183,63 @@ Partial Class FindNamesDialog
         Me.DisplayNameTextBox.Location = New System.Drawing.Point(82, 44)
         Me.DisplayNameTextBox.Name = "txtDisplayName"
         Me.DisplayNameTextBox.Size = New System.Drawing.Size(406, 20)
-        Me.DisplayNameTextBox.TabIndex = 21
+        Me.DisplayNameTextBox.TabIndex = 12
         '
         'LastNameTextBox
         '
         Me.LastNameTextBox.Location = New System.Drawing.Point(82, 75)
         Me.LastNameTextBox.Name = "txtLastName"
         Me.LastNameTextBox.Size = New System.Drawing.Size(166, 20)
-        Me.LastNameTextBox.TabIndex = 22
+        Me.LastNameTextBox.TabIndex = 14
         '
         'TitleTextBox
         '
         Me.TitleTextBox.Location = New System.Drawing.Point(82, 102)
         Me.TitleTextBox.Name = "txtTitle"
         Me.TitleTextBox.Size = New System.Drawing.Size(166, 20)
-        Me.TitleTextBox.TabIndex = 23
+        Me.TitleTextBox.TabIndex = 16
         '
         'CompanyTextBox
         '
         Me.CompanyTextBox.Location = New System.Drawing.Point(82, 128)
         Me.CompanyTextBox.Name = "txtCompany"
         Me.CompanyTextBox.Size = New System.Drawing.Size(166, 20)
-        Me.CompanyTextBox.TabIndex = 24
+        Me.CompanyTextBox.TabIndex = 18
         '
         'OfficeTextBox
         '
         Me.OfficeTextBox.Location = New System.Drawing.Point(82, 157)
         Me.OfficeTextBox.Name = "txtOffice"
         Me.OfficeTextBox.Size = New System.Drawing.Size(166, 20)
-        Me.OfficeTextBox.TabIndex = 25
+        Me.OfficeTextBox.TabIndex = 20
         '
         'FirstNameTextBox
         '
         Me.FirstNameTextBox.Location = New System.Drawing.Point(324, 74)
         Me.FirstNameTextBox.Name = "txtFirstName"
         Me.FirstNameTextBox.Size = New System.Drawing.Size(164, 20)
-        Me.FirstNameTextBox.TabIndex = 26
+        Me.FirstNameTextBox.TabIndex = 22
         '
         'AliasTextBox
         '
         Me.AliasTextBox.Location = New System.Drawing.Point(324, 100)
         Me.AliasTextBox.Name = "txtAlias"
         Me.AliasTextBox.Size = New System.Drawing.Size(164, 20)
-        Me.AliasTextBox.TabIndex = 27
+        Me.AliasTextBox.TabIndex = 24
         '
         'DepartmentTextBox
         '
         Me.DepartmentTextBox.Location = New System.Drawing.Point(324, 126)
         Me.DepartmentTextBox.Name = "txtDepartment"
         Me.DepartmentTextBox.Size = New System.Drawing.Size(164, 20)
-        Me.DepartmentTextBox.TabIndex = 28
+        Me.DepartmentTextBox.TabIndex = 26
         '
         'CityTextBox
         '
         Me.CityTextBox.Location = New System.Drawing.Point(324, 152)
         Me.CityTextBox.Name = "txtCity"
         Me.CityTextBox.Size = New System.Drawing.Size(164, 20)
-        Me.CityTextBox.TabIndex = 29
+        Me.CityTextBox.TabIndex = 28
         '
         'FindInComboBox
         '
