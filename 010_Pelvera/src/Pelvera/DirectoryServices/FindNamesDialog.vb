@@ -220,7 +220,7 @@ Public Class FindNamesDialog
         Dim isError As Boolean = False
         Dim objDirectoryEntry As DirectoryEntry = Nothing
         Dim objSearch As DirectorySearcher = Nothing
-        Dim objResults As SearchResultCollection
+        Dim objResults As SearchResultCollection = Nothing
         Try
             strDomainName = DirectoryServicesHelper.GetDefalutNamingContext(DirectoryServicesHelper.gServerName)
             If DirectoryServicesHelper.OpenDirectoryEntryObject(strDomainName, String.Empty, String.Empty, AuthenticationTypes.Secure, objDirectoryEntry) Then
@@ -316,6 +316,9 @@ Public Class FindNamesDialog
             ' Errors are only logged. Rows added before the failure stay in the list.
             DirectoryServicesHelper.WriteToLogFile(CLS_NAME, "FindRecipients", ex.Message, DirectoryServicesHelper.gErrorLogFileName, 0L)
         Finally
+            If objResults IsNot Nothing Then objResults.Dispose()
+            If objSearch IsNot Nothing Then objSearch.Dispose()
+            If objDirectoryEntry IsNot Nothing Then objDirectoryEntry.Close()
             objSearch = Nothing
             objDirectoryEntry = Nothing
         End Try
@@ -386,6 +389,7 @@ Public Class FindNamesDialog
                 ' Name holds the mail address stored as the item key in FindRecipients.
                 gpObj.EMail = Me.RecipientsListView.SelectedItems(0).Name
                 gpObj.ShowDialog()
+                gpObj.Dispose()
                 gpObj = Nothing
             End If
 
