@@ -176,13 +176,14 @@ Public Class Mailer
     End Function
 
     ''' <summary>
-    ''' Returns Failure only when the report name is empty or an exception is caught.
+    ''' Returns Failure when the report name, SMTP server or an address is empty, sending fails,
+    ''' or an exception is caught.
     ''' </summary>
     Public Function SendMailInScheduleMode(ByVal SourceDataTable As DataTable, ByVal ToAddress As String, ByVal MailSubject As String, _
                                             ByVal MailBodyText As String, ByVal AttachmentFormat As String, ByVal IsZipNeed As Boolean) As EMailStaus
         Dim AttachmentFilePath As String
         Dim errorDescription As String = String.Empty
-        Dim Status As EMailStaus
+        Dim Status As EMailStaus = EMailStaus.None
         Try
             If Not String.IsNullOrEmpty(Me._SMTPServerName) Then
                 If Not String.IsNullOrEmpty(Me._fromAddress) And Not String.IsNullOrEmpty(ToAddress) Then
@@ -231,6 +232,7 @@ Public Class Mailer
                         If Not String.IsNullOrEmpty(errorDescription) Then
                             DirectoryServicesHelper.WriteToLogFile(errorSource, "SendMailInScheduleMode", errorDescription, ErrorLogFileName, 0)
                         End If
+                        Status = EMailStaus.Failure
                     End If
                     ' The run folder is removed whether or not sending succeeded; an exception
                     ' earlier leaves it on disk.
@@ -239,11 +241,13 @@ Public Class Mailer
                     End If
                 Else
                     DirectoryServicesHelper.WriteToLogFile(errorSource, "SendMailInScheduleMode", "From/To address cannot be empty.", ErrorLogFileName, 0)
+                    Status = EMailStaus.Failure
                 End If
             Else
                 DirectoryServicesHelper.WriteToLogFile(errorSource, "SendMailInScheduleMode", "SMTP server name cannot be empty.", ErrorLogFileName, 0)
+                Status = EMailStaus.Failure
             End If
-            Status = EMailStaus.Success
+            If Status = EMailStaus.None Then Status = EMailStaus.Success
         Catch ex As Exception
             DirectoryServicesHelper.WriteToLogFile(errorSource, "SendMailInScheduleMode", ex.Message, ErrorLogFileName, 0)
             Status = EMailStaus.Failure
