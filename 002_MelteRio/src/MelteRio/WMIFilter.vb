@@ -237,7 +237,11 @@ Err_Handler:
         m_strReportTableName = strReportTableName
 
         If (Len(Trim(m_strUserName)) = 0) = False And (Len(Trim(m_strDomainName)) = 0) = False Then
-            m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
+            If Not m_strUserName.Contains("\") Then
+                m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
+            Else
+                m_strConnectAsUsr = m_strUserName
+            End If
         End If
 
         m_varContainerDNList = varContainerDNList
@@ -245,7 +249,11 @@ Err_Handler:
         m_varContainerEnumLevel = varContainerEnumLevel
 
         If (Len(Trim(m_strUserName)) = 0) = False And (Len(Trim(m_strDomainName)) = 0) = False Then
-            m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
+            If Not m_strUserName.Contains("\") Then
+                m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
+            Else
+                m_strConnectAsUsr = m_strUserName
+            End If
         End If
 
 
@@ -399,7 +407,7 @@ Err_Handler:
                         ' but non-Nothing name still tries. The session is removed only if it was
                         ' opened.
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(m_strDomainName + "\" + m_strUserName), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterSecurity(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -408,7 +416,7 @@ Err_Handler:
 
                     Case strWMIFilterReport4
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(m_strDomainName + "\" + m_strUserName), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterAuditing(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -426,7 +434,7 @@ Err_Handler:
                         ' entries. Each runs inside a session opened the same way as for reports 3
                         ' and 4.
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(m_strDomainName + "\" + m_strUserName), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterSecurity(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -435,7 +443,7 @@ Err_Handler:
 
                     Case 2      'WMI filters
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(m_strDomainName + "\" + m_strUserName), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterAuditing(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -468,8 +476,8 @@ Err_Handler:
             ' written.
             SavePermissionsReportHeaderInfo(m_strErrorFile, m_strDomainName, m_strScanSource, m_strReportName, m_strReportDB)
         End If
-        ' The wait cursor is left set for the caller.
-        Cursor.Current = Cursors.WaitCursor
+        ' The default cursor is restored for the caller.
+        Cursor.Current = Cursors.Default
 
     End Sub
 
@@ -1511,8 +1519,8 @@ Err_Handler:
         Dim blnSaveCreateDeleteRecord As Boolean
         Dim sngTotalAccessMask As Short
 
-        ' These totals grow only when a right is reported from an ACE with no object type. The
-        ' remainder computed later therefore counts only the bits not yet turned into an entry.
+        ' These totals grow only when a right is reported from an ACE with no object type. Later a
+        ' nonzero total tells that some read or write right was reported.
         Dim lngTotalWriteAccessMaskAgg As Integer = 0   'Total aggregated accessmask for all write permissions
         Dim lngTotalCreateDeleteAccessMaskAgg As Integer = 0       'Total aggregated accessmask for all create/delete permissions
 
@@ -1711,14 +1719,11 @@ Err_Handler:
             ' earlier failure cannot pass for a missing key.
             targetDic = dicToCheckExisteceOfSeciurityInfoObjects(objACE.Trustee)
             If Err.Number <> 0 Then
-                ' The remainder is the mask minus the amounts added for rights already reported,
-                ' so only what is left decides the child-object entries. For example, a mask of
-                ' 131093 with aggregates totalling 131092 leaves 1 and adds Create All Child
-                ' Objects. A remainder of 2 adds Delete All Child Objects, 3 adds both, and any
-                ' other value adds nothing. sngTotalAccessMask is a Short, so a remainder outside
-                ' its range raises an overflow; that error is skipped and the variable keeps its
-                ' previous value.
-                sngTotalAccessMask = objACE.AccessMask - (lngTotalWriteAccessMaskAgg + lngTotalCreateDeleteAccessMaskAgg)
+                ' Only the create-child (1) and delete-child (2) bits of the mask decide the
+                ' child-object entries, whatever other bits it holds. For example, a mask of
+                ' 131093 gives 1 and adds Create All Child Objects. 2 adds Delete All Child
+                ' Objects and 3 adds both.
+                sngTotalAccessMask = objACE.AccessMask And (AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If sngTotalAccessMask <> 0 Then
                     'Check for extended rights
                     If IsNothing(objACE.ObjectType) Then
@@ -1766,8 +1771,8 @@ Err_Handler:
                 'In this block, the processing is done for the permission set containing an extended right
                 If IsNothing(objACE.ObjectType) Then
                     ' This trustee has exactly one extended right and the ACE has no object type.
-                    ' Child rights are tested bit by bit here, not by remainder, so other bits in
-                    ' the mask do not stop them from being reported.
+                    ' Child rights are tested bit by bit here, so other bits in the mask do not
+                    ' stop them from being reported.
                     If (objACE.AccessMask And AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                         strPermissionNameToLog = "Create All Child Objects"
                         AddSecurityInfoToCollection( _
@@ -1796,10 +1801,10 @@ Err_Handler:
                     AddSecurityInfoForReadOrWriteGuid(strAceType, objACE, strTrusteeName, strInheritedFrom, listToKeepRecordsOfSeciurityInfoObjects)
                 End If
             ElseIf Err.Number = 0 And targetDic.ExtendedRightCount = 0 Then
-                ' A known trustee with no extended rights uses the same remainder rule as an
+                ' A known trustee with no extended rights uses the same child-bit rule as an
                 ' unknown trustee. Unlike that branch, this one does not require the ACE to lack
                 ' an object type.
-                sngTotalAccessMask = objACE.AccessMask - (lngTotalWriteAccessMaskAgg + lngTotalCreateDeleteAccessMaskAgg)
+                sngTotalAccessMask = objACE.AccessMask And (AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If sngTotalAccessMask <> 0 Then
                     If sngTotalAccessMask = 1 Then
                         strPermissionNameToLog = "Create All Child Objects"
@@ -1842,7 +1847,7 @@ Err_Handler:
             ElseIf Err.Number = 0 And targetDic.ExtendedRightCount > 1 Then
                 ' With more than one extended right for the trustee, an ACE without an object type
                 ' is matched on its whole mask: the create-child right, the delete-child right, or
-                ' 3 map to Create, Delete or both. Any other mask falls to the remainder rule only
+                ' 3 map to Create, Delete or both. Any other mask falls to the child-bit rule only
                 ' if some right above was already reported.
                 Err.Clear()
                 If IsNothing(objACE.ObjectType) Then
@@ -1882,7 +1887,7 @@ Err_Handler:
                                    strInheritedFrom, _
                                    listToKeepRecordsOfSeciurityInfoObjects)
                     ElseIf Not lngTotalWriteAccessMaskAgg = 0 Or Not lngTotalCreateDeleteAccessMaskAgg = 0 Then
-                        sngTotalAccessMask = objACE.AccessMask - (lngTotalWriteAccessMaskAgg + lngTotalCreateDeleteAccessMaskAgg)
+                        sngTotalAccessMask = objACE.AccessMask And (AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                         If sngTotalAccessMask <> 0 Then
                             If sngTotalAccessMask = 1 Then
                                 strPermissionNameToLog = "Create All Child Objects"
