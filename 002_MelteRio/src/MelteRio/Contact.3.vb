@@ -184,6 +184,11 @@ Partial Public Class Contact
                                 If Not fDomainPhonesCol And Not fOtherPagerCol And Not fOtherMobileCol And Not fOtherFaxCol And Not fOtherIpPhoneCol Then
                                     uInd2 = -1
                                 Else
+                                    If IsNothing(avOtherPhone) Then avOtherPhone = New Object() {}
+                                    If IsNothing(avOtherPager) Then avOtherPager = New Object() {}
+                                    If IsNothing(avOtherMobile) Then avOtherMobile = New Object() {}
+                                    If IsNothing(avOtherFax) Then avOtherFax = New Object() {}
+                                    If IsNothing(avOtherIpPhone) Then avOtherIpPhone = New Object() {}
                                     If UBound(avOtherPhone) >= UBound(avOtherPager) And UBound(avOtherPhone) >= UBound(avOtherMobile) And UBound(avOtherPhone) >= UBound(avOtherFax) And UBound(avOtherPhone) >= UBound(avOtherIpPhone) Then
                                         uInd2 = UBound(avOtherPhone)
                                     ElseIf UBound(avOtherPager) >= UBound(avOtherPhone) And UBound(avOtherPager) >= UBound(avOtherMobile) And UBound(avOtherPager) >= UBound(avOtherFax) And UBound(avOtherPager) >= UBound(avOtherIpPhone) Then
