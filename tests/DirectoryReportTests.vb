@@ -220,6 +220,27 @@ Public Class DirectoryReportTests
     End Sub
 
     ''' <summary>
+    ''' Object Reports, Users › Telephones: a user with three other pager numbers and no other home
+    ''' phone gets a row for each of them.
+    ''' </summary>
+    <Fact>
+    Public Sub TelephonesReportListsEveryOtherPagerNumber()
+        Const strAlice As String = "dn: CN=Alice Archer,OU=Sales,DC=corp,DC=test" & vbLf & "changetype: modify" & vbLf
+        RunLdapTool("ldapmodify", strAlice & "add: otherPager" & vbLf & "otherPager: 555-0001" & vbLf & "otherPager: 555-0002" & vbLf & "otherPager: 555-0003" & vbLf & vbLf)
+        Try
+            Using objForm As ADReportsForm = ShowObjectReport("users|corp.test", "UserReport5")
+                Using objClose As Timer = CloseDialogs(New List(Of String))
+                    objForm.CollectData(True)
+                End Using
+                Dim lstRows As List(Of Dictionary(Of String, String)) = GridRows(objForm.grdReportData)
+                Assert.Equal({"555-0001", "555-0002", "555-0003"}, lstRows.Where(Function(r) r("Object Name") = "Alice Archer").Select(Function(r) r("Pager Number (Others)")).OrderBy(Function(t) t))
+            End Using
+        Finally
+            RunLdapTool("ldapmodify", strAlice & "delete: otherPager" & vbLf & vbLf)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Object Reports, Users › General, collected anew (as Refresh does) over 300 more users: Cancel,
     ''' clicked through the X server as the user clicks it (press, a moment, release) while the
     ''' collection processes the users, stops it; the report is left Canceled with fewer rows than
