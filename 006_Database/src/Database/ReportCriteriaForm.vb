@@ -530,7 +530,7 @@ KeyPress_Err:
         Else
             ' The delete-bracket buttons follow the selected condition, or the first one when
             ' nothing is selected.
-            strTextString = IIf(shtSelectedConditionIndex = -1, GetItemString(lstConditions, 0), GetItemString(lstConditions, shtSelectedConditionIndex))
+            strTextString = If(shtSelectedConditionIndex = -1, GetItemString(lstConditions, 0), GetItemString(lstConditions, shtSelectedConditionIndex))
 
             If shtSelectedConditionIndex <= 0 Then
                 tbrFilter.Items("delopen").Enabled = VB.Left(strTextString, 1) = "("
@@ -925,8 +925,8 @@ LoadOperators_Err:
     ''' <summary>
     ''' Tries strCriteriaName with suffix 1, 2, 3 and so on until no row in tblReportFilterCriteria
     ''' has that name. For example, "Sales-criteria-" becomes "Sales-criteria-1", or
-    ''' "Sales-criteria-2" if 1 is taken. If the connection does not open, it returns False and
-    ''' leaves the name as it was.
+    ''' "Sales-criteria-2" if 1 is taken. If the connection or a lookup does not open, it returns
+    ''' False and leaves the name as it was.
     ''' </summary>
     Private Function GetUniqueFilterCriteriaName(ByRef strCriteriaName As String) As Boolean
 
@@ -979,6 +979,10 @@ LoadOperators_Err:
                     End If
 
                     objDatabaseHelper.CloseRecordset(rsExistingCriteriaNameExists, False)
+
+                Else
+
+                    blnFilterNameExists = False
 
                 End If
 
