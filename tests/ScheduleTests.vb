@@ -69,6 +69,19 @@ Public Class ScheduleTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' EVRENOSchedule.exe started without a task name, as a user may start it by hand: it logs that
+    ''' no task name was given and ends normally.
+    ''' </summary>
+    <Fact>
+    Public Sub ScheduleStartedWithoutATaskNameLogsItAndEnds()
+        Using objRun As Process = Process.Start(New ProcessStartInfo("mono", """" & GetType(ReportGrid.ReportExportForm).Assembly.Location & """") With {.UseShellExecute = False})
+            If Not objRun.WaitForExit(60000) Then objRun.Kill()
+            Assert.Equal(0, objRun.ExitCode)
+        End Using
+        Assert.Contains("No task name was given on the command line.", File.ReadAllText(Path.Combine(EVRENOManager60.Support.Common.CurrentPath(""), "EVRENOErrorLog.Log")))
+    End Sub
+
     <Fact>
     Public Sub SavedUserReportTaskIsCollectedAndExportedAsCsv()
         Dim exportPath As String = Path.Combine(Path.GetTempPath(), "schedule-" & Guid.NewGuid().ToString("N"))
