@@ -71,6 +71,26 @@ Public Class SmallPartsTests
         Assert.Equal("([Created] >= #20100601#", parsed)
     End Sub
 
+    ''' <summary>
+    ''' The filter criteria dialog (006, Friend) opened on two stored conditions, as InvokeDialog
+    ''' opens it: once activated its toolbar follows the first one, and Delete on the toolbar
+    ''' removes the selected condition and leaves the other.
+    ''' </summary>
+    <Fact>
+    Public Sub FilterDialogOnStoredConditionsDeletesTheSelectedOneFromItsToolbar()
+        Dim folder As String = NewFolder()
+        Using frm As Form = CType(Activator.CreateInstance(GetType(EvreVik.RptFilterCriteria).Assembly.GetType("Database.ReportCriteriaForm"), True), Form)
+            CallByName(frm, "Initialize", CallType.Method, "", EvreVik.RptFilterCriteria.ReportFilterCriteriaCreationDispositionEnum.rfcDispositionCreateNewFromArray, "Users", New Object() {"Department"}, New Object() {1}, Path.Combine(folder, "error.log"), folder, New Object() {"[Department] = 'Sales'", "AND [Department] = 'IT'"})
+            WindowJobsTests.ShowActivated(frm)
+            Dim tbrFilter As ToolStrip = CallByName(frm, "tbrFilter", CallType.Get)
+            Dim lstConditions As ListBox = CallByName(frm, "lstConditions", CallType.Get)
+            Assert.True(tbrFilter.Items("delete").Enabled)
+            lstConditions.SelectedIndex = 1
+            tbrFilter.Items("delete").PerformClick()
+            Assert.Equal({"[Department] = 'Sales'"}, lstConditions.Items.Cast(Of Object)().Select(Function(o) CStr(o)))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub ScheduledCsvExportWritesTheHeadersAndTheRows()
         Dim folder As String = NewFolder()
