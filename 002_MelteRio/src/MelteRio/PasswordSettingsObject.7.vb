@@ -75,8 +75,8 @@ Namespace MelteRio
 
                 If Not RightDelete Then
                     If (e.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST) Then
-                        ' Bits reported here are added to intDeleteFlag so that the later leftover
-                        ' calculation leaves them out.
+                        ' Bits reported here are added to intDeleteFlag, which later tells that a
+                        ' read right was counted.
                         intDeleteFlag += DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST
                         AccessPermission = "List Contents"
                         DirectoryUtilities.AddSecurityInfoToCollection(AccessControl, AccessPermission, e.Trustee, InheritedAce, Inheritance, o)
@@ -151,7 +151,7 @@ Namespace MelteRio
                 ' one, an exact mask match is needed.
                 If Err.Number <> 0 Then
                     'Object Specific Permissions
-                    RightComboFlag = e.AccessMask - (intDeleteFlag + intWriteFlag)
+                    RightComboFlag = e.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If RightComboFlag Then
                         If IsNothing(e.ObjectType) Then
                             If RightComboFlag = 1 Then
@@ -187,7 +187,7 @@ Namespace MelteRio
                     End If
                 ElseIf Err.Number = 0 And ExtendedRights.ExtendedRightCount = 0 Then
                     'Object Specific Permissions
-                    RightComboFlag = e.AccessMask - (intDeleteFlag + intWriteFlag)
+                    RightComboFlag = e.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If RightComboFlag Then
                         If RightComboFlag = 1 Then
                             AccessPermission = "Create All Child Objects"
@@ -221,7 +221,7 @@ Namespace MelteRio
                             AccessPermission = "Delete All Child Objects"
                             DirectoryUtilities.AddSecurityInfoToCollection(AccessControl, AccessPermission, e.Trustee, InheritedAce, Inheritance, o)
                         ElseIf intDeleteFlag <> 0 Or intWriteFlag <> 0 Then
-                            RightComboFlag = e.AccessMask - (intDeleteFlag + intWriteFlag)
+                            RightComboFlag = e.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                             If RightComboFlag Then
                                 If RightComboFlag = 1 Then
                                     AccessPermission = "Create All Child Objects"
