@@ -61,8 +61,7 @@ Partial Public Class Site
         ElseIf rec.AccessMask <> 0 Then
             If (rec.AccessMask And &H80000000) = &H80000000 Then
                 bHasReadRight = True
-                ' -1 marks the read right as reported, and this value enters the remainder
-                ' arithmetic below.
+                ' -1 marks the read right as reported.
                 iReadRights = -1
                 Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Read", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
             End If
@@ -123,10 +122,9 @@ Partial Public Class Site
             ' above keeps earlier errors from reading as a missing key.
             oTmpRecRights = oRecRights(rec.Trustee)
             If Err.Number <> 0 Then
-                ' The remainder is the mask minus the read and write bits already reported, read
-                ' as 1 = create child, 2 = delete child, 3 = both. For example, a mask of 131095
-                ' with no read right reported gives 131072 + 16 + 4 = 131092 counted, leaving 3.
-                ysNumRecOldRights = rec.AccessMask - (iReadRights + iWriteRights)
+                ' The create and delete child bits of the mask are read as 1 = create child,
+                ' 2 = delete child, 3 = both. For example, a mask of 131095 gives 3.
+                ysNumRecOldRights = rec.AccessMask And (ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If ysNumRecOldRights <> 0 Then
                     If IsNothing(rec.ObjectType) Then
                         If ysNumRecOldRights = 1 Then
@@ -157,7 +155,7 @@ Partial Public Class Site
             ElseIf (Err.Number = 0) And (oTmpRecRights.ExtendedRightCount = 0) Then
                 ' This uses the same remainder decoding as the missing-trustee case, but without
                 ' requiring an absent ObjectType.
-                ysNumRecOldRights = rec.AccessMask - (iReadRights + iWriteRights)
+                ysNumRecOldRights = rec.AccessMask And (ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If ysNumRecOldRights <> 0 Then
                     If ysNumRecOldRights = 1 Then
                         Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Create All Child Objects", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
@@ -184,7 +182,7 @@ Partial Public Class Site
                         ' Suppression de l'etude des cas separés entre ACCESS_DENIED et les autres droits.
                         ' Maintenant, dans tous les cas, on affecte à la variable ysNumRecOldRights la valeur 
                         ' du droit qu'il reste à étudier, et on supprime ceux déjà étudiés
-                        ysNumRecOldRights = (rec.AccessMask - (iReadRights + iWriteRights))
+                        ysNumRecOldRights = rec.AccessMask And (ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or ActiveDirectory.AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                         If ysNumRecOldRights <> 0 Then
                             If ysNumRecOldRights = 1 Then
                                 Call ActiveDirectory.AdHelper.AddSecurityInfoToCollection(sTypeAce, "Create All Child Objects", rec.Trustee, sInherited, sInheritedFrom, oNtSecurityDescriptorDacl)
