@@ -65,7 +65,7 @@ Partial Public Class OrganizationalUnit
                 End If
 
                 ' The individual read rights are listed only when no general Read record was
-                ' added. Each match is also added to RdMask so it is not decoded again below.
+                ' added. Each match is also added to RdMask, which tells below that one was counted.
                 If bolRead = False Then
                     If (objAce.AccessMask And Ds.AccessRights.ADS_RIGHT_ACTRL_DS_LIST) = Ds.AccessRights.ADS_RIGHT_ACTRL_DS_LIST Then
                         RdMask += Ds.AccessRights.ADS_RIGHT_ACTRL_DS_LIST
@@ -98,12 +98,10 @@ Partial Public Class OrganizationalUnit
                 AllMapObject = htAce(CStr(objAce.Trustee))
 
                 If Err.Number <> 0 Then ' Following rights needs to be decoded
-                    ' Strips the read and write rights already reported, leaving create and delete
-                    ' child bits to decode. For example, LIST + READ_PROP + CREATE_CHILD leaves
-                    ' CREATE_CHILD, which gives "Create All Child Objects". ExMask is a Short, so
-                    ' a difference outside its range raises an error that Resume Next passes over,
-                    ' and the assignment does not happen.
-                    ExMask = objAce.AccessMask - (RdMask + WrMask)
+                    ' Keeps only the create and delete child bits to decode. For example, LIST +
+                    ' READ_PROP + CREATE_CHILD leaves CREATE_CHILD, which gives "Create All Child
+                    ' Objects".
+                    ExMask = objAce.AccessMask And (Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or Ds.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If ExMask <> 0 Then
                         If IsNothing(objAce.ObjectType) Then
                             If ExMask = Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
@@ -137,7 +135,7 @@ Partial Public Class OrganizationalUnit
                 ElseIf Err.Number = 0 And AllMapObject.ExtendedRightCount = 0 Then
                     ' With no extended rights, the remainder is decoded whether or not the entry
                     ' has an object type.
-                    ExMask = objAce.AccessMask - (RdMask + WrMask)
+                    ExMask = objAce.AccessMask And (Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or Ds.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
 
                     If ExMask <> 0 Then
                         If ExMask = Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
@@ -164,7 +162,7 @@ Partial Public Class OrganizationalUnit
                             ' already counted. Otherwise the whole-mask tests above have covered
                             ' the entry.
                             If Not (RdMask = 0 And WrMask = 0) Then
-                                ExMask = objAce.AccessMask - (RdMask + WrMask)
+                                ExMask = objAce.AccessMask And (Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or Ds.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                                 If ExMask <> 0 Then
                                     If ExMask = Ds.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                                         Call DirectoryUtilities.AddSecurityInfoToCollection(ACEStatus, "Create All Child Objects", objAce.Trustee, AceFlag, AceType, objList)
