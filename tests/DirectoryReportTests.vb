@@ -241,6 +241,32 @@ Public Class DirectoryReportTests
     End Sub
 
     ''' <summary>
+    ''' Object Reports, Password Settings Objects › Links: a group that the PSO still applies to but
+    ''' that the directory no longer holds is named, by its own path, in the error dialog.
+    ''' </summary>
+    <Fact>
+    Public Sub ErrorDialogOfPsoLinksNamesTheLinkedObjectThatIsGone()
+        Dim strPso As String = $"dn: CN=Admins PSO,CN=Password Settings Container,CN=System,DC=corp,DC=test{vbLf}changetype: modify{vbLf}"
+        Dim strLink As String = $"msDS-PSOAppliesTo: CN=Former Admins,CN=Users,DC=corp,DC=test{vbLf}{vbLf}"
+        Dim lstErrors As New List(Of String)
+        RunLdapTool("ldapmodify", strPso & $"add: msDS-PSOAppliesTo{vbLf}" & strLink)
+        Try
+            Using objForm As ADReportsForm = ShowObjectReport("password settings objects|corp.test", "PasswordSettingsReport4", lstErrors)
+                Using objClose As Timer = CloseDialogs(lstErrors)
+                    Dim dtmEnd As Date = Now.AddSeconds(30)
+                    While lstErrors.Count = 0 AndAlso Now < dtmEnd
+                        Application.DoEvents()
+                        Threading.Thread.Sleep(50)
+                    End While
+                End Using
+            End Using
+        Finally
+            RunLdapTool("ldapmodify", strPso & $"delete: msDS-PSOAppliesTo{vbLf}" & strLink)
+        End Try
+        Assert.Contains(lstErrors, Function(e) e.IndexOf("|Bind to: LDAP://" & Server & "/CN=Former Admins,", StringComparison.OrdinalIgnoreCase) >= 0)
+    End Sub
+
+    ''' <summary>
     ''' Object Reports, Users › General, collected anew (as Refresh does) over 300 more users: Cancel,
     ''' clicked through the X server as the user clicks it (press, a moment, release) while the
     ''' collection processes the users, stops it; the report is left Canceled with fewer rows than
