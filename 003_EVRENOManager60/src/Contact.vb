@@ -308,7 +308,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 			
 			strFields = ""
 			vntall = GetAllFields(strReportID)
-			If Not IsNothing(vntall) Then
+			If IsArray(vntall) Then
 				iUBound = UBound(vntall)
 				For iIndex = 0 To iUBound
 					strFields = strFields & "[" & vntall(iIndex) & "]"
