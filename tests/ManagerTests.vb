@@ -77,6 +77,18 @@ Public Class ManagerTests
         Assert.DoesNotContain(strTabs, Function(s) s.StartsWith("Deleted Objects"))
     End Sub
 
+    <Fact>
+    Public Sub PermissionsReportDatabaseWithoutClassIsFound()
+        Dim strName As String = Nothing
+        Assert.True(ReportDatabaseUtilities.GetReportDatabaseName("DC1", Common.ReportTypeEnum.ReportTypeObjectBasedPermissionsReport, "", "PR1", strName))
+        Assert.Equal("DC1-arkadpr-PR1.ark", strName)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownSummaryReportGivesAnEmptyQuery()
+        Assert.Equal("", New EVRENOManager60.ADSummaryReport().Query("NoSuchReport"))
+    End Sub
+
     Private Class LargeInteger
         Implements ActiveDs.IADsLargeInteger
         Public Property HighPart As Integer Implements ActiveDs.IADsLargeInteger.HighPart
