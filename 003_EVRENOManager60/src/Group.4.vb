@@ -84,7 +84,7 @@ Partial Public Class Group
 				' T1 counts non-empty member rows per group. COUNT skips NULLs, and "<> ''" also
 				' drops NULLs. With N = 30, a group needs 31 or more member rows. Groups with no
 				' member rows never reach T1.
-				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]"
+				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 			Case "GroupInsightReportItem6" 'Groups with less than *Number* members
 				sTableAlias = "T1"
 				sGetFields = Fields(vParamNames(0))
@@ -97,7 +97,7 @@ Partial Public Class Group
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0) & ","
 				' Same shape as report 5 with "<". With the default 5, groups with 1 to 4 member
 				' rows are kept. Groups with none appear only in report 4.
-				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) < " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]"
+				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) < " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 			Case "GroupInsightReportItem7" 'Empty groups (groups without members and not members of other groups)
 				sGetFields = Fields(vParamNames(1))
 
@@ -118,7 +118,7 @@ Partial Public Class Group
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0) & ","
 				' No empty-string filter here. COUNT([Member Of]) skips only NULLs, so empty
 				' strings are counted. With the default 1, a group needs 2 or more rows.
-				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Member Of]) AS [Number of groups] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " GROUP BY [Fully qualified domain name of object]" & " HAVING COUNT([Member Of]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]"
+				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Member Of]) AS [Number of groups] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " GROUP BY [Fully qualified domain name of object]" & " HAVING COUNT([Member Of]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 
 			Case "GroupInsightReportItem9" 'Groups with type *Type* (Universal)
 				sGetFields = Fields(vParamNames(0))
