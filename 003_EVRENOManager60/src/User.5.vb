@@ -182,7 +182,7 @@ Partial Public Class User
                 " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND [Member Of] <> ''" & _
                 " GROUP BY [Fully qualified domain name of object] " & _
                 " HAVING COUNT([Member Of]) > " & strReportItemValue & ")" & strLeafLevelReportItemCalculated & _
-                " WHERE " & strTables(0) & ".[Fully qualified domain name of object]" & " = " & strLeafLevelReportItemCalculated & ".[Fully qualified domain name of object]"
+                " WHERE " & strTables(0) & ".[Fully qualified domain name of object]" & " = " & strLeafLevelReportItemCalculated & ".[Fully qualified domain name of object]" & " AND " & strTables(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & strTables(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName)
         ElseIf pstrName = "UserInsightReportItem17" Then
             strReportItem = rvntQueryDefn(0)
             strReportItemFields = Fields(strReportItem, "")
