@@ -109,6 +109,44 @@ Public Class DirectoryReportTests
     End Sub
 
     ''' <summary>
+    ''' A scheduled run of the Terminal Services report, as EVRENOSchedule's export form makes it,
+    ''' after an earlier collection was canceled: no one is there to answer, so it asks nothing and
+    ''' collects the report again.
+    ''' </summary>
+    <Fact>
+    Public Sub ScheduledTerminalServicesRunCollectsACanceledReportAgainWithoutAsking()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim strDb As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & "-tsreports.ark")
+        Dim objReport As New EVRENOManager60.TerminalServices(Server, "corp.test", "", "")
+        objReport.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+        objReport.ReportID = "tsreports"
+        objReport.DatabasePath = strDb
+        objReport.CheckDB(strDb)
+        Dim cn As Object = Nothing
+        EvrenoReporting.ReportDatabaseUtilities.OpenConnection(cn, strDb)
+        cn.Execute("INSERT INTO [tblStatus] ([DomainName], [HostName], [ReportID], [ReportStatus]) VALUES ('corp.test', '" & Server & "', 'tsreports', 'C')")
+        EvrenoReporting.ReportDatabaseUtilities.CloseConnection(cn)
+        ' A question, if one comes, is noted and answered No.
+        Dim lstAsked As New List(Of String)
+        Dim strStatus As String = ""
+        Using objTimer As New Timer With {.Interval = 300}
+            AddHandler objTimer.Tick,
+                Sub()
+                    For Each objOpen As Form In Application.OpenForms.Cast(Of Form).Where(Function(f) f.Modal).ToArray()
+                        lstAsked.Add(objOpen.Text)
+                        Dim btnNo As Button = objOpen.Controls.OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "No")
+                        If btnNo IsNot Nothing Then btnNo.PerformClick() Else objOpen.DialogResult = DialogResult.No
+                    Next
+                End Sub
+            objTimer.Start()
+            objReport.CollectData(strStatus, True, False)
+        End Using
+        IO.File.Delete(strDb)
+        Assert.Empty(lstAsked)
+        Assert.Equal("Done", strStatus)
+    End Sub
+
+    ''' <summary>
     ''' Object Reports, Organizational Units: the General tab gives the postal code as the directory
     ''' holds it, leading zero and all; the Group Policy tab lists each OU's GPO links, and none for
     ''' an OU without them.
