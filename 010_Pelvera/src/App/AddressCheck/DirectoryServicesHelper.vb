@@ -76,9 +76,9 @@ Module DirectoryServicesHelper
             objStreamWriter = File.AppendText(ErrLogFileName)
             ' An ErrorNumber of 0 leaves out the number column.
             If ErrorNumber = 0 Then
-                objStreamWriter.Write(Now.ToString() & Space(3) & strModuleName & "-" & strFunctionName & vbTab & strErrorMessage)
+                objStreamWriter.WriteLine(Now.ToString() & Space(3) & strModuleName & "-" & strFunctionName & vbTab & strErrorMessage)
             Else
-                objStreamWriter.Write(Now.ToString() & Space(3) & strModuleName & "-" & strFunctionName & vbTab & ErrorNumber & vbTab & strErrorMessage)
+                objStreamWriter.WriteLine(Now.ToString() & Space(3) & strModuleName & "-" & strFunctionName & vbTab & ErrorNumber & vbTab & strErrorMessage)
             End If
             ' Any failure while writing shows a message box, so this must run where a UI can be
             ' displayed.
@@ -121,6 +121,7 @@ Module DirectoryServicesHelper
         Catch ex As Exception
             WriteToLogFile(cstrModuleName, "GetDefalutNamingContextEX", ex.Message, gErrorLogFileName)
         Finally
+            If Not rootDSE Is Nothing Then rootDSE.Close()
             GetDefalutNamingContextEX = rootDSEPath
         End Try
 
@@ -165,6 +166,7 @@ Module DirectoryServicesHelper
                 If mViewer.CreateReportUsingDataTable(mReportDTable) Then
                     If mViewer.LoadReportViewer Then
                         mViewer.Export(strTimeStampFolderPath, strReportName, strExportFormat, True, "")
+                        IsViewerLoaded = True
                     End If
                 End If
             End If
@@ -324,7 +326,7 @@ Module DirectoryServicesHelper
                 StrLDAPFilterString = "(&(mailnickname=*)(|(&(objectCategory=group)(!(homeMDB=*))(!(msExchHomeServerName=*)))))"
             ElseIf (String.Compare(RecipientObjectClassName, "Contact", True) = 0) Then
                 StrLDAPFilterString = "(&(objectCategory=person)(objectClass=contact))"
-            ElseIf (String.Compare(RecipientObjectClassName, "Public Folder") = 0) Then
+            ElseIf (String.Compare(RecipientObjectClassName, "Public Folder", True) = 0) Then
                 StrLDAPFilterString = "(&(objectCategory=publicFolder)(objectClass=publicFolder)(|(homeMDB=*)(msExchHomeServerName=*)))"
             Else
                 StrLDAPFilterString = "(&(&(& (mailnickname=*) (|(&(objectCategory=person)(objectClass=user)(!(homeMDB=*))(!(msExchHomeServerName=*)))(&(objectCategory=person)(objectClass=user)(|(homeMDB=*)(msExchHomeServerName=*)))(&(objectCategory=person)(objectClass=contact))(objectCategory=group)(objectCategory=publicFolder)))))"
@@ -543,9 +545,10 @@ Module DirectoryServicesHelper
                     attachment = New System.Net.Mail.Attachment(attachmentPath)
                 End If
                 mMailMsg.Attachments.Add(attachment)
+                Dim mEmailSession As SmtpClient = Nothing
 
                 Try
-                    Dim mEmailSession As New SmtpClient(sSmtpServerName)
+                    mEmailSession = New SmtpClient(sSmtpServerName)
                     ' The SMTP server sees the current Windows account's credentials.
                     mEmailSession.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
 
@@ -579,6 +582,10 @@ Module DirectoryServicesHelper
                     bSent = False
                     failure += ex.Message
                     WriteToLogFile(cstrModuleName, "SendEmail", ex.Message, ErrorLogFileName)
+                Finally
+                    If Not mEmailSession Is Nothing Then mEmailSession.Dispose()
+                    attachment.Dispose()
+                    mMailMsg.Dispose()
                 End Try
             Else
                 failure += "SMTP Server name is not set. Go to Tools menu and click E-mail Settings to Enter SMTP Server name."
