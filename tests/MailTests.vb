@@ -94,6 +94,32 @@ Public Class MailTests
     End Sub
 
     ''' <summary>
+    ''' A To box that ends with the separator, as typed or left by the address book, still sends
+    ''' the report.
+    ''' </summary>
+    <Fact>
+    Public Sub ToBoxEndingWithTheSeparatorSendsTheReport()
+        Dim strSubject As String = "OU summary " & Guid.NewGuid().ToString("N")
+        Dim intStep As Integer = 0
+        EmailTheReport(Sub(objOpen)
+                           ' The fields are set once Activated has filled them (the subject among them).
+                           If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text <> "" Then
+                               intStep = 1
+                               objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test;"
+                               objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                               objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                               objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                               CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
+                               objOpen.Close()
+                           ElseIf objOpen.GetType().Name = "MessageBoxForm" Then
+                               objOpen.Close()
+                           End If
+                       End Sub)
+        Dim message As String = IO.Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf IO.File.ReadAllText).Single(Function(text) text.Contains(strSubject))
+        Assert.Contains("To: alice@corp.test", message)
+    End Sub
+
+    ''' <summary>
     ''' A format that the renderer refuses (PDF): Send ends in the program's message that the
     ''' attachment is missing, the E-mail window stays for another try, and once it is closed the
     ''' report window can e-mail again.

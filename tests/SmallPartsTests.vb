@@ -128,6 +128,21 @@ Public Class SmallPartsTests
         Assert.Equal({"Added|carol|Sales", "Deleted|bob|Sales"}, result.Rows.Cast(Of DataRow)().Select(Function(row) String.Join("|", row.ItemArray)))
     End Sub
 
+    ' An empty Description in the compared report must not hide the rows deleted from the base.
+    <Fact>
+    Public Sub ComparisonFindsTheDeletedRowsWhenTheOtherReportHasAnEmptyCell()
+        Dim folder As String = NewFolder()
+        For Each report In {New String() {"Monday", """alice"",""A""", """bob"",""B""", """dave"",""D"""}, New String() {"Tuesday", """alice"",""A""", """carol"",""""", """erin"",""E"""}}
+            File.WriteAllLines(Path.Combine(folder, report(0) & ".csv"), {"""Report Kit v8.5"",""" & Date.Now.ToString() & """", "", """Report Name"",""" & report(0) & """", "", """Object Name"",""Description"""}.Concat(report.Skip(1)))
+        Next
+        Dim settings As Object = Nothing
+        Dim comparer As New Pelvera.CompareReports.ReportComparer("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), Path.Combine(folder, "Monday.csv"), Path.Combine(folder, "Tuesday.csv"), New List(Of String) From {"Report Name"}, settings)
+        comparer.CompareReportsUsingMDB(settings, "EVRENOCompareReports.ark")
+        Dim rows = comparer.CollectResultDataFromMDB().Rows.Cast(Of DataRow)().Select(Function(row) String.Join("|", row.ItemArray)).ToList()
+
+        Assert.Contains("Deleted|bob|B", rows)
+    End Sub
+
     <Fact>
     Public Sub ScheduledMailWithoutAReportNameFails()
         Dim folder As String = NewFolder()
@@ -137,5 +152,12 @@ Public Class SmallPartsTests
         Dim status = mailer.SendMailInScheduleMode(table, "boss@corp.test", "Users", "Report", "csv", False)
         Assert.Equal(Pelvera.DirectoryServices.EMailStaus.Failure, status)
         Assert.Contains("Report Name cannot be empty.", File.ReadAllText(Path.Combine(folder, "error.log")))
+    End Sub
+
+    <Fact>
+    Public Sub ScheduledMailWithoutAnSmtpServerFails()
+        Dim folder As String = NewFolder()
+        Dim mailer As New Pelvera.DirectoryServices.Mailer("Report Kit", "EVRENO", "8.5", "Users", folder, Path.Combine(folder, "error.log"), False, 10, "", "admin@corp.test")
+        Assert.Equal(Pelvera.DirectoryServices.EMailStaus.Failure, mailer.SendMailInScheduleMode(New DataTable(), "boss@corp.test", "Users", "Report", "csv", False))
     End Sub
 End Class
