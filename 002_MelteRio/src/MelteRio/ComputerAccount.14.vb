@@ -241,11 +241,10 @@ Partial Public Class ComputerAccount
             ' missing from dicADRights.
             objADRights = dicADRights.Item(strName.Trustee)
             If Err.Number <> 0 Then
-                ' The leftover is the mask minus the read and write bits already counted. For
-                ' example, mask 21 with no ObjectType adds 4 for List and 16 for Read Property to
-                ' intMainRead. That leaves 1, which lists only "Create All Child Objects". Only
-                ' leftovers of exactly 1, 2 or 3 produce entries here.
-                intNumberExtendedRights = strName.AccessMask - (intMainRead + intMainWrite)
+                ' Only the create-child (1) and delete-child (2) bits of the mask count here,
+                ' whatever other bits it holds. For example, mask 21 with no ObjectType gives 1,
+                ' which lists only "Create All Child Objects".
+                intNumberExtendedRights = strName.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If intNumberExtendedRights <> 0 Then
                     If IsNothing(strName.ObjectType) Then
                         If intNumberExtendedRights = 1 Then
