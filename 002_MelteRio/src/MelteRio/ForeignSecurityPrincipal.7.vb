@@ -67,9 +67,8 @@ Partial Public Class ForeignSecurityPrincipal
             ' is not listed twice.
             If Not ReadFound Then
                 If (Ace.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST) Then
-                    ' iRead and iWrite add up the mask bits already reported, so that later the
-                    ' mask minus their sum leaves only the unreported bits. Example: a mask of
-                    ' &H20015 gives iRead = &H4 + &H10 + &H20000 = &H20014, which leaves 1.
+                    ' iRead and iWrite add up the mask bits already reported. Later a nonzero
+                    ' value tells that some read or write right was counted.
                     iRead += &H4
                     Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "List Contents", Ace.Trustee, sInhFrom, sInheritType, ResultList)
                 End If
@@ -124,9 +123,9 @@ Partial Public Class ForeignSecurityPrincipal
             ' method. The nonzero Err.Number then selects the first branch.
             oResolvedValue = NameDictionary(Ace.Trustee)
             If Err.Number <> 0 Then
-                ' Only a remainder of exactly 1, 2 or 3 adds child-object lines. Any other
-                ' remainder adds nothing here.
-                iRes = CType(Ace.AccessMask - (iRead + iWrite), Short)
+                ' Only the create-child (1) and delete-child (2) bits of the mask count here,
+                ' whatever other bits it holds.
+                iRes = CType(Ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD), Short)
                 If iRes Then
                     If (IsNothing(Ace.ObjectType)) Then
                         If iRes = 1 Then
@@ -156,9 +155,9 @@ Partial Public Class ForeignSecurityPrincipal
                     Err.Clear()
                 End If
             ElseIf Err.Number = 0 And oResolvedValue.ExtendedRightCount = 0 Then
-                ' With no extended rights, the remainder is used whether or not an object type is
-                ' set.
-                iRes = CType(Ace.AccessMask - (iRead + iWrite), Short)
+                ' With no extended rights, the child bits are read whether or not an object type
+                ' is set.
+                iRes = CType(Ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD), Short)
                 If iRes Then
                     If iRes = 1 Then
                         Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Create All Child Objects", Ace.Trustee, sInhFrom, sInheritType, ResultList)
@@ -173,7 +172,7 @@ Partial Public Class ForeignSecurityPrincipal
                 Err.Clear()
                 If (IsNothing(Ace.ObjectType)) Then
                     ' With more than one extended right, the mask must equal the child bits
-                    ' exactly. A mask with other bits falls back to the remainder, and only when
+                    ' exactly. A mask with other bits falls back to its child bits, and only when
                     ' some read or write bit was counted.
                     If Ace.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                         Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Create All Child Objects", Ace.Trustee, sInhFrom, sInheritType, ResultList)
@@ -183,7 +182,7 @@ Partial Public Class ForeignSecurityPrincipal
                         Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Create All Child Objects", Ace.Trustee, sInhFrom, sInheritType, ResultList)
                         Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Delete All Child Objects", Ace.Trustee, sInhFrom, sInheritType, ResultList)
                     ElseIf iRead <> 0 Or iWrite <> 0 Then
-                        iRes = CType(Ace.AccessMask - (iRead + iWrite), Short)
+                        iRes = CType(Ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD), Short)
                         If iRes Then
                             If iRes = 1 Then
                                 Call DirectoryUtilities.AddSecurityInfoToCollection(sType, "Create All Child Objects", Ace.Trustee, sInhFrom, sInheritType, ResultList)
