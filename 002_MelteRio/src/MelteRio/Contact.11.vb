@@ -54,8 +54,7 @@ Partial Public Class Contact
             If aceObject.AccessMask <> 0 Then
                 If aceObject.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_READ_CONTROL Then
                     ' READ_CONTROL marks the whole entry as readable and skips the finer read rows
-                    ' in the Not readGranted block. readRights is set to -1, and that value enters
-                    ' the remainder sum below.
+                    ' in the Not readGranted block. readRights is set to -1, so that it is nonzero.
                     readGranted = True
 
                     'Read
@@ -65,7 +64,7 @@ Partial Public Class Contact
                 If aceObject.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_WRITE_PROP Then
                     ' WRITE_PROP marks the whole entry as writable and skips the finer write rows
                     ' in the Not writeGranted block. writeRights is set to the WRITE_PROP bit, so
-                    ' the remainder sum below leaves that bit out.
+                    ' that it is nonzero.
                     writeGranted = True
 
                     'Write
@@ -129,13 +128,10 @@ Partial Public Class Contact
                 ' the cache-miss branch below is chosen.
                 Dim rightsEntry As UserRightsEntry = rightsCache(aceObject.Trustee)
                 If Err.Number Then
-                    ' In ADSI, create-child is 1 and delete-child is 2, so a remainder of 1, 2 or
-                    ' 3 means create, delete or both. Any other remainder adds no child-object
-                    ' row. For example, with the list and create-child bits set, readRights holds
-                    ' the list bit and the remainder is 1. remainingRights is Int16, so a
-                    ' difference outside its range raises an error that is skipped, and the
-                    ' variable keeps its previous value.
-                    remainingRights = aceObject.AccessMask - (readRights + writeRights)
+                    ' In ADSI, create-child is 1 and delete-child is 2. Only these two bits of the
+                    ' mask are kept, whatever other bits it holds, so 1, 2 or 3 means create,
+                    ' delete or both.
+                    remainingRights = aceObject.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If remainingRights Then
                         If IsNothing(aceObject.ObjectType) Then
                             If remainingRights = 1 Then
@@ -153,9 +149,9 @@ Partial Public Class Contact
                     End If
                 Else
                     ' On a cache hit, ExtendedRightCount picks the rule. With exactly one, the
-                    ' create and delete child bits are tested one by one. With zero, the remainder
-                    ' rule is used. With more than one, only an exact create, delete or
-                    ' create-plus-delete mask matches; otherwise the remainder rule applies if any
+                    ' create and delete child bits are tested one by one. With zero, the child
+                    ' bits of the mask are read. With more than one, only an exact create, delete
+                    ' or create-plus-delete mask matches; otherwise the child bits are read if any
                     ' read or write right was counted.
                     If Err.Number = 0 And rightsEntry.ExtendedRightCount = 1 Then
                         If IsNothing(aceObject.ObjectType) Then
@@ -171,7 +167,7 @@ Partial Public Class Contact
                             Err.Clear()
                         End If
                     ElseIf Err.Number = 0 And rightsEntry.ExtendedRightCount = 0 Then
-                        remainingRights = aceObject.AccessMask - (readRights + writeRights)
+                        remainingRights = aceObject.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                         If remainingRights Then
                             If remainingRights = 1 Then
                                 'Create All Child Objects
@@ -200,7 +196,7 @@ Partial Public Class Contact
                                 DirectoryUtilities.AddSecurityInfoToCollection(aceKind, "Delete All Child Objects", aceObject.Trustee, aceInfo, aceExtraInfo, securityEntries)
                             Else
                                 If readRights <> 0 Or writeRights <> 0 Then
-                                    remainingRights = aceObject.AccessMask - (readRights + writeRights)
+                                    remainingRights = aceObject.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                                     If remainingRights Then
                                         If remainingRights = 1 Then
                                             'Create All Child Objects
