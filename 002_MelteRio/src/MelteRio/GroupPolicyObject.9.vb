@@ -90,9 +90,8 @@ Partial Public Class GroupPolicyObject
                 If Not FullControlSet Then
                     If ace.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST Then
                         If IsNothing(ace.ObjectType) Then
-                            ' The amount added must equal the bit tested above, so that the
-                            ' subtraction further down removes exactly this right. The same holds
-                            ' for every readMask and writeMask increment.
+                            ' The amount added is the bit tested above. A nonzero readMask or
+                            ' writeMask later tells that some read or write right was counted.
                             readMask += 4
                             aclRights = "List Contents"
                             Call DirectoryUtilities.AddSecurityInfoToCollection(acType, aclRights, ace.Trustee,
@@ -164,21 +163,17 @@ Partial Public Class GroupPolicyObject
                 ' schemaRightsObject unset. The branches below tell the cases apart by Err.Number.
                 schemaRightsObject = rightsCache.Item(ace.Trustee)
 
-                ' When the trustee is not cached, the leftover bits decide the child-object rows,
+                ' When the trustee is not cached, the child bits decide the child-object rows,
                 ' and only for an entry without an ObjectType.
                 If Not Err.Number = 0 Then
-                    ' This is the remainder after removing the read and write bits already
-                    ' reported. For example, AccessMask 21 with no ObjectType reports List
-                    ' Contents (4) and Read All Properties (16), so flag = 21 - 20 = 1 and a
-                    ' "Create All Child Objects" row follows. flag is a Short: a remainder beyond
-                    ' its range overflows, the assignment is skipped, flag stays 0 and no child
-                    ' row is added.
-                    flag = ace.AccessMask - (readMask + writeMask)
+                    ' Only the create-child (1) and delete-child (2) bits of the mask count here,
+                    ' whatever other bits it holds. For example, AccessMask 21 with no ObjectType
+                    ' gives flag = 1 and a "Create All Child Objects" row follows.
+                    flag = ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If Not flag = 0 Then
                         If IsNothing(ace.ObjectType) Then
-                            ' Rows are added only when the remainder is exactly 1, 2 or 3. If any
-                            ' other bit is left, such as the Modify Owner bit checked further
-                            ' down, no child-object row is added even when those two bits are set.
+                            ' 1, 2 and 3 name create, delete or both. Other bits, such as the
+                            ' Modify Owner bit checked further down, do not change them.
                             Select Case flag
                                 Case 1
                                     permittedFunctions = "Create All Child Objects"
@@ -220,9 +215,9 @@ Partial Public Class GroupPolicyObject
                     End If
                 ElseIf Err.Number = 0 And
                        schemaRightsObject.ExtendedRightCount = 0 Then
-                    ' This is the same remainder rule as for an uncached trustee, but here it
+                    ' This is the same child-bit rule as for an uncached trustee, but here it
                     ' applies whether or not the entry has an ObjectType.
-                    flag = ace.AccessMask - (readMask + writeMask)
+                    flag = ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                     If Not flag = 0 Then
                         Select Case flag
                             Case 1
@@ -246,7 +241,7 @@ Partial Public Class GroupPolicyObject
                        schemaRightsObject.ExtendedRightCount > 1 Then
                     Err.Clear()
                     ' With more than one extended right, the mask must equal the create bit, the
-                    ' delete bit or both exactly. Failing that, the remainder rule is used only if
+                    ' delete bit or both exactly. Failing that, the child-bit rule is used only if
                     ' some read or write right was counted.
                     If IsNothing(ace.ObjectType) Then
                         If ace.AccessMask = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
@@ -266,7 +261,7 @@ Partial Public Class GroupPolicyObject
                             Call DirectoryUtilities.AddSecurityInfoToCollection(acType, permittedFunctions, ace.Trustee,
                                                                        aclInheritance, aclPropagation, aceList)
                         ElseIf readMask <> 0 Or writeMask <> 0 Then
-                            flag = ace.AccessMask - (readMask + writeMask)
+                            flag = ace.AccessMask And (DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                             If Not flag = 0 Then
                                 Select Case flag
                                     Case 1
