@@ -78,9 +78,8 @@ Partial Public Class Domain
             ' When FullControlStatus is set, the individual read rights below are skipped.
             If FullControlStatus = False Then
                 If (EachAce.AccessMask And AdsConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST) = AdsConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST Then
-                    ' Each read right found is added to ReadRightsCount. The right-hand sum later
-                    ' subtracts these bits from the mask, leaving only the child create/delete
-                    ' bits.
+                    ' Each read right found is added to ReadRightsCount. A nonzero count later
+                    ' tells that some read right was found.
                     ReadRightsCount = ReadRightsCount + AdsConstants.AccessRights.ADS_RIGHT_ACTRL_DS_LIST
                     AddSecurityInfoToCollection(ACETypeText, "List Contents", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
                 End If
@@ -149,15 +148,15 @@ Partial Public Class Domain
             ' RightsField keeps its previous value.
             RightsField = ACEMasks.Item(EachAce.Trustee)
 
-            ' The trustee has no cached entry. The mask minus the counted read and write bits is
+            ' The trustee has no cached entry. The create and delete child bits of the mask are
             ' read as a child-rights value. Example: List Contents (4) plus create child (1) gives
-            ' mask 5, count 4, remainder 1, so "Create All Child Objects" is added.
+            ' mask 5, child bits 1, so "Create All Child Objects" is added.
             If Err.Number <> 0 Then
-                i = EachAce.AccessMask - (ReadRightsCount + WriteRightsCount)
+                i = EachAce.AccessMask And (AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If i <> 0 Then
                     If IsNothing(EachAce.ObjectType) Then
-                        ' Only exact remainders of 1, 2 or 3 name anything here. Any other
-                        ' leftover bits add no entry.
+                        ' 1, 2 or 3 name create, delete or both; other bits of the mask do not
+                        ' count here.
                         If i = 1 Then
                             AddSecurityInfoToCollection(ACETypeText, "Create All Child Objects", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
                         ElseIf i = 2 Then
@@ -184,9 +183,8 @@ Partial Public Class Domain
                     AddObjectClassSecurity(ACETypeText, EachAce, GUID, PropertyTypeText, Permissions)
                 End If
             ElseIf (Err.Number = 0) And (RightsField.ExtendedRightCount = 0) Then
-                ' Same remainder as above, but tested bit by bit. So a remainder holding other
-                ' bits still reports create and delete if bits 1 and 2 are present.
-                i = EachAce.AccessMask - (ReadRightsCount + WriteRightsCount)
+                ' Same child bits as above, tested bit by bit.
+                i = EachAce.AccessMask And (AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                 If i <> 0 Then
                     If (i And 1) = 1 Then
                         AddSecurityInfoToCollection(ACETypeText, "Create All Child Objects", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
@@ -207,7 +205,7 @@ Partial Public Class Domain
                         AddSecurityInfoToCollection(ACETypeText, "Delete All Child Objects", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
                     Else
                         If ReadRightsCount <> 0 Or WriteRightsCount <> 0 Then
-                            i = EachAce.AccessMask - (ReadRightsCount + WriteRightsCount)
+                            i = EachAce.AccessMask And (AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Or AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD)
                             If i <> 0 Then
                                 If (i And 1) = 1 Then
                                     AddSecurityInfoToCollection(ACETypeText, "Create All Child Objects", EachAce.Trustee, GUID, PropertyTypeText, Permissions)
