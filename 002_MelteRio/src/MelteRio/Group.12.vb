@@ -83,8 +83,8 @@ Partial Public Class Group
 
 #Region " Microsoft Schema "
 
-            ' AccessTeller and ChangeTeller sum the values of the rights already reported. The
-            ' child-object branches subtract them from the mask to find what is left.
+            ' AccessTeller and ChangeTeller sum the values of the rights already reported. A
+            ' nonzero sum later tells that some read or write right was counted.
             If READ = False Then
                 If (AceDacl.AccessMask And ADS_RIGHT_ACTRL_DS_LIST) Then
                     ' Schema rights are only counted for entries without an ObjectType. An
@@ -154,11 +154,11 @@ Partial Public Class Group
             ' objRN as Nothing and Err.Number nonzero, which selects the first branch.
             Dim objRN As UserRightsEntry = objCachedExtRightNames.Item(AceDacl.Trustee)
             If Err.Number <> 0 Then
-                'compute the remainders with thee ordinary rights
-                ANDer = AceDacl.AccessMask - (AccessTeller + ChangeTeller)
+                'keep the create/delete child bits of the mask
+                ANDer = AceDacl.AccessMask And (ADS_RIGHT_DS_CREATE_CHILD Or ADS_RIGHT_DS_DELETE_CHILD)
 
-                ' A nonzero Short is True. Only the exact remainders 1, 2 and 3 produce lines; any
-                ' other remainder adds nothing.
+                ' A nonzero Short is True. Only the create (1) and delete (2) child bits of the
+                ' mask are kept, whatever other bits it holds.
                 If ANDer Then
                     If IsNothing(AceDacl.ObjectType) Then
                         If ANDer = 1 Then   'Create Child Objects
@@ -195,8 +195,8 @@ Partial Public Class Group
                     Err.Clear()
                 End If
             ElseIf Err.Number = 0 And objRN.ExtendedRightCount = 0 Then
-                'compute the remainders with thee ordinary rights
-                ANDer = AceDacl.AccessMask - (AccessTeller + ChangeTeller)
+                'keep the create/delete child bits of the mask
+                ANDer = AceDacl.AccessMask And (ADS_RIGHT_DS_CREATE_CHILD Or ADS_RIGHT_DS_DELETE_CHILD)
 
                 If ANDer Then
                     If ANDer = 1 Then   'Create Child Objects
@@ -218,7 +218,7 @@ Partial Public Class Group
                 If IsNothing(AceDacl.ObjectType) Then
 
                     ' With several cached rights, only a mask made up of the child bits alone
-                    ' matches directly. Otherwise the remainder is used, and only if something was
+                    ' matches directly. Otherwise the child bits are used, and only if something was
                     ' already counted.
                     If AceDacl.AccessMask = ADS_RIGHT_DS_CREATE_CHILD Then
                         X = "Create All Child Objects"
@@ -233,8 +233,8 @@ Partial Public Class Group
                         X = "Delete All Child Objects"
                         DirectoryUtilities.AddSecurityInfoToCollection(AllowDeny, X, AceDacl.Trustee, ISInherit, AppliesTo, AceArray)
                     ElseIf AccessTeller <> 0 Or ChangeTeller <> 0 Then
-                        'compute the remainders with thee ordinary rights
-                        ANDer = AceDacl.AccessMask - (AccessTeller + ChangeTeller)
+                        'keep the create/delete child bits of the mask
+                        ANDer = AceDacl.AccessMask And (ADS_RIGHT_DS_CREATE_CHILD Or ADS_RIGHT_DS_DELETE_CHILD)
 
                         If ANDer Then
                             If ANDer = 1 Then   'Create Child Objects
