@@ -98,4 +98,37 @@ Public Class MelteRioTests
         Assert.Contains("Alice Archer|alice@corp.test", colNames)
         Assert.Equal(5, colNames.Count)
     End Sub
+
+    ''' <summary>
+    ''' Domain Security (DomainReport4): Domain Admins hold 0xF01BD on the domain, create child among
+    ''' other rights but not delete child, which is listed as Create All Child Objects.
+    ''' </summary>
+    <Fact>
+    Public Sub DomainSecurityReportListsCreateChildBesideOtherRights()
+        Dim strReportDB As String = IO.Path.Combine(IO.Path.GetTempPath(), "domain-" & Guid.NewGuid().ToString("N") & ".ark")
+        Assert.True(New EVRENOManager60.Domain().CheckDB(strReportDB))
+
+        Dim objDomain As New MelteRio.Domain()
+        objDomain.HostName = Server
+        objDomain.TargetHostName = Server
+        objDomain.DomainName = "corp.test"
+        objDomain.AppPath = IO.Path.GetTempPath()
+        objDomain.CollectData("DomainReport4", 1, Nothing, IO.Path.Combine(IO.Path.GetTempPath(), "EVRENOEnum-" & Guid.NewGuid().ToString("N") & ".ark"), strReportDB, "tblDomainSecurity", 0, False, True)
+
+        Dim colRights As New List(Of String)
+        Dim cn As Object = CreateObject("ADODB.Connection")
+        Dim rs As Object = CreateObject("ADODB.Recordset")
+        cn.Provider = "Microsoft.Jet.OLEDB.4.0"
+        cn.Open(strReportDB)
+        rs.Open("SELECT [Name], [Type], [Permissions] FROM tblDomainSecurity", cn, 0, 1)
+        Do While Not rs.EOF
+            colRights.Add(CStr(rs("Name").Value) & "|" & CStr(rs("Type").Value) & "|" & CStr(rs("Permissions").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
+        cn.Close()
+
+        Assert.Contains("CORP\Domain Admins|Allow|Create All Child Objects", colRights)
+        Assert.DoesNotContain("CORP\Domain Admins|Allow|Delete All Child Objects", colRights)
+    End Sub
 End Class
