@@ -61,6 +61,13 @@ ErrorHandler:
         intRetCode = -1
     End Function
 
+    ' The account name for a session or bind: a user name that already holds a backslash
+    ' (DOMAIN\user) is used as it is; any other is put after the domain name.
+    Public Function QualifiedUserName(ByVal strDomainName As String, ByVal strUserName As String) As String
+        If InStr(strUserName, "\") > 0 Then Return strUserName
+        Return strDomainName & "\" & strUserName
+    End Function
+
     Public Sub RemoveSession(ByVal strHostName As Object)
         Dim objADInfo As Object
         Dim intRetCode As Integer

@@ -211,12 +211,12 @@ CleanExit:
         Me._permissionsReportType = iPermissionsReportType
         _tableName = strReportTableName
         ' As in CollectData, a user name that already holds a backslash is used as it is.
-        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
         ''setcontainerDNList
         Me._computerNames = varContainerDNList
         Me._includeChildContainers = varIncludeChildContainers
         Me._containerEnumLevel = varContainerEnumLevel
-        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
         
         objProcessingDlg = New ReportProgressController
         Dim objDialog As New ProgressDialog
@@ -305,7 +305,7 @@ CleanExit:
                         ' removed afterwards only if this call opened it, so a failed
                         ' EstablishSession leads to no removal attempt.
                         If IsNothing(_connectAsUser) = False Then
-                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password)) 'establish a session
+                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password)) 'establish a session
                         End If
                         
                         Call ExportAclReport(_adEnumerationDbName, _reportDbName, _userName)
@@ -319,7 +319,7 @@ CleanExit:
                         
                     Case "ComputerAccountReport8"
                         If IsNothing(_connectAsUser) = False Then
-                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password)) 'establish a session
+                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password)) 'establish a session
                         End If
                         
                         Call CollectObjectPermissions(_adEnumerationDbName, _reportDbName, _userName)
@@ -347,7 +347,7 @@ CleanExit:
                     Case 1
                         
                         If IsNothing(_connectAsUser) = False Then
-                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         
                         
@@ -372,7 +372,7 @@ CleanExit:
                         
                     Case 2
                         If IsNothing(_connectAsUser) = False Then
-                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         If _scanOption = 1 Then 'limited to selected containers in the domain
                             If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then

@@ -292,13 +292,13 @@ ErrorHandler:
 					Case "ContactReport6"
 						GetContactObjectProperties(_adEnumerationDbName, _contactFilter, _connectPath)
 					Case "ContactReport7"
-						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						CollectReport(_adEnumerationDbName, _contactFilter, _connectPath)
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
 						End If
 					Case "ContactReport8"
-						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						WriteAclReport(_adEnumerationDbName, _contactFilter, _connectPath)
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
@@ -310,7 +310,7 @@ ErrorHandler:
 			Else
 				Select Case _permissionsReportType
 					Case 1
-						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						Select Case _scanOption
 							Case 1
 								'Container Type Selected
@@ -327,7 +327,7 @@ ErrorHandler:
 						End If
 						
 					Case 2
-						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						Select Case _scanOption
 							Case 1
 								'Container Type Selected

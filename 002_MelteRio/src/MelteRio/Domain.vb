@@ -506,7 +506,7 @@ LOCAL_ERROR_HANDLER:
                         ' The session uses the user with the domain prefixed, unless it already
                         ' holds one. It is removed only if it was established.
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAccessRights(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
@@ -516,7 +516,7 @@ LOCAL_ERROR_HANDLER:
                         End If
                     Case ReportFiveId
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAuditEntries(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
@@ -528,7 +528,7 @@ LOCAL_ERROR_HANDLER:
                         CollectGpoLinks(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                     Case ReportSevenId
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectDelegatedTasks(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
@@ -551,7 +551,7 @@ LOCAL_ERROR_HANDLER:
                     Case 1
 
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAccessRights(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
@@ -563,7 +563,7 @@ LOCAL_ERROR_HANDLER:
                     Case 2
 
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAuditEntries(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
 

@@ -313,7 +313,7 @@ ErrorHandler:
                         ' it is removed only when EstablishSession returned True. The export runs
                         ' in either case.
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
                         End If
                         GenerateReport(_adEnumerationDbName, _objectClass, _userName)
                         If Not IsNothing(_baseDn) Then
@@ -323,7 +323,7 @@ ErrorHandler:
                         End If
                     Case AuditingReportId
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
                         End If
                         WriteAclReport(_adEnumerationDbName, _objectClass, _userName)
                         If Not IsNothing(_baseDn) Then
@@ -339,7 +339,7 @@ ErrorHandler:
                 Select Case _permissionsReportType
                     Case 1
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 
@@ -361,7 +361,7 @@ ErrorHandler:
                         End If
                     Case 2
                         If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_baseDn.Contains("\"), _baseDn, _domainName + "\" + _baseDn)), Trim(_password))
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 

@@ -367,7 +367,7 @@ Err_Label:
                         ' tries to connect.
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userName)), _password)
 
                         End If
 
@@ -385,7 +385,7 @@ Err_Label:
                     Case "GroupReport7"
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userName)), _password)
 
                         End If
 
@@ -410,7 +410,7 @@ Err_Label:
                     Case 1
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userName)), _password)
 
                         End If
 
@@ -438,7 +438,7 @@ Err_Label:
 
                         If IsNothing(_userName) <> True Then
 
-                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userName.Contains("\"), _userName, _domainName + "\" + _userName)), _password)
+                            blnIsConnected = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userName)), _password)
 
                         End If
 

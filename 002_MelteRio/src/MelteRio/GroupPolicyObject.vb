@@ -322,7 +322,7 @@ Err_CollectData:
             ' A session is opened only when a user was set, and removed only if it was actually
             ' established.
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(If(ParentContainer.Contains("\"), ParentContainer, _domainName2 & "\" & ParentContainer)), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
               Trim(OrganizationalUnit)))
             End If
             CollectSecurityFiltering(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
@@ -333,7 +333,7 @@ Err_CollectData:
             End If
           Case _reportIdGpoPermissions
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(If(ParentContainer.Contains("\"), ParentContainer, _domainName2 & "\" & ParentContainer)), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
@@ -344,7 +344,7 @@ Err_CollectData:
             End If
           Case _reportIdGpoLinks
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(If(ParentContainer.Contains("\"), ParentContainer, _domainName2 & "\" & ParentContainer)), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
@@ -362,7 +362,7 @@ Err_CollectData:
         Select Case _permissionsReportType
           Case 1
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(If(ParentContainer.Contains("\"), ParentContainer, _domainName2 & "\" & ParentContainer)), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
@@ -373,7 +373,7 @@ Err_CollectData:
             End If
           Case 2
             If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(If(ParentContainer.Contains("\"), ParentContainer, _domainName2 & "\" & ParentContainer)), _
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
               Trim(OrganizationalUnit)))
             End If
             GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)

@@ -210,7 +210,7 @@ ErrorHandler:
 
         ' As in CollectData, a user name that already contains a backslash is kept as given.
         If Not Len(Trim(_connectAsUser)) = 0 And Not Len(Trim(_domainName)) = 0 Then
-            _userName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
+            _userName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
         End If
 
         'Create the ProcessingDlg object        
@@ -303,7 +303,7 @@ ErrorHandler:
                         ' removed afterwards only if this call reported opening it.
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+                            ConnectAsUser = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -319,7 +319,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+                            ConnectAsUser = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -336,7 +336,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+                            ConnectAsUser = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -365,7 +365,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+                            ConnectAsUser = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
@@ -395,7 +395,7 @@ ErrorHandler:
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
                             Dim ConnectAsUser As String
-                            ConnectAsUser = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName + "\" + _connectAsUser)
+                            ConnectAsUser = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
                         If _scanOption = 1 Then       '' Selected containers   

@@ -228,7 +228,7 @@ Err_Handler:
 		
 		' As in CollectData, a user name that already contains a backslash is kept as given.
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
-			_bindUserName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
+			_bindUserName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
 		End If
 		
 		_computerNames = varContainerDNList
@@ -236,7 +236,7 @@ Err_Handler:
 		_containerEnumLevel = varContainerEnumLevel
 		
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
-			_bindUserName = If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)
+			_bindUserName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
 		End If
 		
 		objProcessingDlg = New ReportProgressController
@@ -325,7 +325,7 @@ Err_Renamed:
 						' The test is for Nothing only, so an empty user name still attempts a
 						' session. The session is removed only if it was actually established.
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
 						CollectPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
@@ -335,7 +335,7 @@ Err_Renamed:
 						End If
 					Case AuditingReportId
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
 						AuditPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
@@ -350,7 +350,7 @@ Err_Renamed:
 				Select Case _permissionsReportType
 					Case 1
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
 						If _scanOption = 1 Then
 							' All three container arguments must be present. Otherwise only a log
@@ -370,7 +370,7 @@ Err_Renamed:
 						End If
 					Case 2
 						If Not IsNothing(_connectAsUser) Then
-							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_connectAsUser.Contains("\"), _connectAsUser, _domainName & "\" & _connectAsUser)), Trim(_password))
+							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
 						If _scanOption = 1 Then
 							If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then

@@ -113,7 +113,7 @@ Namespace MelteRio
         ' IsNothing is False for an empty string. A ConnectAsUser set to "" still attempts a
         ' session; only a property that was never set skips it.
         If Not IsNothing(mstrConnectAsUser) Then
-            blnSetRSoPConnection = DirectoryUtilities.EstablishSession(mstrHostName, Trim(If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName + "\" + mstrConnectAsUser)), Trim(mstrConnectAsPassword))
+            blnSetRSoPConnection = DirectoryUtilities.EstablishSession(mstrHostName, Trim(DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser)), Trim(mstrConnectAsPassword))
         End If
 
         iOSVersion = DirectoryUtilities.GetOSVersion(mstrHostName, mlngWndHandle)
@@ -182,7 +182,7 @@ ErrorHandler:
         '////set last report type befoe collecting/////
         strLastReportType = GetLastReportType(mstrReportID)
         '////get WMI object connected to RSoP DB
-        Call ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator)
+        Call ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator)
 
         ' Without a bound service no collector runs, but the status is still written below.
         If Not IsNothing(objWMILocator) Then
@@ -637,7 +637,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 ' The -pwdpolicy1 and -pwdpolicy2 suffixes exist only to select a label set in
@@ -712,7 +712,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_SecuritySettingNumeric", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -822,7 +822,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 ' The suffix is spelled "kerberpspolicy" in both places and must stay identical
@@ -896,7 +896,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_AuditPolicy", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -1030,7 +1030,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID, "RSOP_UserPrivilegeRight", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -1154,7 +1154,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
 
                 GetRSoPPoliciesTitle(mstrReportID & "-eventlogpolicy1", "RSOP_SecurityEventLogSettingBoolean", RSoPKeyName, RSoPKeySettingsName, strWMIRSoPClassName)
@@ -1226,7 +1226,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1390,11 +1390,11 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             ' Second binding with an empty namespace, which WMI treats as its default namespace.
             ' It is used only to look up Win32_Service display names, and its result is not
             ' checked.
-            ConnectServer(mstrHostName, "", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocatorWin32)
+            ConnectServer(mstrHostName, "", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocatorWin32)
 
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
@@ -1535,7 +1535,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1665,7 +1665,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1791,7 +1791,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -1918,7 +1918,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String
@@ -2090,7 +2090,7 @@ ErrorHandler:
         objProcessingDlg.EnableCancelButton(True)
 
         '////get WMI object connected to RSoP DB
-        If ConnectServer(mstrHostName, "root\RSOP\Computer", If(InStr(mstrConnectAsUser, "\") > 0, mstrConnectAsUser, mstrDomainName & "\" & mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
+        If ConnectServer(mstrHostName, "root\RSOP\Computer", DirectoryUtilities.QualifiedUserName(mstrDomainName, mstrConnectAsUser), mstrConnectAsPassword, objWMILocator) Then
             If Not IsNothing(objWMILocator) Then
                 If DirectoryUtilities.OpenConnection(rsReportData, strOUReportDBName) Then
                     Dim strSQL As String

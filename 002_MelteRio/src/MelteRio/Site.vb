@@ -305,7 +305,7 @@ ErrorHandler:
                         ' attempts a session. The session must be open before the collector runs
                         ' and is removed only if it was actually established.
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
                             CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
@@ -318,7 +318,7 @@ ErrorHandler:
                         End Try
                     Case "SiteReport5"
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
                             CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
@@ -333,7 +333,7 @@ ErrorHandler:
                         CollectGpoLinks(_adEnumDbName, _reportDbName, _connectPath)
                     Case "SiteReport7"
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
                             ExportSiteSecurity(_adEnumDbName, _reportDbName, _connectPath)
@@ -352,7 +352,7 @@ ErrorHandler:
                 Select Case _permissionsReportType
                     Case 1
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
                             CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
@@ -365,7 +365,7 @@ ErrorHandler:
                         End Try
                     Case 2
                         If IsNothing(_userNameInput) = False Then
-                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(If(_userNameInput.Contains("\"), _userNameInput, _domainName & "\" & _userNameInput)), Trim(_password))
+                            blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
                             CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)

@@ -505,7 +505,7 @@ PROC_ERR:
                         ' A session is set up only when an account was given. It is removed only
                         ' if EstablishSession returned True for this call.
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)),
+                            blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)),
                                 Trim(_password))
                         End If
                         Call ExportPermissions(DatabasePath, DefaultNamingContext, UserName)
@@ -518,7 +518,7 @@ PROC_ERR:
 
                     Case "UserReport10"
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)),
+                            blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)),
                                 Trim(_password))
                         End If
                         Call ExportAclReport(DatabasePath, DefaultNamingContext, UserName)
@@ -548,7 +548,7 @@ PROC_ERR:
 
                     Case 1
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)), Trim(_password))
+                            blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
                             ' If any of the container, level or child-container values is missing,
@@ -570,7 +570,7 @@ PROC_ERR:
 
                     Case 2
                         If Not IsNothing(Account) Then
-                            blnCreatedSession = EstablishSession(_hostName, Trim(If(Account.Contains("\"), Account, _domainName & "\" & Account)), Trim(_password))
+                            blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
                             If Not (IsNothing(TargetNames) = True) And Not (IsNothing(ScopeLevels) = True) And Not (IsNothing(_includeChildContainers) = True) Then

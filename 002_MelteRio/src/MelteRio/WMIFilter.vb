@@ -237,11 +237,7 @@ Err_Handler:
         m_strReportTableName = strReportTableName
 
         If (Len(Trim(m_strUserName)) = 0) = False And (Len(Trim(m_strDomainName)) = 0) = False Then
-            If Not m_strUserName.Contains("\") Then
-                m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
-            Else
-                m_strConnectAsUsr = m_strUserName
-            End If
+            m_strConnectAsUsr = DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)
         End If
 
         m_varContainerDNList = varContainerDNList
@@ -249,11 +245,7 @@ Err_Handler:
         m_varContainerEnumLevel = varContainerEnumLevel
 
         If (Len(Trim(m_strUserName)) = 0) = False And (Len(Trim(m_strDomainName)) = 0) = False Then
-            If Not m_strUserName.Contains("\") Then
-                m_strConnectAsUsr = m_strDomainName + "\" + m_strUserName
-            Else
-                m_strConnectAsUsr = m_strUserName
-            End If
+            m_strConnectAsUsr = DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)
         End If
 
 
@@ -407,7 +399,7 @@ Err_Handler:
                         ' but non-Nothing name still tries. The session is removed only if it was
                         ' opened.
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterSecurity(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -416,7 +408,7 @@ Err_Handler:
 
                     Case strWMIFilterReport4
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterAuditing(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -434,7 +426,7 @@ Err_Handler:
                         ' entries. Each runs inside a session opened the same way as for reports 3
                         ' and 4.
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterSecurity(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
@@ -443,7 +435,7 @@ Err_Handler:
 
                     Case 2      'WMI filters
                         If Not IsNothing(m_strUserName) Then
-                            blnConnection = EstablishSession(m_strHostName, Trim(If(m_strUserName.Contains("\"), m_strUserName, m_strDomainName + "\" + m_strUserName)), Trim(m_strPassword))
+                            blnConnection = EstablishSession(m_strHostName, Trim(DirectoryUtilities.QualifiedUserName(m_strDomainName, m_strUserName)), Trim(m_strPassword))
                         End If
                         GetWMIFilterAuditing(m_strADEnumDB, m_strReportDB, m_strConnectAsUsr)
                         If Not IsNothing(m_strUserName) Then
