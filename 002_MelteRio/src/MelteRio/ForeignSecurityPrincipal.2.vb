@@ -45,8 +45,8 @@ Partial Public Class ForeignSecurityPrincipal
 
         ' If the time zone cannot be read, the failure is logged and collection still goes on.
         ' Biases the call leaves unset stay 0, so times are written unadjusted.
-        If Not a.AdHelper.GetTimeZoneInformation(nBias, nDaylightBias, objErrorInfo) Then
-            Call a.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", CInt(objErrorInfo(0)), CStr(objErrorInfo(1)), "ForeignSecurityPrincipal", GetReportTitle(_reportName))
+        If Not ActiveDirectory.AdHelper.GetTimeZoneInformation(nBias, nDaylightBias, objErrorInfo) Then
+            Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", CInt(objErrorInfo(0)), CStr(objErrorInfo(1)), "ForeignSecurityPrincipal", GetReportTitle(_reportName))
             If Not IsNothing(objErrorInfo) Then
                 objErrorInfo = Nothing
             End If
@@ -55,26 +55,26 @@ Partial Public Class ForeignSecurityPrincipal
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If a.AdHelper.OpenConnection(objConnection, sTargetConnection) Then
+        If ActiveDirectory.AdHelper.OpenConnection(objConnection, sTargetConnection) Then
             ' The condition 1=2 matches no rows. The table is opened only to get its columns for
             ' AddNew.
             sQuery = "SELECT * FROM " & _tableName & " WHERE 1=2"
-            If a.AdHelper.OpenRecordSet(objTarget, sQuery, objConnection, a.AdsConstants.CursorType.adOpenForwardOnly, a.AdsConstants.LockType.adLockOptimistic, a.AdsConstants.CursorLocation.adUseServer) Then
-                If a.AdHelper.OpenConnection(objTemp, sSourceConnection) Then
-                    If a.AdHelper.OpenRecordSet(objRecordset, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & a.AdHelper.Quotes(_hostName) & " And [ClassName] = " & a.AdHelper.Quotes(_className), objTemp, a.AdsConstants.CursorType.adOpenForwardOnly, a.AdsConstants.LockType.adLockReadOnly, a.AdsConstants.CursorLocation.adUseServer) Then
+            If ActiveDirectory.AdHelper.OpenRecordSet(objTarget, sQuery, objConnection, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
+                If ActiveDirectory.AdHelper.OpenConnection(objTemp, sSourceConnection) Then
+                    If ActiveDirectory.AdHelper.OpenRecordSet(objRecordset, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objTemp, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
                         ' Cancel is checked once per object, so the object in progress is finished
                         ' before the loop stops.
                         While Not _cancelRequested And Not objRecordset.EOF
                             ' Messages are pumped only when input is waiting. This keeps the
                             ' dialog responsive and lets Cancel set _cancelRequested.
-                            If a.AdsConstants.GetInputState() <> 0 Then
+                            If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then
                                 System.Windows.Forms.Application.DoEvents()
                             End If
 
                             sADsPath = objRecordset("adspath").Value
 
                             Err.Clear()
-                            If a.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objCurrent, objErrorInfo) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objCurrent, objErrorInfo) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objRecordset("Name").Value)
 
                                 Err.Clear()
@@ -87,7 +87,7 @@ Partial Public Class ForeignSecurityPrincipal
                                 sObjectName = String.Empty
                                 sObjectName = Trim(objCurrent.Get("cn"))
                                 ' An empty cn falls back to the object's relative name.
-                                If a.AdHelper.ISEmpty(sObjectName) Then
+                                If ActiveDirectory.AdHelper.ISEmpty(sObjectName) Then
                                     Err.Clear()
                                     sObjectName = objCurrent.name
                                 End If
@@ -97,7 +97,7 @@ Partial Public Class ForeignSecurityPrincipal
                                 bytObjectGUID = objCurrent.Get("objectGUID")
                                 ' The GUID is converted only if it was actually read.
                                 If (Err.Number = 0) Then
-                                    Call a.AdHelper.GetStringGUID(bytObjectGUID, sObjectGUID)
+                                    Call ActiveDirectory.AdHelper.GetStringGUID(bytObjectGUID, sObjectGUID)
                                     If (IsNothing(bytObjectGUID) = False) Then
                                         Erase bytObjectGUID
                                     End If
@@ -111,7 +111,7 @@ Partial Public Class ForeignSecurityPrincipal
                                 bytObjectSID = objCurrent.Get("objectSID")
                                 ' If the SID does not resolve to an account, the readable name
                                 ' comes from msds-PrincipalName instead.
-                                If a.AdHelper.ConvertSIDToAccountName(bytObjectSID, sNTDomName, sNTObjName) Then
+                                If ActiveDirectory.AdHelper.ConvertSIDToAccountName(bytObjectSID, sNTDomName, sNTObjName) Then
                                     sNTFullName = sNTDomName
                                     sNTAccountName = sNTObjName
                                 Else
@@ -201,16 +201,16 @@ Partial Public Class ForeignSecurityPrincipal
                                 ' The pending row is then cancelled so the next AddNew starts
                                 ' clean.
                                 If (Err.Number <> 0) Then
-                                    Call a.AdHelper.WriteToLog(Err.Number, Err.Description, "ForeignSecurityPrincipal", GetReportTitle(_reportName))
+                                    Call ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "ForeignSecurityPrincipal", GetReportTitle(_reportName))
                                     Call objTarget.CancelUpdate()
                                 End If
 
                             Else
-                                Call a.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & sADsPath, CInt(objErrorInfo(0)), CStr(objErrorInfo(1)), "ForeignSecurityPrincipal", GetReportTitle(_reportName))
+                                Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & sADsPath, CInt(objErrorInfo(0)), CStr(objErrorInfo(1)), "ForeignSecurityPrincipal", GetReportTitle(_reportName))
 
                                 ' A critical bind error stops the whole collection. Any other bind
                                 ' error skips only this object.
-                                If a.AdHelper.IsCriticalErrorCode(CInt(objErrorInfo(0))) Then
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(CInt(objErrorInfo(0))) Then
                                     Exit While
                                 Else
                                     If Not IsNothing(objErrorInfo) Then
@@ -228,10 +228,10 @@ Partial Public Class ForeignSecurityPrincipal
 
         ' Runs however far the nested opens got. Recordsets are closed before the connections they
         ' use.
-        Call a.AdHelper.CloseRecordset(objRecordset, True)
-        Call a.AdHelper.CloseRecordset(objTarget, True)
-        Call a.AdHelper.CloseConnection(objTemp)
-        Call a.AdHelper.CloseConnection(objConnection)
+        Call ActiveDirectory.AdHelper.CloseRecordset(objRecordset, True)
+        Call ActiveDirectory.AdHelper.CloseRecordset(objTarget, True)
+        Call ActiveDirectory.AdHelper.CloseConnection(objTemp)
+        Call ActiveDirectory.AdHelper.CloseConnection(objConnection)
 
         If Not IsNothing(objErrorInfo) Then
             objErrorInfo = Nothing

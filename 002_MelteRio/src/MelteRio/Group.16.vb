@@ -32,7 +32,7 @@ Partial Public Class Group
             ' Stops when the enumerator reports -1 or when RequestStop has set the cancel flag.
             While (_cancelRequested = False And Not dblCount = -1)
                 'let things happen once in a while so we don't lock up
-                If a.AdsConstants.GetInputState() <> 0 Then
+                If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then
                     Application.DoEvents()
                 End If
                 Dim objMemberInfo As ActiveDirectory.GroupMemberInfo = objMember.GetNextMemberInfoItem(dblCount)
@@ -67,7 +67,7 @@ Partial Public Class Group
                     ' A failed row is logged under the report name and cancelled, so no
                     ' half-filled row stays pending.
                     If Err.Number <> 0 Then
-                        a.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
+                        ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
                         rsMember.CancelUpdate()
                     End If
                     On Error GoTo ErrorHandler
@@ -78,7 +78,7 @@ Partial Public Class Group
 
         Exit Sub
 ErrorHandler:
-        a.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", "SaveGroupMembers") 'Record error
+        ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", "SaveGroupMembers") 'Record error
         Resume Next
 
     End Sub
@@ -115,7 +115,7 @@ EXIT_FUNCTION:
         Exit Function
 
 ERROR_HANDLER:
-        a.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", "GetAccountRid") 'Record any error
+        ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", "GetAccountRid") 'Record any error
         GetAccountRid = False
         Resume EXIT_FUNCTION
 
@@ -174,7 +174,7 @@ ERROR_HANDLER:
 
         Try
 
-            If a.AdHelper.OpenDirectoryEntryObject(strAdsPath, _userName, _password, System.DirectoryServices.AuthenticationTypes.Secure,
+            If ActiveDirectory.AdHelper.OpenDirectoryEntryObject(strAdsPath, _userName, _password, System.DirectoryServices.AuthenticationTypes.Secure,
                                         objDirectoryEntry) Then 'Open the container i.e. domain
 
                 direResults = Nothing
@@ -232,17 +232,17 @@ ERROR_HANDLER:
                         ' The default naming context is fetched once and cached for later calls on
                         ' this instance.
                         If String.IsNullOrEmpty(_defaultNamingContext) Then
-                            a.DirectoryFunctions.GetDefaultNamingContext(_hostName, _userName, _password, _defaultNamingContext,
+                            ActiveDirectory.DirectoryFunctions.GetDefaultNamingContext(_hostName, _userName, _password, _defaultNamingContext,
                                                                               Nothing)
                         End If
                         If Not String.IsNullOrEmpty(_defaultNamingContext) Then
-                            If a.AdHelper.OpenDirectoryEntryObject(_defaultNamingContext, _userName, _password,
+                            If ActiveDirectory.AdHelper.OpenDirectoryEntryObject(_defaultNamingContext, _userName, _password,
                                                         System.DirectoryServices.AuthenticationTypes.Secure,
                                                         objDirectoryEntry1) Then
                                 If GetSIDWithPrimaryGroupID(strPrimaryGroupName, objDirectoryEntry1, primaryGroupSID) Then
                                     Dim primaryGroupFilter As String = String.Format("(&(objectClass=group)(objectSID={0}))",
                                                                                      primaryGroupSID)
-                                    objDirectorySearchResult = CType(a.AdHelper.SearchTheDirectory(objDirectoryEntry1,
+                                    objDirectorySearchResult = CType(ActiveDirectory.AdHelper.SearchTheDirectory(objDirectoryEntry1,
                                                                                         primaryGroupFilter, 1000,
                                                                                         TimeSpan.FromSeconds(2),
                                                                                         New [String]() {"name"},
@@ -270,7 +270,7 @@ ERROR_HANDLER:
             End If
 
         Catch ex As Exception
-            a.AdHelper.WriteToLog(Err.Number, ex.Message, "Group", "GetMemberof") 'Record any error
+            ActiveDirectory.AdHelper.WriteToLog(Err.Number, ex.Message, "Group", "GetMemberof") 'Record any error
         Finally
             ' Runs on every path, including the early Exit Function, so both entries are released.
             If objDirectoryEntry IsNot Nothing Then

@@ -19,8 +19,8 @@ Partial Public Class Group
         Dim Ace As Object, colAccessControlList As Object, objSD As Object
         Dim bIsObjectHasCreateORDeleteRight As Boolean
         Dim vSourceFileName() As Byte, arrObjSID() As Byte
-        Dim dicPermissions As Dictionary(Of String, a.AceCache)
-        Dim OwnerAces As List(Of a.AceEntry)
+        Dim dicPermissions As Dictionary(Of String, ActiveDirectory.AceCache)
+        Dim OwnerAces As List(Of ActiveDirectory.AceEntry)
         Dim objTemp As Object, objRSAcl As Object, Obj As Object, objOwner As Object, objRSTblADEnum As Object
         Dim strAdsPath As String, strFqdn As String, strObjGUID As String, strCn As String, strOwner As String, strSQL As String, strObjSID As String
         Dim vDestinationFileName As Object
@@ -29,8 +29,8 @@ Partial Public Class Group
         objRSTblADEnum = Nothing
         objTemp = CreateObject("ADODB.Connection")
         objRSAcl = CreateObject("ADODB.Connection")
-        OwnerAces = New List(Of a.AceEntry)
-        dicPermissions = New Dictionary(Of String, a.AceCache)
+        OwnerAces = New List(Of ActiveDirectory.AceEntry)
+        dicPermissions = New Dictionary(Of String, ActiveDirectory.AceCache)
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
@@ -49,19 +49,19 @@ Partial Public Class Group
                 If objTemp.state Then
                     objOwner = CreateObject("ADODB.Recordset")
 
-                    objOwner.Open("Select * from tblADEnum where [HostName] = " & a.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & a.AdHelper.Quotes(_className), objTemp, 0, 1)
+                    objOwner.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objTemp, 0, 1)
 
                     If objOwner.state Then
                         Do While Not _cancelRequested And Not objOwner.EOF
-                            If a.AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
+                            If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
                             strAdsPath = objOwner("adspath").Value
                             Err.Clear()
 
-                            If a.AdHelper.ADsOpenObject(strAdsPath, sUserName, _password, Obj, vDestinationFileName) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strAdsPath, sUserName, _password, Obj, vDestinationFileName) Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objOwner("Name").Value)
                                 Err.Clear()
-                                Obj.SetOption(a.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or a.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
+                                Obj.SetOption(ActiveDirectory.AdsConstants.AdsOption.ADS_OPTION_SECURITY_MASK, ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or ActiveDirectory.AdsConstants.SecurityInformation.ADS_SECURITY_INFO_SACL)
 
                                 Err.Clear()
                                 Obj.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "ntSecurityDescriptor"}, 0)
@@ -73,7 +73,7 @@ Partial Public Class Group
                                     vSourceFileName = CType(Obj.Get("objectGUID"), Byte())
 
                                     If Err.Number = 0 Then
-                                        a.AdHelper.GetStringGUID(vSourceFileName, strObjGUID)
+                                        ActiveDirectory.AdHelper.GetStringGUID(vSourceFileName, strObjGUID)
                                         If Not (IsNothing(vSourceFileName)) Then vSourceFileName = Nothing
                                     End If
                                     Err.Clear()
@@ -81,7 +81,7 @@ Partial Public Class Group
                                     arrObjSID = CType(Obj.Get("objectSID"), Byte())
 
                                     If Err.Number = 0 Then
-                                        a.AdHelper.GetStringSID(arrObjSID, strObjSID)
+                                        ActiveDirectory.AdHelper.GetStringSID(arrObjSID, strObjSID)
                                         If Not (IsNothing(arrObjSID)) Then arrObjSID = Nothing
                                     End If
                                     Err.Clear()
@@ -91,14 +91,14 @@ Partial Public Class Group
                                     strOwner = String.Empty
                                     strOwner = objSD.Owner
                                     colAccessControlList = objSD.SystemAcl
-                                    bIsObjectHasCreateORDeleteRight = a.AdHelper.IsCreateOrDeleteRightPresentInACL(colAccessControlList, dicPermissions)
+                                    bIsObjectHasCreateORDeleteRight = ActiveDirectory.AdHelper.IsCreateOrDeleteRightPresentInACL(colAccessControlList, dicPermissions)
 
                                     For Each Ace In colAccessControlList
                                         Call DescribeAce(Ace, OwnerAces, dicPermissions)
                                         Err.Clear()
                                         strCn = String.Empty
                                         strCn = Trim(Obj.Get("cn"))
-                                        If a.AdHelper.ISEmpty(strCn) Then
+                                        If ActiveDirectory.AdHelper.ISEmpty(strCn) Then
                                             Err.Clear()
                                             strCn = Obj.name
                                         End If
@@ -126,7 +126,7 @@ Partial Public Class Group
                                             objRSTblADEnum.Update()
 
                                             If Err.Number <> 0 Then
-                                                a.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
+                                                ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "Group", GetReportName(_reportName))
                                                 objRSTblADEnum.CancelUpdate()
                                             End If
                                             Err.Clear()
@@ -138,10 +138,10 @@ Partial Public Class Group
 
                             Else
 
-                                a.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strAdsPath, vDestinationFileName(0), vDestinationFileName(1), "Group", GetReportName(_reportName))
+                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strAdsPath, vDestinationFileName(0), vDestinationFileName(1), "Group", GetReportName(_reportName))
 
                                 ' The return value specifies whether critical errors occurred
-                                If a.AdHelper.IsCriticalErrorCode(vDestinationFileName(0)) Then Exit Do
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(vDestinationFileName(0)) Then Exit Do
                                 If Not IsNothing(vDestinationFileName) Then vDestinationFileName = Nothing
 
                             End If

@@ -41,10 +41,10 @@ Partial Public Class PasswordSettingsObject
         arrTimeZoneInfo = Nothing
 
         'Get time zone information from the current machine
-        If Not (a.AdHelper.GetTimeZoneInformation(lDaylightOffset, lOffset, arrTimeZoneInfo)) Then
+        If Not (ActiveDirectory.AdHelper.GetTimeZoneInformation(lDaylightOffset, lOffset, arrTimeZoneInfo)) Then
 
             ' The report still runs when time zone lookup fails. The failure is only recorded.
-            a.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), _
+            ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), _
                          Environ("COMPUTERNAME"), _reportName, _
                          "Time Zone information", arrTimeZoneInfo(0), arrTimeZoneInfo(1), "PasswordSettingsObject", GetReportTitle(_reportName))
 
@@ -55,29 +55,29 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting " & "'" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If a.AdHelper.OpenConnection(conAD, sHostName) = True Then 'Open ADO connection
+        If ActiveDirectory.AdHelper.OpenConnection(conAD, sHostName) = True Then 'Open ADO connection
 
             ' This condition never matches, so the recordset opens empty and only supplies the
             ' table schema for AddNew.
             sType = "SELECT * FROM " & _tableName & " WHERE 1=2"
 
-            If a.AdHelper.OpenRecordSet(rsCommon, sType, conAD, a.AdsConstants.CursorType.adOpenForwardOnly, a.AdsConstants.LockType.adLockOptimistic, a.AdsConstants.CursorLocation.adUseServer) = True Then
+            If ActiveDirectory.AdHelper.OpenRecordSet(rsCommon, sType, conAD, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
 
-                If a.AdHelper.OpenConnection(conTableCon, sConnectionString) = True Then 'Open ADO connection
+                If ActiveDirectory.AdHelper.OpenConnection(conTableCon, sConnectionString) = True Then 'Open ADO connection
 
                     'Get all the password settings objects from the table that enumerated them
-                    If a.AdHelper.OpenRecordSet(rsTable, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & a.AdHelper.Quotes(_hostName) & " And [ClassName] = " & a.AdHelper.Quotes(_className), conTableCon, a.AdsConstants.CursorType.adOpenForwardOnly, a.AdsConstants.LockType.adLockReadOnly, a.AdsConstants.CursorLocation.adUseServer) = True Then
+                    If ActiveDirectory.AdHelper.OpenRecordSet(rsTable, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), conTableCon, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
                         Do While Not _stopRequested And Not rsTable.EOF
 
                             ' Pending messages are pumped only when input is waiting, which keeps
                             ' the Cancel button responsive so it can set _stopRequested.
-                            If a.AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
+                            If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
 
                             sADsPath = rsTable("adspath").Value
 
                             Err.Clear()
 
-                            If a.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objEntry, arrTimeZoneInfo) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objEntry, arrTimeZoneInfo) Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rsTable("Name").Value)
 
@@ -96,7 +96,7 @@ Partial Public Class PasswordSettingsObject
                                 sName = String.Empty
                                 sName = Trim(objEntry.Get("cn"))
 
-                                If a.AdHelper.ISEmpty(sName) Then
+                                If ActiveDirectory.AdHelper.ISEmpty(sName) Then
 
                                     Err.Clear()
 
@@ -212,7 +212,7 @@ Partial Public Class PasswordSettingsObject
 
                                 If Err.Number <> 0 Then
                                     'Log this error to the log file
-                                    a.AdHelper.WriteToLog(Err.Number, Err.Description, "PasswordSettingsObject", GetReportTitle(_reportName))
+                                    ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "PasswordSettingsObject", GetReportTitle(_reportName))
                                     ' Discards the partly filled row so the next AddNew starts
                                     ' clean.
                                     rsCommon.CancelUpdate()
@@ -220,13 +220,13 @@ Partial Public Class PasswordSettingsObject
                                 End If
                             Else
                                 'Save connection error
-                                a.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _
+                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _
                                     _reportName, "Bind to: " & sADsPath, arrTimeZoneInfo(0), arrTimeZoneInfo(1), _
                                     "PasswordSettingsObject", GetReportTitle(_reportName))
 
                                 ' A critical bind error ends the whole loop. Other bind errors
                                 ' skip only this object.
-                                If a.AdHelper.IsCriticalErrorCode(arrTimeZoneInfo(0)) Then Exit Do
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(arrTimeZoneInfo(0)) Then Exit Do
 
                                 ' arrTimeZoneInfo also receives bind error details. It is cleared
                                 ' so the next failure fills it fresh.
@@ -243,10 +243,10 @@ Partial Public Class PasswordSettingsObject
         End If
 
         ' Runs whichever open failed, because the nested Ifs all fall through to here.
-        a.AdHelper.CloseRecordset(rsTable, True)
-        a.AdHelper.CloseRecordset(rsCommon, True)
-        a.AdHelper.CloseConnection(conTableCon)
-        a.AdHelper.CloseConnection(conAD)
+        ActiveDirectory.AdHelper.CloseRecordset(rsTable, True)
+        ActiveDirectory.AdHelper.CloseRecordset(rsCommon, True)
+        ActiveDirectory.AdHelper.CloseConnection(conTableCon)
+        ActiveDirectory.AdHelper.CloseConnection(conAD)
         If Not IsNothing(arrTimeZoneInfo) Then arrTimeZoneInfo = Nothing
         objEntry = Nothing
         objChanged = Nothing
