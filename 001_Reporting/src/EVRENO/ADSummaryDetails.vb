@@ -80,8 +80,8 @@ Public Class ADSummaryDetails
         InitializingComponent = True
         InitializeComponent()
         InitializingComponent = False
-        MdiParent = MyServices.Forms.MainForm
-        MyServices.Forms.MainForm.Show()
+        MdiParent = My.Forms.MainForm
+        My.Forms.MainForm.Show()
     End Sub
 #End Region
 
@@ -313,13 +313,13 @@ Public Class ADSummaryDetails
     Private Sub ADSummaryDetails_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
         Try
             Cursor.Current = Cursors.WaitCursor
-            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
+            My.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
             ' Pairs with the increment in Load. InvalidateMDIToolBar then disables the shared menu
             ' items when the count reaches zero.
             ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount - 1
             Me.InvalidateMDIToolBar(False)
 
-            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
+            My.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
 
             Cursor.Current = Cursors.Default
         Catch ex As Exception
@@ -340,11 +340,11 @@ Public Class ADSummaryDetails
         Me.Size = New System.Drawing.Size(750, 365)
         ' The grid uses the MDI's shared context menu. ShowPopupMenu hides the items that do not
         ' apply here.
-        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
 
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
 
-        ReportFunctions.SetToolBarButtonsImage(tbrReport, MyServices.Forms.MainForm.img16by16)
+        ReportFunctions.SetToolBarButtonsImage(tbrReport, My.Forms.MainForm.img16by16)
         ReportNameBox.Text = CurrentReportName
         txtServerName.Text = CurrentHostName
 
@@ -458,9 +458,9 @@ Public Class ADSummaryDetails
                             ' LoginCanceled is cleared before the dialog so a cancel from an
                             ' earlier attempt does not abort this one.
                             objCon.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
-                            MyServices.Forms.ConnectAsForm.gUserContextInfoEx = objCon
-                            MyServices.Forms.ConnectAsForm.ShowDialog()
-                            MyServices.Forms.ConnectAsForm = Nothing
+                            My.Forms.ConnectAsForm.gUserContextInfoEx = objCon
+                            My.Forms.ConnectAsForm.ShowDialog()
+                            My.Forms.ConnectAsForm = Nothing
                             Me.Refresh()
                             ' Cancelling the login ends the refresh before the grid is cleared, so
                             ' the previous results stay on screen.
@@ -1163,7 +1163,7 @@ Public Class ADSummaryDetails
         Dim blnCanRefresh As Boolean
         Dim blnHasRows As Boolean
 
-        With MyServices.Forms.MainForm
+        With My.Forms.MainForm
             ' Zero active windows means the last report window has closed, so the shared menu
             ' items are disabled.
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons Then
@@ -1316,14 +1316,14 @@ Public Class ADSummaryDetails
         If SourceControl = Common.enumSourceControl.SourceControlTreeView Then Exit Sub
 
         If SourceControl = Common.enumSourceControl.SourceControlGrid Then
-            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
-            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
-            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.MainForm.ViewSeparator.Visible = False
-            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = False
+            My.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator2.Visible = False
+            My.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            My.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator1.Visible = False
+            My.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            My.Forms.MainForm.ViewSeparator.Visible = False
+            My.Forms.MainForm.ToolsMenuItem2.Visible = False
             grdReportData.Focus()
             ptMenu = New System.Drawing.Point(CInt(X), CInt(Y))
             grdReportData.ContextMenuStrip.Show(grdReportData, ptMenu)

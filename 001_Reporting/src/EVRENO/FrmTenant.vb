@@ -231,7 +231,7 @@ Public Class FrmTenant
 
                         ' The saved user name is trimmed; the password is saved as typed, as the
                         ' connection used it.
-                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
+                        My.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
 
                     Else
 
@@ -240,7 +240,7 @@ Public Class FrmTenant
 
                         Process = Nothing
                         _Success = True
-                        MyServices.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
+                        My.Forms.DomainSelectionForm.SaveCredentials(txtUserName.Text.Trim(), txtPassword.Text)
 
                     End If
                 End If

@@ -107,13 +107,13 @@ Public Class frmCompareReports
         grdReportData.ColumnCount = 0
         ' The grid shares the MDI form's context menu. ShowPopUpMenu changes which items are
         ' visible each time it opens the menu for this grid.
-        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
         grdReportData.Visible = False
 
 
         ' InvalidateMDIToolBar disables the MDI menu items while this count is 0.
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
-        Me.ReportToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
+        Me.ReportToolStrip.ImageList = My.Forms.MainForm.img16by16
         Refreshdata.ImageKey = "Refreshdata"
         Export.ImageKey = "export"
         Email.ImageKey = "email"
@@ -197,7 +197,7 @@ SetErrorHandler:
             ' Locks redraw of the whole form while the tabs are rebuilt. The Finally passes 0 to
             ' release the lock even when building fails.
             LockWindowUpdate(tabReportTabs1.FindForm.Handle.ToInt32) ' So that the Update do not occur till the grid property is set
-            tabReportTabs1.ImageList = MyServices.Forms.MainForm.img16by16
+            tabReportTabs1.ImageList = My.Forms.MainForm.img16by16
             With tabReportTabs1
                 .TabPages.Clear()
                 .TabPages.Add("all", Space(1) & "Show All Changes")
@@ -252,7 +252,7 @@ SetErrorHandler:
         On Error Resume Next
         Dim returnVal As Boolean
         Dim enableToolbarButtons As Boolean
-        With MyServices.Forms.MainForm
+        With My.Forms.MainForm
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons = True Then
                 .mnuFileConnectAs.Enabled = False
                 .mnuFileNewWindow.Enabled = False
@@ -444,22 +444,22 @@ SetErrorHandler:
             Exit Sub
 
         ElseIf nControlId = enumSourceControl.SourceControlGrid Then
-            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
-            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
-            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            My.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator2.Visible = False
+            My.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            My.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator1.Visible = False
+            My.Forms.MainForm.PopupGridRefreshItem.Enabled = True
             ' The View and Reports items are offered only when rows exist.
             If grdReportData.RowCount = 0 Then
-                MyServices.Forms.MainForm.ViewMenuItem2.Visible = False
-                MyServices.Forms.MainForm.ReportsMenuItem2.Visible = False
+                My.Forms.MainForm.ViewMenuItem2.Visible = False
+                My.Forms.MainForm.ReportsMenuItem2.Visible = False
             Else
-                MyServices.Forms.MainForm.ViewMenuItem2.Visible = True
-                MyServices.Forms.MainForm.ReportsMenuItem2.Visible = True
+                My.Forms.MainForm.ViewMenuItem2.Visible = True
+                My.Forms.MainForm.ReportsMenuItem2.Visible = True
             End If
-            MyServices.Forms.MainForm.ViewSeparator.Visible = False
-            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = False
+            My.Forms.MainForm.ViewSeparator.Visible = False
+            My.Forms.MainForm.ToolsMenuItem2.Visible = False
             grdReportData.Focus()
             grdReportData.ContextMenuStrip.Show(grdReportData, New Point(mouseposX, mouseposY))
         End If
@@ -748,18 +748,18 @@ SetErrorHandler:
         Dim compareform As New EVRENO.frmCompareReports
         Try
             objCompareReportSettings = New CompareReportSettings()
-            MyServices.Forms.frmCompareRptSelection.ReportSettings = objCompareReportSettings
-            MyServices.Forms.frmCompareRptSelection.ShowDialog()
+            My.Forms.frmCompareRptSelection.ReportSettings = objCompareReportSettings
+            My.Forms.frmCompareRptSelection.ShowDialog()
 
             ' The dialog is disposed and cleared after each use. The chosen settings are read from
             ' objCompareReportSettings, which outlives the dialog.
-            MyServices.Forms.frmCompareRptSelection.Dispose()
-            MyServices.Forms.frmCompareRptSelection = Nothing
+            My.Forms.frmCompareRptSelection.Dispose()
+            My.Forms.frmCompareRptSelection = Nothing
             ' Lets pending messages run so the closed dialog is gone from the screen before the
             ' new window loads.
             Application.DoEvents()
             If objCompareReportSettings.CloseReason = -1 Then
-                compareform.MdiParent = MyServices.Forms.MainForm
+                compareform.MdiParent = My.Forms.MainForm
                 compareform.BaseFile = objCompareReportSettings.BaseFile
                 compareform.CompareFile = objCompareReportSettings.CompareFile
                 compareform.ReportDBName = objCompareReportSettings.ReportDBName

@@ -65,7 +65,7 @@ Public Class frmPowerSearchReports
 #Region "Class Initialization And Termination"
     Public Sub New()
         InitializeComponent()
-        Me.MdiParent = MyServices.Forms.MainForm
+        Me.MdiParent = My.Forms.MainForm
 
     End Sub
 #End Region
@@ -290,7 +290,7 @@ Public Class frmPowerSearchReports
             m_objReportDataSource = Nothing
 
             Cursor.Current = Cursors.WaitCursor
-            MyServices.Forms.MainForm.sbrMain.Items.Item("msg").Text = "Performing cleanup..."
+            My.Forms.MainForm.sbrMain.Items.Item("msg").Text = "Performing cleanup..."
 
             'REMOVE CONNECTION OBJECTS FROM MEMORY
             ReportConstants.gobjConnectionMGR.RemoveConnection(Me.CurrentConnectionID)
@@ -302,7 +302,7 @@ Public Class frmPowerSearchReports
             Call Me.InvalidateMDIToolBar(False)
 
             'Clear sbrStatusBar messages
-            MyServices.Forms.MainForm.sbrMain.Items.Item("msg").Text = String.Empty
+            My.Forms.MainForm.sbrMain.Items.Item("msg").Text = String.Empty
             Cursor.Current = Cursors.Default
         Catch ex As Exception
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "frmPowerSearchReports", "FormClosed", "")
@@ -316,9 +316,9 @@ Public Class frmPowerSearchReports
         Dim strProviderPropertyValue As String
         m_blnIsReportsLoaded = False
         Me.Size = New Size(750, 365)
-        Reportpicture = CType(MyServices.Forms.MainForm.img16by16.Images.Item("reportwindow"), Bitmap)
+        Reportpicture = CType(My.Forms.MainForm.img16by16.Images.Item("reportwindow"), Bitmap)
         Me.Icon = ReportFunctions.IconFromBitmap(Reportpicture)
-        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
 
         ReportNameBox.Text = CurrentReportName
         Me.Text = "Power Search" & " - " & m_strDomainName
@@ -327,7 +327,7 @@ Public Class frmPowerSearchReports
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
 
         'Set toolbar images
-        ReportToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
+        ReportToolStrip.ImageList = My.Forms.MainForm.img16by16
 
         Me.Refreshdata.ImageKey = "Refreshdata"
         Me.Export.ImageKey = "export"
@@ -336,7 +336,7 @@ Public Class frmPowerSearchReports
 
 
         'Use Image List to display corresponding images to each Toolbar.
-        tbrAdvFilter.ImageList = MyServices.Forms.MainForm.ImgFilter
+        tbrAdvFilter.ImageList = My.Forms.MainForm.ImgFilter
 
         Me.newfilter.ImageKey = "newfilter"
         Me.editfilter.ImageKey = "editfilter"
@@ -363,7 +363,7 @@ Public Class frmPowerSearchReports
         lblReportStatus.Cursor = Cursors.Default
 
         'Set a ImageList object to the Toolbar 
-        Call ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.MainForm.ImgFilter)
+        Call ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, My.Forms.MainForm.ImgFilter)
 
         'TAKE CARE OF THE GRID 
         'MAKE SURE THAT THE GRID DOESN'T HAVE ANY COLUMNS AND RECORDS ASSIGNED 
@@ -799,17 +799,17 @@ Public Class frmPowerSearchReports
 
         If eSource = EVRENOManager60.Support.Common.enumSourceControl.SourceControlGrid Then
 
-            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
+            My.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator2.Visible = False
 
-            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            My.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            My.Forms.MainForm.PopupGridNewWindowItem.Visible = False
 
-            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
+            My.Forms.MainForm.PopupGridSeparator1.Visible = False
 
-            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.MainForm.ViewSeparator.Visible = True
-            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = True
+            My.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            My.Forms.MainForm.ViewSeparator.Visible = True
+            My.Forms.MainForm.ToolsMenuItem2.Visible = True
 
             grdReportData.Focus() 'Move focus
 
@@ -826,12 +826,12 @@ Public Class frmPowerSearchReports
     Private Sub SearchSettingsButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SearchSettingsButton.Click
         ' The dialog is modal. It is disposed and its reference cleared afterwards so the disposed
         ' instance is not used again.
-        MyServices.Forms.frmSearchSettings.PowerSearchSettings = m_objPowerSearchSettings
-        MyServices.Forms.frmSearchSettings.ReportName = CurrentReportName
-        MyServices.Forms.frmSearchSettings.Description = SearchDescription
-        MyServices.Forms.frmSearchSettings.ShowDialog()
-        MyServices.Forms.frmSearchSettings.Dispose()
-        MyServices.Forms.frmSearchSettings = Nothing
+        My.Forms.frmSearchSettings.PowerSearchSettings = m_objPowerSearchSettings
+        My.Forms.frmSearchSettings.ReportName = CurrentReportName
+        My.Forms.frmSearchSettings.Description = SearchDescription
+        My.Forms.frmSearchSettings.ShowDialog()
+        My.Forms.frmSearchSettings.Dispose()
+        My.Forms.frmSearchSettings = Nothing
     End Sub
 
 #End Region
@@ -1556,7 +1556,7 @@ Public Class frmPowerSearchReports
         Dim blnCan As Boolean
         Dim blnCanExport As Boolean
 
-        With MyServices.Forms.MainForm
+        With My.Forms.MainForm
             'THESE ARE THE MAIN MENU BUTTONS THAT ARE NOT RELATED TO OBJECTS 
             'IMPORTED FROM ACTIVE DIRECTORY
             If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons Then
@@ -1905,7 +1905,7 @@ Public Class frmPowerSearchReports
             lFormFieldPickFromList = New frmCustomView
 
             lFormFieldPickFromList.CustomViewSelectionInfo = lNewGrpSelectedFieldsInfo
-            Call lFormFieldPickFromList.ShowDialog(MyServices.Forms.MainForm)
+            Call lFormFieldPickFromList.ShowDialog(My.Forms.MainForm)
 
             'UPDATE THE REPORTVIEW IF THE COLUMN ORDER IS CHANGED OR THE COLUMNS
             'HAVE BEEN ADDED OR DELETED

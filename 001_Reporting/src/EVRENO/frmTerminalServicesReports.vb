@@ -69,20 +69,20 @@ Public Class frmTerminalServicesReports
         MyBase.OnLoad(e)
         m_blnWindowMaximized = False
         Me.Size = New Size(750, 365)
-        Dim bm As Bitmap = CType(MyServices.Forms.MainForm.img16by16.Images("reportwindow"), Bitmap)
+        Dim bm As Bitmap = CType(My.Forms.MainForm.img16by16.Images("reportwindow"), Bitmap)
         Me.Icon = ReportFunctions.IconFromBitmap(bm)
-        grdReportData.ContextMenuStrip = MyServices.Forms.MainForm.mnuContextMenuGrid
+        grdReportData.ContextMenuStrip = My.Forms.MainForm.mnuContextMenuGrid
         ' DomainName must not be Nothing, or ToUpper throws.
         Me.Text = c_WindowCaption & " - " & m_strDomainName.ToUpper
         ' Paired with the decrement in FormClosed. InvalidateMDIToolBar disables the MDI menu
         ' items when this count is zero.
         ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount + 1
-        MainToolStrip.ImageList = MyServices.Forms.MainForm.img16by16
+        MainToolStrip.ImageList = My.Forms.MainForm.img16by16
         Refreshdata.ImageKey = "Refreshdata"
         Export.ImageKey = "export"
         Preview.ImageKey = "preview"
         Email.ImageKey = "email"
-        tbrAdvFilter.ImageList = MyServices.Forms.MainForm.ImgFilter
+        tbrAdvFilter.ImageList = My.Forms.MainForm.ImgFilter
         newfilter.ImageKey = "newfilter"
         editfilter.ImageKey = "editfilter"
         deletefilter.ImageKey = "deletefilter"
@@ -100,7 +100,7 @@ Public Class frmTerminalServicesReports
         lblReportStatus.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000018)
         lblReportFilterStatus.BackColor = System.Drawing.ColorTranslator.FromOle(&H80000018)
         lblReportStatus.Cursor = System.Windows.Forms.Cursors.Default
-        ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, MyServices.Forms.MainForm.ImgFilter)
+        ReportFunctions.SetToolBarButtonsImage(tbrAdvFilter, My.Forms.MainForm.ImgFilter)
         grdReportData.Columns.Clear()
         grdReportData.ColumnCount = 0
         HelpToolTip.SetToolTip(txtValue, "Example 1: *Servers Example 2: AD?User*")
@@ -311,7 +311,7 @@ Public Class frmTerminalServicesReports
         On Error Resume Next
         Dim blnRefreshData As Boolean
         Dim blnEnable As Boolean
-        Dim objMDIForm As MainForm = MyServices.Forms.MainForm
+        Dim objMDIForm As MainForm = My.Forms.MainForm
         If ReportConstants.giActiveWindowsCount = 0 Or blnDisableAllButtons = True Then
             With objMDIForm
                 .mnuFileConnectAs.Enabled = False
@@ -610,14 +610,14 @@ Public Class frmTerminalServicesReports
         Try
             Me.m_clsReportFilters = Nothing
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
+            My.Forms.MainForm.sbrMain.Items("msg").Text = "Performing cleanup..."
             ReportConstants.gobjConnectionMGR.RemoveConnection(Me.m_CurrentConnectionID)
             ReleaseGroupsAdvancedFilters(m_colCurrentAdvancedFiltersList)
             ' The count is decremented before InvalidateMDIToolBar, so that the last window
             ' closing reaches the zero branch and disables the MDI menu items.
             ReportConstants.giActiveWindowsCount = ReportConstants.giActiveWindowsCount - 1
             InvalidateMDIToolBar(False)
-            MyServices.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
+            My.Forms.MainForm.sbrMain.Items("msg").Text = String.Empty
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
         Catch ex As Exception
             StartupHelpers.WriteToLog(Err.Number, Err.Description, "frmTerminalServiceReports", "FormClosed", "")
@@ -885,7 +885,7 @@ Public Class frmTerminalServicesReports
             objCustomizeDialog.ReportType = Common.ReportTypeEnum.ReportTypeTerminalServicesReport
             Cstmizefrm = New frmCustomView
             Cstmizefrm.CustomViewSelectionInfo = objCustomizeDialog
-            Cstmizefrm.ShowDialog(MyServices.Forms.MainForm)
+            Cstmizefrm.ShowDialog(My.Forms.MainForm)
             If objCustomizeDialog.IsDirty = True Then
                 If Not String.IsNullOrEmpty(objCustomizeDialog.CommaSeperatedSelectedFieldList) Then strNewView = "Select distinct " & objCustomizeDialog.CommaSeperatedSelectedFieldList & " from " & m_strCurrentTerminalServicesReportSelectQuery
                 ' The current WHERE clause from a quick or saved filter is appended, so changing
@@ -1012,14 +1012,14 @@ Public Class frmTerminalServicesReports
         ElseIf objControlType = Common.enumSourceControl.SourceControlGrid Then
             ' These changes are made on the MDI form's shared menu, so they stay in effect for
             ' other windows that show it.
-            MyServices.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator2.Visible = False
-            MyServices.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridNewWindowItem.Visible = False
-            MyServices.Forms.MainForm.PopupGridSeparator1.Visible = False
-            MyServices.Forms.MainForm.PopupGridRefreshItem.Enabled = True
-            MyServices.Forms.MainForm.ViewSeparator.Visible = True
-            MyServices.Forms.MainForm.ToolsMenuItem2.Visible = True
+            My.Forms.MainForm.PopupGridInsightDetailsItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator2.Visible = False
+            My.Forms.MainForm.PopupGridInsightOptionsItem.Visible = False
+            My.Forms.MainForm.PopupGridNewWindowItem.Visible = False
+            My.Forms.MainForm.PopupGridSeparator1.Visible = False
+            My.Forms.MainForm.PopupGridRefreshItem.Enabled = True
+            My.Forms.MainForm.ViewSeparator.Visible = True
+            My.Forms.MainForm.ToolsMenuItem2.Visible = True
             grdReportData.Focus()
             pt = New System.Drawing.Point(CInt(i), CInt(j))
             Me.grdReportData.ContextMenuStrip.Show(Me.grdReportData, pt)

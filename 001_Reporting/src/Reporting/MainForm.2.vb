@@ -112,7 +112,7 @@ Partial Friend Class MainForm
 ' a key set for one window from carrying over to the next window opened.
 ErrorHandlerBreak:
 
-        MyServices.Forms.DomainSelectionForm = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         _actionPaneNodeKey = String.Empty
 
@@ -143,11 +143,11 @@ ErrorHandler:
 
         frmPermissionReportsDetailsObj = New PermissionsReportOptions
         'Displaying form for PermisisionReportDetails
-        MyServices.Forms.ViewPermissionsReportsWizard.ReportSelectionInfoObject = frmPermissionReportsDetailsObj
-        MyServices.Forms.ViewPermissionsReportsWizard.ShowDialog()
+        My.Forms.ViewPermissionsReportsWizard.ReportSelectionInfoObject = frmPermissionReportsDetailsObj
+        My.Forms.ViewPermissionsReportsWizard.ShowDialog()
         ' The wizard is cleared as soon as the dialog returns. The results read below come from
         ' the options object, not from the wizard.
-        MyServices.Forms.ViewPermissionsReportsWizard = Nothing
+        My.Forms.ViewPermissionsReportsWizard = Nothing
 
         If frmPermissionReportsDetailsObj.IsDialogCanceled = False Then
             DomainSelectionObject = frmPermissionReportsDetailsObj.DomainSelectionInfoObject
@@ -227,7 +227,7 @@ ErrorHandler:
 
 ErrorHandlerBreak:
 
-        MyServices.Forms.DomainSelectionForm = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         frmPermissionReportsDetailsObj = Nothing
         Exit Sub
@@ -293,14 +293,14 @@ ErrorHandler:
         'Check the existence of the readme file. If available then display it
 
         If Len(Dir(ProgramFilePath("readme.txt", True), FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) Then
-            MyServices.Forms.ReadMeForm.ShowDialog()
+            My.Forms.ReadMeForm.ShowDialog()
         End If
 
     End Sub
 
     Public Sub mnuHelpTips_Click(eventSender As System.Object, eventArgs As System.EventArgs) Handles mnuHelpTips.Click
-        MyServices.Forms.StartupTipsForm.ShowDialog()
-        MyServices.Forms.StartupTipsForm = Nothing
+        My.Forms.StartupTipsForm.ShowDialog()
+        My.Forms.StartupTipsForm = Nothing
     End Sub
 
     ''' <summary>
@@ -539,7 +539,7 @@ ErrorHandler:
         End If
 ErrorHandlerBreak:
 
-        MyServices.Forms.DomainSelectionForm = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         DomainSelectionObject = Nothing
         _actionPaneNodeKey = String.Empty
 

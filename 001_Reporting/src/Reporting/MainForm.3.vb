@@ -94,9 +94,9 @@ Partial Friend Class MainForm
         SetPowerExportSelection()
         ' The task settings must be assigned before ShowDialog, because the modal dialog reads
         ' them while it is open.
-        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
-        MyServices.Forms.PowerExportForm.ShowDialog()
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        My.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportForestReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportForestReports.Click
         Dim gTaskSettings As ReportTaskState
@@ -111,9 +111,9 @@ Partial Friend Class MainForm
 
         'Code to open Power Export page
         SetPowerExportSelection()
-        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
-        MyServices.Forms.PowerExportForm.ShowDialog()
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        My.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportPermissionsReports_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportPermissionsReports.Click
         Me.Refresh()
@@ -167,10 +167,10 @@ Partial Friend Class MainForm
         objReportSelectionInfo.ConnectionObjectID = strHostName
         objReportSelectionInfo.TargetServerName = strTargetserverName
 
-        MyServices.Forms.PowerExportForm.ReportSelectionInfoObject = objReportSelectionInfo
-        MyServices.Forms.PowerExportForm.gTaskSettings = gPermissionRptTaskSettings
-        MyServices.Forms.PowerExportForm.ShowDialog()
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm.ReportSelectionInfoObject = objReportSelectionInfo
+        My.Forms.PowerExportForm.gTaskSettings = gPermissionRptTaskSettings
+        My.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm = Nothing
 
     End Sub
     Private Sub ShowCustomReportsWizard(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles ReportTypeMenuItem.Click
@@ -189,25 +189,25 @@ Partial Friend Class MainForm
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, gTaskSettings)
         'Code to open Power Export page
         SetPowerExportSelection()
-        MyServices.Forms.PowerExportForm.gTaskSettings = gTaskSettings
-        MyServices.Forms.PowerExportForm.ShowDialog()
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm.gTaskSettings = gTaskSettings
+        My.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm = Nothing
     End Sub
     Public Sub mnuPowerExportScheduledTasks_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuPowerExportScheduledTasks.Click
         Me.Refresh()
         ' A fresh TreeView is created for each opening, and it is never parented to a form.
-        MyServices.Forms.frmSchedule.Azuretreeview = New System.Windows.Forms.TreeView
+        My.Forms.frmSchedule.Azuretreeview = New System.Windows.Forms.TreeView
         For Each myNode As System.Windows.Forms.TreeNode In AzureTvwActionStandard.Nodes
             ' Nodes are cloned because a TreeNode can belong to only one TreeView at a time.
             ' Adding the originals would fail while they are still in AzureTvwActionStandard.
             ' Clone copies each node's child nodes as well.
-            MyServices.Forms.frmSchedule.Azuretreeview.Nodes.Add(myNode.Clone)
+            My.Forms.frmSchedule.Azuretreeview.Nodes.Add(myNode.Clone)
         Next
 
-        MyServices.Forms.frmSchedule.ShowDialog()
+        My.Forms.frmSchedule.ShowDialog()
         ' The copied tree is dropped once the dialog closes, so the next opening builds it again
         ' from the current action pane.
-        MyServices.Forms.frmSchedule.Azuretreeview = Nothing
+        My.Forms.frmSchedule.Azuretreeview = Nothing
     End Sub
     'Start of Window menu handlers
     Public Sub mnuWindowArrange_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles mnuWindowArrange.Click
@@ -413,15 +413,15 @@ Partial Friend Class MainForm
         objReportSelectionInfo.ConnectionObjectID = strConnectionIDAdded
         objReportSelectionInfo.TargetServerName = strTargetServerName
 
-        MyServices.Forms.ForestReportsWizard.ReportSelectionInfoObject = objReportSelectionInfo
+        My.Forms.ForestReportsWizard.ReportSelectionInfoObject = objReportSelectionInfo
         ' A Nothing key is normalised to String.Empty before it reaches the wizard.
         If String.IsNullOrEmpty(_actionPaneNodeKey) = False Then
-            MyServices.Forms.ForestReportsWizard.ActionPaneNodeKey = _actionPaneNodeKey
+            My.Forms.ForestReportsWizard.ActionPaneNodeKey = _actionPaneNodeKey
         Else
-            MyServices.Forms.ForestReportsWizard.ActionPaneNodeKey = String.Empty
+            My.Forms.ForestReportsWizard.ActionPaneNodeKey = String.Empty
         End If
-        MyServices.Forms.ForestReportsWizard.ShowDialog()
-        MyServices.Forms.ForestReportsWizard = Nothing
+        My.Forms.ForestReportsWizard.ShowDialog()
+        My.Forms.ForestReportsWizard = Nothing
         ' The key is cleared after one use so that a later launch from the menu does not inherit
         ' the action-pane node.
         _actionPaneNodeKey = String.Empty
@@ -602,8 +602,8 @@ NewForestReport_Error:
             ' The Connect As dialog opens only when the connection manager finds this ID, and it
             ' works on the same property store the report window uses.
             If ReportConstants.gobjConnectionMGR.GetConnectionObject(strConnectionObjectID, objUserContextInfoEx) Then
-                MyServices.Forms.ConnectAsForm.gUserContextInfoEx = objUserContextInfoEx
-                MyServices.Forms.ConnectAsForm.ShowDialog()
+                My.Forms.ConnectAsForm.gUserContextInfoEx = objUserContextInfoEx
+                My.Forms.ConnectAsForm.ShowDialog()
             End If
             ' With Option Strict Off, the login-canceled property is converted to Boolean at run
             ' time. The DNS name is pushed to the window only when this flag is false and the name
@@ -640,7 +640,7 @@ NewForestReport_Error:
         On Error Resume Next
         ReportToolBar.Visible = False
         fraActionPane.Visible = False
-        MyServices.Forms.frmSplash.Close()
+        My.Forms.frmSplash.Close()
         ContextHelp.HelpNamespace = StartupHelpers.ProgramFilePath("EVRENO.CHM", True)
 
         _isActionPaneVisible = False

@@ -120,19 +120,19 @@ Partial Friend Class MainForm
             objWizardSettings = New PowerSearchSettings
             objWizardSettings.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
 
-            MyServices.Forms.PowerSearchForm.CurrentConnectionObjectID = lstrConnectionObjectID
-            MyServices.Forms.PowerSearchForm.IsPreviousConnectionPresent = blnIsPreviousConnectionPresent
-            MyServices.Forms.PowerSearchForm.DCInputOPtion = DCNameOPtion
-            MyServices.Forms.PowerSearchForm.UserName = lstrUserName
-            MyServices.Forms.PowerSearchForm.Password = lstrPassword
-            MyServices.Forms.PowerSearchForm.CurrentHostName = lstrDCName
-            MyServices.Forms.PowerSearchForm.CurrentDomainName = lstrDomainName
-            MyServices.Forms.PowerSearchForm.WizardSettings = objWizardSettings
-            MyServices.Forms.PowerSearchForm.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
+            My.Forms.PowerSearchForm.CurrentConnectionObjectID = lstrConnectionObjectID
+            My.Forms.PowerSearchForm.IsPreviousConnectionPresent = blnIsPreviousConnectionPresent
+            My.Forms.PowerSearchForm.DCInputOPtion = DCNameOPtion
+            My.Forms.PowerSearchForm.UserName = lstrUserName
+            My.Forms.PowerSearchForm.Password = lstrPassword
+            My.Forms.PowerSearchForm.CurrentHostName = lstrDCName
+            My.Forms.PowerSearchForm.CurrentDomainName = lstrDomainName
+            My.Forms.PowerSearchForm.WizardSettings = objWizardSettings
+            My.Forms.PowerSearchForm.WizardMode = EVRENOManager60.Support.Common.WizardEditModeEnum.ModeCreate
             ' The wizard is modal, so the code below runs only after it closes, and the shared
             ' form reference is then cleared.
-            MyServices.Forms.PowerSearchForm.ShowDialog()
-            MyServices.Forms.PowerSearchForm = Nothing
+            My.Forms.PowerSearchForm.ShowDialog()
+            My.Forms.PowerSearchForm = Nothing
 
             ' Only CloseReason -1 opens a results window. Every other value ends the handler with
             ' nothing shown, and the same rule holds in the other wizards below.
@@ -178,12 +178,12 @@ Partial Friend Class MainForm
         Try
 
             objWizardSettings = New PowerSearchSettings
-            MyServices.Forms.frmCustomPowerSearch.WizardSettings = objWizardSettings
-            MyServices.Forms.frmCustomPowerSearch.ShowDialog()
+            My.Forms.frmCustomPowerSearch.WizardSettings = objWizardSettings
+            My.Forms.frmCustomPowerSearch.ShowDialog()
             ' The dialog is disposed and its reference cleared. DoEvents then processes pending
             ' messages before the results window is created.
-            MyServices.Forms.frmCustomPowerSearch.Dispose()
-            MyServices.Forms.frmCustomPowerSearch = Nothing
+            My.Forms.frmCustomPowerSearch.Dispose()
+            My.Forms.frmCustomPowerSearch = Nothing
             System.Windows.Forms.Application.DoEvents()
             If objWizardSettings.CloseReason = -1 Then
                 objfrmPowerSearchReports = New frmPowerSearchReports()
@@ -258,9 +258,9 @@ Partial Friend Class MainForm
         lobjViewCustomReportsWizard.ConnectionObjectID = lstrConnectionObjectID
         lobjViewCustomReportsWizard.TargetServerName = lstrPrevHostName
 
-        MyServices.Forms.CustomReportsWizardForm.ReportSelectionInfoObject = lobjViewCustomReportsWizard
-        MyServices.Forms.CustomReportsWizardForm.ShowDialog()
-        MyServices.Forms.CustomReportsWizardForm = Nothing
+        My.Forms.CustomReportsWizardForm.ReportSelectionInfoObject = lobjViewCustomReportsWizard
+        My.Forms.CustomReportsWizardForm.ShowDialog()
+        My.Forms.CustomReportsWizardForm = Nothing
 
         If lobjViewCustomReportsWizard.IsDialogCanceled = False Then
 
@@ -370,7 +370,7 @@ Partial Friend Class MainForm
         End If
 
 ExitHandler:
-        MyServices.Forms.DomainSelectionForm = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         lobjDomainSelectionObject = Nothing
         lobjViewCustomReportsWizard = Nothing
 
@@ -422,7 +422,7 @@ ErrHandler:
 
 
 ExitHandler:
-        MyServices.Forms.DomainSelectionForm = Nothing
+        My.Forms.DomainSelectionForm = Nothing
         lobjDomainSelectionObject = Nothing
         lobjDomainSelectionForm = Nothing
 
@@ -482,10 +482,10 @@ ErrHandler:
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, lobjTaskSettings)
 
         SetPowerExportSelection()
-        MyServices.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
-        MyServices.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
+        My.Forms.PowerExportForm.ShowDialog()
 
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm = Nothing
 
     End Sub
 
@@ -524,10 +524,10 @@ ErrHandler:
         ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, lobjTaskSettings)
 
         SetPowerExportSelection()
-        MyServices.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
+        My.Forms.PowerExportForm.gTaskSettings = lobjTaskSettings
 
-        MyServices.Forms.PowerExportForm.ShowDialog()
-        MyServices.Forms.PowerExportForm = Nothing
+        My.Forms.PowerExportForm.ShowDialog()
+        My.Forms.PowerExportForm = Nothing
 
     End Sub
 
@@ -576,25 +576,25 @@ ErrHandler:
 
                 lobjSearchSettings = New AccountSearchSettings
 
-                MyServices.Forms.AccountSearchForm.CurrentConnectionObjectID = lobjDomainSelectionObject.ConnectionObjectID
-                MyServices.Forms.AccountSearchForm.CurrentDomainName = lobjDomainSelectionObject.DomainName
-                MyServices.Forms.AccountSearchForm.CurrentHostName = lobjDomainSelectionObject.DCName
-                MyServices.Forms.AccountSearchForm.DCInputOPtion = lobjDomainSelectionObject.DCInputOption
+                My.Forms.AccountSearchForm.CurrentConnectionObjectID = lobjDomainSelectionObject.ConnectionObjectID
+                My.Forms.AccountSearchForm.CurrentDomainName = lobjDomainSelectionObject.DomainName
+                My.Forms.AccountSearchForm.CurrentHostName = lobjDomainSelectionObject.DCName
+                My.Forms.AccountSearchForm.DCInputOPtion = lobjDomainSelectionObject.DCInputOption
 
                 ' Specified user passes the user name, with AuthInfo as the password. Current user
                 ' clears both. Any other connection option leaves these two properties unset by
                 ' this code.
                 If lobjDomainSelectionObject.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser Then
-                    MyServices.Forms.AccountSearchForm.UserName = lobjDomainSelectionObject.UserName
-                    MyServices.Forms.AccountSearchForm.Password = lobjDomainSelectionObject.AuthInfo
+                    My.Forms.AccountSearchForm.UserName = lobjDomainSelectionObject.UserName
+                    My.Forms.AccountSearchForm.Password = lobjDomainSelectionObject.AuthInfo
                 ElseIf lobjDomainSelectionObject.ConnectionOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
-                    MyServices.Forms.AccountSearchForm.UserName = String.Empty
-                    MyServices.Forms.AccountSearchForm.Password = String.Empty
+                    My.Forms.AccountSearchForm.UserName = String.Empty
+                    My.Forms.AccountSearchForm.Password = String.Empty
                 End If
 
-                MyServices.Forms.AccountSearchForm.SearchSettings = lobjSearchSettings
-                MyServices.Forms.AccountSearchForm.ShowDialog()
-                MyServices.Forms.AccountSearchForm = Nothing
+                My.Forms.AccountSearchForm.SearchSettings = lobjSearchSettings
+                My.Forms.AccountSearchForm.ShowDialog()
+                My.Forms.AccountSearchForm = Nothing
 
                 If lobjSearchSettings.CloseReason = -1 Then
                     lobjfrmAccountSearchResults = New frmAccountSearchReports()
@@ -722,10 +722,10 @@ ErrHandler:
         Try
 
             lobjReportSettings = New CompareReportSettings
-            MyServices.Forms.frmCompareRptSelection.ReportSettings = lobjReportSettings
-            MyServices.Forms.frmCompareRptSelection.ShowDialog()
-            MyServices.Forms.frmCompareRptSelection.Dispose()
-            MyServices.Forms.frmCompareRptSelection = Nothing
+            My.Forms.frmCompareRptSelection.ReportSettings = lobjReportSettings
+            My.Forms.frmCompareRptSelection.ShowDialog()
+            My.Forms.frmCompareRptSelection.Dispose()
+            My.Forms.frmCompareRptSelection = Nothing
             System.Windows.Forms.Application.DoEvents()
             If lobjReportSettings.CloseReason = -1 Then
 

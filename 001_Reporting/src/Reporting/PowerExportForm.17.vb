@@ -123,7 +123,7 @@ L1:
                 tvwReports.ShowLines = False
                 tvwReports.ShowPlusMinus = False
                 tvwReports.CheckBoxes = False
-                tvwReports.ImageList = MyServices.Forms.MainForm.img16by16
+                tvwReports.ImageList = My.Forms.MainForm.img16by16
 
                 Do While Not recordset.EOF
                     Dim reportName As String
@@ -286,7 +286,7 @@ L1:
         Dim reportEntries As String() = New String() {}
 
         Try
-            tree.ImageList = MyServices.Forms.MainForm.img16by16
+            tree.ImageList = My.Forms.MainForm.img16by16
             tree.Nodes.Clear()
 
             objectInfo = New EVRENOManager60.ADObjectInfoBase()
