@@ -6,7 +6,7 @@ Partial Public Class ComputerAccount
     ''' Resume Next lets a failing object or row be skipped rather than end the run, so Err is
     ''' cleared before each call whose result is checked.
     ''' </summary>
-    Private Sub GetComputerAuditingPermissions(ByRef strHostName As String, ByRef strDomainName As String, ByRef strDomainFQDN As String)
+    Private Sub GetComputerAuditingPermissions(ByRef strHostName As String, ByRef strDomainName As String, ByRef strUserName As String)
 
         On Error Resume Next
 
@@ -101,7 +101,7 @@ Partial Public Class ComputerAccount
                                     strADsPath = "LDAP://" & _hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(strDistinguishedName)
 
                                     Err.Clear()
-                                    If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strDomainFQDN, _password, objComputer, objErrInfo)) Then
+                                    If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strUserName, _password, objComputer, objErrInfo)) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & objComputer.name)
 
