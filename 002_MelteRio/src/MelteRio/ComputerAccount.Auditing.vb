@@ -11,7 +11,7 @@ Partial Public Class ComputerAccount
     ''' to each object and appends one report row per entry built from its system ACL. It runs until
     ''' the rows end, cancel is requested, or a bind fails with a critical error code.
     ''' </summary>
-    Private Sub CollectObjectPermissions(ByRef sSchemaPath As String, ByRef sTargetPath As String, ByRef sUserName As String)
+    Private Sub CollectObjectPermissions(ByRef sEnumDBName As String, ByRef sTargetPath As String, ByRef sUserName As String)
         ' Errors never stop the method, so each step clears Err first and then checks Err.Number
         ' for that step alone.
         On Error Resume Next
@@ -58,7 +58,7 @@ Partial Public Class ComputerAccount
             ' Update.
             objAclDetailReport.Open(sSearchPath, objAclDetailsRS, 2, 3)
             If CBool(objAclDetailReport.state) Then
-                objExcludeObjectsRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sSchemaPath)
+                objExcludeObjectsRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDBName)
                 If CBool(objExcludeObjectsRS.state) Then
                     objExcludeOuRS = CreateObject("ADODB.Recordset")
                     ' Forward-only (0) and read-only (1), because the rows are only read once, in

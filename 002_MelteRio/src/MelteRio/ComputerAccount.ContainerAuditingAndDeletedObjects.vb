@@ -6,7 +6,7 @@ Partial Public Class ComputerAccount
     ''' Resume Next lets a failing object or row be skipped rather than end the run, so Err is
     ''' cleared before each call whose result is checked.
     ''' </summary>
-    Private Sub GetComputerAuditingPermissions(ByRef strHostName As String, ByRef strDomainName As String, ByRef strUserName As String)
+    Private Sub GetComputerAuditingPermissions(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
 
         On Error Resume Next
 
@@ -49,7 +49,7 @@ Partial Public Class ComputerAccount
         objProcessingDlg.EnableCancelButton(True)
 
         'Open output recordset
-        If (ActiveDirectory.AdHelper.OpenConnection(objInnerConn, strDomainName)) Then
+        If (ActiveDirectory.AdHelper.OpenConnection(objInnerConn, strReportDBName)) Then
 
             ' 1=2 matches no rows, so this opens an empty recordset with the table's columns,
             ' ready for AddNew.
@@ -262,7 +262,7 @@ Partial Public Class ComputerAccount
     ''' Hands the whole computer report to a separate COM component. The dialog's window handles are
     ''' passed so that component can show progress and react to cancel.
     ''' </summary>
-    Private Sub LoadComputerInfo(ByVal strHostName As String, ByVal strDomainName As String)
+    Private Sub LoadComputerInfo(ByVal strReportDBName As String, ByVal strUserName As String)
 
         On Error GoTo ProcError
 

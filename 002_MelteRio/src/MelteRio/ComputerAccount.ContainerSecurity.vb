@@ -11,7 +11,7 @@ Partial Public Class ComputerAccount
     'used internally
 #End Region
 
-    Private Sub ExportComputerPermissions(ByRef reportArgument As String, ByRef connectionString As String, ByRef accountName As String)
+    Private Sub ExportComputerPermissions(ByRef enumDbName As String, ByRef reportDbName As String, ByRef accountName As String)
         ' With On Error Resume Next a failing call does not stop the method, so Err is cleared
         ' before each checked call to make Err.Number reflect only that call.
         On Error Resume Next
@@ -28,7 +28,7 @@ Partial Public Class ComputerAccount
 
         Me.objProcessingDlg.SetReportDescription("Collecting '" + Me.GetReportTitle(_reportName) + "' report for '" + _domainName + "'")
         objProcessingDlg.EnableCancelButton(True)
-        If DirectoryUtilities.OpenConnection(dbConnection, connectionString) = True Then
+        If DirectoryUtilities.OpenConnection(dbConnection, reportDbName) = True Then
             ' 1=2 matches no rows, so this opens an empty updatable recordset that only receives
             ' new rows.
             sql = "Select * from " + _tableName + " where 1=2"

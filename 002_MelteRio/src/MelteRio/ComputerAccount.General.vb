@@ -64,7 +64,7 @@ Partial Public Class ComputerAccount
     ''' report table, reading live attributes through ADSI. Because of On Error Resume Next, each
     ''' step clears Err first so that a check of Err.Number sees only that step's failure.
     ''' </summary>
-    Private Sub ExportComputerAccounts(ByRef sCmpAccountConnectionString As String, ByRef sExcludeConnectionString As String, ByRef sServer As String)
+    Private Sub ExportComputerAccounts(ByRef sEnumDBName As String, ByRef sReportDBName As String, ByRef sUserName As String)
         On Error Resume Next
         Dim objCmpExcludesConnection As Object = Nothing
         Dim objComputerAdsPath As Object = Nothing
@@ -96,7 +96,7 @@ Partial Public Class ComputerAccount
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objCmpExcludesConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sExcludeConnectionString)
+        objCmpExcludesConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDBName)
         If objCmpExcludesConnection.state Then
             objCmpExcludeRecordset = CreateObject("ADODB.Recordset")
             ' The condition 1=2 is never true, so this opens an empty, updatable recordset with
@@ -105,7 +105,7 @@ Partial Public Class ComputerAccount
             objCmpExcludeRecordset.Open(sSearchString, objCmpExcludesConnection, 0, 2)
 
             If objCmpExcludeRecordset.state Then
-                objCmpAccountConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sCmpAccountConnectionString)
+                objCmpAccountConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDBName)
                 If objCmpAccountConnection.state Then
                     objCmpCollectedProperties = CreateObject("ADODB.Recordset")
                     objCmpCollectedProperties.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_hostName) & " And [ClassName] = " & AdHelper.Quotes(_className), objCmpAccountConnection, 0, 1)
@@ -125,7 +125,7 @@ Partial Public Class ComputerAccount
 
                             sAdsPath = objCmpCollectedProperties("adspath").Value
                             Err.Clear()
-                            If AdHelper.ADsOpenObject(sAdsPath, sServer, _password, objComputerAdsPath, objADSPath) = True Then
+                            If AdHelper.ADsOpenObject(sAdsPath, sUserName, _password, objComputerAdsPath, objADSPath) = True Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objCmpCollectedProperties("Name").Value)
 

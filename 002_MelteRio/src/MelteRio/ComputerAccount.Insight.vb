@@ -12,7 +12,7 @@ Partial Public Class ComputerAccount
     ''' Writes one summary row into tblComputerInsight in strDBName for every record returned by
     ''' each configured report's source query.
     ''' </summary>
-    Private Sub CollectInsight(ByRef strServer As String, ByRef strDBName As String, ByRef strComputerName As String)
+    Private Sub CollectInsight(ByRef strEnumDBName As String, ByRef strDBName As String, ByRef strUserName As String)
         ' Errors do not stop the run; each failing statement is skipped and execution continues,
         ' so one bad report or row does not end the loop. A failing row is logged.
         On Error Resume Next

@@ -18,12 +18,12 @@ Partial Public Class ComputerAccount
 
 #Region " Private subs and functions "
 
-    Private Sub CollectComputerLocations(ByRef p_ADOCnnStr As String, ByRef p_strADOfilename As String, ByRef p_strDomainBindPath As String)
+    Private Sub CollectComputerLocations(ByRef p_strEnumDBName As String, ByRef p_strADOfilename As String, ByRef p_strUserName As String)
         '###############################################################################
         'subprogram     : CollectComputerLocations
-        'arguments      : p_ADOCnnStr as String - ADO connection string.
+        'arguments      : p_strEnumDBName as String - enumeration database file (MDB format).
         '                 p_strADOfilename as String - Name of the report file (MDB format).
-        '                 p_strDomainBindPath as String - Active Directory domain path.
+        '                 p_strUserName as String - user name used to bind.
         'description    : output of computer location property to the report
         '###############################################################################
 
@@ -65,7 +65,7 @@ Partial Public Class ComputerAccount
             objReportRS.Open(strTableName, objReportsCnn, 0, 2)
 
             If (objReportRS.state) Then
-                objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_ADOCnnStr)
+                objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_strEnumDBName)
                 If (objConnection.state) Then
 
                     objRecordSet = CreateObject("ADODB.Recordset")
@@ -88,7 +88,7 @@ Partial Public Class ComputerAccount
 
 
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strPath, p_strDomainBindPath, _password, objDirObject, objDirError) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strPath, p_strUserName, _password, objDirObject, objDirError) Then
 
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objRecordSet("Name").Value)

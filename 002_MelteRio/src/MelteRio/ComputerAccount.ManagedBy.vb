@@ -9,7 +9,7 @@ Partial Public Class ComputerAccount
     ''' Note objHostEnumConn opens the output database and objADSIConn opens the enumeration
     ''' database.
     ''' </summary>
-    Private Sub CollectComputerAccounts(ByRef strDBPathHostEnum As String, ByRef strDBPathOutput As String, ByRef strDomainHost As String)
+    Private Sub CollectComputerAccounts(ByRef strDBPathHostEnum As String, ByRef strDBPathOutput As String, ByRef strUserName As String)
         ' Every failing call falls through to the next line, so Err is cleared before each call
         ' whose outcome is tested.
         On Error Resume Next
@@ -69,7 +69,7 @@ Partial Public Class ComputerAccount
                             End If
                             strADsPath = objHostEnumRset("adspath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(strADsPath, strDomainHost, _password, objSrc, objErr) Then
+                            If DirectoryUtilities.ADsOpenObject(strADsPath, strUserName, _password, objSrc, objErr) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objHostEnumRset("Name").Value)
                                 Dim sCN As String
                                 Dim sCanonicalName As String

@@ -13,10 +13,10 @@ Namespace MelteRio
 
 #End Region
 
-        Private Sub GetComputerMemberOfProp(ByRef ADODBConnectionString As String, _
-                                    ByRef DefaultNamingContext As String, _
-                                    ByRef ADODBMemorySourceConnectionString As String, _
-                                    ByRef ADsPathMain As String)
+        Private Sub GetComputerMemberOfProp(ByRef EnumDatabase As String, _
+                                    ByRef GroupEnumDatabase As String, _
+                                    ByRef ReportDatabase As String, _
+                                    ByRef UserName As String)
             ' Every COM call below continues past a failure, so each step clears Err first and
             ' reads Err.Number straight after, to judge only that step.
             On Error Resume Next
@@ -40,7 +40,7 @@ Namespace MelteRio
             objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
             objProcessingDlg.EnableCancelButton(True)
             Err.Clear()
-            objMainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ADODBMemorySourceConnectionString)
+            objMainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportDatabase)
             If objMainConnection.state Then
                 objMainSchemaRecordset = CreateObject("ADODB.Recordset")
                 ' The condition 1=2 matches no rows. The report table is opened only for its
@@ -51,7 +51,7 @@ Namespace MelteRio
 
                 If objMainSchemaRecordset.state Then
                     Err.Clear()
-                    objDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ADODBConnectionString)
+                    objDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & EnumDatabase)
                     If objDBConnection.state Then
                         objMainRecordset = CreateObject("ADODB.Recordset")
                         'adOpenForwardOnly, adLockReadOnly
@@ -67,7 +67,7 @@ Namespace MelteRio
                                 End If
                                 strActiveDirectoryPath = objMainRecordset("adspath").Value
                                 Err.Clear()
-                                If AdHelper.ADsOpenObject(strActiveDirectoryPath, ADsPathMain, _password, Member, objordered) Then
+                                If AdHelper.ADsOpenObject(strActiveDirectoryPath, UserName, _password, Member, objordered) Then
 
                                     'Update the status window with the computername
                                     objProcessingDlg.SetReportItemDescription("Processing: " & objMainRecordset("Name").Value)
@@ -120,13 +120,13 @@ Namespace MelteRio
                                             membersOf = String.Empty
                                             membersOf = membr
 
-                                            membersOf = AdHelper.GetDisplayNameofDN(_hostName, ADsPathMain, _password, membersOf)
+                                            membersOf = AdHelper.GetDisplayNameofDN(_hostName, UserName, _password, membersOf)
                                             Err.Clear()
                                             strActiveDirectoryFolder = String.Empty
                                             strActiveDirectoryFolder = AdHelper.GetActiveDirectoryFolder(membr)
                                             Err.Clear()
                                             result1 = String.Empty
-                                            result1 = AdHelper.LookupPrimaryGroupName(DefaultNamingContext, Member.primaryGroupID)
+                                            result1 = AdHelper.LookupPrimaryGroupName(GroupEnumDatabase, Member.primaryGroupID)
                                             ' Clearing here means the check after Update reflects
                                             ' only the add, the field assignments and the Update
                                             ' itself.
@@ -153,10 +153,10 @@ Namespace MelteRio
                                     Else
                                         Err.Clear()
                                         result1 = String.Empty
-                                        result1 = AdHelper.LookupPrimaryGroupName(DefaultNamingContext, Member.primaryGroupID)
+                                        result1 = AdHelper.LookupPrimaryGroupName(GroupEnumDatabase, Member.primaryGroupID)
                                         Err.Clear()
                                         strActiveDirectoryFolder = String.Empty
-                                        resultDn = AdHelper.GetDNForGroupFromDB(DefaultNamingContext, result1)
+                                        resultDn = AdHelper.GetDNForGroupFromDB(GroupEnumDatabase, result1)
                                         strActiveDirectoryFolder = AdHelper.GetActiveDirectoryFolder(resultDn)
                                         Err.Clear()
                                         objMainSchemaRecordset.AddNew()

@@ -8,10 +8,10 @@ Partial Public Class ComputerAccount
 
     ''' <summary>
     ''' Reads the tblADEnum rows for _hostName and _className from sADCon, binds to each adspath
-    ''' using sDomain and _password, and adds one row per bound object to _tableName in
+    ''' using sUserName and _password, and adds one row per bound object to _tableName in
     ''' sMDBFileName.
     ''' </summary>
-    Private Sub SyncComputerObjects(ByRef sADCon As String, ByRef sMDBFileName As String, ByRef sDomain As String)
+    Private Sub SyncComputerObjects(ByRef sADCon As String, ByRef sMDBFileName As String, ByRef sUserName As String)
 
         ' Every failing statement is skipped rather than raised, so each attribute read below
         ' first sets a default and clears Err, and a failure leaves that default in place.
@@ -85,7 +85,7 @@ Partial Public Class ComputerAccount
                             sADsPath = oRS("adspath").Value
 
                             Err.Clear()
-                            If AdHelper.ADsOpenObject(sADsPath, sDomain, _password, oCurrentObject, vType) Then
+                            If AdHelper.ADsOpenObject(sADsPath, sUserName, _password, oCurrentObject, vType) Then
 
                                 Call objProcessingDlg.SetReportItemDescription("Processing: " & oRS("Name").Value)
 

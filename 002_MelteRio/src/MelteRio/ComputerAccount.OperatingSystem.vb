@@ -9,7 +9,7 @@ Partial Public Class ComputerAccount
     ' Purpose   : #23: Αναφορά των Λειτουργικών Συστημάτων
     '***********************************************************************
     '
-    Private Sub GetComputerOperatingSystemProps(ByRef strEnumMDBFile As String, ByRef strMDBFile As String, ByRef strADsPath As String)
+    Private Sub GetComputerOperatingSystemProps(ByRef strEnumMDBFile As String, ByRef strMDBFile As String, ByRef strUserName As String)
         ' Every failing statement falls through to the next one. This is why Err.Clear comes
         ' before each step: Err.Number then reflects only that step.
         On Error Resume Next
@@ -72,7 +72,7 @@ Partial Public Class ComputerAccount
                             strLDAP = rs1("adspath").Value
 
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(strLDAP, strADsPath, _password, objADs, ADsError) Then
+                            If DirectoryUtilities.ADsOpenObject(strLDAP, strUserName, _password, objADs, ADsError) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rs1("Name").Value)
                                 '
                                 Err.Clear()
