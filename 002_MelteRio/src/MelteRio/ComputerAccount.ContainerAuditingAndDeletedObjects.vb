@@ -57,13 +57,13 @@ Partial Public Class ComputerAccount
 
             If (ActiveDirectory.AdHelper.OpenRecordSet(objInnerRs, strSqlText, objInnerConn, ActiveDirectory.AdsConstants.CursorType.adOpenDynamic, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer)) Then
 
-                If (Not IsNothing(_computerNames)) Then
+                If (Not IsNothing(_containerDnList)) Then
 
-                    For k = 0 To UBound(_computerNames)
+                    For k = 0 To UBound(_containerDnList)
 
-                        strADsPath = "LDAP://" & _hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(_computerNames(k))
+                        strADsPath = "LDAP://" & _hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(_containerDnList(k))
 
-                        ' _containerEnumLevel is read with the same index as _computerNames, so
+                        ' _containerEnumLevel is read with the same index as _containerDnList, so
                         ' both arrays must line up. A level of 0 is treated as 1.
                         intFilter = _containerEnumLevel(k)
                         If (intFilter = 0) Then intFilter = 1

@@ -33,10 +33,10 @@ Partial Public Class ComputerAccount
             ' new rows.
             sql = "Select * from " + _tableName + " where 1=2"
             If DirectoryUtilities.OpenRecordSet(outputRecordset, sql, dbConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer) = True Then
-                If IsNothing(_computerNames) = False Then
-                    For index = 0 To UBound(_computerNames)
-                        ldapPath = "LDAP://" + _hostName + "/" + DirectoryUtilities.GetValidDNSegment(_computerNames(index))
-                        ' _containerEnumLevel is read with the same index as _computerNames, so
+                If IsNothing(_containerDnList) = False Then
+                    For index = 0 To UBound(_containerDnList)
+                        ldapPath = "LDAP://" + _hostName + "/" + DirectoryUtilities.GetValidDNSegment(_containerDnList(index))
+                        ' _containerEnumLevel is read with the same index as _containerDnList, so
                         ' both must hold the same number of items.
                         searchScope = _containerEnumLevel(index)
                         ' A stored level of 0 is searched as 1.

@@ -40,7 +40,7 @@ Partial Public Class ComputerAccount
     Dim _scanOption As Short
     Dim _permissionsReportType As Short
     Dim _errorSource As String
-    Dim _computerNames As Object
+    Dim _containerDnList As Object
     Dim _includeChildContainers As Object
     Dim _containerEnumLevel As Object
     Dim _tableName As String
@@ -213,7 +213,7 @@ CleanExit:
         ' As in CollectData, a user name that already holds a backslash is used as it is.
         If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
         ''setcontainerDNList
-        Me._computerNames = varContainerDNList
+        Me._containerDnList = varContainerDNList
         Me._includeChildContainers = varIncludeChildContainers
         Me._containerEnumLevel = varContainerEnumLevel
         If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then _userName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
@@ -355,7 +355,7 @@ CleanExit:
                         ' a log entry is written and nothing is collected. Options other than 0
                         ' and 1 collect nothing.
                         If _scanOption = 1 Then 'limited to selected containers in the domain
-                            If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+                            If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
                                 ExportComputerPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "ComputerAccount", "PrepareReport")
@@ -375,7 +375,7 @@ CleanExit:
                             bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         If _scanOption = 1 Then 'limited to selected containers in the domain
-                            If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+                            If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
                                 GetComputerAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "ComputerAccount", "PrepareReport")
