@@ -13,7 +13,7 @@ Partial Public Class Contact
 #End Region
 
     ''' <summary>
-    ''' For each container in _accountNames, enumerates contacts, reads each one's security
+    ''' For each container in _containerDnList, enumerates contacts, reads each one's security
     ''' descriptor and writes one row per auditing entry. Errors do not stop the run: each step
     ''' clears Err and checks Err.Number itself.
     ''' </summary>
@@ -58,22 +58,22 @@ Partial Public Class Contact
 
             ' open DB recordset
             If AdHelper.OpenRecordSet(objRecordset, strSql, objRecordsetConnection, AdsConstants.CursorType.adOpenDynamic, AdsConstants.LockType.adLockOptimistic, AdsConstants.CursorLocation.adUseServer) Then
-                If Not IsNothing(_accountNames) Then
+                If Not IsNothing(_containerDnList) Then
                     With Me
-                        ' _accountFlags is read at the same index, so it must have at least as
-                        ' many entries as _accountNames.
-                        For intChildPos = 0 To UBound(_accountNames)
+                        ' _containerEnumLevel is read at the same index, so it must have at least as
+                        ' many entries as _containerDnList.
+                        For intChildPos = 0 To UBound(_containerDnList)
 
-                            strADsPathADRootRecordset = "LDAP://" & ._hostName & "/" & AdHelper.GetValidDNSegment(_accountNames(intChildPos))
+                            strADsPathADRootRecordset = "LDAP://" & ._hostName & "/" & AdHelper.GetValidDNSegment(_containerDnList(intChildPos))
 
                             ' A flag of zero is passed to the enumeration as 1; any other value is
                             ' passed unchanged.
-                            vChildPos = _accountFlags(intChildPos)
+                            vChildPos = _containerEnumLevel(intChildPos)
                             If vChildPos = 0 Then
                                 vChildPos = 1
                             End If
 
-                            Call AdHelper.EnumerateDirectoryPersistAdoRecordset(strADsPathADRootRecordset, ._connectPath, ._password, strSearchFilter, vChildPos, "distinguishedName", objADsPathADRootRecordset, objADContactRecordset, objErr)
+                            Call AdHelper.EnumerateDirectoryPersistAdoRecordset(strADsPathADRootRecordset, ._userName, ._password, strSearchFilter, vChildPos, "distinguishedName", objADsPathADRootRecordset, objADContactRecordset, objErr)
 
                             If Not IsNothing(objErr) Then
                                 If Not IsNothing(objErr) Then
@@ -252,7 +252,7 @@ Partial Public Class Contact
 
         Dim objADInfo As Object = CreateObject("EVRENO60Support.ADInfo")
         objADInfo.ErrorLogFileName = _errorLogFile
-        objADInfo.GetADContactInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _contactFilter, lngCancelDialogHWND, lngReportNameHWND, lngReportItemHWND, lngCancelButtonHWND)
+        objADInfo.GetADContactInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _reportDbName, lngCancelDialogHWND, lngReportNameHWND, lngReportItemHWND, lngCancelButtonHWND)
 
 CleanUp:
         objADInfo = Nothing

@@ -13,9 +13,9 @@ Imports System.Security.Principal
 Namespace MelteRio
 Partial Public Class Contact
 
-	Private _connectPath As String
-	Private _accountNames As Object
-	Private _accountFlags As Object
+	Private _userName As String
+	Private _containerDnList As Object
+	Private _containerEnumLevel As Object
 
     ''' <summary>
     ''' For each configured container, finds contact objects, reads each one's security descriptor
@@ -76,22 +76,22 @@ Partial Public Class Contact
             If ActiveDirectory.AdHelper.OpenRecordSet(rsLog, sOrgLogRecordsetQuery, conLog, ActiveDirectory.AdsConstants.CursorType.adOpenDynamic, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
 
                 'No need to enumerate for this case
-                If Not IsNothing(_accountNames) Then
+                If Not IsNothing(_containerDnList) Then
 
                     intLBound = 0
-                    ' _accountNames and _accountFlags are parallel arrays read with the same
+                    ' _containerDnList and _containerEnumLevel are parallel arrays read with the same
                     ' index, so they must have the same bounds.
-                    For i = intLBound To UBound(_accountNames)
+                    For i = intLBound To UBound(_containerDnList)
 
-                        strContainer = "LDAP://" & (_hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(_accountNames(i)))
+                        strContainer = "LDAP://" & (_hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(_containerDnList(i)))
 
-                        intScope = _accountFlags(i)
+                        intScope = _containerEnumLevel(i)
                         ' A flag of 0 is replaced by 1, so enumeration never gets a scope of 0.
                         If intScope = 0 Then
                             intScope = 1
                         End If
 
-                        Call ActiveDirectory.AdHelper.EnumerateDirectoryPersistAdoRecordset(strContainer, _connectPath, _password, strFilter, intScope, "distinguishedName", org, rsADO, arrLdapErrorRecordset)
+                        Call ActiveDirectory.AdHelper.EnumerateDirectoryPersistAdoRecordset(strContainer, _userName, _password, strFilter, intScope, "distinguishedName", org, rsADO, arrLdapErrorRecordset)
 
                         If Not IsNothing(arrLdapErrorRecordset) Then
                             If Not IsNothing(arrLdapErrorRecordset) Then

@@ -16,7 +16,7 @@ Partial Public Class Contact
 	Private _connectAsUser As String
 	Private _errorLogFile As String
 	Private _adEnumerationDbName As String
-	Private _contactFilter As String
+	Private _reportDbName As String
 	Private _adObjectEnumerationDbName As String
 	Private _windowHandle As Integer 'hWnd to window owning the processing dialogbox
 	Private _reportCompleted As Boolean
@@ -106,7 +106,7 @@ Partial Public Class Contact
 		_className = strClassName
 		_reportName = strReportID
 		_adEnumerationDbName = strADEnumerationDBName
-		_contactFilter = strOUReportDBName
+		_reportDbName = strOUReportDBName
 		' This optional database name defaults to "" and is only read for ContactReport5.
 		_adObjectEnumerationDbName = strADObjectEnumerationDBName
 		_windowHandle = lngWndHandle
@@ -116,18 +116,18 @@ Partial Public Class Contact
 		_reportCompleted = False
 		
 		' store the results db for the use in multiple classes.
-		_errorSource = _contactFilter
+		_errorSource = _reportDbName
 		_objectType = iReportType 'Deletion of report requires this global variable
 		_tableName = strReportTableName
 		
-		' The connect path is only rebuilt when both user and domain are nonblank. Otherwise it
+		' The bind user name is only rebuilt when both user and domain are nonblank. Otherwise it
 		' keeps the value from an earlier call on this instance. Example: domain "CORP", user
 		' "svc" gives "CORP\svc". A user already holding a backslash is used unchanged.
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
 			If _connectAsUser.Contains("\") = False Then
-				_connectPath = _domainName & "\" & _connectAsUser
+				_userName = _domainName & "\" & _connectAsUser
 			Else
-				_connectPath = _connectAsUser
+				_userName = _connectAsUser
 			End If
 		End If
 		
@@ -171,7 +171,7 @@ ErrorHandler:
 		_className = varClassName
 		_reportName = strReportID
 		_adEnumerationDbName = strADEnumerationDBName
-		_contactFilter = strReportDBName
+		_reportDbName = strReportDBName
 		_windowHandle = lngWndHandle
 		
 		'initialize variables
@@ -188,21 +188,21 @@ ErrorHandler:
 		
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) Then
 			If _connectAsUser.Contains("\") = False Then
-				_connectPath = _domainName & "\" & _connectAsUser
+				_userName = _domainName & "\" & _connectAsUser
 			Else
-				_connectPath = _connectAsUser
+				_userName = _connectAsUser
 			End If
 		End If
 		
 		' save container info
-		_accountNames = varContainerDNList
+		_containerDnList = varContainerDNList
 		' save container info
 		_includeChildContainers = varIncludeChildContainers
 		' save container info
-		_accountFlags = varContainerEnumLevel
+		_containerEnumLevel = varContainerEnumLevel
 		
 		If (Len(Trim(_connectAsUser)) <> 0) And (Len(Trim(_domainName)) <> 0) AndAlso _connectAsUser.Contains("\") = False Then
-			_connectPath = _domainName & "\" & _connectAsUser
+			_userName = _domainName & "\" & _connectAsUser
 		End If
 		
 		'Create report generation progress modal dialogbox object
@@ -280,31 +280,31 @@ ErrorHandler:
 				'Select the report to run by comparing with the Report ID
 				Select Case _reportName
 					Case "ContactReport1"
-						ExportDirectoryContacts(_adEnumerationDbName, _contactFilter, _connectPath)
+						ExportDirectoryContacts(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport2"
-						ExportContactAddresses(_adEnumerationDbName, _contactFilter, _connectPath)
+						ExportContactAddresses(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport3"
-						GetContactTelephones(_adEnumerationDbName, _contactFilter, _connectPath)
+						GetContactTelephones(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport4"
-						ExportContactOrganization(_adEnumerationDbName, _contactFilter, _connectPath)
+						ExportContactOrganization(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport5"
-						GetContactMemberOfProp(_adEnumerationDbName, _adObjectEnumerationDbName, _contactFilter, _connectPath)
+						GetContactMemberOfProp(_adEnumerationDbName, _adObjectEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport6"
-						GetContactObjectProperties(_adEnumerationDbName, _contactFilter, _connectPath)
+						GetContactObjectProperties(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport7"
 						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
-						CollectReport(_adEnumerationDbName, _contactFilter, _connectPath)
+						CollectReport(_adEnumerationDbName, _reportDbName, _userName)
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
 						End If
 					Case "ContactReport8"
 						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
-						WriteAclReport(_adEnumerationDbName, _contactFilter, _connectPath)
+						WriteAclReport(_adEnumerationDbName, _reportDbName, _userName)
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
 						End If
 					Case "ContactReport9"
-						GetContactInfo(_contactFilter, _connectPath)
+						GetContactInfo(_reportDbName, _userName)
 				End Select
 				
 			Else
@@ -314,13 +314,13 @@ ErrorHandler:
 						Select Case _scanOption
 							Case 1
 								'Container Type Selected
-								If Not IsNothing(_accountNames) And Not IsNothing(_accountFlags) And Not IsNothing(_includeChildContainers) Then
-									CollectSecurityPermissions(_adEnumerationDbName, _contactFilter, _connectPath)
+								If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+									CollectSecurityPermissions(_adEnumerationDbName, _reportDbName, _userName)
 								Else
 									DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "Contact", "PrepareReport")
 								End If
 							Case 0
-								CollectReport(_adEnumerationDbName, _contactFilter, _connectPath)
+								CollectReport(_adEnumerationDbName, _reportDbName, _userName)
 						End Select
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
@@ -331,13 +331,13 @@ ErrorHandler:
 						Select Case _scanOption
 							Case 1
 								'Container Type Selected
-								If Not IsNothing(_accountNames) And Not IsNothing(_accountFlags) And Not IsNothing(_includeChildContainers) Then
-									GetComputerAuditingPermissions(_adEnumerationDbName, _contactFilter, _connectPath)
+								If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+									GetComputerAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
 								Else
 									DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "Contact", "PrepareReport")
 								End If
 							Case 0
-								WriteAclReport(_adEnumerationDbName, _contactFilter, _connectPath)
+								WriteAclReport(_adEnumerationDbName, _reportDbName, _userName)
 						End Select
 						
 						If Not IsNothing(_connectAsUser) Then
@@ -370,7 +370,7 @@ ErrorHandler:
 		
 		If _objectType = 4 Then 'permissions
 			'Save the header info
-			DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _contactFilter)
+			DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _reportDbName)
 		End If
 		
 		If _fromQuickReport = True Then
@@ -424,7 +424,7 @@ ErrorHandler:
 			objADInfo.ErrorLogFileName = _errorLogFile
 			
 			'Enumerate the directory objects
-			objADInfo.EnumObjects(_targetHostName, _connectPath, _password, _adEnumerationDbName, _reportName, _className, "LDAP://" & _targetHostName & "/RootDSE", lngHiddenWndHandle)
+			objADInfo.EnumObjects(_targetHostName, _userName, _password, _adEnumerationDbName, _reportName, _className, "LDAP://" & _targetHostName & "/RootDSE", lngHiddenWndHandle)
 			
 			'release COM object
 			objADInfo = Nothing
@@ -474,7 +474,7 @@ ErrorHandler:
 				objADInfo.ErrorLogFileName = _errorLogFile
 				
 				'Enumerate the group objects
-				objADInfo.EnumGroupObjects(_targetHostName, _connectPath, _password, _adObjectEnumerationDbName, _reportName, "group", "LDAP://" & _targetHostName & "/RootDSE", lngHiddenWndHandle)
+				objADInfo.EnumGroupObjects(_targetHostName, _userName, _password, _adObjectEnumerationDbName, _reportName, "group", "LDAP://" & _targetHostName & "/RootDSE", lngHiddenWndHandle)
 				
 				'release COM object
 				objADInfo = Nothing
