@@ -9,7 +9,7 @@ Partial Public Class Contact
     ''' _targetHostName in tblADEnum. Errors never stop the method; Err is checked after the steps
     ''' that matter.
     ''' </summary>
-    Private Sub WriteAclReport(ByRef ExcludeFileName As String, ByRef NtfsPermFileName As String, ByRef UserName As String)
+    Private Sub WriteAclReport(ByRef EnumFileName As String, ByRef ReportFileName As String, ByRef UserName As String)
         ' Every failing statement falls through to the next one, so Err must be cleared before
         ' each check or an older error would be read.
         On Error Resume Next
@@ -50,7 +50,7 @@ Partial Public Class Contact
         End With
 
         'Connect to the output log file
-        adoOutputConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & NtfsPermFileName)
+        adoOutputConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportFileName)
         If adoOutputConnection.state Then
             adoOutputRS = CreateObject("ADODB.Recordset")
             ' The 1=2 filter returns no rows, only the table's columns, which gives an updatable
@@ -63,7 +63,7 @@ Partial Public Class Contact
             If adoOutputRS.state Then
 
                 'Connect to the exclude file
-                adoExcludeConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ExcludeFileName)
+                adoExcludeConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & EnumFileName)
                 If adoExcludeConnection.state Then
 
                     'Open contact recordset

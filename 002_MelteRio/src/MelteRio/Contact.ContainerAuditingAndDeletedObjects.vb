@@ -17,7 +17,7 @@ Partial Public Class Contact
     ''' descriptor and writes one row per auditing entry. Errors do not stop the run: each step
     ''' clears Err and checks Err.Number itself.
     ''' </summary>
-    Private Sub GetComputerAuditingPermissions(ByRef strUserName As String, ByRef strADsPath As String, ByRef strDomainFilter As String)
+    Private Sub GetComputerAuditingPermissions(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
         On Error Resume Next
 
         Dim objADsPathADRootRecordset As Object = Nothing
@@ -51,7 +51,7 @@ Partial Public Class Contact
         objProcessingDlg.EnableCancelButton(True)
 
         ' open connection with auditing DB
-        If AdHelper.OpenConnection(objRecordsetConnection, strADsPath) Then
+        If AdHelper.OpenConnection(objRecordsetConnection, strReportDBName) Then
             ' The condition matches no rows, so this opens an empty, updatable recordset used only
             ' to append rows with AddNew.
             strSql = "Select * from " & _tableName & " where 1=2"
@@ -99,7 +99,7 @@ Partial Public Class Contact
                                         strADContactsPath = "LDAP://" & ._hostName & "/" & AdHelper.GetValidDNSegment(strParentADContainer)
 
                                         Err.Clear()
-                                        If AdHelper.ADsOpenObject(strADContactsPath, strDomainFilter, ._password, objADContact, objErr) Then
+                                        If AdHelper.ADsOpenObject(strADContactsPath, strUserName, ._password, objADContact, objErr) Then
                                             objProcessingDlg.SetReportItemDescription("Processing: " & objADContact.name)
 
                                             Err.Clear()
@@ -240,7 +240,7 @@ Partial Public Class Contact
     ''' Hands contact collection to the support component. The dialog's window handles let it update
     ''' progress and see Cancel itself.
     ''' </summary>
-    Private Sub GetContactInfo(ByVal strUserName As String, ByVal strADsPath As String)
+    Private Sub GetContactInfo(ByVal strReportDBName As String, ByVal strUserName As String)
         On Error GoTo ErrorHandler
 
         Dim lngCancelButtonHWND As Integer

@@ -19,10 +19,10 @@ Partial Public Class Contact
 
     ''' <summary>
     ''' For each configured container, finds contact objects, reads each one's security descriptor
-    ''' and adds one log row per access entry. Logging uses the name passed as UserName. Binding to
-    ''' each object uses UserPwd and _password.
+    ''' and adds one log row per access entry. Logging uses the name passed as ReportDBName. Binding to
+    ''' each object uses UserName and _password.
     ''' </summary>
-    Private Sub CollectSecurityPermissions(ByRef Domainname As String, ByRef UserName As String, ByRef UserPwd As String)
+    Private Sub CollectSecurityPermissions(ByRef EnumDBName As String, ByRef ReportDBName As String, ByRef UserName As String)
 
         ' Every failing statement falls through to the next one, so failures are only seen through
         ' Err.Number. That is why Err.Clear comes before each checked step: a stale error must not
@@ -66,7 +66,7 @@ Partial Public Class Contact
         objProcessingDlg.EnableCancelButton(True)
 
         'Open ADO connection to log DACL related info
-        If ActiveDirectory.AdHelper.OpenConnection(conLog, UserName) Then
+        If ActiveDirectory.AdHelper.OpenConnection(conLog, ReportDBName) Then
 
             'Build a query that opens an empty recordset on the log table to add records to
             sOrgLogRecordsetQuery = "Select * from " & _tableName & " where 1=2"
@@ -131,7 +131,7 @@ Partial Public Class Contact
                                     Err.Clear()
 
                                     'Bind to the path
-                                    If ActiveDirectory.AdHelper.ADsOpenObject(strContainer, UserPwd, _password, ado_conn, arrLdapErrorRecordset) Then
+                                    If ActiveDirectory.AdHelper.ADsOpenObject(strContainer, UserName, _password, ado_conn, arrLdapErrorRecordset) Then
 
                                         'Log current container
                                         objProcessingDlg.SetReportItemDescription("Processing: " & ado_conn.name)

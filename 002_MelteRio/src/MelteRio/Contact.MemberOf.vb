@@ -6,9 +6,9 @@ Partial Public Class Contact
     ''' <summary>
     ''' Writes one report row into _tableName of the database at szAccessFilePath for each group
     ''' membership of each contact listed for the target host and class in tblADEnum of the database
-    ''' at szADsPath.
+    ''' at szEnumDBPath.
     ''' </summary>
-    Private Sub GetContactMemberOfProp(ByRef szADsPath As String, ByRef szTableName As String, ByRef szAccessFilePath As String, ByRef szClass As String)
+    Private Sub GetContactMemberOfProp(ByRef szEnumDBPath As String, ByRef szGroupEnumDBPath As String, ByRef szAccessFilePath As String, ByRef szUserName As String)
         ' Every failing call falls through to the next line, so Err.Clear() comes before each call
         ' whose Err.Number is tested, leaving only that call's error visible.
         On Error Resume Next
@@ -47,7 +47,7 @@ Partial Public Class Contact
             szSQL = "Select * from " & _tableName & " where 1=2"
             oTempRS.Open(szSQL, oTempConn, 0, 2)
             If (oTempRS.state) Then
-                oDbConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & szADsPath)
+                oDbConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & szEnumDBPath)
                 If (oDbConn.state) Then
                     rsThisSearch = CreateObject("ADODB.Recordset")
                     oSearchCmd = CreateObject("ADODB.Command")
@@ -69,7 +69,7 @@ Partial Public Class Contact
                             End If
                             szCurrentADsPath = rsThisSearch("adspath").Value
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(szCurrentADsPath, szClass, _password, ODynForm, arrError) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(szCurrentADsPath, szUserName, _password, ODynForm, arrError) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rsThisSearch("Name").Value)
                                 Err.Clear()
 
@@ -125,7 +125,7 @@ Partial Public Class Contact
                                         szDisplayValue = CStr(thismembers)
                                         ' Each member DN is replaced by the group's display name,
                                         ' looked up through _hostName.
-                                        szDisplayValue = CStr(ActiveDirectory.AdHelper.GetDisplayNameofDN(_hostName, szClass, _password, szDisplayValue))
+                                        szDisplayValue = CStr(ActiveDirectory.AdHelper.GetDisplayNameofDN(_hostName, szUserName, _password, szDisplayValue))
 
                                         Err.Clear()
 

@@ -18,11 +18,11 @@ Partial Public Class Contact
 #Region "Class Private methods"
 
     ''' <summary>
-    ''' Reads inventory rows for the target host and class from the strWorkComputer database, binds
-    ''' to each object with strTargetRepHostName and the password, and appends one row per object to
+    ''' Reads inventory rows for the target host and class from the strEnumDBName database, binds
+    ''' to each object with strUserName and the password, and appends one row per object to
     ''' the report table in strTargetFilePath.
     ''' </summary>
-    Private Sub GetContactObjectProperties(ByRef strWorkComputer As String, ByRef strTargetFilePath As String, ByRef strTargetRepHostName As String)
+    Private Sub GetContactObjectProperties(ByRef strEnumDBName As String, ByRef strTargetFilePath As String, ByRef strUserName As String)
         ' Under Resume Next a failing statement is skipped and execution continues, so each step
         ' clears Err first and then checks Err.Number for that step alone.
         On Error Resume Next
@@ -83,7 +83,7 @@ Partial Public Class Contact
 
             If adoTSRec.state Then
                 '''''''''' ADO '''''''''
-                objTZ.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strWorkComputer)
+                objTZ.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDBName)
 
                 If objTZ.state Then
                     objGroupDate = CreateObject("ADODB.Recordset")
@@ -100,7 +100,7 @@ Partial Public Class Contact
                             sAD_Path = objGroupDate("adspath").Value
 
                             Call Err.Clear()
-                            If (AdHelper.ADsOpenObject(sAD_Path, strTargetRepHostName, Me._password, objObject, dReportFormat) = True) Then
+                            If (AdHelper.ADsOpenObject(sAD_Path, strUserName, Me._password, objObject, dReportFormat) = True) Then
                                 Call objProcessingDlg.SetReportItemDescription("Processing: " & objGroupDate("Name").Value)
 
                                 Call Err.Clear()

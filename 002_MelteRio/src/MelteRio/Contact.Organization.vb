@@ -10,10 +10,10 @@ Partial Public Class Contact
 
 #Region "Contact Inventory Core"
     ''' <summary>
-    ''' bstrDomainDns is the Jet database holding tblADEnum, and bstrADsPath is the Jet database
+    ''' bstrEnumDBName is the Jet database holding tblADEnum, and bstrReportDBName is the Jet database
     ''' that receives the rows.
     ''' </summary>
-    Private Sub ExportContactOrganization(ByRef bstrDomainDns As String, ByRef bstrADsPath As String, ByRef strUser As String)
+    Private Sub ExportContactOrganization(ByRef bstrEnumDBName As String, ByRef bstrReportDBName As String, ByRef strUser As String)
         ' With Resume Next in force, a failing call never stops the method; each step clears Err
         ' first so that Err.Number only reflects the call just made.
         On Error Resume Next
@@ -38,7 +38,7 @@ Partial Public Class Contact
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        cnOrg.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & bstrADsPath)
+        cnOrg.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & bstrReportDBName)
         If cnOrg.state Then
             rsOrg = CreateObject("ADODB.Recordset")
             ' The condition 1=2 matches no rows, so this opens an empty, forward-only,
@@ -49,7 +49,7 @@ Partial Public Class Contact
             'safety check - making sure connection ok
             If rsOrg.state Then
 
-                cnLdapQuery.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & bstrDomainDns)
+                cnLdapQuery.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & bstrEnumDBName)
                 If cnLdapQuery.state Then
                     rsLdapQuery = CreateObject("ADODB.Recordset")
 

@@ -18,11 +18,11 @@ Partial Public Class Contact
     ''' <summary>
     ''' Collects the permissions of the contacts into the report table.
     ''' </summary>
-    ''' <param name="p_strArkCfgPath">path of the configuration database</param>
-    ''' <param name="p_strAdTreePath">path of the report database</param>
-    ''' <param name="p_strEvreNoUserName">user name used to bind</param>
+    ''' <param name="p_strEnumDBPath">path of the enumeration database</param>
+    ''' <param name="p_strReportDBPath">path of the report database</param>
+    ''' <param name="p_strUserName">user name used to bind</param>
     ''' <remarks></remarks>
-    Private Sub CollectReport(ByRef p_strArkCfgPath As String, ByRef p_strAdTreePath As String, ByRef p_strEvreNoUserName As String)
+    Private Sub CollectReport(ByRef p_strEnumDBPath As String, ByRef p_strReportDBPath As String, ByRef p_strUserName As String)
         ' Every failure below is ignored and execution goes on. Err is cleared before each call
         ' whose outcome is tested, so an older error cannot be mistaken for a new one.
         On Error Resume Next
@@ -44,7 +44,7 @@ Partial Public Class Contact
         colRemovedAceItems = New Generic.Dictionary(Of String, UserRightsEntry)
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
-        m_objTempConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_strAdTreePath)
+        m_objTempConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_strReportDBPath)
 
         If m_objTempConnection.state Then
             objRSSCTemp = CreateObject("ADODB.Recordset")
@@ -55,7 +55,7 @@ Partial Public Class Contact
             objRSSCTemp.Open(strQuery, m_objTempConnection, 2, 3)
 
             If objRSSCTemp.state Then
-                m_objADConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_strArkCfgPath)
+                m_objADConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & p_strEnumDBPath)
 
                 If m_objADConnection.state Then
                     objTempAllUsers = CreateObject("ADODB.Recordset")
@@ -74,7 +74,7 @@ Partial Public Class Contact
 
                             strGroupPath = objTempAllUsers("adspath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(strGroupPath, p_strEvreNoUserName, _password, objAllUsers, atpParameter) Then
+                            If DirectoryUtilities.ADsOpenObject(strGroupPath, p_strUserName, _password, objAllUsers, atpParameter) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objTempAllUsers("Name").Value)
                                 Err.Clear()
                                 ' This loads the three attributes in one round trip before they

@@ -4,10 +4,10 @@ Partial Public Class Contact
     ''' <summary>
     ''' Reads every row of tblADEnum in the FileName database that matches _targetHostName and
     ''' _className. It binds to each row's adspath and writes the telephone attributes to _tableName
-    ''' in the database opened from SQLServerName, which is used as a Jet data source path. The loop
+    ''' in the database opened from ReportFileName, which is used as a Jet data source path. The loop
     ''' stops on cancel, on a critical bind error, or at the end of the rows.
     ''' </summary>
-    Private Sub GetContactTelephones(ByRef FileName As String, ByRef SQLServerName As String, ByRef UserName As String)
+    Private Sub GetContactTelephones(ByRef FileName As String, ByRef ReportFileName As String, ByRef UserName As String)
 
         ' Any failing call simply moves on to the next statement. That is why each read is
         ' preceded by Err.Clear, and Err.Number is checked only where a failure changes what gets
@@ -47,7 +47,7 @@ Partial Public Class Contact
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        oADRecordset.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & SQLServerName)
+        oADRecordset.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportFileName)
 
         If oADRecordset.state Then
 
