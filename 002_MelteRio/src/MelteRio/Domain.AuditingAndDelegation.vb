@@ -6,7 +6,7 @@ Partial Public Class Domain
     ''' stop the method, so errors are read from Err at fixed points and Err is cleared first to
     ''' drop stale values.
     ''' </summary>
-    Private Sub CollectAuditEntries(ByRef p_DomainName As String, ByRef p_DBCatalog As String, ByRef p_UserName As String)
+    Private Sub CollectAuditEntries(ByRef p_EnumDBName As String, ByRef p_DBCatalog As String, ByRef p_UserName As String)
         On Error Resume Next
         Dim rsReport As Object
         Dim MDatabase As Object
@@ -150,7 +150,7 @@ Partial Public Class Domain
     ''' Writes one row per delegated task found for each account in the DACL of the domain root. The
     ''' bind steps and error handling match CollectAuditEntries.
     ''' </summary>
-    Private Sub CollectDelegatedTasks(ByRef p_DomainName As String, ByRef p_DBCatalog As String, ByRef p_UserName As String)
+    Private Sub CollectDelegatedTasks(ByRef p_EnumDBName As String, ByRef p_DBCatalog As String, ByRef p_UserName As String)
 
         On Error Resume Next
         Dim rsReport As Object

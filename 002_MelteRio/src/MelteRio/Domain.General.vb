@@ -15,7 +15,7 @@ Partial Public Class Domain
     ''' levels, and appends one row to _tableName in the Jet database at strDomainODBCAccessDBPath.
     ''' Bind failures are reported through SetErrorInfo, and no row is written for them.
     ''' </summary>
-    Private Sub GetDomainGeneralProp(ByRef iDomainADArrayDC As String, ByRef strDomainODBCAccessDBPath As String, ByRef strDCUserName As String)
+    Private Sub GetDomainGeneralProp(ByRef strEnumDBName As String, ByRef strDomainODBCAccessDBPath As String, ByRef strDCUserName As String)
         ' On Error Resume Next means a failing statement is skipped and the next one runs. That is
         ' why each Get is preceded by a String.Empty default and followed by Err.Clear: a failed
         ' read leaves the default, and it does not leave a stale error for the check before the
@@ -74,7 +74,7 @@ Partial Public Class Domain
 
                 'enumerate Partitions -> CN=Partitions,CN=Configuration,<forest_root_domain>
                 'strPartitionsADsPath contains the LDAP path to the Partitions container
-                Call TryGetObjectAdsPath(iDomainADArrayDC, _targetHostName, "PartitionsContainer", strPartitionsADsPath)
+                Call TryGetObjectAdsPath(strEnumDBName, _targetHostName, "PartitionsContainer", strPartitionsADsPath)
 
                 'Setting Ldap string
                 strLDAP_RootDSE_Path = "LDAP://" & _targetHostName & "/RootDSE"

@@ -1,7 +1,7 @@
 Namespace MelteRio
 Partial Public Class Domain
 
- Private Sub CollectGpoLinks(ByRef strPathName As String, ByRef objADODB As String, ByRef strUserName As String)
+ Private Sub CollectGpoLinks(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
   'DomainGPOLinks_
   'Columns	
   '  DomainName,Hostname,TargetHostname,Object Name, Fully qualified domain name of object,Block Policy Inheritance,No Override,Disabled, Group Policy Object Links
@@ -38,7 +38,7 @@ Partial Public Class Domain
   objProcessingDlg.EnableCancelButton(True)
 
 
-  objConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & objADODB)
+  objConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDBName)
   If objConn.state Then
    objRS = CreateObject("ADODB.Recordset")
    ' The condition 1=2 returns no rows, so the recordset is opened only to add new rows. Cursor 2

@@ -24,7 +24,7 @@ Partial Public Class Domain
         End Select
     End Function
 
-    Private Sub GetDomainManagedBy(ByRef strPassword As String, ByRef accessFileName As String, ByRef strUserName As String)
+    Private Sub GetDomainManagedBy(ByRef strEnumDBName As String, ByRef accessFileName As String, ByRef strUserName As String)
 
         ' With Resume Next every failing call falls through to the next line, so Err is cleared
         ' before each step and checked only after the row is written.

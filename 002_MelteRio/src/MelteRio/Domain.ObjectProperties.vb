@@ -5,7 +5,7 @@ Namespace MelteRio
 Partial Public Class Domain
 	
 	
-	Private Sub LoadDomainProperties(ByRef strParam1 As String, ByRef strLdapProviderDBFileName As String, ByRef strSearchCredentials As String)
+	Private Sub LoadDomainProperties(ByRef strEnumDBName As String, ByRef strReportDBFileName As String, ByRef strUserName As String)
 		
 		' Every failure falls through to the next statement, so each read below is preceded by
 		' Err.Clear and checked against a sentinel instead of raising.
@@ -65,7 +65,7 @@ Partial Public Class Domain
 		objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
 		objProcessingDlg.EnableCancelButton(True)
 		
-		objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strLdapProviderDBFileName)
+		objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDBFileName)
 		
 		If objConnection.state Then
 			objRS = CreateObject("ADODB.Recordset")
@@ -85,7 +85,7 @@ Partial Public Class Domain
 					System.Windows.Forms.Application.DoEvents()
 				End If
 				Err.Clear()
-				If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
+				If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strUserName, _password, objRootDSE, errArray) Then
 					
 					rootDSE = Replace(rootDSE, "RootDSE", "")
 					rootDSE = rootDSE & objRootDSE.Get("defaultNamingContext")
@@ -94,7 +94,7 @@ Partial Public Class Domain
 						System.Windows.Forms.Application.DoEvents()
 					End If
 					Err.Clear()
-					If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strSearchCredentials, _password, objRootDSE, errArray) Then
+					If ActiveDirectory.AdHelper.ADsOpenObject(rootDSE, strUserName, _password, objRootDSE, errArray) Then
 						
 						If ActiveDirectory.AdsConstants.GetInputState Then
 							System.Windows.Forms.Application.DoEvents()

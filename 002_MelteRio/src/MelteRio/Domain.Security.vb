@@ -6,7 +6,7 @@ Partial Public Class Domain
 #End Region
 
 #Region "Collect Domain Properties"
-    Private Sub CollectAccessRights(ByRef RptFoldername As String, ByRef DatabaseFile As String, ByRef UserName As String)
+    Private Sub CollectAccessRights(ByRef EnumDatabaseFile As String, ByRef DatabaseFile As String, ByRef UserName As String)
 
 		Dim pACL As Object
 		pACL = Nothing

@@ -11,7 +11,7 @@ Partial Public Class Domain
     ''' tblDomainTrust row per trust that binds. The three arguments are only read here, although
     ''' they are passed ByRef.
     ''' </summary>
-    Private Sub CollectTrustInformation(ByRef strTargetHostName As String, ByRef strCatalogHostName As String, ByRef strUserName As String)
+    Private Sub CollectTrustInformation(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
 
         ' Every failing statement is skipped, so each attribute read below relies on the same
         ' pattern. It assigns a default, clears Err, then reads, so a failed read leaves the
@@ -59,13 +59,13 @@ Partial Public Class Domain
         objProcessingDlg.EnableCancelButton(True)
 
         'open catalog database connection
-        If AdHelper.OpenConnection(cnADOCatalog, strCatalogHostName) Then
+        If AdHelper.OpenConnection(cnADOCatalog, strReportDBName) Then
             ' The "where 1=2" condition returns no rows. It opens an empty, updatable recordset
             ' with the table's columns for AddNew.
             If AdHelper.OpenRecordSet(rsReport, "Select * from tblDomainTrust where 1=2", cnADOCatalog, _
                 AdsConstants.CursorType.adOpenForwardOnly, AdsConstants.LockType.adLockOptimistic, AdsConstants.CursorLocation.adUseServer) Then
                 'open a connection to the Forest-wide enumeration data
-                If AdHelper.OpenConnection(cnADOTarget, strTargetHostName) Then
+                If AdHelper.OpenConnection(cnADOTarget, strEnumDBName) Then
                     ' Only objects enumerated for this target host and ClassName are processed.
                     If AdHelper.OpenRecordSet(rsADEnum, "Select * from tblADEnum where " & _
                         "[HostName] = " & AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & AdHelper.Quotes(ClassName), cnADOTarget, _
