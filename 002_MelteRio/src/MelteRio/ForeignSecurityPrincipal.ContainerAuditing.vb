@@ -8,11 +8,11 @@ Partial Public Class ForeignSecurityPrincipal
     '''<summary>
     ''' This function will collect the auditing entries of the Foreign Security Principals in the target domain or OU.
     '''</summary>
-    ''' <param name="strDomainName">Name of the domain to which this ForeignSecurityPrincipal belongs.</param>
+    ''' <param name="strEnumDBName">Name of the enumeration database that lists the objects.</param>
     ''' <param name="strDataSource">Name passed to open the connection for the report table.</param>
     ''' <param name="strBindUser">User name used to bind to each Foreign Security Principal.</param>
     ''' <remarks></remarks>
-    Private Sub GetComputerAuditingPermissions(ByRef strDomainName As String, ByRef strDataSource As String, ByRef strBindUser As String)
+    Private Sub GetComputerAuditingPermissions(ByRef strEnumDBName As String, ByRef strDataSource As String, ByRef strBindUser As String)
         ' Errors never throw here. Each failing statement falls through to the next, so every step
         ' that matters clears Err first and checks Err.Number afterwards.
         On Error Resume Next

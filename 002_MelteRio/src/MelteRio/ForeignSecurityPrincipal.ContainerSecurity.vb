@@ -4,7 +4,7 @@ Namespace MelteRio
 Partial Public Class ForeignSecurityPrincipal
 
 
-    Private Sub CollectPermissions(ByRef strCurrentDomainDNSName As String, ByRef strReportFullPath As String, ByRef strCredentialsUserName As String)
+    Private Sub CollectPermissions(ByRef strEnumDBName As String, ByRef strReportFullPath As String, ByRef strCredentialsUserName As String)
 
         ' Every failing statement falls through to the next one, so each call that matters is
         ' preceded by Err.Clear and followed by an Err.Number check.

@@ -14,7 +14,7 @@ Partial Public Class ForeignSecurityPrincipal
 
 #Region "***Methods***"
 
-    Private Sub LoadPasswordSettings(ByVal strADPSOSearchRoot As String, ByVal strADPSODeletedObjectInfoPath As String)
+    Private Sub LoadPasswordSettings(ByVal strReportDBName As String, ByVal strUserName As String)
         On Error GoTo Err_Handler
 
         Dim lngCancelButtonHWND As Integer
@@ -38,11 +38,11 @@ Partial Public Class ForeignSecurityPrincipal
         ' itself.
         objADReporting.GetADPasswordSettingsObjectInfo(_hostName, _
                                                        _domainName, _
-                                                       _baseDn, _
+                                                       _connectAsUser, _
                                                        _password, _
                                                        _reportName, _
                                                        _className, _
-                                                       _objectClass, _
+                                                       _reportDbName, _
                                                        lngCancelHWND, _
                                                        lngReportNameIndicatorHWND, _
                                                        lngReportItemIndicatorHWND, _

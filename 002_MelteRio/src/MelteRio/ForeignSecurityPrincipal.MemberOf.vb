@@ -16,14 +16,14 @@ Partial Public Class ForeignSecurityPrincipal
 
 #End Region
 
-#Region "Private ExportGroupMemberOf(ByRef mSourceDatabase As String, ByRef mSourceReportTable As String, ByRef mDestinationMDBPath As String, ByRef pPrevUsername As String)"
+#Region "Private ExportGroupMemberOf(ByRef mSourceDatabase As String, ByRef mGroupSourceDatabase As String, ByRef mDestinationMDBPath As String, ByRef pUserName As String)"
     ''' <summary>
     ''' Reads the tblADEnum rows for this host and class from the source database, binds to each
     ''' foreign security principal, and appends one report row per memberOf entry to _tableName in
     ''' the destination database. A principal with no readable memberOf still gets one row with
     ''' empty membership columns.
     ''' </summary>
-    Private Sub ExportGroupMemberOf(ByRef mSourceDatabase As String, ByRef mSourceReportTable As String, ByRef mDestinationMDBPath As String, ByRef pPrevUsername As String)
+    Private Sub ExportGroupMemberOf(ByRef mSourceDatabase As String, ByRef mGroupSourceDatabase As String, ByRef mDestinationMDBPath As String, ByRef pUserName As String)
         ' Every failing statement is skipped and execution continues, so errors are only detected
         ' by clearing Err before a call and testing Err.Number right after it.
         On Error Resume Next
@@ -125,7 +125,7 @@ Partial Public Class ForeignSecurityPrincipal
                             'first must bind to object
                             pAdsPath = oRs("adspath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(pAdsPath, pPrevUsername, _password, amEnumObject, amRC) Then
+                            If DirectoryUtilities.ADsOpenObject(pAdsPath, pUserName, _password, amEnumObject, amRC) Then
 
                                 'Processing-Report Description
                                 objProcessingDlg.SetReportItemDescription("Processing: " & oRs("Name").Value)
@@ -224,7 +224,7 @@ Partial Public Class ForeignSecurityPrincipal
 
                                         'gather properties
                                         pMemberofCN = objMember
-                                        pMemberOfDisplayName = DirectoryUtilities.GetDisplayNameofDN(_hostName, pPrevUsername, _password, pMemberofCN)
+                                        pMemberOfDisplayName = DirectoryUtilities.GetDisplayNameofDN(_hostName, pUserName, _password, pMemberofCN)
 
                                         'use GetObjectAttributesEx sub
                                         Call DirectoryUtilities.GetObjectAttributesEx(pMemberofCN, _hostName, _userName, _password, pLDAPClassName, pMemberOfGroup, pMemberOfGUID, pMemberOfSID, pMemberOfFQDN, lngErrNum, amRC, "", "", "")

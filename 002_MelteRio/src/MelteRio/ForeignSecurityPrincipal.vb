@@ -28,7 +28,7 @@ Partial Public Class ForeignSecurityPrincipal
 
 
     Private _appPath As String
-    Private _baseDn As String
+    Private _connectAsUser As String
     Private _domainName As String
     Private _password As String
     Private _hostName As String
@@ -36,7 +36,7 @@ Partial Public Class ForeignSecurityPrincipal
     Private _className As String
     Private _reportName As String
     Private _adEnumerationDbName As String
-    Private _objectClass As String
+    Private _reportDbName As String
     Private _adObjectEnumerationDbName As String
     Private _wndHandle As Integer
     Private _userName As String
@@ -128,9 +128,7 @@ Partial Public Class ForeignSecurityPrincipal
 
     Public WriteOnly Property ConnectAsUser() As String
         Set(ByVal Value As String)
-            ' The connect-as user is stored in _baseDn, and every later use of _baseDn treats it
-            ' as that account name.
-            _baseDn = Value
+            _connectAsUser = Value
         End Set
     End Property
 
@@ -142,7 +140,7 @@ Partial Public Class ForeignSecurityPrincipal
         _className = strClassName
         _reportName = strReportID
         _adEnumerationDbName = strADEnumerationDBName
-        _objectClass = strOUReportDBName
+        _reportDbName = strOUReportDBName
         _adObjectEnumerationDbName = strADObjectEnumerationDBName
         _wndHandle = lngWndHandle
 
@@ -150,15 +148,15 @@ Partial Public Class ForeignSecurityPrincipal
         _reportIncomplete = False
 
 
-        _errorSource = _objectClass
+        _errorSource = _reportDbName
         _objectKind = iReportType
         _tableName = strReportTableName
 
-        If Not (Len(Trim(_baseDn)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
-            If Not _baseDn.Contains("\") Then
-                Me._userName = _domainName & "\" & _baseDn
+        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
+            If Not _connectAsUser.Contains("\") Then
+                Me._userName = _domainName & "\" & _connectAsUser
             Else
-                Me._userName = _baseDn
+                Me._userName = _connectAsUser
             End If
         End If
 
@@ -193,7 +191,7 @@ ErrorHandler:
         _className = varClassName
         _reportName = strReportID
         _adEnumerationDbName = strADEnumerationDBName
-        _objectClass = strReportDBName
+        _reportDbName = strReportDBName
 
 
         _wndHandle = lngWndHandle
@@ -210,11 +208,11 @@ ErrorHandler:
         _permissionsReportType = iPermissionsReportType
         _tableName = strReportTableName
 
-        If Not (Len(Trim(_baseDn)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
-            If Not _baseDn.Contains("\") Then
-                _userName = _domainName & "\" & _baseDn
+        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
+            If Not _connectAsUser.Contains("\") Then
+                _userName = _domainName & "\" & _connectAsUser
             Else
-                _userName = _baseDn
+                _userName = _connectAsUser
             End If
         End If
 
@@ -224,9 +222,9 @@ ErrorHandler:
         _containerEnumLevel = varContainerEnumLevel
 
 
-        If Not (Len(Trim(_baseDn)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
-            If Not _baseDn.Contains("\") Then '' Means the user is an netbios user
-                Me._userName = _domainName & "\" & _baseDn
+        If Not (Len(Trim(_connectAsUser)) = 0) And Not (Len(Trim(_domainName)) = 0) Then
+            If Not _connectAsUser.Contains("\") Then '' Means the user is an netbios user
+                Me._userName = _domainName & "\" & _connectAsUser
             End If
         End If
 
@@ -302,44 +300,44 @@ ErrorHandler:
                 Select Case _reportName
 
                     Case GeneralReportId
-                        GetFSPGeneral(_adEnumerationDbName, _objectClass, _userName)
+                        GetFSPGeneral(_adEnumerationDbName, _reportDbName, _userName)
                     Case MemberOfReportId
-                        ExportGroupMemberOf(_adEnumerationDbName, _adObjectEnumerationDbName, _objectClass, _userName)
+                        ExportGroupMemberOf(_adEnumerationDbName, _adObjectEnumerationDbName, _reportDbName, _userName)
                     Case ObjectReportId
-                        ExportDirectoryObjects(_adEnumerationDbName, _objectClass, _userName)
+                        ExportDirectoryObjects(_adEnumerationDbName, _reportDbName, _userName)
 
                     Case SecurityReportId
                         ' A session to _hostName is opened only when a connect-as user is set, and
                         ' it is removed only when EstablishSession returned True. The export runs
                         ' in either case.
-                        If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
+                        If Not IsNothing(_connectAsUser) Then
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
-                        GenerateReport(_adEnumerationDbName, _objectClass, _userName)
-                        If Not IsNothing(_baseDn) Then
+                        GenerateReport(_adEnumerationDbName, _reportDbName, _userName)
+                        If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
                         End If
                     Case AuditingReportId
-                        If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
+                        If Not IsNothing(_connectAsUser) Then
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
-                        WriteAclReport(_adEnumerationDbName, _objectClass, _userName)
-                        If Not IsNothing(_baseDn) Then
+                        WriteAclReport(_adEnumerationDbName, _reportDbName, _userName)
+                        If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
                         End If
                     Case DeletedObjectsReportId
-                        LoadPasswordSettings(_objectClass, _userName)
+                        LoadPasswordSettings(_reportDbName, _userName)
                 End Select
             Else
 
                 Select Case _permissionsReportType
                     Case 1
-                        If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
+                        If Not IsNothing(_connectAsUser) Then
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 
@@ -347,34 +345,34 @@ ErrorHandler:
                             ' and the child container flag. If any is missing, only a log line is
                             ' written and no permissions are collected.
                             If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-                                CollectPermissions(_adEnumerationDbName, _objectClass, _userName)
+                                CollectPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ReportBaseName, "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then
-                            GenerateReport(_adEnumerationDbName, _objectClass, _userName)
+                            GenerateReport(_adEnumerationDbName, _reportDbName, _userName)
                         End If
-                        If Not IsNothing(_baseDn) Then
+                        If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
                         End If
                     Case 2
-                        If Not IsNothing(_baseDn) Then
-                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _baseDn)), Trim(_password))
+                        If Not IsNothing(_connectAsUser) Then
+                            blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         If _scanOption = 1 Then
 
 
                             If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-                                GetComputerAuditingPermissions(_adEnumerationDbName, _objectClass, _userName)
+                                GetComputerAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ReportBaseName, "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then
-                            WriteAclReport(_adEnumerationDbName, _objectClass, _userName)
+                            WriteAclReport(_adEnumerationDbName, _reportDbName, _userName)
                         End If
-                        If Not IsNothing(_baseDn) Then
+                        If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
@@ -408,7 +406,7 @@ ErrorHandler:
 
         ' Only kind 4 reports store header info, keyed by that error status database name.
         If _objectKind = 4 Then
-            DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _objectClass)
+            DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _reportDbName)
         End If
         ' The cursor is restored to the default once the work is finished.
         System.Windows.Forms.Cursor.Current = Cursors.Default
@@ -513,7 +511,7 @@ ErrorHandler:
                         Else
                             objScope = SearchScope.Subtree
                         End If
-                        Call DirectoryUtilities.EnumerateDirectoryStructure(objDefinedQueryArray(i), _hostName, _domainName, _baseDn, _password, _className, stReportType, objScope, _adEnumerationDbName, _quickReportId)
+                        Call DirectoryUtilities.EnumerateDirectoryStructure(objDefinedQueryArray(i), _hostName, _domainName, _connectAsUser, _password, _className, stReportType, objScope, _adEnumerationDbName, _quickReportId)
                     Next
                 End If
             End If
