@@ -32,7 +32,7 @@ Partial Public Class GroupPolicyObject
 
         objReportConnection = Nothing
 
-        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
         If AdHelper.OpenConnection(objReportConnection, pConnectionPath) = True Then
@@ -76,7 +76,7 @@ Partial Public Class GroupPolicyObject
                                     strDomainName = ""
                                     strDomainName = gpfResult.Path
 
-                                    AdHelper.GetCanonicalName(strDomainName, _targetHost, pServerName, OrganizationalUnit, strObjectDomainName, CanonicalName)
+                                    AdHelper.GetCanonicalName(strDomainName, _targetHost, pServerName, _password, strObjectDomainName, CanonicalName)
                                     ' A CanonicalName that is not Nothing is logged as an error
                                     ' number in element 0 and a description in element 1. It is
                                     ' reset so the next policy does not log it again.
@@ -103,10 +103,10 @@ Partial Public Class GroupPolicyObject
                                     Err.Clear()
 
                                     rsReportData.AddNew()
-                                    rsReportData("DomainName") = _domainName2
+                                    rsReportData("DomainName") = _domainName
                                     rsReportData("HostName") = _hostName
                                     rsReportData("TargetHostName") = _targetHost
-                                    rsReportData("Domain Name") = _domainName2
+                                    rsReportData("Domain Name") = _domainName
                                     rsReportData("Object Name") = on_strObjectName
                                     rsReportData("Unique ID") = strDistinguishedName
                                     rsReportData("Fully qualified domain name of object") = strObjectDomainName
@@ -197,7 +197,7 @@ PROC_EXIT:
 
         objADInfo = CreateObject("EVRENO60Support.ADInfo")
         objADInfo.ErrorLogFileName = ErrorLogPath
-        objADInfo.GetADGroupPolicyObjectInfo(_hostName, _domainName2, ParentContainer, OrganizationalUnit, _reportId, _className, ObjectFilter, lngCancelDialogHWND, lngReportNameIndicatorHWND, lngReportItemIndicatorHWND, lngCancelButtonHWND)
+        objADInfo.GetADGroupPolicyObjectInfo(_hostName, _domainName, _connectAsUser, _password, _reportId, _className, _reportDbName, lngCancelDialogHWND, lngReportNameIndicatorHWND, lngReportItemIndicatorHWND, lngCancelButtonHWND)
 
 PROC_EXIT:
         objADInfo = Nothing

@@ -223,7 +223,7 @@ ErrHandler:
 
         'Show message on ProcessingDlg 
         objProcessingDlg.SetReportDescription("Collecting '" _
-                    & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+                    & GetReportName(_reportId) & "' report for '" & _domainName & "'")
 
         'Enable cancel button
         objProcessingDlg.EnableCancelButton(True)
@@ -281,7 +281,7 @@ ErrHandler:
                     strGpoPath = objGPO.Path
                     ' Failure here is reported through pvarOutputArray rather than Err. The row is
                     ' still written, with the canonical name left empty.
-                    Call DirectoryUtilities.GetCanonicalName(strGpoPath, _targetHost, strDomainName, OrganizationalUnit, strGpoCanonicalname, pvarOutputArray)
+                    Call DirectoryUtilities.GetCanonicalName(strGpoPath, _targetHost, strDomainName, _password, strGpoCanonicalname, pvarOutputArray)
                     'Log error if failed to get canonical name of the GPO
                     If Not IsNothing(pvarOutputArray) Then
                         DirectoryUtilities.WriteToLog(pvarOutputArray(0), pvarOutputArray(1), "GroupPolicyObject", "GetGPOGeneralProperties-CanonicalName")
@@ -368,12 +368,12 @@ ErrHandler:
                     objADOTarRecordset.AddNew()
                     ' Err was cleared just before AddNew, so the check after Update covers only
                     ' these field writes and the Update itself.
-                    objADOTarRecordset("DomainName") = _domainName2
+                    objADOTarRecordset("DomainName") = _domainName
                     objADOTarRecordset("HostName") = _hostName
                     objADOTarRecordset("TargetHostName") = _targetHost
                     ' DomainName and "Domain Name" both hold the domain being reported. "Domain"
                     ' below holds the GPO's own DomainName.
-                    objADOTarRecordset("Domain Name") = _domainName2
+                    objADOTarRecordset("Domain Name") = _domainName
                     objADOTarRecordset("Object Name") = strGpoDisplayName
                     objADOTarRecordset("Unique ID") = strGpoGUID
                     objADOTarRecordset("Fully qualified domain name of object") = strGpoCanonicalname

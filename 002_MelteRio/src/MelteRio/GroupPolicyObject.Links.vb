@@ -67,7 +67,7 @@ Partial Public Class GroupPolicyObject
 		On Error Resume Next
 
 		'*** Specify Processing Dialog
-		objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+		objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
 		objProcessingDlg.EnableCancelButton(True)
 		objProcessingDlg.SetReportItemDescription("Initializing...")
 
@@ -82,7 +82,7 @@ Partial Public Class GroupPolicyObject
 
 		' Get forest name to enumerate all group policy links in the forest
 		objProcessingDlg.SetReportItemDescription("Detecting forest...")
-		If Not DirectoryUtilities.GetForestDnsName(_targetHost, p_foreignCredentialUserPath, OrganizationalUnit, ForestDNSName, objGpmcConstants) Then
+		If Not DirectoryUtilities.GetForestDnsName(_targetHost, p_foreignCredentialUserPath, _password, ForestDNSName, objGpmcConstants) Then
 			If Not IsNothing(objGpmcConstants) Then
 				DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-ForestDnsName")
 				objGpmcConstants = Nothing
@@ -91,7 +91,7 @@ Partial Public Class GroupPolicyObject
 		End If
 
 		objProcessingDlg.SetReportItemDescription("Initializing...")
-		If Not DirectoryUtilities.GetGpmcSitesContainerObject(ForestDNSName, _domainName, _targetHost, 0, RefClass, objGpmSitesContainer, objGpmcConstants) Then
+		If Not DirectoryUtilities.GetGpmcSitesContainerObject(ForestDNSName, _dnsDomainName, _targetHost, 0, RefClass, objGpmSitesContainer, objGpmcConstants) Then
 			DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-SitesContainerObject")
 			objGpmcConstants = Nothing
 			Exit Sub
@@ -163,7 +163,7 @@ Partial Public Class GroupPolicyObject
 									' with a code in index 0 and a description in index 1. It is
 									' reset to Nothing after logging so the next check does not
 									' log the same error again.
-									DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, OrganizationalUnit, xFQDN, objGpmcConstants)
+									DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, _password, xFQDN, objGpmcConstants)
 									If Not IsNothing(objGpmcConstants) Then
 										DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOGeneralProperties-CanonicalName")
 										objGpmcConstants = Nothing
@@ -178,7 +178,7 @@ Partial Public Class GroupPolicyObject
 
 									If DirectoryUtilities.PrepareSearchCriteria(_reportId, objSearchCriteria, objGpmcConstants, vSearchPropertyId, vSearchOperator, vSearchValue) Then
 
-										If EnumerateGroupPolicyObjects(_domainName, _targetHost, _className, GpoProvider, objSearchCriteria, objSitesFound1, objGpmcConstants, DirectoryConstants.GpoSearchObjectType.SearchObjectTypeSOMs) Then
+										If EnumerateGroupPolicyObjects(_dnsDomainName, _targetHost, _className, GpoProvider, objSearchCriteria, objSitesFound1, objGpmcConstants, DirectoryConstants.GpoSearchObjectType.SearchObjectTypeSOMs) Then
 
 											If DirectoryConstants.GetInputState() <> 0 Then
 												System.Windows.Forms.Application.DoEvents()
@@ -228,10 +228,10 @@ Partial Public Class GroupPolicyObject
 												Err.Clear()
 												objADORecordset.AddNew()
 
-												objADORecordset("DomainName") = _domainName2
+												objADORecordset("DomainName") = _domainName
 												objADORecordset("HostName") = _hostName
 												objADORecordset("TargetHostName") = _targetHost
-												objADORecordset("Domain Name") = _domainName2
+												objADORecordset("Domain Name") = _domainName
 												objADORecordset("Object Name") = xObjectName
 												objADORecordset("Unique ID") = xGPOID
 												objADORecordset("Fully qualified domain name of object") = xFQDN
@@ -289,7 +289,7 @@ Partial Public Class GroupPolicyObject
 															strTemp = objGpoLink.Path
 															' Converts the link's path to a canonical name for
 															' the report.
-															DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, OrganizationalUnit, xLinkFQDN, objGpmcConstants)
+															DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, _password, xLinkFQDN, objGpmcConstants)
 															If Not IsNothing(objGpmcConstants) Then
 																DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-CanonicalName")
 																objGpmcConstants = Nothing
@@ -392,10 +392,10 @@ Partial Public Class GroupPolicyObject
 															' container returned by both searches gets two rows.
 															objADORecordset.AddNew()
 
-															objADORecordset("DomainName") = _domainName2
+															objADORecordset("DomainName") = _domainName
 															objADORecordset("HostName") = _hostName
 															objADORecordset("TargetHostName") = _targetHost
-															objADORecordset("Domain Name") = _domainName2
+															objADORecordset("Domain Name") = _domainName
 															objADORecordset("Object Name") = xObjectName
 															objADORecordset("Unique ID") = xGPOID
 															objADORecordset("Fully qualified domain name of object") = xFQDN

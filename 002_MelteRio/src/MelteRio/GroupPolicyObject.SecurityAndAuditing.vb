@@ -38,7 +38,7 @@ Partial Public Class GroupPolicyObject
         Dim sSQL As String
         Dim arrAdsOpenErrors As Object = Nothing
 
-        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
         If DirectoryUtilities.OpenConnection(objConn2, p_strEVRENOConnectionString) Then
@@ -59,7 +59,7 @@ Partial Public Class GroupPolicyObject
                             End If
                             sAdsPath = objADEnum("AdsPath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, OrganizationalUnit, objContainer, arrAdsOpenErrors) Then
+                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, _password, objContainer, arrAdsOpenErrors) Then
                                 ' Load the four attributes into the property cache in one call.
                                 ' Errors here are cleared on the next line; only the descriptor
                                 ' read below decides whether rows are written.
@@ -107,7 +107,7 @@ Partial Public Class GroupPolicyObject
                                             ' reflects only this row's writes.
                                             Err.Clear()
                                             objEVRENORs.AddNew()
-                                            objEVRENORs("DomainName") = _domainName2
+                                            objEVRENORs("DomainName") = _domainName
                                             objEVRENORs("HostName") = _hostName
                                             ' When _objectType is 4, the row gets Object Type
                                             ' instead of TargetHostName, Domain Name and Unique
@@ -115,7 +115,7 @@ Partial Public Class GroupPolicyObject
                                             ' whichever branch runs.
                                             If _objectType <> 4 Then
                                                 objEVRENORs("TargetHostName") = _targetHost
-                                                objEVRENORs("Domain Name") = _domainName2
+                                                objEVRENORs("Domain Name") = _domainName
                                                 objEVRENORs("Unique ID") = sCN
                                             End If
                                             objEVRENORs("Object Name") = sDisplayName
@@ -209,7 +209,7 @@ GetGPOSecurityError:
         Dim sSQL As String
         Dim arrAdsOpenErrors As Object = Nothing
 
-        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
         If DirectoryUtilities.OpenConnection(objConn2, p_strEVRENOConnectionString) Then
@@ -223,7 +223,7 @@ GetGPOSecurityError:
                             End If
                             sAdsPath = objADEnum("AdsPath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, OrganizationalUnit, objContainer, arrAdsOpenErrors) Then
+                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, _password, objContainer, arrAdsOpenErrors) Then
                                 Err.Clear()
 
                                 'Set the control option to read SACL
@@ -260,11 +260,11 @@ GetGPOSecurityError:
                                         While aceList.Count > 0
                                             Err.Clear()
                                             objEVRENORs.AddNew()
-                                            objEVRENORs("DomainName") = _domainName2
+                                            objEVRENORs("DomainName") = _domainName
                                             objEVRENORs("HostName") = _hostName
                                             If _objectType <> 4 Then
                                                 objEVRENORs("TargetHostName") = _targetHost
-                                                objEVRENORs("Domain Name") = _domainName2
+                                                objEVRENORs("Domain Name") = _domainName
                                                 objEVRENORs("Unique ID") = sCN
                                             End If
                                             objEVRENORs("Object Name") = sDisplayName

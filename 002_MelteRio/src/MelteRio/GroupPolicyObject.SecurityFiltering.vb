@@ -31,7 +31,7 @@ Partial Public Class GroupPolicyObject
         On Error Resume Next
 
         'Describe the report in the processing dialog
-        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+        objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
         ' _cancelled is only tested before each GPO, so a cancel finishes the current GPO and its
         ' rows first.
         objProcessingDlg.EnableCancelButton(True)
@@ -82,7 +82,7 @@ Partial Public Class GroupPolicyObject
                                     sObjPath = String.Empty
                                     sObjPath = oGPM.Path
                                     'Get the objects canonical name
-                                    Call ActiveDirectory.AdHelper.GetCanonicalName(sObjPath, _targetHost, sDomSearchRoot, OrganizationalUnit, sObjName, oADParams)
+                                    Call ActiveDirectory.AdHelper.GetCanonicalName(sObjPath, _targetHost, sDomSearchRoot, _password, sObjName, oADParams)
                                     ' A canonical-name failure is only logged; rows are still
                                     ' written with sObjName empty.
                                     If Not IsNothing(oADParams) Then
@@ -144,7 +144,7 @@ Partial Public Class GroupPolicyObject
                                                 Err.Clear()
                                                 sTrusteeName = aGPMTrustee.Trustee.TrusteeDSPath
                                                 'Get the trustee's canonical name
-                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _targetHost, sDomSearchRoot, OrganizationalUnit, sAccName, oADParams)
+                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _targetHost, sDomSearchRoot, _password, sAccName, oADParams)
                                                 If Not IsNothing(oADParams) Then
                                                     ActiveDirectory.AdHelper.WriteToLog(CInt(oADParams(0)), CStr(oADParams(1)), "GroupPolicyObject", "GetGPOSecurityFiltering-CanonicalName")
                                                     oADParams = Nothing
@@ -157,10 +157,10 @@ Partial Public Class GroupPolicyObject
                                                 ' only this insert.
                                                 Err.Clear()
                                                 rs.AddNew()
-                                                rs("DomainName") = _domainName2
+                                                rs("DomainName") = _domainName
                                                 rs("HostName") = _hostName
                                                 rs("TargetHostName") = _targetHost
-                                                rs("Domain Name") = _domainName2
+                                                rs("Domain Name") = _domainName
                                                 rs("Object Name") = sDisplayName
                                                 rs("Unique ID") = sCurrentObjName
                                                 rs("Fully qualified domain name of object") = sObjName

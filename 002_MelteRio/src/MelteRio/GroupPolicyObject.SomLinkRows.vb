@@ -61,7 +61,7 @@ Partial Public Class GroupPolicyObject
                     strSOMFQDN = String.Empty
                     FQDNSOM = somObject.Path()
 
-                    ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, OrganizationalUnit, strSOMFQDN, aryCanonical)
+                    ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, _password, strSOMFQDN, aryCanonical)
                     ' A non-Nothing array carries an error code and message from the name lookup.
                     ' It is reset so the policy lookup below starts clean.
                     If Not IsNothing(aryCanonical) Then
@@ -179,7 +179,7 @@ Partial Public Class GroupPolicyObject
                                         FQDNSOM = String.Empty
                                         strGPOFQDN = String.Empty
                                         FQDNSOM = oGPO.Path()
-                                        ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, OrganizationalUnit, strGPOFQDN, aryCanonical)
+                                        ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, _password, strGPOFQDN, aryCanonical)
                                         If Not IsNothing(aryCanonical) Then
                                             ActiveDirectory.AdHelper.WriteToLog(CInt(aryCanonical(0)), CStr(aryCanonical(1)), "GroupPolicyObject", "ProcessSOMGPOLinks-GPOFqdn")
                                             aryCanonical = Nothing
@@ -196,10 +196,10 @@ Partial Public Class GroupPolicyObject
                                 ' sees only failures from writing the row.
                                 Err.Clear()
                                 rstData.AddNew()
-                                rstData("DomainName") = _domainName2
+                                rstData("DomainName") = _domainName
                                 rstData("HostName") = _hostName
                                 rstData("TargetHostName") = _targetHost
-                                rstData("Domain Name") = _domainName2
+                                rstData("Domain Name") = _domainName
                                 rstData("Object Name") = strSOMName
                                 rstData("Fully qualified domain name of object") = strSOMFQDN
                                 rstData("Object Type") = strSOMType
@@ -226,10 +226,10 @@ Partial Public Class GroupPolicyObject
                         Else
                             Err.Clear()
                             rstData.AddNew()
-                            rstData("DomainName") = _domainName2
+                            rstData("DomainName") = _domainName
                             rstData("HostName") = _hostName
                             rstData("TargetHostName") = _targetHost
-                            rstData("Domain Name") = _domainName2
+                            rstData("Domain Name") = _domainName
                             rstData("Object Name") = strSOMName
                             rstData("Fully qualified domain name of object") = strSOMFQDN
                             rstData("Object Type") = strSOMType

@@ -99,7 +99,7 @@ End Function
           Dim lngErr As Integer
           Dim strErr As String
 
-          objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName2 & "'")
+          objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportId) & "' report for '" & _domainName & "'")
 
           objProcessingDlg.EnableCancelButton(True)
 
@@ -145,7 +145,7 @@ End Function
 
                       lngErr = Err.Number
                       strErr = GetErrorMessage(lngErr, "Group Policy Object")
-                      Call SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Bind to:  " & _domainName, lngErr, strErr, "GroupPolicyObject", GetReportName(_reportId))
+                      Call SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Bind to:  " & _dnsDomainName, lngErr, strErr, "GroupPolicyObject", GetReportName(_reportId))
                   End If
 
                   strSOM = Nothing
@@ -200,10 +200,10 @@ End Function
                   If _enumerationPending = True Then
 
 
-                      If GetForestDnsName(_targetHost, p_strForestDomain, OrganizationalUnit, strForest, objErr) = True Then
+                      If GetForestDnsName(_targetHost, p_strForestDomain, _password, strForest, objErr) = True Then
 
                           'open the sites container object
-                          If GetGpmcSitesContainerObject(strForest, _domainName, _targetHost, 0, "Group Policy Object", objGPMSitesContainer, objErr) = True Then
+                          If GetGpmcSitesContainerObject(strForest, _dnsDomainName, _targetHost, 0, "Group Policy Object", objGPMSitesContainer, objErr) = True Then
 
                               If OpenRecordSet(objRS1, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & Quotes(_hostName) & " And [ClassName] = " & Quotes("Site") & " AND [Enumerator ID] = " & 1, objTemp, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseServer) Then
                                   Do While Not _cancelled And Not objRS1.EOF

@@ -15,13 +15,13 @@ Partial Public Class GroupPolicyObject
 
   'Report IDs
   Private Const GeneralReportId As String = "GroupPolicyObjectReport1"
-  Private Const _reportIdGpoSettings As String = "GroupPolicyObjectReport2"
-  Private Const _reportIdGpoSecurity As String = "GroupPolicyObjectReport3"
-  Private Const _reportIdGpoPermissions As String = "GroupPolicyObjectReport4"
-  Private Const _reportIdGpoLinks As String = "GroupPolicyObjectReport5"
-  Private Const _reportIdGpoHierarchy As String = "GroupPolicyObjectReport6"
+  Private Const LinksReportId As String = "GroupPolicyObjectReport2"
+  Private Const SecurityFilteringReportId As String = "GroupPolicyObjectReport3"
+  Private Const SecurityReportId As String = "GroupPolicyObjectReport4"
+  Private Const AuditingReportId As String = "GroupPolicyObjectReport5"
+  Private Const DeletedObjectsReportId As String = "GroupPolicyObjectReport6"
   Private Const SomLinksReportId As String = "GroupPolicyObjectReport7"
-  Private Const _reportIdGpoWmi As String = "GroupPolicyObjectReport8"
+  Private Const CommentReportId As String = "GroupPolicyObjectReport8"
 #End Region
 
 #Region "Private variables"
@@ -32,17 +32,17 @@ Partial Public Class GroupPolicyObject
   Private _adoConnection As Object
   Private _enumerationPending As Boolean
   Private _appPath As String
-  Private ParentContainer As String
-  Private _domainName2 As String
+  Private _connectAsUser As String
   Private _domainName As String
-  Private OrganizationalUnit As String
+  Private _dnsDomainName As String
+  Private _password As String
   Private _hostName As String
   Private ErrorLogPath As String
   Private _className As String
   Private _enumeratedClassNames As Object
   Private _reportId As String
   Private _adEnumerationDbName As String
-  Private ObjectFilter As String
+  Private _reportDbName As String
   Private _parentWindowHandle As Integer
   Private _connectAsAccount As String
   Private _cancelled As Boolean
@@ -94,21 +94,19 @@ Partial Public Class GroupPolicyObject
   End Property
   Public WriteOnly Property ConnectAsPassword() As String
     Set(ByVal Value As String)
-      ' The password is kept in OrganizationalUnit, and that field is what the domain lookup,
-      ' EnumObjects and EstablishSession later receive as the credential.
-      OrganizationalUnit = Value
+      _password = Value
     End Set
   End Property
   Public WriteOnly Property DomainName() As String
     Set(ByVal Value As String)
-      _domainName2 = Value
+      _domainName = Value
     End Set
   End Property
   Public WriteOnly Property ConnectAsUser() As String
     Set(ByVal Value As String)
-      ' The user name is kept in ParentContainer and becomes the user part of the connect-as
+      ' The user name is kept in _connectAsUser and becomes the user part of the connect-as
       ' account.
-      ParentContainer = Value
+      _connectAsUser = Value
     End Set
   End Property
 #End Region
@@ -136,22 +134,22 @@ Partial Public Class GroupPolicyObject
     _className = varClassName(0)
     _reportId = strReportID
     _adEnumerationDbName = strADEnumerationDBName
-    ObjectFilter = strReportDBName
+    _reportDbName = strReportDBName
     _parentWindowHandle = lngWndHandle
     _cancelled = False
     _collectionFailed = False
     ' ErrorContext is the report database name here but the separate error-status database name in
     ' CollectPermissionsReportData; errors and collection status are written there.
-    ErrorContext = ObjectFilter
+    ErrorContext = _reportDbName
     _objectType = iReportType
     _tableName = strReportTableName
     ' The connect-as account is built only when both user and domain are non-blank; e.g. domain
     ' "DOM" with user "admin" gives "DOM\admin", while "DOM\admin" is used unchanged.
-    If (Len(Trim(ParentContainer)) <> 0 And Len(Trim(_domainName2)) <> 0) Then
-      If (Not ParentContainer.Contains("\")) Then
-        _connectAsAccount = _domainName2 & "\" & ParentContainer
+    If (Len(Trim(_connectAsUser)) <> 0 And Len(Trim(_domainName)) <> 0) Then
+      If (Not _connectAsUser.Contains("\")) Then
+        _connectAsAccount = _domainName & "\" & _connectAsUser
       Else
-        _connectAsAccount = ParentContainer
+        _connectAsAccount = _connectAsUser
       End If
     End If
     ' A controller supplied through ProcessingDialogObject is reused, and a progress dialog is
@@ -197,7 +195,7 @@ Err_CollectData:
     _className = varClassName(0)
     _reportId = strReportID
     _adEnumerationDbName = strADEnumerationDBName
-    ObjectFilter = strReportDBName
+    _reportDbName = strReportDBName
     _parentWindowHandle = lngWndHandle
     _cancelled = False
     _collectionFailed = False
@@ -206,11 +204,11 @@ Err_CollectData:
     _objectType = iReportType
     _permissionsReportType = iPermissionsReportType
     _tableName = strReportTableName
-    If (Len(Trim(ParentContainer)) <> 0 And Len(Trim(_domainName2)) <> 0) Then
-      If (Not ParentContainer.Contains("\")) Then
-        _connectAsAccount = _domainName2 & "\" & ParentContainer
+    If (Len(Trim(_connectAsUser)) <> 0 And Len(Trim(_domainName)) <> 0) Then
+      If (Not _connectAsUser.Contains("\")) Then
+        _connectAsAccount = _domainName & "\" & _connectAsUser
       Else
-        _connectAsAccount = ParentContainer
+        _connectAsAccount = _connectAsUser
       End If
     End If
     _containerDNList = varContainerDNList
@@ -248,19 +246,19 @@ Err_CollectData:
     If (_objectType <> 4) Then
       ' The permissions and links reports enumerate directory containers instead of binding
       ' through GPM; the hierarchy report needs neither step.
-      If ((_reportId = _reportIdGpoPermissions) Or (_reportId = _reportIdGpoLinks) Or (_reportId = _reportIdGpoHierarchy)) Then
-        If (_reportId <> _reportIdGpoHierarchy) Then
+      If ((_reportId = SecurityReportId) Or (_reportId = AuditingReportId) Or (_reportId = DeletedObjectsReportId)) Then
+        If (_reportId <> DeletedObjectsReportId) Then
           blnSuccess = EnumerateDirectory()
         Else
           blnSuccess = True
         End If
       Else
         objProcessingDlg.SetReportItemDescription("Connecting to domain...")
-        ' This resolves the DNS domain name into _domainName for the GPM bind; _domainName2 stays
+        ' This resolves the DNS domain name into _dnsDomainName for the GPM bind; _domainName stays
         ' the configured name used for sessions and status.
-        blnSuccess = (ActiveDirectory.AdHelper.GetDnsDomainName(_targetHost, _connectAsAccount, OrganizationalUnit, _domainName, varErrorInfo))
+        blnSuccess = (ActiveDirectory.AdHelper.GetDnsDomainName(_targetHost, _connectAsAccount, _password, _dnsDomainName, varErrorInfo))
         If (blnSuccess) Then
-          blnSuccess = (ActiveDirectory.AdHelper.GetGpmDomainObject(_domainName, _targetHost, 0, _gpoDisplayName, GpoProvider, varErrorInfo))
+          blnSuccess = (ActiveDirectory.AdHelper.GetGpmDomainObject(_dnsDomainName, _targetHost, 0, _gpoDisplayName, GpoProvider, varErrorInfo))
           If (blnSuccess) Then
             If (_reportId <> SomLinksReportId) Then
               iTotalRecs = ActiveDirectory.AdHelper.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & _
@@ -272,7 +270,7 @@ Err_CollectData:
                 objProcessingDlg.SetReportItemDescription("Enumerating directory structure. Please wait...")
                 If (ActiveDirectory.AdHelper.PrepareSearchCriteria(_reportId, objGpoSearchCriteria, varErrorInfo, _
                 Nothing, Nothing, Nothing)) Then
-                  blnSuccess = (EnumerateGroupPolicyObjects(_domainName, _targetHost, _className, GpoProvider, objGpoSearchCriteria, objGroupPolicyObjects, varErrorInfo, _
+                  blnSuccess = (EnumerateGroupPolicyObjects(_dnsDomainName, _targetHost, _className, GpoProvider, objGpoSearchCriteria, objGroupPolicyObjects, varErrorInfo, _
                    ActiveDirectory.AdsConstants.GpoSearchObjectType.SearchObjectTypeGPOs))
                   ' Enumeration errors are recorded even when the call reported success, so
                   ' partial failures still appear in the error log.
@@ -296,7 +294,7 @@ Err_CollectData:
             End If
           Else
             ActiveDirectory.AdHelper.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Bind to domain: " & _
-            _domainName, varErrorInfo(0), varErrorInfo(1), _gpoProgId, GetReportName(_reportId))
+            _dnsDomainName, varErrorInfo(0), varErrorInfo(1), _gpoProgId, GetReportName(_reportId))
           End If
         Else
           ActiveDirectory.AdHelper.SetErrorInfo(ErrorContext, _hostName, _targetHost, _reportId, "Domain DNS name", varErrorInfo(0), varErrorInfo(1), _
@@ -313,71 +311,71 @@ Err_CollectData:
       If (_objectType <> 4) Then
         Select Case _reportId
           Case GeneralReportId
-            GetGPOGeneralProperties(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-          Case _reportIdGpoSettings
-            GetGpoLinks(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
+            GetGPOGeneralProperties(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+          Case LinksReportId
+            GetGpoLinks(_adEnumerationDbName, _reportDbName, _connectAsAccount)
           Case SomLinksReportId
-            CollectGpoLinks(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-          Case _reportIdGpoSecurity
+            CollectGpoLinks(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+          Case SecurityFilteringReportId
             ' A session is opened only when a user was set, and removed only if it was actually
             ' established.
-            If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
-              Trim(OrganizationalUnit)))
+            If (Not IsNothing(_connectAsUser)) Then
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              Trim(_password)))
             End If
-            CollectSecurityFiltering(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-            If (Not IsNothing(ParentContainer)) Then
+            CollectSecurityFiltering(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            If (Not IsNothing(_connectAsUser)) Then
               If (blnIsFileDemo) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
-          Case _reportIdGpoPermissions
-            If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
-              Trim(OrganizationalUnit)))
+          Case SecurityReportId
+            If (Not IsNothing(_connectAsUser)) Then
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              Trim(_password)))
             End If
-            GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-            If (Not IsNothing(ParentContainer)) Then
+            GetGpoSecurity(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            If (Not IsNothing(_connectAsUser)) Then
               If (blnIsFileDemo) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
-          Case _reportIdGpoLinks
-            If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
-              Trim(OrganizationalUnit)))
+          Case AuditingReportId
+            If (Not IsNothing(_connectAsUser)) Then
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              Trim(_password)))
             End If
-            GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-            If (Not IsNothing(ParentContainer)) Then
+            GetGpoAuditing(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            If (Not IsNothing(_connectAsUser)) Then
               If (blnIsFileDemo) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
-          Case _reportIdGpoWmi
-            CollectGroupPolicyObjects(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-          Case _reportIdGpoHierarchy
-            RefreshGroupPolicyInfo(ObjectFilter, _connectAsAccount)
+          Case CommentReportId
+            CollectGroupPolicyObjects(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+          Case DeletedObjectsReportId
+            RefreshGroupPolicyInfo(_reportDbName, _connectAsAccount)
         End Select
       Else
         Select Case _permissionsReportType
           Case 1
-            If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
-              Trim(OrganizationalUnit)))
+            If (Not IsNothing(_connectAsUser)) Then
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              Trim(_password)))
             End If
-            GetGpoSecurity(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-            If (Not IsNothing(ParentContainer)) Then
+            GetGpoSecurity(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            If (Not IsNothing(_connectAsUser)) Then
               If (blnIsFileDemo) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case 2
-            If (Not IsNothing(ParentContainer)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName2, ParentContainer)), _
-              Trim(OrganizationalUnit)))
+            If (Not IsNothing(_connectAsUser)) Then
+              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              Trim(_password)))
             End If
-            GetGpoAuditing(_adEnumerationDbName, ObjectFilter, _connectAsAccount)
-            If (Not IsNothing(ParentContainer)) Then
+            GetGpoAuditing(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            If (Not IsNothing(_connectAsUser)) Then
               If (blnIsFileDemo) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
@@ -402,12 +400,12 @@ Err_CollectData:
     If (Not _collectionFailed) Then
       strCollectionStatus = "C"
     End If
-    ActiveDirectory.AdHelper.SetReportCollectionStatus(_domainName2, _targetHost, _reportId, strReportExportFileName, _
+    ActiveDirectory.AdHelper.SetReportCollectionStatus(_domainName, _targetHost, _reportId, strReportExportFileName, _
     ErrorContext, strCollectionStatus)
     ' Header info is saved after the collection status, only for permissions reports.
     If (_objectType = 4) Then
-      ActiveDirectory.AdHelper.SavePermissionsReportHeaderInfo(ErrorContext, _domainName2, _targetHost, _reportId, _
-      ObjectFilter)
+      ActiveDirectory.AdHelper.SavePermissionsReportHeaderInfo(ErrorContext, _domainName, _targetHost, _reportId, _
+      _reportDbName)
     End If
     System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
   End Sub
@@ -457,7 +455,7 @@ Err_CollectData:
             Call objADInfo.EnumObjects( _
               serverName, _
               _connectAsAccount, _
-              OrganizationalUnit, _
+              _password, _
               _adEnumerationDbName, _
               _reportId, _
               _enumeratedClassNames(i), _
