@@ -4,7 +4,7 @@ Namespace MelteRio
 Partial Public Class GroupPolicyObject
 
 
-    Private Sub CollectGroupPolicyObjects(ByRef pHostConnectionPath As String, ByRef pConnectionPath As String, ByRef pServerName As String)
+    Private Sub CollectGroupPolicyObjects(ByRef pHostConnectionPath As String, ByRef pConnectionPath As String, ByRef pUserName As String)
 
 
         Dim objHostADConnection As Object = Nothing
@@ -76,7 +76,7 @@ Partial Public Class GroupPolicyObject
                                     strDomainName = ""
                                     strDomainName = gpfResult.Path
 
-                                    AdHelper.GetCanonicalName(strDomainName, _targetHost, pServerName, _password, strObjectDomainName, CanonicalName)
+                                    AdHelper.GetCanonicalName(strDomainName, _targetHost, pUserName, _password, strObjectDomainName, CanonicalName)
                                     ' A CanonicalName that is not Nothing is logged as an error
                                     ' number in element 0 and a description in element 1. It is
                                     ' reset so the next policy does not log it again.
@@ -180,7 +180,7 @@ PROC_EXIT:
     ''' This hands collection to an external component. The processing dialog's window handles are
     ''' passed along with the filter settings.
     ''' </summary>
-    Private Sub RefreshGroupPolicyInfo(ByVal pDomainName As String, ByVal pTargetHostName As String)
+    Private Sub RefreshGroupPolicyInfo(ByVal pReportDBName As String, ByVal pUserName As String)
 
 
         Dim lngCancelDialogHWND As Integer

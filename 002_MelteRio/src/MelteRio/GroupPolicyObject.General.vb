@@ -184,8 +184,8 @@ ErrHandler:
     ''' </summary>
     ''' <param name="strADConnString">Pass AD connection string</param>
     ''' <param name="strDBConnString">Pass database connection string</param>
-    ''' <param name="strDomainName">Pass domain name.</param>
-    Private Sub GetGPOGeneralProperties(ByRef strADConnString As String, ByRef strDBConnString As String, ByRef strDomainName As String)
+    ''' <param name="strUserName">User name used to bind.</param>
+    Private Sub GetGPOGeneralProperties(ByRef strADConnString As String, ByRef strDBConnString As String, ByRef strUserName As String)
 
         ' Under Resume Next a failed property read skips only its own assignment. Each value then
         ' keeps the default set on the line before it, which is why every variable is reset before
@@ -281,7 +281,7 @@ ErrHandler:
                     strGpoPath = objGPO.Path
                     ' Failure here is reported through pvarOutputArray rather than Err. The row is
                     ' still written, with the canonical name left empty.
-                    Call DirectoryUtilities.GetCanonicalName(strGpoPath, _targetHost, strDomainName, _password, strGpoCanonicalname, pvarOutputArray)
+                    Call DirectoryUtilities.GetCanonicalName(strGpoPath, _targetHost, strUserName, _password, strGpoCanonicalname, pvarOutputArray)
                     'Log error if failed to get canonical name of the GPO
                     If Not IsNothing(pvarOutputArray) Then
                         DirectoryUtilities.WriteToLog(pvarOutputArray(0), pvarOutputArray(1), "GroupPolicyObject", "GetGPOGeneralProperties-CanonicalName")

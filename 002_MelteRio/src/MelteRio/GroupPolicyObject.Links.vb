@@ -20,7 +20,7 @@ Partial Public Class GroupPolicyObject
 	''' with empty link columns for a GPO with no links. Each row is committed on its own, so rows
 	''' already written stay in the report if the run is cancelled or a later row fails.
 	''' </summary>
-	Private Sub GetGpoLinks(ByRef p_masterMDBPath As String, ByRef p_reportFilePath As String, ByRef p_foreignCredentialUserPath As String)
+	Private Sub GetGpoLinks(ByRef p_masterMDBPath As String, ByRef p_reportFilePath As String, ByRef p_userName As String)
 
 		Dim objGpmc As Object = Nothing
 		Dim objGpmGpo As Object = Nothing
@@ -82,7 +82,7 @@ Partial Public Class GroupPolicyObject
 
 		' Get forest name to enumerate all group policy links in the forest
 		objProcessingDlg.SetReportItemDescription("Detecting forest...")
-		If Not DirectoryUtilities.GetForestDnsName(_targetHost, p_foreignCredentialUserPath, _password, ForestDNSName, objGpmcConstants) Then
+		If Not DirectoryUtilities.GetForestDnsName(_targetHost, p_userName, _password, ForestDNSName, objGpmcConstants) Then
 			If Not IsNothing(objGpmcConstants) Then
 				DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-ForestDnsName")
 				objGpmcConstants = Nothing
@@ -163,7 +163,7 @@ Partial Public Class GroupPolicyObject
 									' with a code in index 0 and a description in index 1. It is
 									' reset to Nothing after logging so the next check does not
 									' log the same error again.
-									DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, _password, xFQDN, objGpmcConstants)
+									DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_userName, _password, xFQDN, objGpmcConstants)
 									If Not IsNothing(objGpmcConstants) Then
 										DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOGeneralProperties-CanonicalName")
 										objGpmcConstants = Nothing
@@ -289,7 +289,7 @@ Partial Public Class GroupPolicyObject
 															strTemp = objGpoLink.Path
 															' Converts the link's path to a canonical name for
 															' the report.
-															DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_foreignCredentialUserPath, _password, xLinkFQDN, objGpmcConstants)
+															DirectoryUtilities.GetCanonicalName(strTemp, _targetHost, p_userName, _password, xLinkFQDN, objGpmcConstants)
 															If Not IsNothing(objGpmcConstants) Then
 																DirectoryUtilities.WriteToLog(objGpmcConstants(0), objGpmcConstants(1), "GroupPolicyObject", "GetGPOLinks-CanonicalName")
 																objGpmcConstants = Nothing

@@ -14,7 +14,7 @@ Partial Public Class GroupPolicyObject
     ''' group policy object listed in tblADEnum. The listed objects are those for the target host
     ''' and class name with Enumerator ID 1.
     ''' </summary>
-    Private Sub GetGpoSecurity(ByRef p_strADEnumConnectionString As String, ByRef p_strEVRENOConnectionString As String, ByRef p_strLDAPPath As String)
+    Private Sub GetGpoSecurity(ByRef p_strADEnumConnectionString As String, ByRef p_strEVRENOConnectionString As String, ByRef p_strUserName As String)
         ' With Resume Next, a failing statement is skipped and execution moves on. The code
         ' depends on Err.Clear just before each call whose Err.Number it checks, so keep those
         ' pairs together when reordering.
@@ -59,7 +59,7 @@ Partial Public Class GroupPolicyObject
                             End If
                             sAdsPath = objADEnum("AdsPath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, _password, objContainer, arrAdsOpenErrors) Then
+                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strUserName, _password, objContainer, arrAdsOpenErrors) Then
                                 ' Load the four attributes into the property cache in one call.
                                 ' Errors here are cleared on the next line; only the descriptor
                                 ' read below decides whether rows are written.
@@ -188,7 +188,7 @@ GetGPOSecurityError:
     ''' Same flow as GetGpoSecurity, but it reads the SACL, so each row describes an audit entry
     ''' instead of a permission.
     ''' </summary>
-    Private Sub GetGpoAuditing(ByRef p_strADEnumConnectionString As String, ByRef p_strEVRENOConnectionString As String, ByRef p_strLDAPPath As String)
+    Private Sub GetGpoAuditing(ByRef p_strADEnumConnectionString As String, ByRef p_strEVRENOConnectionString As String, ByRef p_strUserName As String)
         On Error Resume Next
 
         Dim objContainer As Object
@@ -223,7 +223,7 @@ GetGPOSecurityError:
                             End If
                             sAdsPath = objADEnum("AdsPath").Value
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strLDAPPath, _password, objContainer, arrAdsOpenErrors) Then
+                            If DirectoryUtilities.ADsOpenObject(sAdsPath, p_strUserName, _password, objContainer, arrAdsOpenErrors) Then
                                 Err.Clear()
 
                                 'Set the control option to read SACL

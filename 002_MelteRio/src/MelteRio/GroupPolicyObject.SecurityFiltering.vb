@@ -13,7 +13,7 @@ Partial Public Class GroupPolicyObject
     ''' Writes one row to _tableName for each trustee that holds the apply permission on each GPO
     ''' listed in tblADEnum for _targetHost and _className.
     ''' </summary>
-    Private Sub CollectSecurityFiltering(ByRef sTopLeveADObjectDN As String, ByRef sGPODBName As String, ByRef sDomSearchRoot As String)
+    Private Sub CollectSecurityFiltering(ByRef sEnumDBName As String, ByRef sGPODBName As String, ByRef sUserName As String)
 
         Dim eConn As Object, aConn As Object, sObjName As String, rs As Object, rsEnum As Object
         Dim sSQL As String, sCurrentObjName As String, oGPM As Object
@@ -53,7 +53,7 @@ Partial Public Class GroupPolicyObject
             ' AddNew on each collected trustee.
             If ActiveDirectory.AdHelper.OpenRecordSet(rs, sSQL, aConn, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
                 'Open connection to AD database
-                If ActiveDirectory.AdHelper.OpenConnection(eConn, sTopLeveADObjectDN) Then
+                If ActiveDirectory.AdHelper.OpenConnection(eConn, sEnumDBName) Then
                     'Return the enumerated GPOs
                     If ActiveDirectory.AdHelper.OpenRecordSet(rsEnum, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className) & " AND [Enumerator ID] = " & 2, eConn, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
                         'Process the GPOs
@@ -82,7 +82,7 @@ Partial Public Class GroupPolicyObject
                                     sObjPath = String.Empty
                                     sObjPath = oGPM.Path
                                     'Get the objects canonical name
-                                    Call ActiveDirectory.AdHelper.GetCanonicalName(sObjPath, _targetHost, sDomSearchRoot, _password, sObjName, oADParams)
+                                    Call ActiveDirectory.AdHelper.GetCanonicalName(sObjPath, _targetHost, sUserName, _password, sObjName, oADParams)
                                     ' A canonical-name failure is only logged; rows are still
                                     ' written with sObjName empty.
                                     If Not IsNothing(oADParams) Then
@@ -144,7 +144,7 @@ Partial Public Class GroupPolicyObject
                                                 Err.Clear()
                                                 sTrusteeName = aGPMTrustee.Trustee.TrusteeDSPath
                                                 'Get the trustee's canonical name
-                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _targetHost, sDomSearchRoot, _password, sAccName, oADParams)
+                                                Call ActiveDirectory.AdHelper.GetCanonicalName(sTrusteeName, _targetHost, sUserName, _password, sAccName, oADParams)
                                                 If Not IsNothing(oADParams) Then
                                                     ActiveDirectory.AdHelper.WriteToLog(CInt(oADParams(0)), CStr(oADParams(1)), "GroupPolicyObject", "GetGPOSecurityFiltering-CanonicalName")
                                                     oADParams = Nothing

@@ -4,7 +4,7 @@ Namespace MelteRio
 Partial Public Class GroupPolicyObject
 
 
-    Private Sub ProcessSomGpoLinks(ByRef somObject As Object, ByRef gpmConstants As Object, ByRef somName As String, ByRef serverName As String, ByRef domainDn As String)
+    Private Sub ProcessSomGpoLinks(ByRef somObject As Object, ByRef gpmConstants As Object, ByRef enumDbName As String, ByRef reportDbName As String, ByRef userName As String)
         ' Writes one report row per policy link on the given domain, organizational unit or site,
         ' or a single row with empty link columns when it has none. Errors never stop the run:
         ' each failure is logged or reported and the row is still written with whatever values
@@ -61,7 +61,7 @@ Partial Public Class GroupPolicyObject
                     strSOMFQDN = String.Empty
                     FQDNSOM = somObject.Path()
 
-                    ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, _password, strSOMFQDN, aryCanonical)
+                    ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, userName, _password, strSOMFQDN, aryCanonical)
                     ' A non-Nothing array carries an error code and message from the name lookup.
                     ' It is reset so the policy lookup below starts clean.
                     If Not IsNothing(aryCanonical) Then
@@ -179,7 +179,7 @@ Partial Public Class GroupPolicyObject
                                         FQDNSOM = String.Empty
                                         strGPOFQDN = String.Empty
                                         FQDNSOM = oGPO.Path()
-                                        ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, domainDn, _password, strGPOFQDN, aryCanonical)
+                                        ActiveDirectory.AdHelper.GetCanonicalName(FQDNSOM, _targetHost, userName, _password, strGPOFQDN, aryCanonical)
                                         If Not IsNothing(aryCanonical) Then
                                             ActiveDirectory.AdHelper.WriteToLog(CInt(aryCanonical(0)), CStr(aryCanonical(1)), "GroupPolicyObject", "ProcessSOMGPOLinks-GPOFqdn")
                                             aryCanonical = Nothing

@@ -80,9 +80,9 @@ End Function
     ''' every site when _enumerationPending is set. Bind failures are recorded and skipped so one
     ''' bad entry does not stop the report.
     ''' </summary>
-    Private Sub CollectGpoLinks(ByRef p_strHostname As String, _
-                                ByRef p_strDNSDomain As String, _
-                                ByRef p_strForestDomain As String)
+    Private Sub CollectGpoLinks(ByRef p_strEnumDBName As String, _
+                                ByRef p_strReportDBName As String, _
+                                ByRef p_strUserName As String)
 
           ' All errors fall through, so each bind is checked through Err.Number right after an
           ' Err.Clear().
@@ -121,9 +121,9 @@ End Function
 
           End If
 
-          If OpenConnection(_adoConnection, p_strDNSDomain) = True Then
+          If OpenConnection(_adoConnection, p_strReportDBName) = True Then
 
-              If OpenConnection(objTemp, p_strHostname) = True Then
+              If OpenConnection(objTemp, p_strEnumDBName) = True Then
 
                   ' Clears any error ignored earlier so it is not taken as a failure of this bind.
                   Err.Clear()
@@ -139,7 +139,7 @@ End Function
 
                       objProcessingDlg.SetReportItemDescription("Processing: " & strName)
 
-                      Call ProcessSomGpoLinks(strSOM, objConstants, p_strHostname, p_strDNSDomain, p_strForestDomain)
+                      Call ProcessSomGpoLinks(strSOM, objConstants, p_strEnumDBName, p_strReportDBName, p_strUserName)
 
                   Else
 
@@ -176,7 +176,7 @@ End Function
 
                               objProcessingDlg.SetReportItemDescription("Processing: " & strName)
 
-                              Call ProcessSomGpoLinks(strSOM, objConstants, p_strHostname, p_strDNSDomain, p_strForestDomain)
+                              Call ProcessSomGpoLinks(strSOM, objConstants, p_strEnumDBName, p_strReportDBName, p_strUserName)
 
                           Else
 
@@ -200,7 +200,7 @@ End Function
                   If _enumerationPending = True Then
 
 
-                      If GetForestDnsName(_targetHost, p_strForestDomain, _password, strForest, objErr) = True Then
+                      If GetForestDnsName(_targetHost, p_strUserName, _password, strForest, objErr) = True Then
 
                           'open the sites container object
                           If GetGpmcSitesContainerObject(strForest, _dnsDomainName, _targetHost, 0, "Group Policy Object", objGPMSitesContainer, objErr) = True Then
@@ -227,7 +227,7 @@ End Function
 
                                           objProcessingDlg.SetReportItemDescription("Processing: " & strName)
 
-                                          Call ProcessSomGpoLinks(strSOM, objConstants, p_strHostname, p_strDNSDomain, p_strForestDomain)
+                                          Call ProcessSomGpoLinks(strSOM, objConstants, p_strEnumDBName, p_strReportDBName, p_strUserName)
 
                                       Else
 
