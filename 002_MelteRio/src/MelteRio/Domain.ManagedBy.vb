@@ -14,7 +14,7 @@ Partial Public Class Domain
             Case "DomainReport5" : GetReportName = "Domain-" + "Auditing"
             Case GroupPolicyReportId : GetReportName = "Domain-" + "Group Policy"
             Case "DomainReport7" : GetReportName = "Domain-" + "Delegated Permissions"
-            Case ReportEightId : GetReportName = "Domain-" + "Trusts"
+            Case TrustsReportId : GetReportName = "Domain-" + "Trusts"
             Case "DomainReport9" : GetReportName = "Domain-" + "Domain Controllers"
             ' These four IDs share one title.
             Case "BRSecurityReport1", "BRSecurityReport2", "BRSecurityReport3", "BRSecurityReport4" : GetReportName = "Domain-" + "Security Reports"

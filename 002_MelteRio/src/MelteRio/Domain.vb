@@ -71,14 +71,14 @@ Partial Public Class Domain
     ''' enumeration first.
     ''' </summary>
     Private Const GeneralReportId As String = "DomainReport1"
-    Private Const ReportTwoId As String = "DomainReport2"
+    Private Const ManagedByReportId As String = "DomainReport2"
     Private Const ObjectReportId As String = "DomainReport3"
-    Private Const ReportFourId As String = "DomainReport4"
-    Private Const ReportFiveId As String = "DomainReport5"
+    Private Const SecurityReportId As String = "DomainReport4"
+    Private Const AuditingReportId As String = "DomainReport5"
     Private Const GroupPolicyReportId As String = "DomainReport6"
-    Private Const ReportSevenId As String = "DomainReport7"
-    Private Const ReportEightId As String = "DomainReport8"
-    Private Const ReportNineId As String = "DomainReport9"
+    Private Const DelegatedPermissionsReportId As String = "DomainReport7"
+    Private Const TrustsReportId As String = "DomainReport8"
+    Private Const DomainControllersReportId As String = "DomainReport9"
 
 #End Region
 
@@ -467,13 +467,13 @@ LOCAL_ERROR_HANDLER:
         If (_reportType <> PermissionsReportType) Then
 
             If (Not _isFromQuickReport) Then
-                If ((_reportName = ReportEightId) Or (_reportName = ReportNineId) Or (_reportName = GeneralReportId)) Then
+                If ((_reportName = TrustsReportId) Or (_reportName = DomainControllersReportId) Or (_reportName = GeneralReportId)) Then
                     blnAllowContinue = RunDirectoryEnumeration()
                 Else
                     blnAllowContinue = True
                 End If
             Else
-                If ((_reportName = ReportEightId) Or (_reportName = ReportNineId) Or (_reportName = GeneralReportId)) Then
+                If ((_reportName = TrustsReportId) Or (_reportName = DomainControllersReportId) Or (_reportName = GeneralReportId)) Then
                     blnAllowContinue = RunQuickReportEnumeration()
                 Else
                     blnAllowContinue = True
@@ -498,11 +498,11 @@ LOCAL_ERROR_HANDLER:
                 Select Case _reportName
                     Case GeneralReportId
                         GetDomainGeneralProp(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
-                    Case ReportTwoId
+                    Case ManagedByReportId
                         GetDomainManagedBy(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                     Case ObjectReportId
                         LoadDomainProperties(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
-                    Case ReportFourId
+                    Case SecurityReportId
                         ' The session uses the user with the domain prefixed, unless it already
                         ' holds one. It is removed only if it was established.
                         If (Not IsNothing(_connectAsUser)) Then
@@ -514,7 +514,7 @@ LOCAL_ERROR_HANDLER:
                                 DirectoryUtilities.RemoveSession(_targetHostName)
                             End If
                         End If
-                    Case ReportFiveId
+                    Case AuditingReportId
                         If (Not IsNothing(_connectAsUser)) Then
                             bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
@@ -526,7 +526,7 @@ LOCAL_ERROR_HANDLER:
                         End If
                     Case GroupPolicyReportId
                         CollectGpoLinks(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
-                    Case ReportSevenId
+                    Case DelegatedPermissionsReportId
                         If (Not IsNothing(_connectAsUser)) Then
                             bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
@@ -536,9 +536,9 @@ LOCAL_ERROR_HANDLER:
                                 DirectoryUtilities.RemoveSession(_targetHostName)
                             End If
                         End If
-                    Case ReportEightId
+                    Case TrustsReportId
                         CollectTrustInformation(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
-                    Case ReportNineId
+                    Case DomainControllersReportId
                         CollectDomainControllerReport(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                 End Select
 
