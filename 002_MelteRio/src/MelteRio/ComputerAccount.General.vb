@@ -219,7 +219,7 @@ Partial Public Class ComputerAccount
                                     Else
                                         sErrorReport = objADSPath(1)
                                     End If
-                                    AdHelper.SetErrorInfo(_errorSource, _hostName, _operationName, _reportName, " Last Logon attribute for " & sObjFQDN, objADSPath(0), sErrorReport, "ComputerAccount", GetReportTitle(_reportName))
+                                    AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, " Last Logon attribute for " & sObjFQDN, objADSPath(0), sErrorReport, "ComputerAccount", GetReportTitle(_reportName))
                                     sErrorReport = String.Empty
                                 End If
 
@@ -259,7 +259,7 @@ Partial Public Class ComputerAccount
                             Else
                                 ' A bind failure skips only this computer. A critical error code
                                 ' ends the whole collection.
-                                AdHelper.SetErrorInfo(_errorSource, _hostName, _operationName, _reportName, "Bind to: " & sAdsPath, objADSPath(0), objADSPath(1), "ComputerAccount", GetReportTitle(_reportName))
+                                AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHostName, _reportName, "Bind to: " & sAdsPath, objADSPath(0), objADSPath(1), "ComputerAccount", GetReportTitle(_reportName))
                                 If (AdHelper.IsCriticalErrorCode(objADSPath(0))) Then Exit While
                                 If Not IsNothing(objADSPath) Then objADSPath = Nothing
                             End If

@@ -23,7 +23,7 @@ Partial Public Class ComputerAccount
     Dim _hostName As String
     
     Dim _errorLogFile As String
-    Dim _operationName As String
+    Dim _targetHostName As String
     Dim _className As String
     Dim _reportName As String
     Dim _adEnumerationDbName As String
@@ -53,7 +53,7 @@ Partial Public Class ComputerAccount
     Public WriteOnly Property TargetHostName() As String
         Set(value As String)
             ' Stored as the host value that the quick-report record count filters on.
-            _operationName = value
+            _targetHostName = value
         End Set
     End Property
     
@@ -547,7 +547,7 @@ CleanExit:
             ' The count filters HostName on the value set through TargetHostName, not on HostName,
             ' so TargetHostName must be set before a quick report is collected.
             iObjectCount = DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, _
-                    "[HostName] = " & DirectoryUtilities.Quotes(_operationName) & " and [ClassName] = " & DirectoryUtilities.Quotes(_className))
+                    "[HostName] = " & DirectoryUtilities.Quotes(_targetHostName) & " and [ClassName] = " & DirectoryUtilities.Quotes(_className))
             If iObjectCount = 0 Then
                 Return False
             Else
