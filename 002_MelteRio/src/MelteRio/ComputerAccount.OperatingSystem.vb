@@ -6,7 +6,7 @@ Partial Public Class ComputerAccount
 
     '***********************************************************************
     ' Procedure : GetComputerOperatingSystemProps
-    ' Purpose   : #23: Αναφορά των Λειτουργικών Συστημάτων
+    ' Purpose   : Αναφορά των Λειτουργικών Συστημάτων
     '***********************************************************************
     '
     Private Sub GetComputerOperatingSystemProps(ByRef strEnumMDBFile As String, ByRef strMDBFile As String, ByRef strUserName As String)
