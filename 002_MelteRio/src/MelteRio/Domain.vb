@@ -456,7 +456,7 @@ LOCAL_ERROR_HANDLER:
 
     Public Sub PrepareReport()
         Dim blnAllowContinue As Boolean
-        Dim bubIsSessionActive As Boolean
+        Dim blnSessionEstablished As Boolean
         Dim strReportName As String
 
         objProcessingDlg.EnableCancelButton(False)  'Disable cancel button
@@ -506,21 +506,21 @@ LOCAL_ERROR_HANDLER:
                         ' The session uses the user with the domain prefixed, unless it already
                         ' holds one. It is removed only if it was established.
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
+                            blnSessionEstablished = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAccessRights(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
-                            If (bubIsSessionActive) Then
+                            If (blnSessionEstablished) Then
                                 DirectoryUtilities.RemoveSession(_targetHostName)
                             End If
                         End If
                     Case AuditingReportId
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
+                            blnSessionEstablished = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAuditEntries(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
-                            If (bubIsSessionActive) Then
+                            If (blnSessionEstablished) Then
                                 DirectoryUtilities.RemoveSession(_targetHostName)
                             End If
                         End If
@@ -528,11 +528,11 @@ LOCAL_ERROR_HANDLER:
                         CollectGpoLinks(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                     Case DelegatedPermissionsReportId
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
+                            blnSessionEstablished = DirectoryUtilities.EstablishSession(_targetHostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectDelegatedTasks(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
-                            If (bubIsSessionActive) Then
+                            If (blnSessionEstablished) Then
                                 DirectoryUtilities.RemoveSession(_targetHostName)
                             End If
                         End If
@@ -551,11 +551,11 @@ LOCAL_ERROR_HANDLER:
                     Case 1
 
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
+                            blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAccessRights(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
                         If (Not IsNothing(_connectAsUser)) Then
-                            If (bubIsSessionActive) Then
+                            If (blnSessionEstablished) Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
                         End If
@@ -563,12 +563,12 @@ LOCAL_ERROR_HANDLER:
                     Case 2
 
                         If (Not IsNothing(_connectAsUser)) Then
-                            bubIsSessionActive = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
+                            blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
                         CollectAuditEntries(_adEnumerationDbName, _reportDbName, _qualifiedUserName)
 
                         If (Not IsNothing(_connectAsUser)) Then
-                            If (bubIsSessionActive) Then
+                            If (blnSessionEstablished) Then
                                 DirectoryUtilities.RemoveSession(_hostName)
                             End If
                         End If
@@ -590,15 +590,15 @@ LOCAL_ERROR_HANDLER:
             _collectionComplete = True
         End If
 
-        Dim strArgs As String = "D"
+        Dim strStatus As String = "D"
 
         If (_collectionComplete = False) Then
-            strArgs = "C"
+            strStatus = "C"
         End If
 
         ' strReportName is only assigned for non-permissions reports. For permissions reports it
         ' is passed unset.
-        Call DirectoryUtilities.SetReportCollectionStatus(_domainName, _targetHostName, _reportName, strReportName, _errorSource, strArgs)
+        Call DirectoryUtilities.SetReportCollectionStatus(_domainName, _targetHostName, _reportName, strReportName, _errorSource, strStatus)
 
         ' Only permissions reports save header information, and only after the status is written.
         If (_reportType = PermissionsReportType) Then

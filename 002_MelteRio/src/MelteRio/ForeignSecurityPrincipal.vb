@@ -395,14 +395,14 @@ ErrorHandler:
 
         ' Status "C" is written only when _reportIncomplete is False at this point, and "D" in
         ' every other case, including when preparation failed and no export ran.
-        Dim objEvrenoFollowUpStatus As String
-        objEvrenoFollowUpStatus = "D"
+        Dim strStatus As String
+        strStatus = "D"
 
         If Not _reportIncomplete Then
-            objEvrenoFollowUpStatus = "C"
+            strStatus = "C"
 
         End If
-        DirectoryUtilities.SetReportCollectionStatus(_domainName, _hostName, _reportName, strReportName, _errorSource, objEvrenoFollowUpStatus)
+        DirectoryUtilities.SetReportCollectionStatus(_domainName, _hostName, _reportName, strReportName, _errorSource, strStatus)
 
         ' Only kind 4 reports store header info, keyed by that error status database name.
         If _objectKind = 4 Then

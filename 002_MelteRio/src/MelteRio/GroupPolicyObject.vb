@@ -234,13 +234,13 @@ Err_CollectData:
     Dim objGpoSearchCriteria As Object = Nothing
     Dim objGroupPolicyObjects As Object = Nothing
     Dim strCollectionStatus As String
-    Dim blnIsFileDemo As Boolean = False
+    Dim blnSessionEstablished As Boolean = False
     Dim iTotalRecs As Integer
-    Dim strReportExportFileName As String = Nothing
+    Dim strReportName As String = Nothing
     Dim varErrorInfo As Object = Nothing
     objProcessingDlg.EnableCancelButton(False)
     objProcessingDlg.SetReportDescription("Preparing to collect report...")
-    strReportExportFileName = GetReportName(_reportId)
+    strReportName = GetReportName(_reportId)
     ' Object type 4 is handled as a permissions report: it only enumerates the directory, then
     ' branches on _permissionsReportType and saves the permissions header info.
     If (_objectType <> 4) Then
@@ -320,34 +320,34 @@ Err_CollectData:
             ' A session is opened only when a user was set, and removed only if it was actually
             ' established.
             If (Not IsNothing(_connectAsUser)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              blnSessionEstablished = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
               Trim(_password)))
             End If
             CollectSecurityFiltering(_adEnumerationDbName, _reportDbName, _connectAsAccount)
             If (Not IsNothing(_connectAsUser)) Then
-              If (blnIsFileDemo) Then
+              If (blnSessionEstablished) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case SecurityReportId
             If (Not IsNothing(_connectAsUser)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              blnSessionEstablished = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
               Trim(_password)))
             End If
             GetGpoSecurity(_adEnumerationDbName, _reportDbName, _connectAsAccount)
             If (Not IsNothing(_connectAsUser)) Then
-              If (blnIsFileDemo) Then
+              If (blnSessionEstablished) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case AuditingReportId
             If (Not IsNothing(_connectAsUser)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              blnSessionEstablished = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
               Trim(_password)))
             End If
             GetGpoAuditing(_adEnumerationDbName, _reportDbName, _connectAsAccount)
             If (Not IsNothing(_connectAsUser)) Then
-              If (blnIsFileDemo) Then
+              If (blnSessionEstablished) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
@@ -360,23 +360,23 @@ Err_CollectData:
         Select Case _permissionsReportType
           Case 1
             If (Not IsNothing(_connectAsUser)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              blnSessionEstablished = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
               Trim(_password)))
             End If
             GetGpoSecurity(_adEnumerationDbName, _reportDbName, _connectAsAccount)
             If (Not IsNothing(_connectAsUser)) Then
-              If (blnIsFileDemo) Then
+              If (blnSessionEstablished) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
           Case 2
             If (Not IsNothing(_connectAsUser)) Then
-              blnIsFileDemo = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
+              blnSessionEstablished = (ActiveDirectory.AdHelper.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), _
               Trim(_password)))
             End If
             GetGpoAuditing(_adEnumerationDbName, _reportDbName, _connectAsAccount)
             If (Not IsNothing(_connectAsUser)) Then
-              If (blnIsFileDemo) Then
+              If (blnSessionEstablished) Then
                 Call ActiveDirectory.AdHelper.RemoveSession(_hostName)
               End If
             End If
@@ -400,7 +400,7 @@ Err_CollectData:
     If (Not _collectionFailed) Then
       strCollectionStatus = "C"
     End If
-    ActiveDirectory.AdHelper.SetReportCollectionStatus(_domainName, _targetHost, _reportId, strReportExportFileName, _
+    ActiveDirectory.AdHelper.SetReportCollectionStatus(_domainName, _targetHost, _reportId, strReportName, _
     ErrorContext, strCollectionStatus)
     ' Header info is saved after the collection status, only for permissions reports.
     If (_objectType = 4) Then
