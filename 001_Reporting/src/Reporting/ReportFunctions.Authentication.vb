@@ -422,7 +422,7 @@ EndHere:
     End Sub
 #End Region
 
-#Region "EVRENO-TFS Item #41"
+#Region "List view and duration helpers"
     Public Sub RemoveListViewItemPattern(ByVal lstRemovableItem As ListViewItem, ByRef lvwParent As ListView)
         Dim intSelectedIndex As Integer
         Try

@@ -188,7 +188,6 @@ Partial Module ReportFunctions
     'Assumptions: varInsightReportItemObjects array items contain the information about the insight reports user created
     'Change List: v 1.2.277 - Support of the condition based report type in the Insight Report module
     '             v 1.2.323 - Default Insight Report integration
-    '             v 1.2.507 - Issue #412 Insight report task group
 
     Public Sub ShowInsightReport(ByRef Grd As DataGridView, ByRef varInsightReportItemObjects As Object, _
                                  ByRef strDBFullPath As String)
@@ -215,7 +214,6 @@ Partial Module ReportFunctions
         ' sizing, cursor reset and window unlock always run.
         On Error GoTo L1
 
-        'v 1.2.507 - Issue #412 Insight report task group
         Grd.Parent.Refresh()
         ' Freezes repainting of the parent while the grid is rebuilt row by row; it is released at
         ' L0 on both the normal and the error path.
@@ -257,7 +255,6 @@ Partial Module ReportFunctions
                     '-- set the properties of the first cell in this row
                     ApplyCellStyle(Grd, DataGridViewContentAlignment.TopLeft, False, System.Drawing.SystemColors.WindowText, 27, False)
 
-                    'v 1.2.507 - Issue #412 Insight report task group
                     varInsightReportItemObjects(intCount).GridRowNumber = Grd.RowCount - 1
 
                 End If
@@ -310,7 +307,6 @@ Partial Module ReportFunctions
                         ' Collect the information considering the database access is failed
                         booCollectObject = False
 
-                        'v 1.2.507 - Issue #412 Insight report task group
                         If Not AllStatusesDone(varInsightReportItemObjects(intCount).PrimaryReportCollectionStatus) Then
 
                             strData = "No data available"
@@ -422,7 +418,6 @@ L0:
 
         SetGridColWidth(Grd)
 
-        'v 1.2.507 - Issue #412 Insight report task group
         On Error Resume Next
         Err.Clear()
         Grd.ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
@@ -494,7 +489,6 @@ L1:
 
         For intNext = 0 To objGrid.ColumnCount - 1
 
-            'v 1.2.507 - Issue #412 Insight report task group
             objGrid.DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             ' Splits the grid width evenly, leaving 3 pixels, for example (603 - 3) / 3 = 200 per
             ' column. The quotient is converted to Integer, and a grid with no columns skips the

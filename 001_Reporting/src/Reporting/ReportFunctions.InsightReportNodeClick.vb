@@ -66,7 +66,7 @@ Partial Module ReportFunctions
         Else
             objFrm.grdReportData.Refresh()
             'If the user selects the SAM accounts, then it won't display the RIGHT PANE of data. This behaviour is different than that of
-            'the LDAP Queries. Hence the bug fix for the Bug #10618.
+            'the LDAP Queries.
             If objFrm.tvwEnterprise.SelectedNode.ImageKey = "computers" Or objFrm.tvwEnterprise.SelectedNode.ImageKey = "net" Then
                 objFrm.InvalidateMDIToolBar(False)
                 objFrm.InvalidateToolBar(False)
@@ -359,7 +359,6 @@ Partial Module ReportFunctions
         objMsglessReportInfoObject.DomainName = strDomainName
         objMsglessReportInfoObject.ReportDatabaseName = strReportDBName
         objMsglessReportInfoObject.ReportID = strReportID
-        'Defect id - #8589
         'To bypass the object creation error, Adding this condition to perform the code if and only if the ReportType is CRReports
         'b'c objMsglessReportInfoObject.PrimaryReportID is an array variable exists only for CR Reports.
         'This condition will protect reports other than CR reports getting failed in the object creation.
@@ -408,7 +407,6 @@ Partial Module ReportFunctions
 
         Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
-        'Start: BUG #11143
 
         On Error Resume Next
         ' A failure while clearing the columns is ignored, and then the normal handler is
@@ -418,10 +416,9 @@ Partial Module ReportFunctions
 
         Grd.Parent.Refresh()
 
-        ' Bug #12577. Following line introduced to avoid flickering when the grid content is rendered
+        ' Following line introduced to avoid flickering when the grid content is rendered
         LockWindowUpdate(Grd.Parent.Handle.ToInt32())
 
-        'End: BUG #11143
 
         If OpenOLEDBConnection(OleDbConnection, strDBFullPath) = True Then
 
@@ -452,13 +449,12 @@ ShowGridColumns:
             Grd.Columns(Grd.ColumnCount - 1).MinimumWidth = Grd.Columns(0).Width
         End If
 
-        ' Bug #12577. Following two lines were included as a part of the fix for avoid the column-mixup during re-ordering of columns
+        ' Following two lines were included as a part of the fix for avoid the column-mixup during re-ordering of columns
         ' The fix causes the PROPERTY GRID not to display property information. 
 
         On Error Resume Next
         Err.Clear()
 
-        'Start: BUG #10204
         'Column header of grid control should be left aligned to the text.
         Grd.RowHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
 
@@ -467,10 +463,8 @@ ShowGridColumns:
             ' The grid is sorted ascending on the first column except for custom reports. Under
             ' Resume Next, a grid with no columns just skips the sort.
             Grd.Sort(Grd.Columns(0), System.ComponentModel.ListSortDirection.Ascending)
-            'End: BUG #10446
         End If
 
-        'End: BUG #10204
         If Not (oRS Is Nothing) Then CloseRecordset(oRS, True)
         ' This also closes the connection when the success path did not reach its close.
         If Not (OleDbConnection Is Nothing) Then
