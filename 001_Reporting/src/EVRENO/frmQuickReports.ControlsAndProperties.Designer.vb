@@ -90,10 +90,10 @@ Partial Class frmQuickReports
 
     Public Property UserNameValue() As String
         Get
-            Return _quickFilterValue
+            Return _userName
         End Get
         Set(ByVal value As String)
-            _quickFilterValue = value
+            _userName = value
         End Set
     End Property
 

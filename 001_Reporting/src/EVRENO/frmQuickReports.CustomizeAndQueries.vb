@@ -81,7 +81,7 @@ Partial Public Class frmQuickReports
 
             SetGridPropertiesForTabType(0, grdReportData)
 
-            FillDGridEx(grdReportData, strNewQuery, GridSortKey, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
+            FillDGridEx(grdReportData, strNewQuery, _reportDBName, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
 
             ' The filter choice is read before the combos are cleared and reloaded, so it can be
             ' put back afterwards. A combo with no selected item gives an empty string.
@@ -99,7 +99,7 @@ Partial Public Class frmQuickReports
                 FieldList = BuildColumnHeaderString(grdReportData)
                 FieldLoader.LoadFieldsToCombo(cboField, FieldList)
             End If
-            UpdateAdvancedFilterState(Not IsDataLocked)
+            UpdateAdvancedFilterState(Not _showCustomQueriesOnly)
             If cboField.Items.Count > 0 AndAlso Not String.IsNullOrEmpty(strTempFieldText) Then
                 cboField.Text = strTempFieldText
                 cboOperator.Text = strTempOperatorText

@@ -49,18 +49,18 @@ Partial Public Class frmQuickReports
 
     Private DefaultDomain As String
     Private DirectoryServer As String
-    Private _currentFilterText As String
-    Private _quickFilterValue As String
+    Private _loadedReportName As String
+    Private _userName As String
     Private _password As String
     Private ConnectionId As String
-    Private GridSortKey As String
-    Private _lastFilterExpression As String
+    Private _reportDBName As String
+    Private _reportTableName As String
     Private FieldList As String
     Private FieldLoader As Reporting.ReportDataSource
     Private _reportFolderPath As String
-    Private _reportOwner As String
-    Private _reportStatusText As String
-    Private _isFilterApplied As Boolean
+    Private _reportSQLQuery As String
+    Private _reportViewerSQLQuery As String
+    Private _isInitializing As Boolean
     Private _autoSelect As Boolean
     Private _autoSelectTreeNodeKey As String
     Private IsNodeLocked As Boolean
@@ -68,6 +68,6 @@ Partial Public Class frmQuickReports
     Private _savedFilters As Collection
     Private IsCustomized As Boolean
     Private _currentReportName As String
-    Private IsDataLocked As Boolean
+    Private _showCustomQueriesOnly As Boolean
 End Class
 End Namespace

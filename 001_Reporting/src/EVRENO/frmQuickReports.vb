@@ -33,7 +33,7 @@ Partial Public Class frmQuickReports
                         ' Setting SelectedNode raises AfterSelect only when the node actually
                         ' changes. The explicit call makes sure the report loads even if the node
                         ' was already selected. For a quick-report node, a repeated run is skipped
-                        ' because _currentFilterText already matches.
+                        ' because _loadedReportName already matches.
                         OnTreeViewAfterSelect(tvwEnterprise, New System.Windows.Forms.TreeViewEventArgs(tvwEnterprise.SelectedNode, System.Windows.Forms.TreeViewAction.ByMouse))
                     End If
                 End If
@@ -55,15 +55,15 @@ Partial Public Class frmQuickReports
     End Property
 
     ''' <summary>
-    ''' Backed by IsDataLocked. It must be set before the form loads, because OnLoad reads it to
+    ''' Backed by _showCustomQueriesOnly. It must be set before the form loads, because OnLoad reads it to
     ''' pick the icon and build the tree.
     ''' </summary>
     Public Property ShowCustomQueriesOnly() As Boolean
         Get
-            Return IsDataLocked
+            Return _showCustomQueriesOnly
         End Get
         Set(ByVal value As Boolean)
-            IsDataLocked = value
+            _showCustomQueriesOnly = value
         End Set
     End Property
 
@@ -114,10 +114,10 @@ Partial Public Class frmQuickReports
         End If
         Dim lSettingName As ConnectionManager.ConnectionProperty = ConnectionManager.ConnectionProperty.ConMGRPropertyDNSDomainName
         strDNSDomainName = CStr(ReportConstants.gobjConnectionMGR.GetInfo(lSettingName, CurrentConnectionObjectID))
-        If IsDataLocked = False Then
+        If _showCustomQueriesOnly = False Then
             ReportFunctions.HostName = DirectoryServer
             ReportFunctions.DomainName = DefaultDomain
-            ReportFunctions.UserName = _quickFilterValue
+            ReportFunctions.UserName = _userName
             ReportFunctions.Password = _password
             'DNS Domain Name
             ReportFunctions.AddDomainToTree(tvwEnterprise, DefaultDomain, strDNSDomainName, False, "computers", ReportConstants.TreeviewReportType.TreeviewReportTypeQuickReports)
@@ -224,29 +224,29 @@ Partial Public Class frmQuickReports
 
     Public Property ReportSQLQuery() As String
         Get
-            Return _reportOwner
+            Return _reportSQLQuery
         End Get
         Set(ByVal value As String)
-            _reportOwner = value
+            _reportSQLQuery = value
         End Set
     End Property
     Public Property ReportViewerSQLQuery() As String
         Get
-            Return _reportStatusText
+            Return _reportViewerSQLQuery
         End Get
         Set(ByVal value As String)
-            _reportStatusText = value
+            _reportViewerSQLQuery = value
         End Set
     End Property
     ''' <summary>
-    ''' Stored in _lastFilterExpression, which CollectData passes to FieldLoader.ReportTableName.
+    ''' Stored in _reportTableName, which CollectData passes to FieldLoader.ReportTableName.
     ''' </summary>
     Public Property ReportTableName() As String
         Get
-            Return _lastFilterExpression
+            Return _reportTableName
         End Get
         Set(ByVal value As String)
-            _lastFilterExpression = value
+            _reportTableName = value
         End Set
     End Property
     ''' <summary>
@@ -288,14 +288,14 @@ Partial Public Class frmQuickReports
         End Set
     End Property
     ''' <summary>
-    ''' Stored in GridSortKey, which CollectData passes to FieldLoader.ReportDatabaseName.
+    ''' Stored in _reportDBName, which CollectData passes to FieldLoader.ReportDatabaseName.
     ''' </summary>
     Public Property ReportDBName() As String
         Get
-            Return GridSortKey
+            Return _reportDBName
         End Get
         Set(ByVal value As String)
-            GridSortKey = value
+            _reportDBName = value
         End Set
     End Property
     'Specify the tree node key which will then be automatically selected once Report Node is activated
@@ -309,10 +309,10 @@ Partial Public Class frmQuickReports
     End Property
     Public Property IsInitializing() As Boolean
         Get
-            Return _isFilterApplied
+            Return _isInitializing
         End Get
         Set(ByVal value As Boolean)
-            _isFilterApplied = value
+            _isInitializing = value
         End Set
     End Property
 
@@ -423,9 +423,9 @@ Partial Public Class frmQuickReports
                     ' Users" give "users-All Users". Reselecting the same report skips the query.
                     strCurrentReportName = Me.tvwEnterprise.SelectedNode.Name & "-" & tvwEnterprise.SelectedNode.Text
                     'Check if selected domain and selected report are the same as already active
-                    If Not (Me._currentFilterText = strCurrentReportName) Then
+                    If Not (Me._loadedReportName = strCurrentReportName) Then
                         'The user may have selected a new report which has not been queried earlier.
-                        _currentFilterText = strCurrentReportName
+                        _loadedReportName = strCurrentReportName
                         RefreshReportView(True)
                         cboField.Items.Clear()
                         cboOperator.Items.Clear()
@@ -439,7 +439,7 @@ Partial Public Class frmQuickReports
                         IsNodeLocked = False
                     End If
                 Else
-                    _currentFilterText = ""
+                    _loadedReportName = ""
                     RefreshReportView(False)
                 End If
             Else
@@ -467,9 +467,9 @@ Partial Public Class frmQuickReports
                         ' Clearing this after a custom query means reselecting a custom query
                         ' always reloads it. It also means the next quick report never matches a
                         ' stale value.
-                        _currentFilterText = ""
+                        _loadedReportName = ""
                     Else
-                        _currentFilterText = ""
+                        _loadedReportName = ""
                         RefreshReportView(False)
                     End If
                 End If
@@ -537,8 +537,8 @@ Partial Public Class frmQuickReports
 
                 ' FieldLoader needs the database and table names, stored by ReportDBName and
                 ' ReportTableName, before it loads fields.
-                FieldLoader.ReportDatabaseName = GridSortKey
-                FieldLoader.ReportTableName = _lastFilterExpression
+                FieldLoader.ReportDatabaseName = _reportDBName
+                FieldLoader.ReportTableName = _reportTableName
 
                 ' With an empty grid cboField stays empty, which keeps every quick and advanced
                 ' filter control disabled.

@@ -39,8 +39,8 @@ Partial Public Class frmQuickReports
             Case "editfilter"
                 If cboAdvancedFilters.Items.Count > 0 Then
                     If GetItemData(cboAdvancedFilters, cboAdvancedFilters.SelectedIndex) = 0 Then 'Volatile Filter
-                        If Len(Trim(GridSortKey)) <> 0 Then
-                            If Len(Dir(GridSortKey, vbReadOnly Or vbHidden Or vbSystem)) Then
+                        If Len(Trim(_reportDBName)) <> 0 Then
+                            If Len(Dir(_reportDBName, vbReadOnly Or vbHidden Or vbSystem)) Then
                                 blnValidFilter = ReportFunctions.IsSavedFilterValid(cboAdvancedFilters.Text, _reportType, ReportDBName, ReportTableName, GetSelectedDomainName, CurrentConnectionObjectID, CurrentReportID)
                                 If blnValidFilter = True Then
                                     blnEnableAdvancedFilter = True
@@ -52,8 +52,8 @@ Partial Public Class frmQuickReports
                     End If
                 End If
             Case "newfilter"
-                If Len(Trim(GridSortKey)) <> 0 Then
-                    If Len(Dir(GridSortKey, vbReadOnly Or vbHidden Or vbSystem)) Then
+                If Len(Trim(_reportDBName)) <> 0 Then
+                    If Len(Dir(_reportDBName, vbReadOnly Or vbHidden Or vbSystem)) Then
                         blnEnableAdvancedFilter = True
                     End If
                 End If
@@ -262,14 +262,14 @@ Partial Public Class frmQuickReports
 
             strHostName = ReportConstants.gobjConnectionMGR.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName, ConnectionId)
 
-            Dim strQuery As String = "Select distinct " & FieldList & " from " & _lastFilterExpression & " where [DomainName]=" & ReportFunctions.Quotes(strDomainName) & " And [HostName]=" & ReportFunctions.Quotes(strHostName)
+            Dim strQuery As String = "Select distinct " & FieldList & " from " & _reportTableName & " where [DomainName]=" & ReportFunctions.Quotes(strDomainName) & " And [HostName]=" & ReportFunctions.Quotes(strHostName)
 
             If Len(strQuickReportQuery) > 0 Then
                 strQuery = strQuery & " And (" & strQuickReportQuery & ")"
             End If
 
             ReportFunctions.SetGridPropertiesForTabType(ReportTypeEnum.ReportTypeObjectQuickReports, grdReportData)
-            ReportFunctions.FillDGridEx(grdReportData, strQuery, GridSortKey, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
+            ReportFunctions.FillDGridEx(grdReportData, strQuery, _reportDBName, SelectedTab, DataGridViewColumnSortMode.Automatic, False)
 
             ShowDataOrNoDataMessage()
             InvalidateMDIToolBar(False)
