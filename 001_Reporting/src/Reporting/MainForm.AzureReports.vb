@@ -86,11 +86,11 @@ Partial Friend Class MainForm
                 End If
             End If
         End If
-        Dim AzureNodeAzureNode As String = Nothing
+        Dim strRootNodeText As String = Nothing
 
         If o.Node.Parent Is Nothing Then
-            AzureNodeAzureNode = o.Node.Text
-            If AzureNodeAzureNode = "Audit Log" Then
+            strRootNodeText = o.Node.Text
+            If strRootNodeText = "Audit Log" Then
                 ' A click on the Audit Log root that follows an expand or a collapse is taken as
                 ' the toggle itself. The flag is cleared and nothing opens, so the wizard opens
                 ' only on a plain click on the root.
@@ -102,10 +102,10 @@ Partial Friend Class MainForm
                 Exit Sub
             End If
         Else
-            ' Setting the root name here makes AzureNodeAzureNode non-Nothing, so the steps below
+            ' Setting the root name here makes strRootNodeText non-Nothing, so the steps below
             ' open the audit-log wizard instead of a report.
             If o.Node.Text = "Add New Activity Report" Then
-                AzureNodeAzureNode = "Audit Log"
+                strRootNodeText = "Audit Log"
             ElseIf o.Node.Parent.Text = "Audit Log" Then
                 Dim dtReportsTable As New DataTable
 
@@ -160,9 +160,9 @@ Partial Friend Class MainForm
                     Exit Sub
                 End If
 
-                ' AzureNodeAzureNode is set only for the Audit Log root or the "Add New Activity
+                ' strRootNodeText is set only for the Audit Log root or the "Add New Activity
                 ' Report" entry. Every other node opens a report.
-                If AzureNodeAzureNode IsNot Nothing Then
+                If strRootNodeText IsNot Nothing Then
                     OpenAzureAuditReports()
                 Else
                     If _isAuditLogReport Then
@@ -180,7 +180,7 @@ Partial Friend Class MainForm
                 End If
 
             Else
-                If AzureNodeAzureNode IsNot Nothing Then
+                If strRootNodeText IsNot Nothing Then
                     OpenAzureAuditReports()
                 Else
                     If _isAuditLogReport Then
@@ -279,7 +279,7 @@ Partial Friend Class MainForm
                 .ReportNodeName = Me.SelectedReportNode
                 .ReportNodeValue = Me.SelectedReport
                 .UserName = ReportFunctions.AzureUserName
-                .SavedReport = _isFormLoaded
+                .SavedReport = _isSavedReport
                 .GetDataBaseLocation(AzuredataBasePath)
             End With
 
@@ -319,7 +319,7 @@ Partial Friend Class MainForm
                 AzureReportCollectionICOM.CollectData()
             End If
             ' Reached only on the normal path. An exception skips this reset.
-            _isFormLoaded = False
+            _isSavedReport = False
 
         Catch ex As Exception
             StartupHelpers.WriteToLog(0, ex.Message, "Azure Report", "Collection and Store Values", "")
@@ -338,7 +338,7 @@ Partial Friend Class MainForm
             AzureReportDisplay.UserName = ReportFunctions.AzureUserName
             AzureReportDisplay.SelectedReportNodeTableName = SelectedReportNodeTableName
             AzureReportDisplay.SelectedReportNode = Me.SelectedReportNode
-            AzureReportDisplay.SavedReport = _isFormLoaded
+            AzureReportDisplay.SavedReport = _isSavedReport
             AzureReportDisplay.SelectedReport = Me.SelectedReport
             AzureReportDisplay.SelectedReportParent = Me.SelectedReportNode
             AzureReportDisplay.SelectedReportTablename = Me.SelectedReportTableName
@@ -412,21 +412,21 @@ Partial Friend Class MainForm
         taskSettings.Mode = "Create"
         taskSettings.ReportType = ReportType
         taskSettings.IsAzureReport = True
-        Dim ScheduleCustomReport4 As TreeNode
-        For Each ScheduleCustomReport4 In AzureTvwActionStandard.Nodes
-            If ScheduleCustomReport4.Name = SelectedReport Then
-                PowerExportForm.SelectedNodeTreeview.Nodes.Add(ScheduleCustomReport4.Clone)
+        Dim objAzureNode As TreeNode
+        For Each objAzureNode In AzureTvwActionStandard.Nodes
+            If objAzureNode.Name = SelectedReport Then
+                PowerExportForm.SelectedNodeTreeview.Nodes.Add(objAzureNode.Clone)
             End If
         Next
         ' UpdateAzureTvwActionStandard always adds "Add New Activity Report" as the last child of
         ' AuditLog. Removing the last child of the copied root keeps that entry out of the
         ' schedule and leaves only saved reports.
         If SelectedReport = "AuditLog" Then
-            Dim ScheduleCustomReport5 As TreeNode
-            Dim intScheduleCustomReport5 As Integer
-            For Each ScheduleCustomReport5 In PowerExportForm.SelectedNodeTreeview.Nodes
-                intScheduleCustomReport5 = ScheduleCustomReport5.Nodes.Count - 1
-                ScheduleCustomReport5.Nodes.RemoveAt(intScheduleCustomReport5)
+            Dim objCopiedRootNode As TreeNode
+            Dim intLastChildIndex As Integer
+            For Each objCopiedRootNode In PowerExportForm.SelectedNodeTreeview.Nodes
+                intLastChildIndex = objCopiedRootNode.Nodes.Count - 1
+                objCopiedRootNode.Nodes.RemoveAt(intLastChildIndex)
             Next
         End If
         ' Task data is moved to the temporary database before the dialog opens with these
@@ -484,7 +484,7 @@ Partial Friend Class MainForm
             AzureTvwActionStandard.SelectedNode = AzureTvwActionStandard.Nodes("AuditLog")
 
             _isAuditLogReport = True
-            _isFormLoaded = True
+            _isSavedReport = True
             SelectedReportTableName = "tbl" + objAuditReports.ReportName
             SelectedReportNode = "Audit Log"
             SelectedReport = objAuditReports.ReportName
@@ -512,12 +512,12 @@ Partial Friend Class MainForm
             ' Unsaved reports always show this fixed title instead of their own name.
             SelectedReportNameToDisplay = "Audit Log Report"
             _isAuditLogReport = True
-            _isFormLoaded = True
+            _isSavedReport = True
             Call AzureReportsOpen()
         Catch ex As Exception
             StartupHelpers.WriteToLog(0, ex.Message, "MDIARKAD", "CollectUnManagedAuditReport", "")
         Finally
-            _isFormLoaded = False
+            _isSavedReport = False
             _isAuditLogReport = False
         End Try
     End Sub

@@ -600,24 +600,24 @@ Partial Class MainForm
 
         Dim objADReportTaskData As ReportPropertyStore
 
-        Dim mintReportTaskData As ReportTaskState
+        Dim objTaskSettings As ReportTaskState
         Dim miADSelInfo As DomainSelectionInfo
-        Dim ADSelInfo As PowerExportForm
+        Dim objPowerExportForm As PowerExportForm
 
-        ADSelInfo = New PowerExportForm()
+        objPowerExportForm = New PowerExportForm()
 
         Me.Refresh()
 
-        mintReportTaskData = New ReportTaskState()
+        objTaskSettings = New ReportTaskState()
 
-        mintReportTaskData.Mode = "Create"
-        mintReportTaskData.ReportType = CType(5, ReportTypeEnum)
+        objTaskSettings.Mode = "Create"
+        objTaskSettings.ReportType = CType(5, ReportTypeEnum)
         'For Azure
-        mintReportTaskData.IsAzureReport = CStr(False)
+        objTaskSettings.IsAzureReport = CStr(False)
 
         ' The task settings are moved to the temporary database before the wizard opens, and the
         ' same object is then handed to the wizard at 600.
-        ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, mintReportTaskData)
+        ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTaskSettings)
 
         Dim strDomainName As String
         Dim vConnectionObjectID As String
@@ -639,21 +639,21 @@ Partial Class MainForm
         Dim dlgsel As New ReportSelectionInfo
         dlgsel.ConnectionObjectID = vConnectionObjectID
         dlgsel.TargetServerName = hostName
-        ADSelInfo.ReportSelectionInfoObject = dlgsel
-        ADSelInfo.gTaskSettings = mintReportTaskData
+        objPowerExportForm.ReportSelectionInfoObject = dlgsel
+        objPowerExportForm.gTaskSettings = objTaskSettings
 
         ' The late-bound Name lookup decides the report type. Only a sender named
         ' "BuiltinSecurityReportsWizard" gets the security type, and every other sender gets the
         ' object type.
         If sender.Name <> "BuiltinSecurityReportsWizard" Then
-            ADSelInfo.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
+            objPowerExportForm.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeObject
         Else
-            ADSelInfo.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeSecurity
+            objPowerExportForm.BuiltinReportType = ReportConstants.BuiltinReportType.BuiltinReportTypeSecurity
         End If
 
-        ADSelInfo.ShowDialog()
-        ADSelInfo.Dispose()
-        ADSelInfo = Nothing
+        objPowerExportForm.ShowDialog()
+        objPowerExportForm.Dispose()
+        objPowerExportForm = Nothing
     End Sub
     Private Sub OnBuiltinObjectWizardClick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveMenuItem.Click
         OpenBuiltinReportWizard(PrintSetupMenuItem, New System.EventArgs())
@@ -750,27 +750,27 @@ ErrorHandler:
     End Sub
     Private Sub OpenPowerExport(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles HelpMenuItem2.Click
 
-        Dim TmpPack As ReportTaskState
-        Dim ADInfo As PowerExportForm
+        Dim objTaskSettings As ReportTaskState
+        Dim objPowerExportForm As PowerExportForm
 
-        ADInfo = New PowerExportForm()
+        objPowerExportForm = New PowerExportForm()
 
         Me.Refresh()
 
-        TmpPack = New ReportTaskState()
+        objTaskSettings = New ReportTaskState()
 
-        TmpPack.Mode = "Create"
-        TmpPack.ReportType = CType(7, ReportTypeEnum)
+        objTaskSettings.Mode = "Create"
+        objTaskSettings.ReportType = CType(7, ReportTypeEnum)
         'For Azure
-        TmpPack.IsAzureReport = CStr(False)
+        objTaskSettings.IsAzureReport = CStr(False)
 
-        ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, TmpPack)
+        ReportFunctions.MoveDataForTask(ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTaskSettings)
 
         ' This must run before ShowDialog, because it sets the selection on the same default
         ' instance that is shown at 715.
         SetPowerExportSelection()
 
-        My.Forms.PowerExportForm.gTaskSettings = TmpPack
+        My.Forms.PowerExportForm.gTaskSettings = objTaskSettings
         My.Forms.PowerExportForm.ShowDialog()
 
         ' Clearing the default instance makes the next export open a new form with fresh task

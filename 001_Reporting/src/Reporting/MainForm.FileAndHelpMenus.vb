@@ -27,7 +27,7 @@ Partial Friend Class MainForm
     Private _isDirty As Boolean = False
     Private _auditLogCollapsed As Boolean = False
     Private _isAuditLogReport As Boolean = False
-    Private _isFormLoaded As Boolean = False
+    Private _isSavedReport As Boolean = False
     Public IsCollected As Boolean = False
 
     Public Property ConnectionMGRFromXMLtoDataTable As DataTable
