@@ -229,7 +229,7 @@ Public Class frmCustomPowerSearch
                             If String.Compare(m_newStrBaseInfo, "Entire domain", True) <> 0 Then
                                 lblnValueReturned2 = GetContainerInfo(strReportName, lcolContainsInfo)
                             End If
-                            If lblnValueReturned2 AndAlso accountMode = CType(2, AccountsSelectionEnum) Then
+                            If lblnValueReturned2 AndAlso accountMode = AccountsSelectionEnum.SpecificAccounts Then
                                 lblnValueReturned2 = GetAccountInfo(strReportName, lDic_SelectedAccounts)
                             End If
                         End If
@@ -755,7 +755,7 @@ Public Class frmCustomPowerSearch
                                 objFrmPowerSearch.WizardSettings = objCustomPS
                                 ' Mode 1 opens the wizard on an existing report. The New button
                                 ' uses mode 0.
-                                objFrmPowerSearch.WizardMode = CType(1, WizardEditModeEnum)
+                                objFrmPowerSearch.WizardMode = WizardEditModeEnum.ModeEdit
                                 objFrmPowerSearch.ReportNameoForEditMode = strReportName
                                 objFrmPowerSearch.ShowDialog()
                                 objFrmPowerSearch.Dispose()
@@ -851,7 +851,7 @@ Public Class frmCustomPowerSearch
                         If lcolNewContainerInfo IsNot Nothing Then objCustomPS.SearchInfoItems.SelectedContainerInfo = lcolNewContainerInfo
                     End If
                 End If
-                If lAccountSelectionType = CType(2, AccountsSelectionEnum) Then
+                If lAccountSelectionType = AccountsSelectionEnum.SpecificAccounts Then
                     lblnValueReturned1 = GetAccountInfo(ReportName, lDic_SelectedAccountsToIgnore)
                     If lblnValueReturned1 Then
                         If lDic_SelectedAccountsToIgnore IsNot Nothing Then objCustomPS.AccountsInfo = lDic_SelectedAccountsToIgnore

@@ -611,7 +611,7 @@ Partial Class MainForm
         objTaskSettings = New ReportTaskState()
 
         objTaskSettings.Mode = "Create"
-        objTaskSettings.ReportType = CType(5, ReportTypeEnum)
+        objTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectBasedBuiltinReport
         'For Azure
         objTaskSettings.IsAzureReport = CStr(False)
 
@@ -760,7 +760,7 @@ ErrorHandler:
         objTaskSettings = New ReportTaskState()
 
         objTaskSettings.Mode = "Create"
-        objTaskSettings.ReportType = CType(7, ReportTypeEnum)
+        objTaskSettings.ReportType = ReportTypeEnum.ReportTypeObjectQuickReports
         'For Azure
         objTaskSettings.IsAzureReport = CStr(False)
 

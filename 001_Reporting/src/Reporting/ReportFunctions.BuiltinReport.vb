@@ -279,7 +279,7 @@ ErrorHandlerExit:
                     ' the database and table names are handed to the form.
                     blnReportGenerationComplete = objEVRENOReportClass.Collect(strCollectionName, _
                                                         strReportID, _
-                                                        CType(5, Common.ReportTypeEnum), _
+                                                        Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport, _
                                                         strTempDB, _
                                                         objFrm.Handle.ToInt32, _
                                                         blnRefreshData, _
