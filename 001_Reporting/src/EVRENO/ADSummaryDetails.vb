@@ -410,7 +410,7 @@ Public Class ADSummaryDetails
 
     Public ReadOnly Property ReportType() As Short
         Get
-            ReportType = 6
+            ReportType = Common.ReportTypeEnum.ReportTypeObjectBasedADSummary
         End Get
     End Property
 

@@ -907,7 +907,7 @@ Public Class frmADSummary
 
     Public ReadOnly Property ReportType() As Short
         Get
-            ReportType = 6
+            ReportType = ReportTypeEnum.ReportTypeObjectBasedADSummary
         End Get
     End Property
 

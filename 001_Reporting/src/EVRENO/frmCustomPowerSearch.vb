@@ -61,7 +61,7 @@ Public Class frmCustomPowerSearch
                 If lstItem.ImageKey = "report" Then
                     CustomReportDetailsForm.CustomReportDescription = lstItem.SubItems(2).Text
                     CustomReportDetailsForm.CustomReportName = lstItem.Text
-                    CustomReportDetailsForm.ReportType = 9
+                    CustomReportDetailsForm.ReportType = ReportTypeEnum.ReportTypePowerSearch
                     ' Passed as a bare file name, whereas the lookups in this form go through
                     ' CurrentPath.
                     CustomReportDetailsForm.CustomDBName = "EVRENOSettings.src"
@@ -135,7 +135,7 @@ Public Class frmCustomPowerSearch
                 ' OnCustomReportSave reloads this list and records the saved name.
                 objFrmPowerSearch = New PowerSearchForm()
                 objSettingsNewFocus = New PowerSearchSettings
-                objSettingsNewFocus.WizardMode = 0
+                objSettingsNewFocus.WizardMode = WizardEditModeEnum.ModeCreate
                 objFrmPowerSearch.CurrentConnectionObjectID = strObjectID
                 objFrmPowerSearch.IsPreviousConnectionPresent = isPreviousConnection
                 objFrmPowerSearch.DCInputOPtion = ObjAuthMode

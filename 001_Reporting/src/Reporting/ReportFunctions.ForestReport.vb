@@ -26,7 +26,7 @@ Namespace Reporting
             'Reset the column information
             objFrm.grdReportData.Columns.Clear()
 
-            enumReportType = 3
+            enumReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectBasedForestReport
             'clear reportdbname and tablename
             objFrm.ReportDBName = Nothing
             objFrm.ReportTableName = Nothing
