@@ -23,7 +23,7 @@ Namespace Reporting
 
          Dim strADDomainName As String
          Dim strDNSName As String
-         Dim objUserContext As ADSummaryReport
+         Dim objADSummaryReport As ADSummaryReport
          Dim strKeyName As String
          Dim objUserCtx As ReportPropertyStore = Nothing
          Dim strTableName() As String
@@ -105,14 +105,14 @@ Namespace Reporting
                   End If
                End If
 
-               objUserContext = New ADSummaryReport
-               objUserContext.AppPath = CurrentPath("")
-               objUserContext.AppInstallFolderPath = CurrentPath("")
+               objADSummaryReport = New ADSummaryReport
+               objADSummaryReport.AppPath = CurrentPath("")
+               objADSummaryReport.AppInstallFolderPath = CurrentPath("")
 
                strControllerName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName))
-               objUserContext.HostName = strControllerName
+               objADSummaryReport.HostName = strControllerName
 
-               objUserContext.DomainName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName))
+               objADSummaryReport.DomainName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName))
 
                GetReportDatabaseName(strControllerName, ReportTypeEnum.ReportTypeObjectBasedADSummary, strProgIDClassName, String.Empty, strSQLDBName)
 
@@ -132,16 +132,16 @@ Namespace Reporting
                ' The current-user option passes no credentials. Any other option passes the stored
                ' user name and password.
                If objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption) = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
-                  objUserContext.ConnectAsUser = Nothing
-                  objUserContext.ConnectAsPassword = Nothing
+                  objADSummaryReport.ConnectAsUser = Nothing
+                  objADSummaryReport.ConnectAsPassword = Nothing
                Else
                   strConnectAsUserName = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
                   ' Drops any domain prefix. "DOMAIN\admin" becomes "admin". With no backslash
                   ' InStr returns 0, Mid starts at 1, and the whole name is kept.
                   strConnectAsUserName = Mid(strConnectAsUserName, InStr(strConnectAsUserName, "\") + 1)
 
-                  objUserContext.ConnectAsUser = strConnectAsUserName
-                  objUserContext.ConnectAsPassword = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword))
+                  objADSummaryReport.ConnectAsUser = strConnectAsUserName
+                  objADSummaryReport.ConnectAsPassword = CStr(objUserCtx.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword))
                End If
 
                ' intReturnType is set to Report at the top and never changed, so this branch and
@@ -156,11 +156,11 @@ Namespace Reporting
                      lngHwnd = 0
                   End If
 
-                  blnCollectResult = objUserContext.Collect(strErrorText, strProgIDClassName, strReportID, strSQLDBName, lngHwnd, blnRefreshData, False)
+                  blnCollectResult = objADSummaryReport.Collect(strErrorText, strProgIDClassName, strReportID, strSQLDBName, lngHwnd, blnRefreshData, False)
 
                End If
 
-               strTableName = objUserContext.GetTableName(strProgIDClassName, strReportID)
+               strTableName = objADSummaryReport.GetTableName(strProgIDClassName, strReportID)
                strKeyName = "tblError"
                ' The error count is read whether or not collection succeeded.
                lngErrRecord = GetReportCollectionErrorRecordCount(strKeyName, CurrentPath(strSQLDBName), strControllerName, strADDomainName, strReportID)
@@ -192,7 +192,7 @@ Namespace Reporting
 
                End If
 
-               strSQLQuery = objUserContext.Query(strReportID)
+               strSQLQuery = objADSummaryReport.Query(strReportID)
                SetGridPropertiesForTabType(intReturnType, objFrm.grdReportData)
 
                If intReturnType = ReportTypeEnum.ReportTypeObjectBasedADSummary Then
@@ -231,7 +231,7 @@ Namespace Reporting
          objFrm.InvalidateMDIToolBar(False)
          objFrm.InvalidateToolBar(False)
          objUserCtx = Nothing
-         objUserContext = Nothing
+         objADSummaryReport = Nothing
 
          'set the cursor into default status 
          System.Windows.Forms.Cursor.Current = Cursors.Default
@@ -310,7 +310,7 @@ ErrHandler:
          Dim strResult1 As String = String.Empty
          Dim domainRoot As DirectoryEntry
 
-         Dim ratResult As Boolean
+         Dim blnResult As Boolean
          Dim strLong As String = String.Empty
 
          Dim strDefNamingContext1 As String = String.Empty
@@ -321,8 +321,8 @@ ErrHandler:
             domainRoot = Nothing
             'get the Root DSE property for the default naming context context
 
-            ratResult = OpenDirectoryEntryObject("LDAP://RootDSE", String.Empty, String.Empty, AuthenticationTypes.Secure, domainRoot)
-            If ratResult = True Then
+            blnResult = OpenDirectoryEntryObject("LDAP://RootDSE", String.Empty, String.Empty, AuthenticationTypes.Secure, domainRoot)
+            If blnResult = True Then
                ' A missing defaultNamingContext value throws here; the Catch then returns an empty
                ' string.
                strDefNamingContext1 = domainRoot.Properties("defaultNamingContext").Item(0).ToString
@@ -335,10 +335,10 @@ ErrHandler:
                   domainRoot = Nothing
                End If
 
-               ratResult = OpenDirectoryEntryObject(strLong, String.Empty, String.Empty, AuthenticationTypes.Secure, domainRoot)
-               If ratResult = True Then
+               blnResult = OpenDirectoryEntryObject(strLong, String.Empty, String.Empty, AuthenticationTypes.Secure, domainRoot)
+               If blnResult = True Then
 
-                  Dim prt As DirectorySearcher = Nothing
+                  Dim dsSearcher As DirectorySearcher = Nothing
 
                   strFilterValue = loginName
                   If strFilterValue IsNot Nothing Then
@@ -350,10 +350,10 @@ ErrHandler:
                   End If
 
                   ''search for the specified user 
-                  ratResult = OpenDirectorySearcher(domainRoot, SearchScope.Subtree, New String(1) {"cn", "sAMAccountName"}, "(&(ObjectCategory=person)(objectclass=user)(sAMAccountName=" & strFilterValue & "))", prt)
-                  If ratResult = True Then
+                  blnResult = OpenDirectorySearcher(domainRoot, SearchScope.Subtree, New String(1) {"cn", "sAMAccountName"}, "(&(ObjectCategory=person)(objectclass=user)(sAMAccountName=" & strFilterValue & "))", dsSearcher)
+                  If blnResult = True Then
 
-                     Using oSearchResults As SearchResultCollection = prt.FindAll
+                     Using oSearchResults As SearchResultCollection = dsSearcher.FindAll
 
                      ' Make sure that we found at least one match.
                      If (oSearchResults.Count > 0) Then
@@ -365,7 +365,7 @@ ErrHandler:
                      End If
                      End Using
                   End If
-                  If prt IsNot Nothing Then prt.Dispose()
+                  If dsSearcher IsNot Nothing Then dsSearcher.Dispose()
                End If
             End If
 

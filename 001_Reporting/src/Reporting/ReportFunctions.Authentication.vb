@@ -206,15 +206,15 @@ EndHere:
     Public Function ISServerAccessible(ByVal strDCName As String, ByVal strUserName As String, ByVal strPassword As String, _
     Optional ByVal blnShowMessageBox As Boolean = True, Optional ByRef iErrorCode As Integer = 0, _
     Optional ByRef StrErrorMessage As String = Nothing) As Boolean
-        Dim objSSBDirectoryObject As DirectoryEntry = Nothing
+        Dim objDirectoryEntry As DirectoryEntry = Nothing
         Dim objTempnativeObject As Object = Nothing
         Cursor.Current = Cursors.WaitCursor
         Try
             Common.OpenDirectoryEntryObject("LDAP://" & strDCName & "/RootDSE", strUserName, _
-                                             strPassword, AuthenticationTypes.Secure, objSSBDirectoryObject)
+                                             strPassword, AuthenticationTypes.Secure, objDirectoryEntry)
 
-            objTempnativeObject = GetObject("LDAP:").OpenDSObject(objSSBDirectoryObject.Path, strUserName, strPassword, AuthenticationTypes.Secure)
-            objSSBDirectoryObject.Dispose()
+            objTempnativeObject = GetObject("LDAP:").OpenDSObject(objDirectoryEntry.Path, strUserName, strPassword, AuthenticationTypes.Secure)
+            objDirectoryEntry.Dispose()
             Return True
         Catch ex As Exception
             If blnShowMessageBox Then
@@ -225,9 +225,9 @@ EndHere:
             StrErrorMessage = ex.Message
             Return False
         Finally
-            If objSSBDirectoryObject IsNot Nothing Then
-                objSSBDirectoryObject.Dispose()
-                objSSBDirectoryObject = Nothing
+            If objDirectoryEntry IsNot Nothing Then
+                objDirectoryEntry.Dispose()
+                objDirectoryEntry = Nothing
             End If
             Cursor.Current = Cursors.Default
         End Try

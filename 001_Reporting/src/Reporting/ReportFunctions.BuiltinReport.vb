@@ -14,25 +14,25 @@ Partial Module ReportFunctions
         Dim i As Integer
         Dim rs As Object = Nothing
         Dim cn As Object = Nothing
-        Dim snp_NetUseEnum As Object = Nothing
+        Dim rsObjectList As Object = Nothing
 
         GetPermissionsReportObjectList = False
 
         If OpenConnection(cn, strDatabaseName) = True Then
-            If OpenRecordSet(snp_NetUseEnum, _
+            If OpenRecordSet(rsObjectList, _
             "SELECT [Object Name] FROM [tblPermissionRptObjectList] WHERE [Report Name] =" & _
             Quotes(strReportID), cn, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, _
             ReportConstants.CursorLocation.adUseClient, True) = True Then
-                If Not snp_NetUseEnum.EOF Then
+                If Not rsObjectList.EOF Then
                     ' The recordset is opened with a client-side cursor, so RecordCount holds the
                     ' real row count here and the array can be sized once. An empty result leaves
                     ' varObjectList untouched and the function returns False.
-                    ReDim varObjectList(snp_NetUseEnum.RecordCount - 1)
+                    ReDim varObjectList(rsObjectList.RecordCount - 1)
 
-                    Do While Not snp_NetUseEnum.EOF
-                        varObjectList(i) = snp_NetUseEnum("Object Name").value
+                    Do While Not rsObjectList.EOF
+                        varObjectList(i) = rsObjectList("Object Name").value
                         i = i + 1
-                        snp_NetUseEnum.MoveNext()
+                        rsObjectList.MoveNext()
                     Loop
                     GetPermissionsReportObjectList = True
                 End If
@@ -42,7 +42,7 @@ Partial Module ReportFunctions
 ' Both the normal path and the error handler end here, so the recordset and connection are closed
 ' on every exit.
 ErrorHandlerExit:
-        CloseRecordset(snp_NetUseEnum, True)
+        CloseRecordset(rsObjectList, True)
         CloseConnection(cn)
         Exit Function
 

@@ -207,7 +207,7 @@ PROC_ERR:
         Dim blnIsConnected As Boolean
 
         Dim objReportInfo As ReportInfo
-        Dim objConnectAsInfo As EVRENOManager60.CustomReport
+        Dim objCustomReport As EVRENOManager60.CustomReport
 
         Dim objCompConMgr As ReportPropertyStore
         Dim objCompConInfo As Object
@@ -319,14 +319,14 @@ PROC_ERR:
                     End If
                 End If
 
-                objConnectAsInfo = New EVRENOManager60.CustomReport
-                objConnectAsInfo.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
-                objConnectAsInfo.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
+                objCustomReport = New EVRENOManager60.CustomReport
+                objCustomReport.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+                objCustomReport.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
 
                 strHostName = objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName)
-                objConnectAsInfo.HostName = strHostName
-                objConnectAsInfo.DomainName = CStr(objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName))
-                objConnectAsInfo.TargetHostName = strHostName
+                objCustomReport.HostName = strHostName
+                objCustomReport.DomainName = CStr(objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName))
+                objCustomReport.TargetHostName = strHostName
 
                 ' The class name is passed empty because the custom branch ignores it. Example:
                 ' host "DC1" and report ID "R7" give "DC1-custom-R7.ark".
@@ -348,13 +348,13 @@ PROC_ERR:
                 objFrm.SetDNSNameforSelectedDomain = strTempString
 
                 If objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption) = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
-                    objConnectAsInfo.ConnectAsUser = String.Empty
-                    objConnectAsInfo.ConnectAsPassword = String.Empty
+                    objCustomReport.ConnectAsUser = String.Empty
+                    objCustomReport.ConnectAsPassword = String.Empty
                 Else
                     strUserName = CStr(objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName))
                     strUserName = Mid(strUserName, InStr(strUserName, "\") + 1)
-                    objConnectAsInfo.ConnectAsUser = strUserName
-                    objConnectAsInfo.ConnectAsPassword = CStr(objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword))
+                    objCustomReport.ConnectAsUser = strUserName
+                    objCustomReport.ConnectAsPassword = CStr(objCompConMgr.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword))
                 End If
 
                 If blnShowWarningMessages = True Then
@@ -369,7 +369,7 @@ PROC_ERR:
                 ' [R7]" becomes "SELECT a FROM [R7] WHERE 1=2".
                 If VB.Len(Dir(EVRENOManager60.Support.Common.CurrentPath(strPrimaryReportDBName), FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System)) > 0 Then
                     If Not blnRefreshData Then
-                        strTestQuery = objConnectAsInfo.Query(strReportID)
+                        strTestQuery = objCustomReport.Query(strReportID)
                         ' This is a case-insensitive match of the first "where" anywhere in the
                         ' query text. If one is found, the false condition is joined with AND
                         ' instead of WHERE.
@@ -389,7 +389,7 @@ PROC_ERR:
                     End If
                 End If
 
-                intCollectResult = objConnectAsInfo.Collect(strReportWhereCondition, strReportID, EVRENOManager60.Support.Common.ReportTypeEnum.CustomReport, strPrimaryReportDBName, intHandle, blnRefreshData, False)
+                intCollectResult = objCustomReport.Collect(strReportWhereCondition, strReportID, EVRENOManager60.Support.Common.ReportTypeEnum.CustomReport, strPrimaryReportDBName, intHandle, blnRefreshData, False)
 
                 ''This should go down here,since it erases  the caption of the object while report is generating for object having corresponding tab
                 objFrm.lblDescription.Top = CInt(((objFrm.tabReportTabs1.ClientRectangle.Height) - objFrm.lblDescription.Height) / 2)
@@ -401,14 +401,14 @@ PROC_ERR:
                 ' spaces.
                 strReportTableName = "[" & strReportID & "]"
 
-                strSQLQuery = objConnectAsInfo.Query(strReportID) '--- note: we haven't added to query like this to query function strReportTable & strCONDITION
+                strSQLQuery = objCustomReport.Query(strReportID) '--- note: we haven't added to query like this to query function strReportTable & strCONDITION
 
-                strReportCondition = objConnectAsInfo.GetReportCondition(strReportID)
+                strReportCondition = objCustomReport.GetReportCondition(strReportID)
 
 
                 ' Both error counts stay 0 when the primary report IDs can't be read. In that case
                 ' no error dialog is shown.
-                If objConnectAsInfo.GetPrimaryReportIDsForCustomReport(strReportID, strPrimaryReportIDs) Then
+                If objCustomReport.GetPrimaryReportIDsForCustomReport(strReportID, strPrimaryReportIDs) Then
                     intADEnumErrCount = GetADEnumErrorRecordCountEx("tblError", EVRENOManager60.Support.Common.CurrentPath("EVRENOEnum.ark"), strHostName, strReportID, strPrimaryReportIDs)
                     intReportCollectionErrCount = GetReportCollectionErrorRecordCountEx("tblError", EVRENOManager60.Support.Common.CurrentPath(strPrimaryReportDBName), strHostName, strDomainName, strReportID, strPrimaryReportIDs)
                 End If
@@ -435,7 +435,7 @@ PROC_ERR:
 
                     If GetCustomViewSelectedFields(strReportID, strReportType, strCustomFiledValues) = True Then
 
-                        Dim reportFields = CType(objConnectAsInfo.GetAllFields(strReportID), String())
+                        Dim reportFields = CType(objCustomReport.GetAllFields(strReportID), String())
                         If reportFields IsNot Nothing Then
                             Dim colCheckedObjects As List(Of String) = New List(Of String)(reportFields)
                             Dim colSelectedObjects = EVRENOManager60.Support.DataUtilities.ConvertCSVToList(strCustomFiledValues, New Char() {"["c, "]"c})
@@ -491,7 +491,7 @@ PROC_ERR:
         Call objFrm.SetDataAvailable()
 
         objCompConMgr = Nothing
-        objConnectAsInfo = Nothing
+        objCustomReport = Nothing
         objCompConInfo = Nothing
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
     End Sub

@@ -7,7 +7,7 @@ Namespace Reporting
             On Error Resume Next
 
             Dim blnSuccess As Boolean, blnCheckOK As Boolean, lngParentHwnd As Integer
-            Dim adsfRSoP As EVRENOManager60.ForestReport
+            Dim objForestReport As EVRENOManager60.ForestReport
             Dim varTableNames() As String, intNumOfErrorADEnumOUR As Integer, intNumofCollectionError As Integer
             Dim strDomainName As String, strConnObjID As String, strHostName As String, strUserName As String
             Dim strCollectionError As String = String.Empty, strTabType As String, strQuery As String = String.Empty
@@ -82,15 +82,15 @@ Namespace Reporting
                             blnCheckOK = True
                         End If
                     End If
-                    adsfRSoP = New EVRENOManager60.ForestReport
-                    adsfRSoP.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
-                    adsfRSoP.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
+                    objForestReport = New EVRENOManager60.ForestReport
+                    objForestReport.AppPath = EVRENOManager60.Support.Common.CurrentPath("")
+                    objForestReport.AppInstallFolderPath = EVRENOManager60.Support.Common.CurrentPath("")
                     strHostName = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDCName)
-                    adsfRSoP.HostName = strHostName
+                    objForestReport.HostName = strHostName
 
-                    adsfRSoP.DomainName = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName)
+                    objForestReport.DomainName = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyDomainName)
 
-                    adsfRSoP.TargetHostName = strHostName 'needed to set the arkadqry.db in right location
+                    objForestReport.TargetHostName = strHostName 'needed to set the arkadqry.db in right location
                     ' ReportCollectionErrordbname is passed here before Collect. It is later
                     ' resolved with CurrentPath as the database for the error count, the grid fill
                     ' and ReportDBName.
@@ -112,12 +112,12 @@ Namespace Reporting
                     ' The current-user option sends empty credentials to the collector; any other
                     ' option sends the stored user name and password.
                     If objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyConnectOption) = ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser Then
-                        adsfRSoP.ConnectAsUser = String.Empty
-                        adsfRSoP.ConnectAsPassword = String.Empty
+                        objForestReport.ConnectAsUser = String.Empty
+                        objForestReport.ConnectAsPassword = String.Empty
                     Else
                         strUserName = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyUserName)
-                        adsfRSoP.ConnectAsUser = strUserName
-                        adsfRSoP.ConnectAsPassword = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword)
+                        objForestReport.ConnectAsUser = strUserName
+                        objForestReport.ConnectAsPassword = objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyPassword)
                     End If
 
                     ' Collect gets the form's handle only when warnings are wanted; otherwise it
@@ -128,8 +128,8 @@ Namespace Reporting
                         lngParentHwnd = 0
                     End If
 
-                    blnSuccess = adsfRSoP.Collect(strCollectionError, strProgIDClassName, strReportID, enumReportType, ReportCollectionErrordbname, lngParentHwnd, blnRefreshData, False)
-                    varTableNames = adsfRSoP.GetTableName(strReportID, strProgIDClassName)
+                    blnSuccess = objForestReport.Collect(strCollectionError, strProgIDClassName, strReportID, enumReportType, ReportCollectionErrordbname, lngParentHwnd, blnRefreshData, False)
+                    varTableNames = objForestReport.GetTableName(strReportID, strProgIDClassName)
                     'Check whether there is an Error
                     intNumOfErrorADEnumOUR = GetADEnumErrorRecordCount("tblError", EVRENOManager60.Support.Common.CurrentPath("EVRENOEnum.ark"), strHostName, strReportID)
                     ' If no errors are recorded for this host, the forest-wide error count for the
@@ -160,7 +160,7 @@ Namespace Reporting
                             End If
                         End If
                     End If
-                    strQuery = adsfRSoP.Query(strReportID, enumReportType, strProgIDClassName)
+                    strQuery = objForestReport.Query(strReportID, enumReportType, strProgIDClassName)
 
                     'Set the Grid Properties
                     SetGridPropertiesForTabType(enumReportType, objFrm.grdReportData)
@@ -203,7 +203,7 @@ Namespace Reporting
             objFrm.SetDataAvailable()
 
             objConnection = Nothing
-            adsfRSoP = Nothing
+            objForestReport = Nothing
             fdoADEnumSource = Nothing
             Cursor.Current = Cursors.Default
         End Sub

@@ -25,7 +25,7 @@ Partial Module ReportFunctions
         Dim lngReportErrorsCount As Integer
         Dim strThumbnailReportCollectionStatus As String
         Dim strTempDCName As String
-        Dim hresult As Boolean
+        Dim blnConnected As Boolean
 
         Dim varCollectionCount As Integer
         Dim blnADEnumSelectedInMultiReportCollection As Boolean
@@ -108,8 +108,8 @@ Partial Module ReportFunctions
 
                     ' The connection is tested only while it is marked not connected. If the test
                     ' fails, the user is asked for credentials.
-                    hresult = TestConnection(objReportConnection)
-                    If hresult = False Then
+                    blnConnected = TestConnection(objReportConnection)
+                    If blnConnected = False Then
 
                         ' The cancel flag is cleared before the dialog opens, so a cancel left
                         ' over from an earlier prompt cannot abort this click.
@@ -131,7 +131,7 @@ Partial Module ReportFunctions
                             Windows.Forms.Cursor.Current = Cursors.Default
                             Exit Sub
                         Else
-                            hresult = True
+                            blnConnected = True
                         End If
                     End If
                 End If

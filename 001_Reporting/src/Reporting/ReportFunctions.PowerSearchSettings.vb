@@ -33,10 +33,10 @@ Partial Module ReportFunctions
                 ' Walks backwards so removing a node does not shift the indices still to be
                 ' visited. Only top-level nodes are checked, and nested childless nodes stay.
                 For nodIndex As Integer = e.Nodes.Count - 1 To 0 Step -1
-                    Dim nodCount As TreeNode = e.Nodes(nodIndex)
-                    If Not nodCount Is Nothing Then
-                        If (nodCount.Nodes.Count = 0) Then
-                            e.Nodes.Remove(nodCount)
+                    Dim objNode As TreeNode = e.Nodes(nodIndex)
+                    If Not objNode Is Nothing Then
+                        If (objNode.Nodes.Count = 0) Then
+                            e.Nodes.Remove(objNode)
                         End If
                     End If
                 Next

@@ -126,21 +126,21 @@ Partial Module ReportFunctions
 
     End Function
     Public Function SetChildNodes(ByRef ANode As System.Windows.Forms.TreeNode, ByRef blnCheck As Boolean) As Short
-        Dim aNode1ANDANode2 As System.Windows.Forms.TreeNode
+        Dim aChildNode As System.Windows.Forms.TreeNode
         Dim aNode3 As System.Windows.Forms.TreeNode
         Dim aNode4 As System.Windows.Forms.TreeNode
         Dim counter As Short
-        aNode1ANDANode2 = ANode.FirstNode
-        While Not aNode1ANDANode2 Is Nothing
-            If aNode1ANDANode2.GetNodeCount(False) > 0 Then
-                If aNode1ANDANode2.Checked = True Or aNode1ANDANode2.Checked = False Then
-                    If aNode1ANDANode2.Checked <> IIf(blnCheck, True, False) Then
+        aChildNode = ANode.FirstNode
+        While Not aChildNode Is Nothing
+            If aChildNode.GetNodeCount(False) > 0 Then
+                If aChildNode.Checked = True Or aChildNode.Checked = False Then
+                    If aChildNode.Checked <> IIf(blnCheck, True, False) Then
                         counter = counter + 1
                     End If
-                    aNode1ANDANode2.Checked = CBool(IIf(blnCheck, True, False))
+                    aChildNode.Checked = CBool(IIf(blnCheck, True, False))
                 End If
 
-                aNode3 = aNode1ANDANode2.FirstNode
+                aNode3 = aChildNode.FirstNode
                 While Not aNode3 Is Nothing
                     If aNode3.Checked = True Or aNode3.Checked = False Then
                         If aNode3.Checked <> IIf(blnCheck, True, False) Then
@@ -170,14 +170,14 @@ Partial Module ReportFunctions
                     aNode3 = aNode3.NextNode
                 End While
             Else
-                If aNode1ANDANode2.Checked = True Or aNode1ANDANode2.Checked = False Then
-                    If aNode1ANDANode2.Checked <> IIf(blnCheck, True, False) Then
+                If aChildNode.Checked = True Or aChildNode.Checked = False Then
+                    If aChildNode.Checked <> IIf(blnCheck, True, False) Then
                         counter = counter + 1
                     End If
-                    aNode1ANDANode2.Checked = CBool(IIf(blnCheck, True, False))
+                    aChildNode.Checked = CBool(IIf(blnCheck, True, False))
                 End If
             End If
-            aNode1ANDANode2 = aNode1ANDANode2.NextNode
+            aChildNode = aChildNode.NextNode
         End While
         SetChildNodes = counter
     End Function
