@@ -78,12 +78,12 @@ Public Class AzureReportDisplay
 
         ' The search runs only when the grid has at least one row.
         If Me.grdReportData.RowCount >= 1 Then
-            Dim Diang        As String
+            Dim strFindValue        As String
             Dim objFindData  As ReportSearcher
-            Diang = Trim(FindValue.Text)
+            strFindValue = Trim(FindValue.Text)
             objFindData = New ReportSearcher
 
-            objFindData.FindDataInReport(Me.grdReportData, Diang)
+            objFindData.FindDataInReport(Me.grdReportData, strFindValue)
             objFindData = Nothing
         End If
     End Sub

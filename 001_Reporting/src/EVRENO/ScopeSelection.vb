@@ -30,7 +30,7 @@ Public Class ScopeSelection
     Private strViewName As String
     Private tpscope As TabPage
     Private sObjectClassArray() As String = New String() {"OrganizationalUnit", "Domain", "Container"}
-    Dim sde As String = "Select the objects in Active Directory for which the permissions have to be searched. " & _
+    Dim ScopeDescription As String = "Select the objects in Active Directory for which the permissions have to be searched. " & _
                         "Select the scope of object search, namely, entire domain or a set of containers. " & _
                         "When Entire Domain is selected, selected objects will be searched across the entire domain. " & _
                         "Otherwise, objects will be searched in the selected containers and or its sub-containers."
@@ -485,7 +485,7 @@ ErrorHandler:
         Else
             bDelegation = False
 
-            Me.Description = sde
+            Me.Description = ScopeDescription
             ' A single remaining tab means the objects tab was removed earlier. The container tab
             ' is removed and both are added back so that the objects tab comes first again.
             If tbctrlAll.TabPages.Count = 1 Then

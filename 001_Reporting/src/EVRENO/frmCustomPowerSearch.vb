@@ -971,7 +971,7 @@ Public Class frmCustomPowerSearch
     End Sub
     Private Sub TogglebtnCustomReports()
         Dim state As Boolean
-        Dim state1 As Boolean
+        Dim blnItemSelected As Boolean
         If SavedSearchTabs.SelectedTab Is BuiltinTab Then
 
 
@@ -986,8 +986,8 @@ Public Class frmCustomPowerSearch
         ElseIf SavedSearchTabs.SelectedTab Is SavedReportsTab Then
 
             btnNewCustomReport.Enabled = True
-            state1 = CheckListItemSelected(lvwCustomPSReports)
-            SetstateOfButtonsOnCustomReports(state1)
+            blnItemSelected = CheckListItemSelected(lvwCustomPSReports)
+            SetstateOfButtonsOnCustomReports(blnItemSelected)
         End If
     End Sub
 

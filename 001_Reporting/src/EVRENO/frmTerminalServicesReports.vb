@@ -859,7 +859,7 @@ Public Class frmTerminalServicesReports
     Public Sub OpenCustomizeDialog()
         Dim rptTerminalServicesReport As TerminalServices
         Dim objCustomizeDialog As CustomSelectionInfo
-        Dim Cstmizefrm As frmCustomView
+        Dim objCustomViewForm As frmCustomView
         Dim strNewView As String = String.Empty
         Dim strFieldOrder As String = String.Empty
         Dim colAllFields As Object
@@ -883,9 +883,9 @@ Public Class frmTerminalServicesReports
             objCustomizeDialog.IsDirty = False
             objCustomizeDialog.ReportID = "tsreports"
             objCustomizeDialog.ReportType = Common.ReportTypeEnum.ReportTypeTerminalServicesReport
-            Cstmizefrm = New frmCustomView
-            Cstmizefrm.CustomViewSelectionInfo = objCustomizeDialog
-            Cstmizefrm.ShowDialog(My.Forms.MainForm)
+            objCustomViewForm = New frmCustomView
+            objCustomViewForm.CustomViewSelectionInfo = objCustomizeDialog
+            objCustomViewForm.ShowDialog(My.Forms.MainForm)
             If objCustomizeDialog.IsDirty = True Then
                 If Not String.IsNullOrEmpty(objCustomizeDialog.CommaSeperatedSelectedFieldList) Then strNewView = "Select distinct " & objCustomizeDialog.CommaSeperatedSelectedFieldList & " from " & m_strCurrentTerminalServicesReportSelectQuery
                 ' The current WHERE clause from a quick or saved filter is appended, so changing

@@ -266,10 +266,10 @@ Partial Friend Class MainForm
     ''' </summary>
     Public Sub CollectionandStoreValues()
 
-        Dim AzureReportCollectionICOM As New MelteRio.AzureReportCollection
+        Dim objAzureReportCollection As New MelteRio.AzureReportCollection
         Try
             Dim AzuredataBasePath As String = Nothing
-            With AzureReportCollectionICOM
+            With objAzureReportCollection
                 .AppPath = EVRENOManager60.Support.Common.CurrentPath("")
                 .SettingsPath = EVRENOManager60.Support.Common.CurrentPath("ServerSettings.XML")
                 .IsCustomReport = _isAuditLogReport
@@ -293,11 +293,11 @@ Partial Friend Class MainForm
                 Me.Cursor = Cursors.Default
                 objFilterCriteria.ShowDialog()
 
-                AzureReportCollectionICOM.selectedUser = objFilterCriteria.ListofSelectedUser
+                objAzureReportCollection.selectedUser = objFilterCriteria.ListofSelectedUser
 
                 ' IsCollected tells AzureReportsOpen whether to display anything. An empty
                 ' selection exits before any data is collected.
-                If AzureReportCollectionICOM.selectedUser.Count > 0 Then
+                If objAzureReportCollection.selectedUser.Count > 0 Then
                     IsCollected = True
                 Else
                     IsCollected = False
@@ -306,17 +306,17 @@ Partial Friend Class MainForm
             End If
 
             If EVRENOManager60.Support.Common.TableExists(AzuredataBasePath, SelectedReportTableName) = True Then
-                If AzureReportCollectionICOM.CheckTableContainsRows(AzuredataBasePath, SelectedReportTableName) = True Then
+                If objAzureReportCollection.CheckTableContainsRows(AzuredataBasePath, SelectedReportTableName) = True Then
                     ' These four reports are collected again on every open, even when rows are
                     ' already stored.
                     If SelectedReport = "RecentlyCreatedUsers" Or SelectedReport = "RecentlyCreatedGroups" Or SelectedReport = "RecentUserLogon" Or SelectedReport = "UserPermissions" Then
-                        AzureReportCollectionICOM.CollectData()
+                        objAzureReportCollection.CollectData()
                     End If
                 Else
-                    AzureReportCollectionICOM.CollectData()
+                    objAzureReportCollection.CollectData()
                 End If
             Else
-                AzureReportCollectionICOM.CollectData()
+                objAzureReportCollection.CollectData()
             End If
             ' Reached only on the normal path. An exception skips this reset.
             _isSavedReport = False
@@ -324,8 +324,8 @@ Partial Friend Class MainForm
         Catch ex As Exception
             StartupHelpers.WriteToLog(0, ex.Message, "Azure Report", "Collection and Store Values", "")
         Finally
-            If AzureReportCollectionICOM IsNot Nothing Then
-                AzureReportCollectionICOM = Nothing
+            If objAzureReportCollection IsNot Nothing Then
+                objAzureReportCollection = Nothing
             End If
         End Try
     End Sub
