@@ -134,47 +134,47 @@ Partial Module ReportFunctions
         While Not aChildNode Is Nothing
             If aChildNode.GetNodeCount(False) > 0 Then
                 If aChildNode.Checked = True Or aChildNode.Checked = False Then
-                    If aChildNode.Checked <> IIf(blnCheck, True, False) Then
+                    If aChildNode.Checked <> blnCheck Then
                         counter = counter + 1
                     End If
-                    aChildNode.Checked = CBool(IIf(blnCheck, True, False))
+                    aChildNode.Checked = blnCheck
                 End If
 
                 aNode3 = aChildNode.FirstNode
                 While Not aNode3 Is Nothing
                     If aNode3.Checked = True Or aNode3.Checked = False Then
-                        If aNode3.Checked <> IIf(blnCheck, True, False) Then
+                        If aNode3.Checked <> blnCheck Then
                             counter = counter + 1
                         End If
-                        aNode3.Checked = CBool(IIf(blnCheck, True, False))
+                        aNode3.Checked = blnCheck
                     End If
                     If aNode3.GetNodeCount(False) > 0 Then
                         aNode4 = aNode3.FirstNode
                         While Not aNode4 Is Nothing
                             If aNode4.Checked = True Or aNode4.Checked = False Then
-                                If aNode4.Checked <> IIf(blnCheck, True, False) Then
+                                If aNode4.Checked <> blnCheck Then
                                     counter = counter + 1
                                 End If
-                                aNode4.Checked = CBool(IIf(blnCheck, True, False))
+                                aNode4.Checked = blnCheck
                             End If
                             aNode4 = aNode4.NextNode
                         End While
                     Else
                         If aNode3.Checked = True Or aNode3.Checked = False Then
-                            If aNode3.Checked <> IIf(blnCheck, True, False) Then
+                            If aNode3.Checked <> blnCheck Then
                                 counter = counter + 1
                             End If
-                            aNode3.Checked = CBool(IIf(blnCheck, True, False))
+                            aNode3.Checked = blnCheck
                         End If
                     End If
                     aNode3 = aNode3.NextNode
                 End While
             Else
                 If aChildNode.Checked = True Or aChildNode.Checked = False Then
-                    If aChildNode.Checked <> IIf(blnCheck, True, False) Then
+                    If aChildNode.Checked <> blnCheck Then
                         counter = counter + 1
                     End If
-                    aChildNode.Checked = CBool(IIf(blnCheck, True, False))
+                    aChildNode.Checked = blnCheck
                 End If
             End If
             aChildNode = aChildNode.NextNode
