@@ -127,8 +127,8 @@ Partial Module ReportFunctions
     End Function
     Public Function SetChildNodes(ByRef ANode As System.Windows.Forms.TreeNode, ByRef blnCheck As Boolean) As Short
         Dim aChildNode As System.Windows.Forms.TreeNode
-        Dim aNode3 As System.Windows.Forms.TreeNode
-        Dim aNode4 As System.Windows.Forms.TreeNode
+        Dim aGrandchildNode As System.Windows.Forms.TreeNode
+        Dim aGreatGrandchildNode As System.Windows.Forms.TreeNode
         Dim counter As Short
         aChildNode = ANode.FirstNode
         While Not aChildNode Is Nothing
@@ -140,34 +140,34 @@ Partial Module ReportFunctions
                     aChildNode.Checked = blnCheck
                 End If
 
-                aNode3 = aChildNode.FirstNode
-                While Not aNode3 Is Nothing
-                    If aNode3.Checked = True Or aNode3.Checked = False Then
-                        If aNode3.Checked <> blnCheck Then
+                aGrandchildNode = aChildNode.FirstNode
+                While Not aGrandchildNode Is Nothing
+                    If aGrandchildNode.Checked = True Or aGrandchildNode.Checked = False Then
+                        If aGrandchildNode.Checked <> blnCheck Then
                             counter = counter + 1
                         End If
-                        aNode3.Checked = blnCheck
+                        aGrandchildNode.Checked = blnCheck
                     End If
-                    If aNode3.GetNodeCount(False) > 0 Then
-                        aNode4 = aNode3.FirstNode
-                        While Not aNode4 Is Nothing
-                            If aNode4.Checked = True Or aNode4.Checked = False Then
-                                If aNode4.Checked <> blnCheck Then
+                    If aGrandchildNode.GetNodeCount(False) > 0 Then
+                        aGreatGrandchildNode = aGrandchildNode.FirstNode
+                        While Not aGreatGrandchildNode Is Nothing
+                            If aGreatGrandchildNode.Checked = True Or aGreatGrandchildNode.Checked = False Then
+                                If aGreatGrandchildNode.Checked <> blnCheck Then
                                     counter = counter + 1
                                 End If
-                                aNode4.Checked = blnCheck
+                                aGreatGrandchildNode.Checked = blnCheck
                             End If
-                            aNode4 = aNode4.NextNode
+                            aGreatGrandchildNode = aGreatGrandchildNode.NextNode
                         End While
                     Else
-                        If aNode3.Checked = True Or aNode3.Checked = False Then
-                            If aNode3.Checked <> blnCheck Then
+                        If aGrandchildNode.Checked = True Or aGrandchildNode.Checked = False Then
+                            If aGrandchildNode.Checked <> blnCheck Then
                                 counter = counter + 1
                             End If
-                            aNode3.Checked = blnCheck
+                            aGrandchildNode.Checked = blnCheck
                         End If
                     End If
-                    aNode3 = aNode3.NextNode
+                    aGrandchildNode = aGrandchildNode.NextNode
                 End While
             Else
                 If aChildNode.Checked = True Or aChildNode.Checked = False Then
@@ -183,34 +183,34 @@ Partial Module ReportFunctions
     End Function
 
     Public Sub SetParentNode(ByRef ANode As System.Windows.Forms.TreeNode)
-        Dim aNode1 As System.Windows.Forms.TreeNode
+        Dim aParentNode As System.Windows.Forms.TreeNode
 
         If (ANode.Parent Is Nothing) Then
             Exit Sub
         End If
 
-        aNode1 = ANode.Parent
-        Do While Not aNode1 Is Nothing
-            If aNode1.GetNodeCount(False) = GetChildSelCount(aNode1) Then
-                aNode1.Checked = True
+        aParentNode = ANode.Parent
+        Do While Not aParentNode Is Nothing
+            If aParentNode.GetNodeCount(False) = GetChildSelCount(aParentNode) Then
+                aParentNode.Checked = True
             Else
-                aNode1.Checked = False
+                aParentNode.Checked = False
             End If
-            aNode1 = aNode1.Parent
+            aParentNode = aParentNode.Parent
         Loop
 
     End Sub
 
     Public Function GetChildSelCount(ByRef ANode As System.Windows.Forms.TreeNode) As Short
-        Dim aNode1 As System.Windows.Forms.TreeNode
+        Dim aChildNode As System.Windows.Forms.TreeNode
         Dim counter As Short
-        aNode1 = ANode.FirstNode
+        aChildNode = ANode.FirstNode
         Do
-            If aNode1.Checked = True Then
+            If aChildNode.Checked = True Then
                 counter = counter + 1
             End If
-            aNode1 = aNode1.NextNode
-        Loop While Not aNode1 Is Nothing
+            aChildNode = aChildNode.NextNode
+        Loop While Not aChildNode Is Nothing
         GetChildSelCount = counter
     End Function
     '***************************************************************************
