@@ -603,10 +603,10 @@ Public Class Rightsselection
             ' An action of Unknown means the check was set in code, for example by
             ' cmnTreeViewCheck or by FillView. Skipping those calls stops the parent/child
             ' propagation from calling itself again.
-            Dim objPREADVProject As Object
-            objPREADVProject = AdvancedTree
-            Reporting.ReportFunctions.cmnTreeViewCheck(objPREADVProject, e)
-            AdvancedTree = objPREADVProject
+            Dim objAdvancedTree As Object
+            objAdvancedTree = AdvancedTree
+            Reporting.ReportFunctions.cmnTreeViewCheck(objAdvancedTree, e)
+            AdvancedTree = objAdvancedTree
         End If
 
     End Sub

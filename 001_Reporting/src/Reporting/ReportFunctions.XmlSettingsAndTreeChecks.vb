@@ -377,7 +377,7 @@ Namespace Reporting
                     ' only when every sibling, this node included, is checked.
                     If Not eCheck.Node.Checked Then eCheck.Node.Parent.Checked = False
                     If eCheck.Node.Checked Then
-                        objResult = valTreeNOde(eCheck.Node, eCheck.Node.Parent.Nodes)
+                        objResult = AreAllNodesChecked(eCheck.Node, eCheck.Node.Parent.Nodes)
                         If CBool(objResult) Then eCheck.Node.Parent.Checked = True
                     End If
                 End If
@@ -386,7 +386,7 @@ Namespace Reporting
             End Try
         End Sub
 
-        Public Function valTreeNOde(ByVal treNode As TreeNode, ByVal treNodeCollection As TreeNodeCollection) As Boolean
+        Public Function AreAllNodesChecked(ByVal treNode As TreeNode, ByVal treNodeCollection As TreeNodeCollection) As Boolean
             Try
                 ' The node passed in is only reused as the loop variable, so only the collection
                 ' decides the result. An empty collection returns True.
