@@ -356,7 +356,6 @@ Namespace Reporting
 
         Public Sub cmnTreeViewCheck(ByRef treeviewObj As Object, ByVal eCheck As TreeViewEventArgs)
             Dim intCheckCount, intCheckIndex, intUncheckCount, intUncheckIndex As Integer
-            Dim objResult As Object
             Try
                 ' Checking or unchecking a node with children sets all of its direct children to
                 ' the same state.
@@ -377,8 +376,7 @@ Namespace Reporting
                     ' only when every sibling, this node included, is checked.
                     If Not eCheck.Node.Checked Then eCheck.Node.Parent.Checked = False
                     If eCheck.Node.Checked Then
-                        objResult = AreAllNodesChecked(eCheck.Node, eCheck.Node.Parent.Nodes)
-                        If CBool(objResult) Then eCheck.Node.Parent.Checked = True
+                        If AreAllNodesChecked(eCheck.Node, eCheck.Node.Parent.Nodes) Then eCheck.Node.Parent.Checked = True
                     End If
                 End If
             Catch ex As Exception
