@@ -14,7 +14,7 @@ Partial Public Class OrganizationalUnit
     ''' Runs when the progress dialog raises onReportCollectionCanceled; it only records the
     ''' cancellation.
     ''' </summary>
-    Private Sub MarkInitialized() _
+    Private Sub RequestStop() _
 Handles objProcessingDlg.onReportCollectionCanceled
         _isCancelled = True
     End Sub

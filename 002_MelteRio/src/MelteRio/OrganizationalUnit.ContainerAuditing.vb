@@ -8,7 +8,7 @@ Imports MelteRio.ActiveDirectory
 Namespace MelteRio
 Partial Public Class OrganizationalUnit
 
-    Private Sub ReportOuSecurity(ByRef strDomainName As String, ByRef strHostName As String, ByRef strUserName As String)
+    Private Sub ReportOuAuditing(ByRef strEnumDbName As String, ByRef strReportDbName As String, ByRef strUserName As String)
         ' With Resume Next, every failing statement falls through to the next one. Each step that
         ' matters clears Err before it runs and checks Err.Number after it, so a stale error from
         ' an earlier step is never read as its own.
@@ -47,7 +47,7 @@ Partial Public Class OrganizationalUnit
 
         objProcessingDlg.EnableCancelButton(True)
 
-        If (OpenConnection(varADOConnection, strHostName)) Then
+        If (OpenConnection(varADOConnection, strReportDbName)) Then
             ' The "1=2" condition matches no rows. It opens an empty recordset with the report
             ' table's columns, used only to append new rows.
             strSQL = "Select * from " & _tableName & " where 1=2"

@@ -14,7 +14,7 @@ Partial Public Class OrganizationalUnit
     ''' container into the report table. Failures are logged, and processing continues with the next
     ''' item.
     ''' </summary>
-    Private Sub CollectOuPermissions(ByRef strTargetDomain As String, ByRef strTargetDomainNetbiosName As String, ByRef strPhysicalObjectName As String)
+    Private Sub CollectOuPermissions(ByRef strEnumDbName As String, ByRef strReportDbName As String, ByRef strUserName As String)
         ' Under Resume Next a failing statement does not stop the method, so Err is cleared before
         ' each step whose result is tested, and Err.Number then reflects only that step.
         On Error Resume Next
@@ -57,7 +57,7 @@ Partial Public Class OrganizationalUnit
         Call objProcessingDlg.EnableCancelButton(True)
 
         'Open recordsets to hold the report
-        If DirectoryUtilities.OpenConnection(objConn, strTargetDomainNetbiosName) Then
+        If DirectoryUtilities.OpenConnection(objConn, strReportDbName) Then
             ' The condition 1=2 matches no rows. It opens an empty, updatable recordset with the
             ' table's columns so that AddNew can append rows.
             strSQL = "Select * from " & _tableName & " where 1=2"
@@ -100,7 +100,7 @@ Partial Public Class OrganizationalUnit
 
                                     Call Err.Clear()
 
-                                    If DirectoryUtilities.ADsOpenObject(strADsPath, strPhysicalObjectName, _password, objSDInfo, contObjs) Then
+                                    If DirectoryUtilities.ADsOpenObject(strADsPath, strUserName, _password, objSDInfo, contObjs) Then
 
                                         Call objProcessingDlg.SetReportItemDescription("Processing: " & objSDInfo.OU)
 

@@ -9,7 +9,7 @@ Partial Public Class OrganizationalUnit
 	'Declaration of private variables
 #End Region
 
-    Private Sub GetAD(ByRef vBE As String, ByRef vFE As String, ByRef lgnNm As String)
+    Private Sub ExportGroupPolicyLinks(ByRef enumDbPath As String, ByRef reportDbPath As String, ByRef userName As String)
         ' With On Error Resume Next every failing call just moves on, so each step clears Err
         ' first and checks Err.Number right after the call it guards.
         On Error Resume Next
@@ -33,13 +33,13 @@ Partial Public Class OrganizationalUnit
         Dim x As Object
         Dim arrGpLinks As Object = Nothing
         Dim aExtended As Object = Nothing
-        ' Despite its name, rs is a Connection to the vBE database. cn is the Connection to the
-        ' vFE report database.
+        ' Despite its name, rs is a Connection to the enumDbPath database. cn is the Connection to the
+        ' reportDbPath report database.
         rs = CreateObject("ADODB.Connection")
         cn = CreateObject("ADODB.Connection")
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
-        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & vFE)
+        cn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & reportDbPath)
         If cn.state Then
             syncRs = CreateObject("ADODB.Recordset")
             ' "where 1=2" returns no rows. It only opens the report table's columns for AddNew,
@@ -47,7 +47,7 @@ Partial Public Class OrganizationalUnit
             Dim SQL = "Select * from " & _tableName & " where 1=2"
             syncRs.Open(SQL, cn, 2, 3)
             If syncRs.state Then
-                rs.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & vBE)
+                rs.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbPath)
                 If rs.state Then
                     TopOU = CreateObject("ADODB.Recordset")
                     ' Forward-only (0), read-only (1) cursor over this host's rows of the chosen
@@ -60,7 +60,7 @@ Partial Public Class OrganizationalUnit
                             If AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
                             namingContext = TopOU("adspath").Value
                             Err.Clear()
-                            If AdHelper.ADsOpenObject(namingContext, lgnNm, _password, bd, aExtended) Then
+                            If AdHelper.ADsOpenObject(namingContext, userName, _password, bd, aExtended) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & TopOU("Name").Value)
                                 Err.Clear()
                                 ' Loads ou and canonicalName into the property cache before they
@@ -125,7 +125,7 @@ Partial Public Class OrganizationalUnit
                                         Dim arrItem As Object = Split(CStr(arrGpLinks(l - 1)), ";")
                                         gpoName = Mid(CStr(arrItem(0)), 9)
                                         flags = "LDAP://" & _hostName & "/" & Mid(CStr(arrItem(0)), 9)
-                                        If AdHelper.GetGPOName(flags, gpoName, lgnNm, _password, optGPOLinks, aExtended) Then
+                                        If AdHelper.GetGPOName(flags, gpoName, userName, _password, optGPOLinks, aExtended) Then
                                             ' The link option after ";" sets the flags: 1 means
                                             ' disabled, 2 means no override, and 3 means both. Any
                                             ' other value leaves both columns as empty strings.

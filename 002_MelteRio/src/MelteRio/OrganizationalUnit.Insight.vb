@@ -18,7 +18,7 @@ Partial Public Class OrganizationalUnit
     ''' tblOUInsight row per result row, tagged with this domain and host. Does nothing when gDpim
     ''' is Nothing.
     ''' </summary>
-    Private Sub CollectInsightData(ByRef insightDbName As String, ByRef reportOptions As String)
+    Private Sub CollectInsightData(ByRef insightDbName As String, ByRef userName As String)
 
 
         ' Any failing statement is skipped and execution continues with the next one, so one bad

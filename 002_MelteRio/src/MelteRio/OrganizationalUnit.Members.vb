@@ -23,7 +23,7 @@ Partial Public Class OrganizationalUnit
     ''' one tblOUMembers row per direct child. An OU with no children still gets one row with empty
     ''' member fields. Errors do not stop the run; they are read from Err.Number where it matters.
     ''' </summary>
-    Private Sub SaveMembers(ByRef strDomainDisplayName As String, ByRef DBName As String, ByRef AuthStr As String)
+    Private Sub SaveMembers(ByRef strEnumDbName As String, ByRef DBName As String, ByRef strUserName As String)
         ' Every failing statement falls through to the next one, so Err.Clear calls decide which
         ' errors reach the Err.Number checks below.
         On Error Resume Next
@@ -54,7 +54,7 @@ Partial Public Class OrganizationalUnit
             ' The 1=2 condition returns no rows; the recordset is opened only as an updatable
             ' target for AddNew.
             If ActiveDirectory.AdHelper.OpenRecordSet(mrstADOWrite, "Select * from tblOUMembers where 1=2", mconADOWrite, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
-                If ActiveDirectory.AdHelper.OpenConnection(mconADO, strDomainDisplayName) = True Then
+                If ActiveDirectory.AdHelper.OpenConnection(mconADO, strEnumDbName) = True Then
                     If ActiveDirectory.AdHelper.OpenRecordSet(mrstADO, "Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(CStr(_hostName)) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), mconADO, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
                         ' Ends on cancel or at the end of the enumeration; a cancel mid-OU also
                         ' stops the inner loop.
@@ -66,7 +66,7 @@ Partial Public Class OrganizationalUnit
 
                             Err.Clear()
 
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strOUPath, AuthStr, CStr(_password), objOU, objErrInfo) = True Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strOUPath, strUserName, CStr(_password), objOU, objErrInfo) = True Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & mrstADO("Name").Value)
 
@@ -253,7 +253,7 @@ Partial Public Class OrganizationalUnit
     ''' Hands the collection to a COM helper instead of SaveMembers. The dialog window handles let
     ''' the helper update progress and watch the cancel button itself.
     ''' </summary>
-    Private Sub LoadOrganizationalUnitInfo(ByVal DBName As String, ByVal strHostName As String)
+    Private Sub LoadOrganizationalUnitInfo(ByVal DBName As String, ByVal strUserName As String)
         On Error GoTo ErrHandler
         Dim lngCancelButtonHWND As Integer
         Dim lngCancelDialogHWND As Integer
@@ -274,7 +274,7 @@ Partial Public Class OrganizationalUnit
         ' exits without collecting.
         objADInfo = CreateObject("EVRENO60Support.ADInfo")
         objADInfo.ErrorLogFileName = _errorLogFile
-        objADInfo.GetADOrganizationalUnitInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _memberFilter, lngCancelDialogHWND, lngReportNameIndicatorHWND, lngReportItemIndicatorHWND, lngCancelButtonHWND)
+        objADInfo.GetADOrganizationalUnitInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _reportDbName, lngCancelDialogHWND, lngReportNameIndicatorHWND, lngReportItemIndicatorHWND, lngCancelButtonHWND)
 
 ExitProc:
         ' Reached on success and after the handler, so the COM reference is always released.

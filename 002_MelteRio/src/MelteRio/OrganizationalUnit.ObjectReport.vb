@@ -16,10 +16,10 @@ Namespace MelteRio
 
         ''' <summary>
         ''' Binds to each organizational unit listed in tblADEnum for this host and class, and
-        ''' appends one report row per bound object to _tableName in strDBPathName. strOU is passed
+        ''' appends one report row per bound object to _tableName in strDBPathName. strUserName is passed
         ''' to the bind along with _password.
         ''' </summary>
-        Private Sub ExportDirectoryObjects(ByRef strDatabase As String, ByRef strDBPathName As String, ByRef strOU As String)
+        Private Sub ExportDirectoryObjects(ByRef strDatabase As String, ByRef strDBPathName As String, ByRef strUserName As String)
             'Purpose:   This procedure will gather all of the OU objects
             '           by binding to 'tblADEnum' table.
             '
@@ -116,7 +116,7 @@ Namespace MelteRio
                                 'Bind to the OU object in Active Directory.
                                 'If successfull we can start to gather some
                                 'objects properties.
-                                If ActiveDirectory.AdHelper.ADsOpenObject(lstrADsPath, strOU, _password, lobjADsPath, lobjError) Then
+                                If ActiveDirectory.AdHelper.ADsOpenObject(lstrADsPath, strUserName, _password, lobjADsPath, lobjError) Then
 
                                     Call objProcessingDlg.SetReportItemDescription("Processing: " & lobjPropertyValue("Name").Value)
 

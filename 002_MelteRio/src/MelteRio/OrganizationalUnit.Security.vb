@@ -11,7 +11,7 @@ Partial Public Class OrganizationalUnit
     ''' Reads the tblADEnum rows for this host and class, binds each ADsPath with the given
     ''' credentials, and writes one report row per entry derived from each ACE in the object's DACL.
     ''' </summary>
-    Private Sub ExportPermissions(ByRef pLogFilePath As String, ByRef pADOMSPath As String, ByRef pUserName As String)
+    Private Sub ExportPermissions(ByRef pEnumDbPath As String, ByRef pReportDbPath As String, ByRef pUserName As String)
 
         ' Every failing statement is skipped instead of thrown, so each call whose outcome matters
         ' is preceded by Err.Clear and followed by an Err.Number or state check.
@@ -55,7 +55,7 @@ Partial Public Class OrganizationalUnit
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objADOADODBAccessDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pADOMSPath)
+        objADOADODBAccessDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbPath)
 
         ' Because errors do not throw, a failed Open shows only as a zero state.
         If objADOADODBAccessDBConnection.state Then
@@ -70,7 +70,7 @@ Partial Public Class OrganizationalUnit
 
             If objADOADODBAccessDBCommand.state Then
 
-                objADOADODBLogFileConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pLogFilePath)
+                objADOADODBLogFileConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbPath)
 
                 If objADOADODBLogFileConnection.state Then
 

@@ -20,7 +20,7 @@ Partial Public Class OrganizationalUnit
     Private _reportName As String
     Private _adEnumerationDbName As String
     Private _adObjectEnumerationDbName As String
-    Private _memberFilter As String
+    Private _reportDbName As String
     Private _windowHandle As Int32
     Private _userName As String
     Private _isCancelled As Boolean
@@ -124,13 +124,13 @@ Partial Public Class OrganizationalUnit
         _reportName = strReportID
         _adEnumerationDbName = strADEnumerationDBName
         _adObjectEnumerationDbName = strADObjectEnumerationDBName
-        _memberFilter = strOUReportDBName
+        _reportDbName = strOUReportDBName
         _windowHandle = lngWndHandle
         _isCancelled = False
         _isReportCollected = False
         ' Here the component name is the report database name. The permissions path uses the error
         ' status database name instead.
-        _componentName = _memberFilter
+        _componentName = _reportDbName
         _objectType = iReportType
         _tableName = strReportTableName
 
@@ -194,7 +194,7 @@ ErrorHandler:
         _className = varClassName(0)
         _reportName = strReportID
         _adEnumerationDbName = strADEnumerationDBName
-        _memberFilter = strReportDBName
+        _reportDbName = strReportDBName
         _windowHandle = lngWndHandle
         _isCancelled = False
         _isReportCollected = False
@@ -260,7 +260,7 @@ ErrorHandler:
             End If
         Else
             If Not _fromQuickReport Then
-                ' The insight report and report 9 read only _memberFilter, so they need no
+                ' The insight report and report 9 read only _reportDbName, so they need no
                 ' directory enumeration.
                 If Not (_reportName = "organizationalUnitInsightReport") And Not (_reportName = "organizationalUnitReport9") Then
                     blnRetVal = EnumerateDirectoryObjects()
@@ -291,11 +291,11 @@ ErrorHandler:
 
                 Select Case _reportName
                     Case "organizationalUnitReport1"
-                        ExportOuGeneralProperties(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportOuGeneralProperties(_adEnumerationDbName, _reportDbName, _userName)
                     Case "organizationalUnitReport2"
-                        ExportManagedByInfo(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportManagedByInfo(_adEnumerationDbName, _reportDbName, _userName)
                     Case "organizationalUnitReport3"
-                        ExportDirectoryObjects(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportDirectoryObjects(_adEnumerationDbName, _reportDbName, _userName)
                     Case "organizationalUnitReport4"
 
                         Dim functionReturnValue As Boolean = False
@@ -307,7 +307,7 @@ ErrorHandler:
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
-                        ExportPermissions(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportPermissions(_adEnumerationDbName, _reportDbName, _userName)
 
                         If Not IsNothing(_connectAsUser) Then
                             If functionReturnValue = True Then
@@ -323,7 +323,7 @@ ErrorHandler:
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
-                        ExportAclReport(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportAclReport(_adEnumerationDbName, _reportDbName, _userName)
 
                         If Not IsNothing(_connectAsUser) Then
                             If functionReturnValue = True Then
@@ -331,7 +331,7 @@ ErrorHandler:
                             End If
                         End If
                     Case "organizationalUnitReport6"
-                        GetAD(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportGroupPolicyLinks(_adEnumerationDbName, _reportDbName, _userName)
                     Case "organizationalUnitReport7"
                         Dim functionReturnValue As Boolean = False
                         If Not IsNothing(_connectAsUser) Then
@@ -340,7 +340,7 @@ ErrorHandler:
                             functionReturnValue = EstablishSession(_hostName, Trim(ConnectAsUser), Trim(_password))
                         End If
 
-                        ExportDelegations(_adEnumerationDbName, _memberFilter, _userName)
+                        ExportDelegations(_adEnumerationDbName, _reportDbName, _userName)
 
                         If Not IsNothing(_connectAsUser) Then
                             If functionReturnValue = True Then
@@ -348,11 +348,11 @@ ErrorHandler:
                             End If
                         End If
                     Case "organizationalUnitReport8"
-                        SaveMembers(_adEnumerationDbName, _memberFilter, _userName)
+                        SaveMembers(_adEnumerationDbName, _reportDbName, _userName)
                     Case "organizationalUnitReport9"
-                        LoadOrganizationalUnitInfo(_memberFilter, _userName)
+                        LoadOrganizationalUnitInfo(_reportDbName, _userName)
                     Case "organizationalUnitInsightReport"
-                        CollectInsightData(_memberFilter, _userName)
+                        CollectInsightData(_reportDbName, _userName)
 
                 End Select
 
@@ -374,14 +374,14 @@ ErrorHandler:
                             ' Selected-container scans need all three container arrays. If any is
                             ' missing, the problem is only logged and no data is collected.
                             If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-                                CollectOuPermissions(_adEnumerationDbName, _memberFilter, _userName)
+                                CollectOuPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "OrganizationalUnit", "PrepareReport")
                             End If
 
                         ElseIf _scanOption = 0 Then   ''All Nodes 
 
-                            ExportPermissions(_adEnumerationDbName, _memberFilter, _userName)
+                            ExportPermissions(_adEnumerationDbName, _reportDbName, _userName)
 
                         End If
 
@@ -401,14 +401,14 @@ ErrorHandler:
                         If _scanOption = 1 Then       '' Selected containers   
 
                             If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-                                ReportOuSecurity(_adEnumerationDbName, _memberFilter, _userName)
+                                ReportOuAuditing(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "OrganizationalUnit", "PrepareReport")
                             End If
 
                         ElseIf _scanOption = 0 Then   ''  All Nodes 
 
-                            ExportAclReport(_adEnumerationDbName, _memberFilter, _userName)
+                            ExportAclReport(_adEnumerationDbName, _reportDbName, _userName)
 
                         End If
                         If Not IsNothing(_connectAsUser) Then
@@ -444,7 +444,7 @@ HandleErrorConditions:
         ' name held in _componentName.
         If _objectType = 4 Then
             DirectoryUtilities.SavePermissionsReportHeaderInfo(_componentName, _domainName, _hostName, _reportName, _
-                _memberFilter)
+                _reportDbName)
         End If
 
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
