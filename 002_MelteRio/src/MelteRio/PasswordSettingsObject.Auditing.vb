@@ -19,7 +19,7 @@ Partial Public Class PasswordSettingsObject
     ''' from its audit list. It stops early when _stopRequested is set or a bind fails with a
     ''' critical code.
     ''' </summary>
-    Private Sub AuditPasswordSettings(ByRef strSourceFileName As String, ByRef strSourceDBName As String, ByRef strObjectDomainAdminLoginToDomain As String)
+    Private Sub AuditPasswordSettings(ByRef strEnumDbName As String, ByRef strReportDbName As String, ByRef strUserName As String)
         ' Failures do not raise. Each step that matters clears Err first and checks Err.Number
         ' afterwards.
         On Error Resume Next
@@ -49,8 +49,8 @@ Partial Public Class PasswordSettingsObject
 
         objSyncConnection = CreateObject("ADODB.Connection")
 
-        ' This connection opens the report database (strSourceDBName). The inventory comes from
-        ' strSourceFileName instead.
+        ' This connection opens the report database (strReportDbName). The inventory comes from
+        ' strEnumDbName instead.
         objSecurityDescriptorsCollection = CreateObject("ADODB.Connection")
         arrDACLTrustee = New List(Of AccessControlEntry)
         dicSIDInfo = New Dictionary(Of String, UserRightsEntry)
@@ -58,7 +58,7 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objSecurityDescriptorsCollection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strSourceDBName)
+        objSecurityDescriptorsCollection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbName)
         If (CBool(objSecurityDescriptorsCollection.state)) Then
             objADsPath = CreateObject("ADODB.Recordset")
             ' The where clause matches no rows. It opens the report table empty so that AddNew can
@@ -68,7 +68,7 @@ Partial Public Class PasswordSettingsObject
             ' AddNew and Update require.
             objADsPath.Open(strObjectFullyQualifiedDomainName, objSecurityDescriptorsCollection, 2, 3)
             If (CBool(objADsPath.state)) Then
-                objSyncConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strSourceFileName)
+                objSyncConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbName)
                 If CBool(objSyncConnection.state) Then
                     objSyncCommand = CreateObject("ADODB.Recordset")
                     ' Cursor type 0 is forward-only and lock type 1 is read-only, which is enough
@@ -86,7 +86,7 @@ Partial Public Class PasswordSettingsObject
                             ' Clearing here stops an error from an earlier record being taken as
                             ' this record's error.
                             Err.Clear()
-                            If DirectoryUtilities.ADsOpenObject(strADsPath, strObjectDomainAdminLoginToDomain, _password, objADsObj, objRetInfo) Then
+                            If DirectoryUtilities.ADsOpenObject(strADsPath, strUserName, _password, objADsObj, objRetInfo) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objSyncCommand("Name").Value)
                                 Err.Clear()
 

@@ -9,7 +9,7 @@ Partial Public Class PasswordSettingsObject
     ''' owner and system ACL, and adds one row to _tableName for each entry ProcessAce yields. Rows
     ''' for all containers go into the single recordset rsOU1.
     ''' </summary>
-    Private Sub CollectAuditPermissions(ByRef strOUName As String, ByRef strHostName As String, ByRef strPasswordSettingsObjectReportType As String)
+    Private Sub CollectAuditPermissions(ByRef strEnumDbName As String, ByRef strReportDbName As String, ByRef strUserName As String)
         ' Every failure falls through to the next statement, so the Err.Number checks further down
         ' are only meaningful because Err.Clear runs right before the calls they guard.
         On Error Resume Next
@@ -33,15 +33,15 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If DirectoryUtilities.OpenConnection(oConnection1, strHostName) Then
+        If DirectoryUtilities.OpenConnection(oConnection1, strReportDbName) Then
             'Open the temp recordset with the required columns only.
             strSQL = "Select * from " & _tableName & " where 1=2"
             If DirectoryUtilities.OpenRecordSet(rsOU1, strSQL, oConnection1, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer) Then
-                If Not IsNothing(_computerNames) Then
-                    ' _computerNames and _containerEnumLevel are read with the same index, so both
+                If Not IsNothing(_containerDnList) Then
+                    ' _containerDnList and _containerEnumLevel are read with the same index, so both
                     ' arrays must have at least as many elements.
-                    For i = 0 To UBound(_computerNames)
-                        strQuery = "LDAP://" & _hostName & "/" & _computerNames(i)
+                    For i = 0 To UBound(_containerDnList)
+                        strQuery = "LDAP://" & _hostName & "/" & _containerDnList(i)
                         iScope = _containerEnumLevel(i)
                         ' A configured level of 0 is passed on as 1.
                         If iScope = 0 Then
@@ -75,7 +75,7 @@ Partial Public Class PasswordSettingsObject
                                     Err.Clear()
 
                                     'If we can bind the object successfully.
-                                    If DirectoryUtilities.ADsOpenObject(strQuery, strPasswordSettingsObjectReportType, _password, oNetworkComputer, vEnumerationResults) Then
+                                    If DirectoryUtilities.ADsOpenObject(strQuery, strUserName, _password, oNetworkComputer, vEnumerationResults) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & oNetworkComputer.name)
 

@@ -20,13 +20,13 @@ Partial Public Class PasswordSettingsObject
 
     '**************************************************************************
     '*
-    '* NAME: GetComputerSecurityPermissions
+    '* NAME: CollectContainerSecurity
     '* This sub routine generates a report on the defined Password Settings.
     '*        These are stored in the msDS-PasswordSettings objects.
     '*
-    '* INPUT:    strDomain - Name of domain
-    '*           strHost - Name of AD host
-    '*           txtUser - Credentials to log on and read AD
+    '* INPUT:    strEnumDbName - AD enumeration database (not read)
+    '*           strReportDbName - report database
+    '*           strUserName - Credentials to log on and read AD
     '*
     '* OUTPUT:   None
     '*
@@ -36,7 +36,7 @@ Partial Public Class PasswordSettingsObject
     '*
     '****************************************************************************
 
-    Private Sub GetComputerSecurityPermissions(ByRef strDomain As String, ByRef strHost As String, ByRef txtUser As String)
+    Private Sub CollectContainerSecurity(ByRef strEnumDbName As String, ByRef strReportDbName As String, ByRef strUserName As String)
         ' With On Error Resume Next every failing statement falls through. Each Err.Number test
         ' below is only meaningful because Err.Clear runs just before the call it checks.
         On Error Resume Next
@@ -86,7 +86,7 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If (Not DirectoryUtilities.OpenConnection(objGeneralAdoConnection, strHost)) Then
+        If (Not DirectoryUtilities.OpenConnection(objGeneralAdoConnection, strReportDbName)) Then
 
             GoTo CleanupAndExit
 
@@ -102,10 +102,10 @@ Partial Public Class PasswordSettingsObject
 
         End If
 
-        If IsNothing(_computerNames) = False Then
-            ' _computerNames and _containerEnumLevel are parallel arrays read with the same index.
-            For index As Short = 0 To UBound(_computerNames)
-                strPath = "LDAP://" & _hostName & "/" & DirectoryUtilities.GetValidDNSegment(_computerNames(index))
+        If IsNothing(_containerDnList) = False Then
+            ' _containerDnList and _containerEnumLevel are parallel arrays read with the same index.
+            For index As Short = 0 To UBound(_containerDnList)
+                strPath = "LDAP://" & _hostName & "/" & DirectoryUtilities.GetValidDNSegment(_containerDnList(index))
                 iScope = _containerEnumLevel(index)
                 ' A level of 0 is never passed on; it is raised to 1.
                 If (iScope = 0) Then
@@ -138,7 +138,7 @@ Partial Public Class PasswordSettingsObject
                             strPath = "LDAP://" & _hostName & "/" & objectCN
 
                             Err.Clear()
-                            If (DirectoryUtilities.ADsOpenObject(strPath, txtUser, _password, objectEntryPasswordSettingsObjects, arrDisplayAttribute) = True) Then
+                            If (DirectoryUtilities.ADsOpenObject(strPath, strUserName, _password, objectEntryPasswordSettingsObjects, arrDisplayAttribute) = True) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objectEntryPasswordSettingsObjects.name)
 
                                 '

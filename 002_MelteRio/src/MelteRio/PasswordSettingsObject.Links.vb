@@ -6,7 +6,7 @@ Partial Public Class PasswordSettingsObject
     ''' row with empty linked columns when the applies-to list cannot be read. Errors never stop the
     ''' method; each step clears Err first so that Err.Number reflects only that step.
     ''' </summary>
-    Private Sub ProcessPasswordSettings(ByRef enumConnectionString As String, ByRef reportConnectionString As String, ByRef userName As String)
+    Private Sub CollectLinks(ByRef enumConnectionString As String, ByRef reportConnectionString As String, ByRef userName As String)
         On Error Resume Next
 
         Dim index As Integer
@@ -98,7 +98,7 @@ Partial Public Class PasswordSettingsObject
                                         linkedObjectName = String.Empty
                                         linkedPath = String.Empty
 
-                                        ldapPrefix = "LDAP://" & _ldapRoot & "/"
+                                        ldapPrefix = "LDAP://" & _targetHostName & "/"
 
                                         ' Each applies-to entry is joined to the LDAP root to form
                                         ' a path that can be bound.
@@ -247,7 +247,7 @@ Partial Public Class PasswordSettingsObject
         Dim objADInfo As Object = CreateObject("EVRENO60Support.ADInfo")
         objADInfo.ErrorLogFileName = _errorLogFile
 
-        Call objADInfo.GetADPasswordSettingsObjectInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _objectFilter, cancelDialogHwnd, reportNameHwnd, reportItemHwnd, cancelButtonHwnd)
+        Call objADInfo.GetADPasswordSettingsObjectInfo(_hostName, _domainName, _connectAsUser, _password, _reportName, _className, _reportDbName, cancelDialogHwnd, reportNameHwnd, reportItemHwnd, cancelButtonHwnd)
 
 ClearAndExit:
 
@@ -306,7 +306,7 @@ ErrorHandler:
         GoTo ClearAndExit
     End Function
     ''' <summary>
-    ''' Only sets the flag; the loop in ProcessPasswordSettings checks it before each enumerated
+    ''' Only sets the flag; the loop in CollectLinks checks it before each enumerated
     ''' row.
     ''' </summary>
     Private Sub StopProcessing() Handles objProcessingDlg.onReportCollectionCanceled

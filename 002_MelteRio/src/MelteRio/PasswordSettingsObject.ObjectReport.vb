@@ -1,7 +1,7 @@
 Namespace MelteRio
 Partial Public Class PasswordSettingsObject
 
-    Private Sub PasswordSettingsObjectReport2(ByRef sConnectionString As String, ByRef sHostName As String, ByRef sUserName As String)
+    Private Sub CollectObjectReport(ByRef sEnumDbName As String, ByRef sReportDbName As String, ByRef sUserName As String)
 
         ' Any failing statement is skipped and execution continues, so each read below is preceded
         ' by Err.Clear and guarded by a preset default or an Err.Number check.
@@ -55,7 +55,7 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting " & "'" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If ActiveDirectory.AdHelper.OpenConnection(conAD, sHostName) = True Then 'Open ADO connection
+        If ActiveDirectory.AdHelper.OpenConnection(conAD, sReportDbName) = True Then 'Open ADO connection
 
             ' This condition never matches, so the recordset opens empty and only supplies the
             ' table schema for AddNew.
@@ -63,7 +63,7 @@ Partial Public Class PasswordSettingsObject
 
             If ActiveDirectory.AdHelper.OpenRecordSet(rsCommon, sType, conAD, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
 
-                If ActiveDirectory.AdHelper.OpenConnection(conTableCon, sConnectionString) = True Then 'Open ADO connection
+                If ActiveDirectory.AdHelper.OpenConnection(conTableCon, sEnumDbName) = True Then 'Open ADO connection
 
                     'Get all the password settings objects from the table that enumerated them
                     If ActiveDirectory.AdHelper.OpenRecordSet(rsTable, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), conTableCon, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then

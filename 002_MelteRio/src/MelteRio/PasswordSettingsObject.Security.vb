@@ -3,7 +3,7 @@ Imports ActiveDirectory
 Namespace MelteRio
 Partial Public Class PasswordSettingsObject
 
-    Private Sub CollectPasswordSettings(ByRef argConnectionString1 As String, ByRef argConnectionString2 As String, ByRef argPassword As String)
+    Private Sub CollectSecurityReport(ByRef argEnumDbPath As String, ByRef argReportDbPath As String, ByRef argUserName As String)
         ' With On Error Resume Next every failing statement is skipped, so Err.Number checks are
         ' the only error detection and Err.Clear must come before each checked call.
         On Error Resume Next
@@ -34,7 +34,7 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        rsPSOBjects.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & argConnectionString2)
+        rsPSOBjects.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & argReportDbPath)
         If rsPSOBjects.state Then 'storage file is opened
             rsDataFound = CreateObject("ADODB.Recordset")
             ' The condition 1=2 matches no rows: this opens an empty recordset carrying the report
@@ -42,7 +42,7 @@ Partial Public Class PasswordSettingsObject
             strObject = "Select * from " & _tableName & " where 1=2"
             rsDataFound.Open(strObject, rsPSOBjects, 2, 3)
             If rsDataFound.state Then
-                cnReport.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & argConnectionString1)
+                cnReport.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & argEnumDbPath)
                 If cnReport.state Then
                     rsRecordset = CreateObject("ADODB.Recordset")
                     ' Forward-only, read-only scan of the enumerated objects for this host and
@@ -62,7 +62,7 @@ Partial Public Class PasswordSettingsObject
 
                             Err.Clear()
 
-                            If DirectoryUtilities.ADsOpenObject(value, argPassword, _password, objQOD, ole) Then
+                            If DirectoryUtilities.ADsOpenObject(value, argUserName, _password, objQOD, ole) Then
                                 'get SD property of the object
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rsRecordset("Name").Value)
                                 Err.Clear()

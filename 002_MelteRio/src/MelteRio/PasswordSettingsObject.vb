@@ -15,7 +15,7 @@ Partial Public Class PasswordSettingsObject
 	''' more.
 	''' </summary>
 	Private Const GeneralReportId As String = "PasswordSettingsObjectReport1"
-	Private Const ReportId As String = "PasswordSettingsObjectReport2"
+	Private Const PasswordSettingsReportId As String = "PasswordSettingsObjectReport2"
 	Private Const LockoutReportId As String = "PasswordSettingsObjectReport3"
 	Private Const LinksReportId As String = "PasswordSettingsReport4"
 	Private Const ObjectReportId As String = "PasswordSettingsObjectReport5"
@@ -32,7 +32,7 @@ Partial Public Class PasswordSettingsObject
 	Private _className As String
 	Private _reportName As String
 	Private _adEnumerationDbName As String
-	Private _objectFilter As String
+	Private _reportDbName As String
 	Private _reportColumnName As String
 	Private _windowHandle As Integer
 	Private _bindUserName As String
@@ -41,7 +41,7 @@ Partial Public Class PasswordSettingsObject
 	Private _permissionsReportType As Short
 	Private _scanOption As Short
 	
-	Private _computerNames As Object
+	Private _containerDnList As Object
 	Private _includeChildContainers As Object
 	Private _containerEnumLevel As Object
 	Private _errorSource As String
@@ -50,7 +50,7 @@ Partial Public Class PasswordSettingsObject
 	Private _tableName As String
 	Private _quickReportId As String
 	Private _isQuickReport As Boolean
-	Private _ldapRoot As String
+	Private _targetHostName As String
 	Private _appInstallFolder As String
 	
 	''' <summary>
@@ -60,7 +60,7 @@ Partial Public Class PasswordSettingsObject
 	Public WriteOnly Property TargetHostName() As String
 		Set(ByVal Value As String)
 			
-			_ldapRoot = Value
+			_targetHostName = Value
 			
 		End Set
 	End Property
@@ -164,11 +164,11 @@ Partial Public Class PasswordSettingsObject
 		_adEnumerationDbName = strADEnumerationDBName
 		' The report database name doubles as the object filter and, on this path, as the error
 		' status source. The permissions path takes its error source from a separate argument.
-		_objectFilter = strReportDBName
+		_reportDbName = strReportDBName
 		_windowHandle = lngWndHandle
 		_stopRequested = False
 		_collectionFailed = False
-		_errorSource = _objectFilter
+		_errorSource = _reportDbName
 		_objectType = iReportType
 		_tableName = strReportTableName
 
@@ -214,7 +214,7 @@ Err_Handler:
 		_className = CStr(varClassName)
 		_reportName = strReportID
 		_adEnumerationDbName = strADEnumerationDBName
-		_objectFilter = strReportDBName
+		_reportDbName = strReportDBName
 		_windowHandle = lngWndHandle
 		_stopRequested = False
 		_collectionFailed = False
@@ -231,7 +231,7 @@ Err_Handler:
 			_bindUserName = DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)
 		End If
 		
-		_computerNames = varContainerDNList
+		_containerDnList = varContainerDNList
 		_includeChildContainers = varIncludeChildContainers
 		_containerEnumLevel = varContainerEnumLevel
 		
@@ -312,22 +312,22 @@ Err_Renamed:
 				
 				Select Case _reportName
 					Case GeneralReportId
-						GetPSOGeneral(_adEnumerationDbName, _objectFilter, _bindUserName)
-					Case ReportId
-						WritePasswordPolicies(_adEnumerationDbName, _objectFilter, _bindUserName)
+						GetPSOGeneral(_adEnumerationDbName, _reportDbName, _bindUserName)
+					Case PasswordSettingsReportId
+						WritePasswordPolicies(_adEnumerationDbName, _reportDbName, _bindUserName)
 					Case LockoutReportId
-						GetLockoutPolicy(_adEnumerationDbName, _objectFilter, _bindUserName)
+						GetLockoutPolicy(_adEnumerationDbName, _reportDbName, _bindUserName)
 					Case LinksReportId
-						ProcessPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
+						CollectLinks(_adEnumerationDbName, _reportDbName, _bindUserName)
 					Case ObjectReportId
-						PasswordSettingsObjectReport2(_adEnumerationDbName, _objectFilter, _bindUserName)
+						CollectObjectReport(_adEnumerationDbName, _reportDbName, _bindUserName)
 					Case SecurityReportId
 						' The test is for Nothing only, so an empty user name still attempts a
 						' session. The session is removed only if it was actually established.
 						If Not IsNothing(_connectAsUser) Then
 							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
-						CollectPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
+						CollectSecurityReport(_adEnumerationDbName, _reportDbName, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
 							If blnSessionEstablished Then
 								DirectoryUtilities.RemoveSession(_hostName)
@@ -337,14 +337,14 @@ Err_Renamed:
 						If Not IsNothing(_connectAsUser) Then
 							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
-						AuditPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
+						AuditPasswordSettings(_adEnumerationDbName, _reportDbName, _bindUserName)
 						If Not IsNothing(_connectAsUser) Then
 							If blnSessionEstablished Then
 								DirectoryUtilities.RemoveSession(_hostName)
 							End If
 						End If
 					Case DeletedObjectsReportId
-						LoadPasswordSettingsInfo(_objectFilter, _bindUserName)
+						LoadPasswordSettingsInfo(_reportDbName, _bindUserName)
 				End Select
 			Else
 				Select Case _permissionsReportType
@@ -355,13 +355,13 @@ Err_Renamed:
 						If _scanOption = 1 Then
 							' All three container arguments must be present. Otherwise only a log
 							' entry is written and nothing is collected.
-							If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-								GetComputerSecurityPermissions(_adEnumerationDbName, _objectFilter, _bindUserName)
+							If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+								CollectContainerSecurity(_adEnumerationDbName, _reportDbName, _bindUserName)
 							Else
 								DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ComponentClassName, "PrepareReport")
 							End If
 						ElseIf _scanOption = 0 Then
-							CollectPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
+							CollectSecurityReport(_adEnumerationDbName, _reportDbName, _bindUserName)
 						End If
 						If Not IsNothing(_connectAsUser) Then
 							If blnSessionEstablished Then
@@ -373,13 +373,13 @@ Err_Renamed:
 							blnSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
 						End If
 						If _scanOption = 1 Then
-							If Not IsNothing(_computerNames) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-								CollectAuditPermissions(_adEnumerationDbName, _objectFilter, _bindUserName)
+							If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
+								CollectAuditPermissions(_adEnumerationDbName, _reportDbName, _bindUserName)
 							Else
 								DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ComponentClassName, "PrepareReport")
 							End If
 						ElseIf _scanOption = 0 Then
-							AuditPasswordSettings(_adEnumerationDbName, _objectFilter, _bindUserName)
+							AuditPasswordSettings(_adEnumerationDbName, _reportDbName, _bindUserName)
 						End If
 						If Not IsNothing(_connectAsUser) Then
 							If blnSessionEstablished Then
@@ -412,7 +412,7 @@ Err_Renamed:
 		If _objectType = 4 Then
 			' The header info is written only for permissions reports, using the error source as
 			' its target.
-			Call DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _objectFilter)
+			Call DirectoryUtilities.SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, _reportDbName)
 		End If
 		
 		' The wait cursor is restored on exit. The default cursor was set only while collecting.
@@ -551,7 +551,7 @@ Err_Handler:
             End If
 
             ' This count uses the TargetHostName value, not HostName, as the host key.
-            lngRecordCount = DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & DirectoryUtilities.Quotes(_ldapRoot) & " and [ClassName] = " & DirectoryUtilities.Quotes(_className))
+            lngRecordCount = DirectoryUtilities.GetRecordCount("tblADEnum", _adEnumerationDbName, "[HostName] = " & DirectoryUtilities.Quotes(_targetHostName) & " and [ClassName] = " & DirectoryUtilities.Quotes(_className))
 
             If lngRecordCount = 0 Then
                 EnumerateQuickReport = False
@@ -576,7 +576,7 @@ Err_Handler:
 				GetReportTitle = "PasswordSettingsObject-General"
 			Case LockoutReportId
 				GetReportTitle = "PasswordSettingsObject-Lockout Settings"
-			Case ReportId
+			Case PasswordSettingsReportId
 				GetReportTitle = "PasswordSettingsObject-Password Settings"
 			Case LinksReportId
 				GetReportTitle = "PasswordSettingsObject-Links"
