@@ -13,7 +13,7 @@ Partial Public Class Group
 
 #Region "Functions"
 
-    Private Sub Collect_GroupInAd(ByRef sDatabaseName As String, ByRef sReportDbPath As String, ByRef sUserName As String)
+    Private Sub CollectEnumeratedGroupAuditing(ByRef sDatabaseName As String, ByRef sReportDbPath As String, ByRef sUserName As String)
 
         On Error Resume Next
         Dim Ace As Object, colAccessControlList As Object, objSD As Object

@@ -7,7 +7,7 @@ Partial Public Class Group
     ''' Writes one report row per entry that DescribeAce produces from each group's SystemAcl, for
     ''' every container in _containerDnList. A group that cannot be bound or read adds no rows.
     ''' </summary>
-    Private Sub CollectGroupAudit(ByRef pTargetHostName As String, ByRef pDCToSearch As String, ByRef pBaseDNForSearch As String)
+    Private Sub CollectGroupAudit(ByRef pEnumDbName As String, ByRef pReportDbName As String, ByRef pUserName As String)
 
         ' Every failing statement falls through to the next one, so each call whose outcome
         ' matters is preceded by Err.Clear and followed by an Err.Number check.
@@ -53,7 +53,7 @@ Partial Public Class Group
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If DirectoryUtilities.OpenConnection(adoConnection, pDCToSearch) Then
+        If DirectoryUtilities.OpenConnection(adoConnection, pReportDbName) Then
 
             ' The filter 1=2 matches no rows, so this opens an empty updatable recordset that is
             ' used only for AddNew.
@@ -339,7 +339,7 @@ Partial Public Class Group
     ''' Hands group collection to a late-bound COM component and passes it the window handles of the
     ''' progress dialog and its cancel button.
     ''' </summary>
-    Private Sub RetrieveGroupInfo(ByVal ActiveObjectName As String, ByVal HostName As String)
+    Private Sub RetrieveGroupInfo(ByVal strReportDbName As String, ByVal strUserName As String)
         ' Any error, including a failed CreateObject when the ProgID is not registered, is logged
         ' and then the component reference is released.
         On Error GoTo TreatControlError

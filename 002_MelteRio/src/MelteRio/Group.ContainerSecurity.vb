@@ -6,7 +6,7 @@ Partial Public Class Group
 #Region "Private class variables"
 #End Region
 
-    Private Sub CollectGroupPermissions(ByRef reportOptions As String, ByRef connectionString As String, ByRef _
+    Private Sub CollectGroupPermissions(ByRef enumDbPath As String, ByRef reportDbPath As String, ByRef _
             bindUserName As String)
         ' Any failing statement is skipped rather than thrown. Err.Clear runs before each checked
         ' call so that Err.Number reflects only that call.
@@ -46,7 +46,7 @@ Partial Public Class Group
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _
             _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
-        If DirectoryUtilities.OpenConnection(connection, connectionString) Then
+        If DirectoryUtilities.OpenConnection(connection, reportDbPath) Then
             ' The condition 1=2 matches no rows. This opens an empty, updatable recordset with the
             ' table's columns, used only for AddNew.
             sqlQuery = "Select * from " & _tableName & " where 1=2"

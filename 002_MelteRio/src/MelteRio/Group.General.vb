@@ -6,7 +6,7 @@ Namespace MelteRio
         '------------------------------------------------------------
         Private Sub CollectGroupProperties(ByRef sADEnumDataFile As String,
                                            ByRef sReportDataFile As String,
-                                           ByRef ADsDomain As String)
+                                           ByRef sUserName As String)
 
             ' With Resume Next, a failing statement is skipped and execution continues, so each
             ' Err.Clear below makes the next Err.Number test reflect only the read just before it.
@@ -78,7 +78,7 @@ Namespace MelteRio
 
                                 Err.Clear()
 
-                                If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, ADsDomain, _password, objADsObject, PropArrByte) Then
+                                If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objADsObject, PropArrByte) Then
                                     objProcessingDlg.SetReportItemDescription("Processing: " & rsADsRecordset("Name").Value)
 
                                     Err.Clear()

@@ -8,7 +8,7 @@ Partial Public Class Group
 
 	Private _reportOptionArray As Object
 
-	Private Sub CollectGroupInsight(ByRef strDatabaseName As String, ByRef strServerName As String)
+	Private Sub CollectGroupInsight(ByRef strDatabaseName As String, ByRef strUserName As String)
 
 		' A failing statement is skipped and execution continues, so one bad item does not stop
 		' the remaining items. A failing row is logged.

@@ -3,7 +3,7 @@ Imports MelteRio.a
 Namespace MelteRio
 Partial Public Class Group
 
-    Private Sub CollectDirectoryObjects(ByRef strSourceMDBPath As String, _
+    Private Sub CollectManagedBy(ByRef strSourceMDBPath As String, _
                                     ByRef strEvrenoDatabasePath As String, _
                                     ByRef strNTLogin As String)
         ' Every failing statement falls through to the next one, so each attribute read below is

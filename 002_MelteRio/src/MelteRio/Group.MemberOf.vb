@@ -8,7 +8,7 @@ Partial Public Class Group
     ''' the target host and class. A group whose memberOf cannot be read still gets a single row
     ''' with empty membership columns. Stops early on cancel or on a critical bind error.
     ''' </summary>
-    Private Sub CollectGroupMemberships(ByRef LocalHostPedigreeConstr As String, ByRef RepordDomainPedigreeConstr As String, ByRef DocName As String, ByRef BindPedigreeAuthConstr As String)
+    Private Sub CollectGroupMemberships(ByRef enumDbName As String, ByRef objectEnumDbName As String, ByRef reportDbName As String, ByRef bindUserName As String)
 
         ' Every failure falls through to the next statement. Err is cleared before each call whose
         ' outcome is checked, so Err.Number reflects only that call.
@@ -48,7 +48,7 @@ Partial Public Class Group
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        adoRepordDomainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & DocName)
+        adoRepordDomainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & reportDbName)
 
         If adoRepordDomainConnection.state Then
 
@@ -60,7 +60,7 @@ Partial Public Class Group
             objReportRecordset.Open(CreateRepordDomainRecordset, adoRepordDomainConnection, 0, 2)
             If objReportRecordset.state Then
 
-                adoLocalHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & LocalHostPedigreeConstr)
+                adoLocalHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbName)
 
                 If adoLocalHostConnection.state Then
 
@@ -82,7 +82,7 @@ Partial Public Class Group
                             ' On failure the helper leaves the error code in CurrentComputer(0)
                             ' and the description in CurrentComputer(1); the Else branch relies on
                             ' this.
-                            If AdHelper.ADsOpenObject(adsPath, BindPedigreeAuthConstr, _password, GroupsCollection, CurrentComputer) Then
+                            If AdHelper.ADsOpenObject(adsPath, bindUserName, _password, GroupsCollection, CurrentComputer) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & GroupRecordSet("Name").Value)
                                 Err.Clear()
                                 ' Loads all five attributes into the property cache in one
@@ -153,9 +153,9 @@ Partial Public Class Group
                                         GroupMemberOfDN = Member
                                         ' The Member Of column receives this display name rather
                                         ' than the raw DN.
-                                        CurrentGroupHostCn = AdHelper.GetDisplayNameofDN(_targetHost, BindPedigreeAuthConstr, _password, GroupMemberOfDN)
+                                        CurrentGroupHostCn = AdHelper.GetDisplayNameofDN(_targetHost, bindUserName, _password, GroupMemberOfDN)
 
-                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, BindPedigreeAuthConstr, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, CurrentComputer, "", "", "")
+                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, bindUserName, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, CurrentComputer, "", "", "")
                                         ' Lookup errors arrive in CurrentComputer, not Err. It is
                                         ' cleared after logging so a stale error is not seen
                                         ' later.

@@ -7,7 +7,7 @@ Imports ActiveDirectory
 Namespace MelteRio
 Partial Public Class Group
 
-    Private Sub GetGroupMembers(ByRef sConnStrYukon As String, ByRef sConnectionString As String, ByRef sDomain As String)
+    Private Sub GetGroupMembers(ByRef sEnumDbPath As String, ByRef sReportDbPath As String, ByRef sUserName As String)
         ' With Resume Next every failing statement is skipped, so each read below clears Err first
         ' and sets its target to empty first; a failed read leaves the empty value.
         On Error Resume Next
@@ -17,7 +17,7 @@ Partial Public Class Group
         Dim objADORecordSet As Object
         Dim objADOfile As Object
         Dim sADsNTPath As String
-        Dim sADSPathYukon As String
+        Dim sSearchBasePath As String
         Dim baObjectGUID() As Byte
         Dim baObjectSID() As Byte
         Dim sCName As String
@@ -33,7 +33,7 @@ Partial Public Class Group
         objADOfile = Nothing
         objADORecordSet = Nothing
 
-        sADSPathYukon = DirectoryUtilities.PrepareAdsPath(_targetHost, sDomain, _password, "defaultNamingContext", String.Empty, DirectoryConstants.MonikerType2.MonikerTypeLDAP, nsObjectADs)
+        sSearchBasePath = DirectoryUtilities.PrepareAdsPath(_targetHost, sUserName, _password, "defaultNamingContext", String.Empty, DirectoryConstants.MonikerType2.MonikerTypeLDAP, nsObjectADs)
 
         If Not IsNothing(nsObjectADs) Then
             DirectoryUtilities.WriteToLog(nsObjectADs(0), nsObjectADs(1), "Group", "GetGroupMembers-PrepareAdsPath")
@@ -49,7 +49,7 @@ Partial Public Class Group
         objProcessingDlg.EnableCancelButton(True)
 
         'Open connection to the CSV for reading
-        objADOfile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sConnectionString)
+        objADOfile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDbPath)
 
         If objADOfile.state Then
             objADORecordSet = CreateObject("ADODB.Recordset")
@@ -62,7 +62,7 @@ Partial Public Class Group
             If objADORecordSet.state Then
 
                 ' open connection
-                objADOConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sConnStrYukon)
+                objADOConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDbPath)
                 If objADOConn.state Then
 
                     'create recordset
@@ -84,7 +84,7 @@ Partial Public Class Group
                             ' Cleared so that Err reflects only this group's bind.
                             Err.Clear()
 
-                            If DirectoryUtilities.ADsOpenObject(sADsNTPath, sDomain, _password, objADGroup, nsObjectADs) Then
+                            If DirectoryUtilities.ADsOpenObject(sADsNTPath, sUserName, _password, objADGroup, nsObjectADs) Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objADMembersADOCompatible("Name").Value)
 
@@ -137,7 +137,7 @@ Partial Public Class Group
                                 ' A new list for each group, cleared afterwards, so names from one
                                 ' group never carry into the next.
                                 _groupDistinguishedNames = New List(Of String)
-                                EnumerateGroupMembers(sCN, sCName, sDN, sGUIDString, sSIDString, sCN, sDN, 0, sADSPathYukon)
+                                EnumerateGroupMembers(sCN, sCName, sDN, sGUIDString, sSIDString, sCN, sDN, 0, sSearchBasePath)
                                 _groupDistinguishedNames.Clear()
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objADMembersADOCompatible("Name").Value)
 
@@ -211,7 +211,7 @@ DisplayError:
     ''' Returns True only when the bind and every read succeed. On failure sClass keeps "unknown"
     ''' and nPrimaryGroupToken keeps 0.
     ''' </summary>
-    Private Function GetObjectAttributes(ByVal sADsPath As String, ByVal sDomain As String, ByVal sUserName As String, ByRef sCN As String, ByRef sClass As String, ByRef nPrimaryGroupToken As Integer, ByRef nsADs As Object) As Boolean
+    Private Function GetObjectAttributes(ByVal sADsPath As String, ByVal sUserName As String, ByVal sPassword As String, ByRef sCN As String, ByRef sClass As String, ByRef nPrimaryGroupToken As Integer, ByRef nsADs As Object) As Boolean
         Dim bReturn As Boolean
         Dim objADS As Object
 
@@ -219,7 +219,7 @@ DisplayError:
 
         sClass = "unknown" ' initialization
         nPrimaryGroupToken = 0 ' initialization        
-        If DirectoryUtilities.ADsOpenObject(sADsPath, sDomain, sUserName, objADS, nsADs) Then
+        If DirectoryUtilities.ADsOpenObject(sADsPath, sUserName, sPassword, objADS, nsADs) Then
             sClass = LCase(objADS.Class)
 
             sCN = String.Empty
@@ -251,7 +251,7 @@ LocalError:
     ''' Returns True with nMembersHandler set to the member list. Any error returns False and fills
     ''' narrError; this includes GetEx on a group that has no members.
     ''' </summary>
-    Private Function ReadMemberAttribute(ByVal sADsPath As String, ByVal sDomain As String, ByVal sUserName As String, ByRef nMembersHandler As Object, ByRef narrError As Object) As Boolean
+    Private Function ReadMemberAttribute(ByVal sADsPath As String, ByVal sUserName As String, ByVal sPassword As String, ByRef nMembersHandler As Object, ByRef narrError As Object) As Boolean
 
         Dim nsADs As Object
         Dim bReturn As Boolean
@@ -265,7 +265,7 @@ LocalError:
         If Not DirectoryUtilities.ISEmpty(sADsPath) Then
 
             ' bind to DC
-            If DirectoryUtilities.ADsOpenObject(sADsPath, sDomain, sUserName, nsADs, narrError) Then
+            If DirectoryUtilities.ADsOpenObject(sADsPath, sUserName, sPassword, nsADs, narrError) Then
 
                 Err.Clear()
                 nsADs.GetInfoEx(New Object() {"member"}, 0)

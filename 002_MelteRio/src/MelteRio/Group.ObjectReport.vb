@@ -5,10 +5,10 @@ Partial Public Class Group
 
     ''' <summary>
     ''' Reads the tblADEnum rows for _targetHost and _className from the strReportSrcCon database,
-    ''' binds each adspath with strHostName and _password, and appends one row per object to
+    ''' binds each adspath with strUserName and _password, and appends one row per object to
     ''' _tableName in the strReportDscCon database.
     ''' </summary>
-    Private Sub CollectGroupObjects(ByRef strReportSrcCon As String, ByRef strReportDscCon As String, ByRef strHostName As String)
+    Private Sub CollectGroupObjects(ByRef strReportSrcCon As String, ByRef strReportDscCon As String, ByRef strUserName As String)
         ' Every failing statement is skipped, so each property read below is preceded by Err.Clear
         ' to make Err.Number reflect only that read.
         On Error Resume Next 
@@ -85,7 +85,7 @@ Partial Public Class Group
 
                             Err.Clear()
                             ' Bind to Object
-                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strHostName, _password, adsG, objTmpProp)) Then
+                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strUserName, _password, adsG, objTmpProp)) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & adsPM("Name").Value)
 
                                 Err.Clear()

@@ -355,7 +355,7 @@ Err_Label:
                     Case "GroupReport3"
                         CollectGroupMemberships(_adEnumerationDbName, _adObjectEnumerationDbName, DatabaseFilePath, _userName2)
                     Case "GroupReport4"
-                        CollectDirectoryObjects(_adEnumerationDbName, DatabaseFilePath, _userName2)
+                        CollectManagedBy(_adEnumerationDbName, DatabaseFilePath, _userName2)
 
                     Case "GroupReport5"
                         CollectGroupObjects(_adEnumerationDbName, DatabaseFilePath, _userName2)
@@ -389,7 +389,7 @@ Err_Label:
 
                         End If
 
-                        Call Collect_GroupInAd(_adEnumerationDbName, DatabaseFilePath, _userName2)
+                        Call CollectEnumeratedGroupAuditing(_adEnumerationDbName, DatabaseFilePath, _userName2)
 
                         If IsNothing(_userName) <> True Then
                             If blnIsConnected = True Then
@@ -450,7 +450,7 @@ Err_Label:
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ComponentName, "PrepareReport")
                             End If
                         ElseIf Me._scanOption = 0 Then
-                            Call Collect_GroupInAd(_adEnumerationDbName, DatabaseFilePath, _userName2)
+                            Call CollectEnumeratedGroupAuditing(_adEnumerationDbName, DatabaseFilePath, _userName2)
                         End If
 
                         If IsNothing(_userName) <> True Then
