@@ -12,7 +12,7 @@ Partial Public Class Site
     ''' Copies the SACL of every enumerated object of _className on _targetHost into _tableName, one
     ''' report row per audit entry. The user can cancel between objects.
     ''' </summary>
-    Private Sub CollectSecurityReport(ByRef strResultsPath As String, ByRef strTargetPath As String, ByRef strUserName As String)
+    Private Sub CollectAuditReport(ByRef strEnumDbPath As String, ByRef strReportDbPath As String, ByRef strUserName As String)
         ' From here on, failing statements are skipped rather than raised. Each check below relies
         ' on Err being cleared just before the call it tests.
         On Error Resume Next
@@ -52,7 +52,7 @@ Partial Public Class Site
         objProcessingDlg.EnableCancelButton(True)
 
         'Open report data
-        objADAMAdReportCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strTargetPath)
+        objADAMAdReportCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
 
         If (objADAMAdReportCon.state) Then
 
@@ -68,7 +68,7 @@ Partial Public Class Site
             If (objADAMAdReportRecordSet.state) Then
 
                 'Open enumeration data
-                objADAMAdEnumCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strResultsPath)
+                objADAMAdEnumCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
                 If (objADAMAdEnumCon.state) Then
 

@@ -5,26 +5,26 @@ Partial Public Class Site
 
 #Region "Get delegated groups and rights from Sites"
 
-    Private Sub AddSiteObjectRights(ByRef sDelServer As String, ByRef SecurityDescriptor As Object, ByRef strDomain As String, ByRef strHost As String, ByRef colSiteAccess As List(Of AccessControlEntry))
+    Private Sub AddSiteObjectRights(ByRef sTypeAce As String, ByRef objAce As Object, ByRef sInherited As String, ByRef sInheritedFrom As String, ByRef colSiteAccess As List(Of AccessControlEntry))
 
         ' Only ACEs with this object type count. The string compare is case-sensitive, so the ACE
         ' GUID must be uppercase with braces.
-        If SecurityDescriptor.ObjectType = UCase("{19195A5D-6DA0-11D0-AFD3-00C04FD930C9}") Then
+        If objAce.ObjectType = UCase("{19195A5D-6DA0-11D0-AFD3-00C04FD930C9}") Then
             ' Create and delete are tested separately, so an ACE that grants both adds two
             ' entries.
-            If (SecurityDescriptor.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
+            If (objAce.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                 Dim strRightComment As String = "Create Site Settings Objects"
-                DirectoryUtilities.AddSecurityInfoToCollection(sDelServer, strRightComment, SecurityDescriptor.Trustee, strDomain, strHost, colSiteAccess)
+                DirectoryUtilities.AddSecurityInfoToCollection(sTypeAce, strRightComment, objAce.Trustee, sInherited, sInheritedFrom, colSiteAccess)
             End If
 
-            If (SecurityDescriptor.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
+            If (objAce.AccessMask And DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD) = DirectoryConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
                 Dim strRightComment As String = "Delete Site Settings Objects"
-                DirectoryUtilities.AddSecurityInfoToCollection(sDelServer, strRightComment, SecurityDescriptor.Trustee, strDomain, strHost, colSiteAccess)
+                DirectoryUtilities.AddSecurityInfoToCollection(sTypeAce, strRightComment, objAce.Trustee, sInherited, sInheritedFrom, colSiteAccess)
             End If
         End If
     End Sub
 
-    Private Sub ExportSiteSecurity(ByRef sDelServer As String, ByRef strDBPath As String, ByRef strUserName As String)
+    Private Sub ExportSiteSecurity(ByRef strEnumDbPath As String, ByRef strDBPath As String, ByRef strUserName As String)
         'Set up references to needed objects
 
         On Error Resume Next
@@ -66,7 +66,7 @@ Partial Public Class Site
 
             If rs_info.state Then
 
-                conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sDelServer)
+                conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
                 If conn.state Then
                     'Get all site settings objects of the target host
                     rs = CreateObject("ADODB.Recordset")

@@ -4,7 +4,7 @@ Namespace MelteRio
     Partial Public Class Site
 
 #Region "Site"
-        Private Sub CollectGpoLinks(ByRef strLogFilePath As String, ByRef strOutputFilePath As String, ByRef strLdapUserName As String)
+        Private Sub CollectGpoLinks(ByRef strEnumDbPath As String, ByRef strReportDbPath As String, ByRef strLdapUserName As String)
             ' Error handling is On Error Resume Next, so a failing call never stops the method;
             ' each check of Err.Number depends on the Err.Clear placed just before the call it
             ' tests.
@@ -34,7 +34,7 @@ Namespace MelteRio
             objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
             objProcessingDlg.EnableCancelButton(True)
 
-            objSiteRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strOutputFilePath)
+            objSiteRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
             If objSiteRS.state Then
                 objSiteCMD = CreateObject("ADODB.Recordset")
                 ' The condition 1=2 matches no rows, so this opens an empty updatable recordset
@@ -43,7 +43,7 @@ Namespace MelteRio
                 objSiteCMD.Open(strFQDN, objSiteRS, 0, 2)
 
                 If objSiteCMD.state Then
-                    objSiteConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strLogFilePath)
+                    objSiteConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
                     If objSiteConnection.state Then
                         objRS = CreateObject("ADODB.Recordset")

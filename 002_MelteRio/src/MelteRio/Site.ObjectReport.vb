@@ -21,7 +21,7 @@ Partial Public Class Site
     ''' </summary>
     Private Sub CollectObjects(ByRef strEnumDBName As String, _
                                ByRef strAccessDBName As String, _
-                               ByRef strParentPath As String)
+                               ByRef strUserName As String)
         On Error Resume Next
         Dim objADOConnection As Object
         Dim objADOAccessConnection As Object
@@ -89,7 +89,7 @@ Partial Public Class Site
                             ' With Resume Next active, Err is cleared before each call so the
                             ' following Err.Number check reflects only that call.
                             Err.Clear()
-                            If AdHelper.ADsOpenObject(strADSPAth, strParentPath, Me._password, ObjADsObject, objErrInfo) Then
+                            If AdHelper.ADsOpenObject(strADSPAth, strUserName, Me._password, ObjADsObject, objErrInfo) Then
                                 Me.objProcessingDlg.SetReportItemDescription("Processing: " & objADOAccessRecordSet("Name").Value)
                                 Err.Clear()
                                 ' Loads these attributes into the property cache in one call. A

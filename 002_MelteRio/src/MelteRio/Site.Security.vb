@@ -7,16 +7,16 @@ Partial Public Class Site
     '*****************************************************************************************************
     '* Name:        CollectPermissions
     '* Inputs:
-    '*     strHostTemplateTablePath:
-    '*     strCollectionTemplateTablePath:
-    '*     strCredsUserName:
+    '*     strEnumDbPath:
+    '*     strReportDbPath:
+    '*     strUserName:
     '*
     '* Purpose: Collects exchange and replication sites
     '*
     '*****************************************************************************************************
-    Private Sub CollectPermissions(ByRef strHostTemplateTablePath As String, _
-                                     ByRef strCollectionTemplateTablePath As String, _
-                                           ByRef strCredsUserName As String)
+    Private Sub CollectPermissions(ByRef strEnumDbPath As String, _
+                                     ByRef strReportDbPath As String, _
+                                           ByRef strUserName As String)
         ' Every failing statement below is skipped rather than raised, so the Err.Clear calls
         ' before each Err.Number check decide which branch runs; moving or dropping one makes a
         ' stale error steer the next check.
@@ -54,7 +54,7 @@ Partial Public Class Site
             .EnableCancelButton(True)
         End With
         'Create connection to Access data source(collection.mdb)
-        adoCollectionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strCollectionTemplateTablePath)
+        adoCollectionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
         'If database is opened
         If adoCollectionConnection.state Then
             adoComputersTemplateTable = CreateObject("ADODB.Recordset")
@@ -66,7 +66,7 @@ Partial Public Class Site
             'If database is opened
             If adoComputersTemplateTable.state Then
                 'Open connection to Access data source(EVRENORep.mdb)
-                adoHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strHostTemplateTablePath)
+                adoHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
                 'If database is opened
                 If adoHostConnection.state Then
                     ' Collect Exchange or replication sites
@@ -86,7 +86,7 @@ Partial Public Class Site
                             strTargetLDAPPath = objLeafCn("adspath").Value
                             '
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strTargetLDAPPath, strCredsUserName, _password, rLeafCn, vReturnCode) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strTargetLDAPPath, strUserName, _password, rLeafCn, vReturnCode) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objLeafCn("Name").Value)
                                 Err.Clear()
                                 ' All three attributes are loaded into the property cache in one

@@ -31,7 +31,7 @@ Partial Public Class Site
     Private _adEnumDbName As String
     Private _reportDbName As String
     Private _windowHandle As Integer
-    Private _connectPath As String
+    Private _bindUserName As String
     Private _cancelRequested As Boolean
     Private _completed As Boolean
     Private _permissionsReportType As Short
@@ -163,9 +163,9 @@ Partial Public Class Site
             'If a UserName was entered that contains a "\" (i.e., domain\username) then don't qualify it
             'with the domain name.
             If _userNameInput.Contains("\") = False Then
-                _connectPath = _domainName & "\" & _userNameInput
+                _bindUserName = _domainName & "\" & _userNameInput
             Else
-                _connectPath = _userNameInput
+                _bindUserName = _userNameInput
             End If
         End If
 
@@ -222,9 +222,9 @@ ErrorHandler:
             'If a UserName was entered that contains a "\" (i.e., domain\username) then don't qualify it
             'with the domain name.
             If _userNameInput.Contains("\") = False Then
-                _connectPath = _domainName & "\" & _userNameInput
+                _bindUserName = _domainName & "\" & _userNameInput
             Else
-                _connectPath = _userNameInput
+                _bindUserName = _userNameInput
             End If
         End If
 
@@ -233,7 +233,7 @@ ErrorHandler:
         _containerEnumLevel = varContainerEnumLevel
         'Convert the user's name into NTDomain\UserName
         If Len(Trim(_userNameInput)) <> 0 And Len(Trim(_domainName)) <> 0 AndAlso _userNameInput.Contains("\") = False Then
-            _connectPath = _domainName & "\" & _userNameInput
+            _bindUserName = _domainName & "\" & _userNameInput
         End If
 
         'Show Processing Dialog
@@ -295,11 +295,11 @@ ErrorHandler:
 
                 Select Case _reportName
                     Case "SiteReport1"
-                        CollectSiteObjects(_adEnumDbName, _reportDbName, _connectPath)
+                        CollectSiteObjects(_adEnumDbName, _reportDbName, _bindUserName)
                     Case "SiteReport2"
-                        CollectSiteLocations(_adEnumDbName, _reportDbName, _connectPath)
+                        CollectSiteLocations(_adEnumDbName, _reportDbName, _bindUserName)
                     Case "SiteReport3"
-                        CollectObjects(_adEnumDbName, _reportDbName, _connectPath)
+                        CollectObjects(_adEnumDbName, _reportDbName, _bindUserName)
                     Case "SiteReport4"
                         ' IsNothing is False for an empty string, so an empty user name still
                         ' attempts a session. The session must be open before the collector runs
@@ -308,7 +308,7 @@ ErrorHandler:
                             blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
-                            CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
+                            CollectPermissions(_adEnumDbName, _reportDbName, _bindUserName)
                         Finally
                             If IsNothing(_userNameInput) = False Then
                                 If blnDoImpersonation = True Then
@@ -321,7 +321,7 @@ ErrorHandler:
                             blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
-                            CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
+                            CollectAuditReport(_adEnumDbName, _reportDbName, _bindUserName)
                         Finally
                             If IsNothing(_userNameInput) = False Then
                                 If blnDoImpersonation = True Then
@@ -330,13 +330,13 @@ ErrorHandler:
                             End If
                         End Try
                     Case "SiteReport6"
-                        CollectGpoLinks(_adEnumDbName, _reportDbName, _connectPath)
+                        CollectGpoLinks(_adEnumDbName, _reportDbName, _bindUserName)
                     Case "SiteReport7"
                         If IsNothing(_userNameInput) = False Then
                             blnDoImpersonation = DirectoryUtilities.EstablishSession(_targetHost, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
-                            ExportSiteSecurity(_adEnumDbName, _reportDbName, _connectPath)
+                            ExportSiteSecurity(_adEnumDbName, _reportDbName, _bindUserName)
                         Finally
                             If IsNothing(_userNameInput) = False Then
                                 If blnDoImpersonation = True Then
@@ -355,7 +355,7 @@ ErrorHandler:
                             blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
-                            CollectPermissions(_adEnumDbName, _reportDbName, _connectPath)
+                            CollectPermissions(_adEnumDbName, _reportDbName, _bindUserName)
                         Finally
                             If IsNothing(_userNameInput) = False Then
                                 If blnDoImpersonation = True Then
@@ -368,7 +368,7 @@ ErrorHandler:
                             blnDoImpersonation = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _userNameInput)), Trim(_password))
                         End If
                         Try
-                            CollectSecurityReport(_adEnumDbName, _reportDbName, _connectPath)
+                            CollectAuditReport(_adEnumDbName, _reportDbName, _bindUserName)
                         Finally
                             If IsNothing(_userNameInput) = False Then
                                 If blnDoImpersonation = True Then
@@ -435,7 +435,7 @@ ErrorHandler:
             objADInfo = CreateObject("EVRENO60Support.ADInfo")
             objADInfo.ErrorLogFileName = _errorLogPath
             'COMCOMPATIBLE
-            objADInfo.EnumObjects(_targetHost, _connectPath, _password, _adEnumDbName, _reportName, _className, "LDAP://" & _targetHost & "/RootDSE", lngHWND)
+            objADInfo.EnumObjects(_targetHost, _bindUserName, _password, _adEnumDbName, _reportName, _className, "LDAP://" & _targetHost & "/RootDSE", lngHWND)
 
             objADInfo = Nothing
 
