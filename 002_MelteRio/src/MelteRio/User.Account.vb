@@ -10,7 +10,7 @@ Partial Public Class User
     ''' row carries names, identifiers, workstation limits, expiry and account-option flags. A
     ''' record whose bind fails gets no row. A critical bind error ends the whole run.
     ''' </summary>
-    Private Sub ReadUserAccounts(ByRef strSourceDBPath As String, ByRef strCollectorDBPath As String, ByRef strFullDNSDomain As String)
+    Private Sub ReadUserAccounts(ByRef strSourceDBPath As String, ByRef strCollectorDBPath As String, ByRef strUserName As String)
 
         ' Every failing call falls through to the next line. Each read below is therefore preceded
         ' by Err.Clear, so that Err.Number reflects only that one read.
@@ -119,7 +119,7 @@ Partial Public Class User
 
                             'Get an Active Directory object.
 
-                            If DirectoryUtilities.ADsOpenObject(strADSPath, strFullDNSDomain _
+                            If DirectoryUtilities.ADsOpenObject(strADSPath, strUserName _
                             , _password, objADObjectProp, colError) Then
 
                                 'concatenate the name of the user to the processing status dialog

@@ -7,7 +7,7 @@ Partial Public Class User
     ''' Reads the inventory rows for the target host and class, binds to each listed object and
     ''' writes one row per audit entry into the work database table.
     ''' </summary>
-    Private Sub ExportAclReport(ByRef strTargetFilePath As String, ByRef strWorkFolder As String, ByRef strUserName As String)
+    Private Sub ExportAclReport(ByRef strEnumDbPath As String, ByRef strReportDbPath As String, ByRef strUserName As String)
         ' Every failing call falls through, so each step that matters clears Err first and tests
         ' Err.Number afterwards.
         On Error Resume Next
@@ -45,7 +45,7 @@ Partial Public Class User
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
-        cDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strWorkFolder)
+        cDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
 
         If cDB.state Then
             rsData = CreateObject("ADODB.Recordset")
@@ -54,7 +54,7 @@ Partial Public Class User
             strQuery = "Select * from " & _tableName & " where 1=2"
             rsData.Open(strQuery, cDB, 2, 3)
             If rsData.state Then
-                cTargetDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strTargetFilePath)
+                cTargetDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
                 If cTargetDB.state Then
                     rsTargetData = CreateObject("ADODB.Recordset")

@@ -13,7 +13,7 @@ Partial Public Class User
     ' variabile
 
 
-    Private Function HasEveryoneAndSelfAces(ByRef e As Object) As Boolean
+    Private Function HasEveryoneAndSelfAces(ByRef objUser As Object) As Boolean
         ' Any failing ADSI call, such as reading a missing security descriptor, is skipped, so the
         ' result falls back to False.
         On Error Resume Next
@@ -24,8 +24,8 @@ Partial Public Class User
         Dim vPermission2 As Boolean
         Dim vVerify As Boolean
         vVerify = Nothing
-        If Not e Is Nothing Then
-            Description = e.Get("ntSecurityDescriptor")
+        If Not objUser Is Nothing Then
+            Description = objUser.Get("ntSecurityDescriptor")
             oDiscRes = Description.DiscretionaryAcl
             For Each Access In oDiscRes
                 'ACETYPE 6
@@ -59,7 +59,7 @@ Partial Public Class User
     ''' <summary>
     ''' Runs when the user cancels report collection in the progress dialog.
     ''' </summary>
-    Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+    Private Sub RequestStop() Handles objProcessingDlg.onReportCollectionCanceled
 
         _stopRequested = True
 

@@ -13,7 +13,7 @@ Partial Public Class User
     ''' _tableName for every security entry produced from each user's SACL. ScopeLevels must have an
     ''' element at every index of TargetNames.
     ''' </summary>
-    Private Sub CollectUserPermissions(ByRef sourceName As String, ByRef connectionString As String, ByRef bindUser As String)
+    Private Sub CollectUserAuditing(ByRef sourceName As String, ByRef connectionString As String, ByRef bindUser As String)
 
         ' Any failing call falls through to the next line. That is why Err is cleared before each
         ' call whose result matters and checked right after it.
@@ -335,7 +335,7 @@ Partial Public Class User
     ''' Hands the dialog's window handles to the COM component, so it can drive the same progress
     ''' labels and cancel button.
     ''' </summary>
-    Private Sub LoadUserInfo(ByVal sourceName As String, ByVal connectionString As String)
+    Private Sub LoadUserInfo(ByVal reportDbPath As String, ByVal userName As String)
         On Error GoTo UserError
 
         Dim objADUser As Object
@@ -357,7 +357,7 @@ Partial Public Class User
         objADUser = CreateObject("EVRENO60Support.ADInfo")
 
         objADUser.ErrorLogFileName = ErrorLogFile2
-        objADUser.GetADUserInfo(_hostName, _domainName, Account, _password, _reportName, _className, DefaultNamingContext, HWNDDialog, HWNDNameIndicator, HWNDItemIndicator, HWNDCancelButton)
+        objADUser.GetADUserInfo(_hostName, _domainName, Account, _password, _reportName, _className, ReportDatabasePath, HWNDDialog, HWNDNameIndicator, HWNDItemIndicator, HWNDCancelButton)
 
 UserExit:
         ' release the object

@@ -14,7 +14,7 @@ Partial Public Class User
     ''' _tableName in the Jet file at pFilePath. On Error Resume Next is in force, so each risky
     ''' call is preceded by Err.Clear and followed by an Err.Number check.
     ''' </summary>
-    Private Sub ExportUserPermissions(ByRef pLDAPPath As String, ByRef pFilePath As String, ByRef pUserName As String)
+    Private Sub ExportUserPermissions(ByRef pEnumDbPath As String, ByRef pFilePath As String, ByRef pUserName As String)
 
         On Error Resume Next
 

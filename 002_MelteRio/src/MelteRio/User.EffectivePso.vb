@@ -14,7 +14,7 @@ Partial Public Class User
 #Region " Class specific methods/functions"
 
     ' Enumerate records
-    Private Sub GenerateReport(ByRef enumConnectionString As String, ByRef reportConnectionString As String, ByRef bindAccount As String)
+    Private Sub ExportEffectivePso(ByRef enumConnectionString As String, ByRef reportConnectionString As String, ByRef bindAccount As String)
 
         ' With Resume Next, any failing statement is skipped and execution carries on. Err.Number,
         ' checked right after an Err.Clear, is the only way a step can tell whether it worked.

@@ -10,7 +10,7 @@ Partial Public Class User
     ''' url values, or a single row when it has neither. Cancelling stops it after the current
     ''' account.
     ''' </summary>
-    Private Sub ExportDirectoryUsers(ByRef DestinationsFn As String, ByRef ReportLogFn As String, ByRef BindUserName As String)
+    Private Sub ExportDirectoryUsers(ByRef EnumDbPath As String, ByRef ReportDbPath As String, ByRef BindUserName As String)
         ' Any failing statement is skipped, and Err is checked only after particular calls. Err is
         ' cleared before each read so an earlier failure cannot be taken for a later one.
         On Error Resume Next
@@ -58,7 +58,7 @@ Partial Public Class User
 
         '-- Open REPORT Database
         Err().Clear()
-        RE.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportLogFn)
+        RE.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ReportDbPath)
         If Err().Number <> 0 Then
             ActiveDirectory.AdHelper.WriteToLog(Err().Number, Err().Description, "User", GetReportCategory(_reportName))
         End If
@@ -76,7 +76,7 @@ Partial Public Class User
 
                 '-- Open Source database
                 Err().Clear()
-                AD.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & DestinationsFn)
+                AD.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & EnumDbPath)
                 If Err().Number <> 0 Then
                     ActiveDirectory.AdHelper.WriteToLog(Err().Number, Err().Description, "User", GetReportCategory(_reportName))
                 End If

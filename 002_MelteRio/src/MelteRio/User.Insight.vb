@@ -15,7 +15,7 @@ Partial Public Class User
     ''' host, target host and report. Errors never stop the run; a failing row is logged and
     ''' dropped.
     ''' </summary>
-    Private Sub CollectUserInsight(ByRef reportKey As String, ByRef insightConnectionString As String, ByRef options As String)
+    Private Sub CollectUserInsight(ByRef enumDbPath As String, ByRef insightConnectionString As String, ByRef userName As String)
         ' Every failing statement is skipped, so each row's outcome is judged only by checking Err
         ' after the update.
         On Error Resume Next

@@ -17,11 +17,11 @@ Partial Public Class User
 
     ''' <summary>
     ''' Writes one row per group in an account's memberOf and one row with empty membership fields
-    ''' when memberOf cannot be read. strUserSID is passed as the bind user name, and the string
+    ''' when memberOf cannot be read. strUserName is passed as the bind user name, and the string
     ''' arguments are read but never reassigned.
     ''' </summary>
     Private Sub ExportUserMemberships(ByRef strConnectionString As String, ByRef strPrimaryGrpConnectionString As String, _
-                                    ByRef strLogFileConnectionString As String, ByRef strUserSID As String)
+                                    ByRef strReportConnectionString As String, ByRef strUserName As String)
 
         ' Every failing statement falls through to the next one, so each read below is followed by
         ' an Err.Number check, and Err.Clear must come before the read it guards or an older error
@@ -71,7 +71,7 @@ Partial Public Class User
         objProcessingDlg.EnableCancelButton(True)
 
         'open database connection for results
-        objConnectionLogFile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strLogFileConnectionString)
+        objConnectionLogFile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportConnectionString)
         'verify that the connection is open
         If CBool(objConnectionLogFile.state) = True Then
 
@@ -118,7 +118,7 @@ Partial Public Class User
                             Err.Clear()
 
                             'bind to object
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strAdsPath, strUserSID, _password, objErrObject, objError) = True Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strAdsPath, strUserName, _password, objErrObject, objError) = True Then
 
                                 'update status bar
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objRs("Name").Value)
@@ -237,7 +237,7 @@ Partial Public Class User
                                         strMemberOf = CStr(vElement)
 
                                         'retrieve the display name
-                                        strDisplayName = ActiveDirectory.AdHelper.GetDisplayNameofDN(_hostName, strUserSID, _password, strMemberOf)
+                                        strDisplayName = ActiveDirectory.AdHelper.GetDisplayNameofDN(_hostName, strUserName, _password, strMemberOf)
 
                                         'retrieve parent group GUID, SID, and FQDN information
                                         If Not (ActiveDirectory.AdHelper.GetObjectAttributesEx(strMemberOf, _hostName, UserName, _password _

@@ -15,7 +15,7 @@ Partial Public Class User
     ''' into _tableName in the report database. It writes one row per direct report, or one row when
     ''' the user has none.
     ''' </summary>
-    Private Sub ExportDirectoryUsers2(ByRef enumDatabasePath As String, ByRef reportDatabasePath As String, ByRef userName As String)
+    Private Sub ExportUserOrganization(ByRef enumDatabasePath As String, ByRef reportDatabasePath As String, ByRef userName As String)
 ' Any failing call continues at the next statement. Each directory read is therefore followed by
 ' Err.Clear, and Err.Number checks pick the fallbacks.
 On Error Resume Next

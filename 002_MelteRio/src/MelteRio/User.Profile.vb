@@ -4,7 +4,7 @@ Namespace MelteRio
 
     Partial Public Class User
 
-        Private Sub CollectUserProfiles(ByRef strOutFile As String, ByRef strTemplateFile As String, ByRef strOpenAsUser As String)
+        Private Sub CollectUserProfiles(ByRef strEnumDbPath As String, ByRef strReportDbPath As String, ByRef strOpenAsUser As String)
             ' Every error in this routine is suppressed. Each step therefore clears Err before the
             ' call it tests, so Err.Number reflects only that call.
             On Error Resume Next
@@ -38,7 +38,7 @@ Namespace MelteRio
             objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
             objProcessingDlg.EnableCancelButton(True)
 
-            cnPZ.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strTemplateFile)
+            cnPZ.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
             If CBool(cnPZ.state) Then
                 rsPZ = CreateObject("ADODB.Recordset")
                 ' The condition never matches, so this opens an empty recordset that carries only
@@ -46,7 +46,7 @@ Namespace MelteRio
                 strSql = "Select * from " & _tableName & " where 1=2"
                 rsPZ.Open(strSql, cnPZ, 0, 2)
                 If CBool(rsPZ.state) Then
-                    cnTemplate.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strOutFile)
+                    cnTemplate.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
                     If CBool(cnTemplate.state) Then
                         rsTemplate = CreateObject("ADODB.Recordset")
                         ' Reads the enumeration rows for this host and class only, using a

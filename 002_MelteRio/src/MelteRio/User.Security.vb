@@ -7,16 +7,16 @@ Partial Public Class User
 #Region "Methods"
     ''' <summary>
     ''' This method is used to collect user's information
-    ''' sAccessDatabase input access database file path
-    ''' sSourceFilePath input source file path
-    ''' sADPath input AD path
+    ''' sEnumDbPath input AD enumeration database path
+    ''' sReportDbPath input report database path
+    ''' sUserName input user name for the binds
     ''' </summary>
-    ''' <param name="sAccessDatabase"></param>
-    ''' <param name="sSourceFilePath"></param>
-    ''' <param name="sADPath"></param>
+    ''' <param name="sEnumDbPath"></param>
+    ''' <param name="sReportDbPath"></param>
+    ''' <param name="sUserName"></param>
     ''' <remarks>This method will not return any value</remarks>
-    Private Sub ExportPermissions(ByRef sAccessDatabase As String, ByRef sSourceFilePath As String, _
-        ByRef sADPath As String)
+    Private Sub ExportPermissions(ByRef sEnumDbPath As String, ByRef sReportDbPath As String, _
+        ByRef sUserName As String)
 
         ' With On Error Resume Next, a failing statement never stops the method. The Err.Clear
         ' calls before each checked step and the later Err.Number tests are the only way failures
@@ -53,7 +53,7 @@ Partial Public Class User
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objPermissionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sSourceFilePath)
+        objPermissionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDbPath)
         If (objPermissionConnection.state) Then
 
             objTempVar = CreateObject("ADODB.Recordset")
@@ -67,7 +67,7 @@ Partial Public Class User
             If (objTempVar.state) Then
 
 
-                objADOResultSet.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sAccessDatabase)
+                objADOResultSet.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDbPath)
 
                 If (objADOResultSet.state) Then
 
@@ -97,7 +97,7 @@ Partial Public Class User
                             sADName = objPermissionResultset("adspath").Value
 
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(sADName, sADPath, _password, objTempVar2, objErrorInfo) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADName, sUserName, _password, objTempVar2, objErrorInfo) Then
 
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objPermissionResultset("Name").Value)

@@ -5,11 +5,11 @@ Partial Public Class User
 
     ''' <summary>
     ''' Exports the telephone details of every User listed in tblADEnum for _targetHostName and
-    ''' _className. pTmpDBName1 is the enumeration database that is read, and pTmpDBName2 is the
-    ''' database holding the report table _tableName that is written. pDomain and _password are
+    ''' _className. pEnumDbName is the enumeration database that is read, and pReportDbName is the
+    ''' database holding the report table _tableName that is written. pUserName and _password are
     ''' passed to every bind.
     ''' </summary>
-    Private Sub ExportUserTelephones(ByRef pTmpDBName1 As String, ByRef pTmpDBName2 As String, ByRef pDomain As String)
+    Private Sub ExportUserTelephones(ByRef pEnumDbName As String, ByRef pReportDbName As String, ByRef pUserName As String)
         ' On Error Resume Next governs the whole method: a failing statement is skipped and
         ' execution continues. Each ADSI read is checked through Err.Number and then cleared, so a
         ' missing attribute never stops the export of an account.
@@ -23,8 +23,8 @@ Partial Public Class User
         'Define variables
         Dim SQLQuery As String
 
-        ' objRs reads the enumeration rows from pTmpDBName1, and objRs2 appends report rows to
-        ' _tableName in pTmpDBName2.
+        ' objRs reads the enumeration rows from pEnumDbName, and objRs2 appends report rows to
+        ' _tableName in pReportDbName.
         Dim objRs As Object
         Dim objRs2 As Object
 
@@ -102,7 +102,7 @@ Partial Public Class User
         'Enable cancel button of progression dialog
         objProcessingDlg.EnableCancelButton(True)
         'Open connection to the LDAP Database
-        ADOConnection_LDAP.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pTmpDBName2)
+        ADOConnection_LDAP.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbName)
 
         'If the LDAP Database can be opened
         If (ADOConnection_LDAP.state) Then
@@ -119,7 +119,7 @@ Partial Public Class User
             ' The enumeration database is opened only when the report recordset is open. Without a
             ' place to write rows, no account is read.
             If (objRs2.state) Then
-                ADOConnection_NetMessage.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pTmpDBName1)
+                ADOConnection_NetMessage.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbName)
                 'If the NetMessage Database can be opened
                 If (ADOConnection_NetMessage.state) Then
                     'Create new ADO recordset showing contents of class
@@ -153,7 +153,7 @@ Partial Public Class User
 
                             ' A failed bind leaves the error code in element 0 and its text in
                             ' element 1 of objADsPathName_NetMessage. The Else branch reads both.
-                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, pDomain, _password, pADsObj, objADsPathName_NetMessage)) Then
+                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, pUserName, _password, pADsObj, objADsPathName_NetMessage)) Then
 
                                 'Update progression dialog
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objRs("Name").Value)

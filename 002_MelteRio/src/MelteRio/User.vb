@@ -23,7 +23,7 @@ Partial Public Class User
     Private _className As String
     Private GroupDatabasePath As String
     Private DatabasePath As String
-	Private DefaultNamingContext As String
+	Private ReportDatabasePath As String
     Private _password As String
 	Private Account As String
     Private _reportName As String
@@ -306,7 +306,7 @@ PROC_ERR:
 		_className = strClassName
 		_reportName = strReportID
 		DatabasePath = strADEnumerationDBName
-		DefaultNamingContext = strOUReportDBName
+		ReportDatabasePath = strOUReportDBName
 		GroupDatabasePath = strADObjectEnumerationDBName
 		_windowHandle = lngWndHandle
 		' These flags are reset on every collection so that a previous run's stop or status cannot
@@ -315,7 +315,7 @@ PROC_ERR:
 		_isCollectionDeferred = False
 		
 		' For this entry point the error source is the report database path itself.
-		_errorSource = DefaultNamingContext
+		_errorSource = ReportDatabasePath
         _objectKind = iReportType
         _tableName = strReportTableName
 		
@@ -371,7 +371,7 @@ PROC_ERR:
 		_className = varClassName
 		_reportName = strReportID
 		DatabasePath = strADEnumerationDBName
-		DefaultNamingContext = strReportDBName
+		ReportDatabasePath = strReportDBName
 		_windowHandle = lngWndHandle
 		_stopRequested = False
 		_isCollectionDeferred = False
@@ -478,28 +478,28 @@ PROC_ERR:
                 Select Case _reportName
 
                     Case "UserReport1"
-                        Call ExportDirectoryUsers(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportDirectoryUsers(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport2"
-                        Call ExportDirectoryAddresses(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportDirectoryAddresses(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport3"
-                        Call ReadUserAccounts(DatabasePath, DefaultNamingContext, UserName)
+                        Call ReadUserAccounts(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport4"
-                        Call CollectUserProfiles(DatabasePath, DefaultNamingContext, UserName)
+                        Call CollectUserProfiles(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport5"
-                        Call ExportUserTelephones(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportUserTelephones(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport6"
-                        Call ExportDirectoryUsers2(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportUserOrganization(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport7"
-                        Call ExportUserMemberships(DatabasePath, GroupDatabasePath, DefaultNamingContext, UserName)
+                        Call ExportUserMemberships(DatabasePath, GroupDatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport8"
-                        Call ExportObjects(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportObjects(DatabasePath, ReportDatabasePath, UserName)
 
                     Case "UserReport9"
                         ' A session is set up only when an account was given. It is removed only
@@ -508,7 +508,7 @@ PROC_ERR:
                             blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)),
                                 Trim(_password))
                         End If
-                        Call ExportPermissions(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportPermissions(DatabasePath, ReportDatabasePath, UserName)
                         If Not IsNothing(Account) Then
                             If blnCreatedSession = True Then
                                 '10599 - Remove stored session.
@@ -521,7 +521,7 @@ PROC_ERR:
                             blnCreatedSession = EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, Account)),
                                 Trim(_password))
                         End If
-                        Call ExportAclReport(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportAclReport(DatabasePath, ReportDatabasePath, UserName)
                         If Not IsNothing(Account) Then
                             If blnCreatedSession = True Then
                                 '10599 - Remove stored session.
@@ -529,17 +529,17 @@ PROC_ERR:
                             End If
                         End If
                     Case "UserReport11"
-                        Call GetUserAdditionalAcctProp(DatabasePath, DefaultNamingContext, UserName)
+                        Call GetUserAdditionalAcctProp(DatabasePath, ReportDatabasePath, UserName)
                     Case "UserReport12"
-                        Call LoadUserInfo(DefaultNamingContext, UserName)
+                        Call LoadUserInfo(ReportDatabasePath, UserName)
                     Case "UserInsightReport"
-                        Call CollectUserInsight(DatabasePath, DefaultNamingContext, UserName)
+                        Call CollectUserInsight(DatabasePath, ReportDatabasePath, UserName)
                     Case "UserReport13"
-                        Call ExportDialInProperties(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportDialInProperties(DatabasePath, ReportDatabasePath, UserName)
                     Case "UserReport14"
-                        Call GenerateReport(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportEffectivePso(DatabasePath, ReportDatabasePath, UserName)
                     Case "UserReport15"
-                        Call ExportUserAttributes(DatabasePath, DefaultNamingContext, UserName)
+                        Call ExportUserAttributes(DatabasePath, ReportDatabasePath, UserName)
                     Case "UserReport16"
                 End Select
 
@@ -555,12 +555,12 @@ PROC_ERR:
                             ' the scan is logged and skipped, but the session is still removed
                             ' below.
                             If Not (IsNothing(TargetNames) = True) And Not (IsNothing(ScopeLevels) = True) And Not (IsNothing(_includeChildContainers) = True) Then
-                                Call ExportUserPermissions(DatabasePath, DefaultNamingContext, UserName)
+                                Call ExportUserPermissions(DatabasePath, ReportDatabasePath, UserName)
                             Else
                                 Call WriteToLog(-1, "Invalid container list was passed.", ComTypeName, "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then
-                            Call ExportPermissions(DatabasePath, DefaultNamingContext, UserName)
+                            Call ExportPermissions(DatabasePath, ReportDatabasePath, UserName)
                         End If
                         If Not IsNothing(Account) Then
                             If blnCreatedSession = True Then
@@ -574,12 +574,12 @@ PROC_ERR:
                         End If
                         If _scanOption = 1 Then
                             If Not (IsNothing(TargetNames) = True) And Not (IsNothing(ScopeLevels) = True) And Not (IsNothing(_includeChildContainers) = True) Then
-                                Call CollectUserPermissions(DatabasePath, DefaultNamingContext, UserName)
+                                Call CollectUserAuditing(DatabasePath, ReportDatabasePath, UserName)
                             Else
                                 Call WriteToLog(-1, "Invalid container list was passed.", ComTypeName, "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then
-                            Call ExportAclReport(DatabasePath, DefaultNamingContext, UserName)
+                            Call ExportAclReport(DatabasePath, ReportDatabasePath, UserName)
                         End If
                         If Not IsNothing(Account) Then
                             If blnCreatedSession = True Then
@@ -613,7 +613,7 @@ PROC_ERR:
 		' Header info is saved only for permissions reports, and only after the status has been
 		' recorded.
 		If _objectKind = PermissionsReportTypeCode Then
-            Call SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, DefaultNamingContext)
+            Call SavePermissionsReportHeaderInfo(_errorSource, _domainName, _hostName, _reportName, ReportDatabasePath)
         End If
 
         ' Quick reports use tblADEnum as a temporary table, and their rows are removed by class
