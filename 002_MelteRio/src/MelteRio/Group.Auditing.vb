@@ -40,7 +40,7 @@ Partial Public Class Group
 
             objRSTblADEnum = CreateObject("ADODB.Recordset")
             strSQL = "Select * from " & _tableName & " where 1=2"
-            objRSTblADEnum.Open(strSQL, objRSAcl, 2, 3)
+            objRSTblADEnum.Open(strSQL, objRSAcl, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If objRSTblADEnum.state Then
 
@@ -49,7 +49,7 @@ Partial Public Class Group
                 If objTemp.state Then
                     objOwner = CreateObject("ADODB.Recordset")
 
-                    objOwner.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objTemp, 0, 1)
+                    objOwner.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objTemp, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objOwner.state Then
                         Do While Not _cancelRequested And Not objOwner.EOF

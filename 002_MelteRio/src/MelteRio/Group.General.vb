@@ -53,7 +53,7 @@ Namespace MelteRio
                 ' The 1=2 filter opens the report table with no rows; the recordset is used only
                 ' to append records through AddNew. Cursor 0 is forward-only and lock 2 is
                 ' pessimistic.
-                rsLocalRecordset.Open(strSQL, cn, 0, 2)
+                rsLocalRecordset.Open(strSQL, cn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
                 If rsLocalRecordset.state Then
                     'Open connection to EVRENOEnum database

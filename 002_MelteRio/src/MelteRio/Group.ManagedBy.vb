@@ -36,7 +36,7 @@ Partial Public Class Group
             ' The 1=2 filter returns no rows. It opens the report table only to append records,
             ' using a forward-only cursor with pessimistic locking.
             strSQLQuery = "Select * from " & _tableName & " where 1=2"
-            rsGroups.Open(strSQLQuery, dbsMDB, 0, 2)
+            rsGroups.Open(strSQLQuery, dbsMDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If rsGroups.state Then
                 rs.Open("Provider=Microsoft.Jet.OLEDB.4.0;" & _
                             "Data Source= " & strSourceMDBPath)

@@ -57,7 +57,7 @@ Partial Public Class Group
             ' 1=2 matches no rows, which opens an empty, writable forward-only recordset used only
             ' to append rows with AddNew.
             CreateRepordDomainRecordset = "Select * from " & _tableName & " where 1=2"
-            objReportRecordset.Open(CreateRepordDomainRecordset, adoRepordDomainConnection, 0, 2)
+            objReportRecordset.Open(CreateRepordDomainRecordset, adoRepordDomainConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If objReportRecordset.state Then
 
                 adoLocalHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbName)
@@ -67,7 +67,7 @@ Partial Public Class Group
                     GroupRecordSet = CreateObject("ADODB.Recordset")
 
                     ' Forward-only, read-only cursor; rows are read once in order.
-                    GroupRecordSet.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), adoLocalHostConnection, 0, 1)
+                    GroupRecordSet.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), adoLocalHostConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If GroupRecordSet.state Then
                         While Not _cancelRequested And Not GroupRecordSet.EOF

@@ -57,7 +57,7 @@ Partial Public Class Group
             ' The condition 1=2 returns no rows. The recordset is opened with lock type 2 only so
             ' SaveGroupMembers can add rows to the report table.
             Dim sSQL As String = "Select * from " & _tableName & " where 1=2"
-            objADORecordSet.Open(sSQL, objADOfile, 0, 2)
+            objADORecordSet.Open(sSQL, objADOfile, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objADORecordSet.state Then
 
@@ -70,7 +70,7 @@ Partial Public Class Group
 
                     ' Forward-only, read-only cursor over the groups that the prior enumeration
                     ' stored for this host and class.
-                    objADMembersADOCompatible.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADOConn, 0, 1)
+                    objADMembersADOCompatible.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADOConn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     'Read each record 
                     If objADMembersADOCompatible.state Then

@@ -63,14 +63,14 @@ Partial Public Class Group
             ' The condition is never true, so this opens an empty recordset that carries the
             ' table's columns and is used only to append rows.
             strSQL = "Select * from " & _tableName & " where 1=2"
-            adoGroups.Open(strSQL, objConnSrc, 0, 2)
+            adoGroups.Open(strSQL, objConnSrc, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If (adoGroups.state) Then
 
                 objConnDst.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportSrcCon)
                 If (objConnDst.state) Then
 
                     adsPM = CreateObject("ADODB.Recordset")
-                    adsPM.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnDst, 0, 1)
+                    adsPM.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnDst, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If (adsPM.state) Then
 
                         ' The loop ends on cancel, at the last enumerated row, or on a critical

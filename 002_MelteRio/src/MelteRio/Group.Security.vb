@@ -53,7 +53,7 @@ Partial Public Class Group
             ' AddNew. Cursor 2 with lock 3 (dynamic, optimistic) is needed for the recordset to be
             ' writable.
             lcn = "Select * from " & _tableName & " where 1=2"
-            objRsTarget.Open(lcn, objSourceConnection, 2, 3)
+            objRsTarget.Open(lcn, objSourceConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If objRsTarget.state Then
                 objTargetConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & targetPath)
@@ -63,7 +63,7 @@ Partial Public Class Group
                     ' cursor (0, 1) is enough.
                     objRs = CreateObject("ADODB.Recordset")
                     'select all enumerated objects of this class
-                    objRs.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), objTargetConnection, 0, 1)
+                    objRs.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), objTargetConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objRs.state Then
                         'get all objects 

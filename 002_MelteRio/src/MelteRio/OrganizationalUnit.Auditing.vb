@@ -66,7 +66,7 @@ Partial Public Class OrganizationalUnit
             strFilter = "Select * from " & _tableName & " where 1=2"
 
             ' Open an empty recordset on the report table to add the rows to
-            objSE.Open(strFilter, objReportCn, 2, 3)
+            objSE.Open(strFilter, objReportCn, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             ' The 1=2 filter returns no rows. The dynamic, optimistic-lock recordset (2, 3) is
             ' used only to append new rows through AddNew.
@@ -78,7 +78,7 @@ Partial Public Class OrganizationalUnit
                     objOUList = CreateObject("ADODB.Recordset")
 
                     ' Query the Organizational Unit(s) collected for this host
-                    objOUList.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objCn, 0, 1)
+                    objOUList.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objCn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     ' The unit list is forward-only and read-only (0, 1), so it is walked exactly
                     ' once with MoveNext.

@@ -110,7 +110,7 @@ Partial Public Class OrganizationalUnit
 		' 2 and lock type 3 are dynamic and optimistic, so rows can be added.
 		sql = "Select * from " & Me._tableName & " where 1=2"
 		
-		destinationRecordset.Open(sql, destinationConnection, 2, 3)
+		destinationRecordset.Open(sql, destinationConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 		
 		If Not CBool(destinationRecordset.state) Then GoTo CloseDestinationRecordset
 		
@@ -123,7 +123,7 @@ Partial Public Class OrganizationalUnit
 		
 		
 		sourceRecordset = CreateObject("ADODB.Recordset")
-		sourceRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(Me._hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(Me._className), sourceConnection, 0, 1)
+		sourceRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(Me._hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(Me._className), sourceConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 		
 		If Not CBool(sourceRecordset.state) Then GoTo CloseSourceRecordSet
 		

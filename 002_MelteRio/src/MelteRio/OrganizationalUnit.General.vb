@@ -36,7 +36,7 @@ Partial Public Class OrganizationalUnit
             ' supplies the table's columns for AddNew.
             strRSSQL = "Select * from " & _tableName & " where 1=2"
             ' Forward-only cursor with pessimistic locking, which allows AddNew and Update.
-            objAdoRecordNewProperty.Open(strRSSQL, dbConnSource, 0, 2)
+            objAdoRecordNewProperty.Open(strRSSQL, dbConnSource, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objAdoRecordNewProperty.state Then
 
@@ -46,7 +46,7 @@ Partial Public Class OrganizationalUnit
 
                     objAdoRecordmyDCSource = CreateObject("ADODB.Recordset")
                     ' Forward-only and read-only, because the scan rows are only walked once.
-                    objAdoRecordmyDCSource.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), dbConnTMP, 0, 1)
+                    objAdoRecordmyDCSource.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), dbConnTMP, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objAdoRecordmyDCSource.state Then
 

@@ -45,14 +45,14 @@ Partial Public Class OrganizationalUnit
             ' "where 1=2" returns no rows. It only opens the report table's columns for AddNew,
             ' using a dynamic cursor (2) with optimistic locking (3).
             Dim SQL = "Select * from " & _tableName & " where 1=2"
-            syncRs.Open(SQL, cn, 2, 3)
+            syncRs.Open(SQL, cn, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             If syncRs.state Then
                 rs.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbPath)
                 If rs.state Then
                     TopOU = CreateObject("ADODB.Recordset")
                     ' Forward-only (0), read-only (1) cursor over this host's rows of the chosen
                     ' class.
-                    TopOU.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_hostName) & " And [ClassName] = " & AdHelper.Quotes(_className), rs, 0, 1)
+                    TopOU.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_hostName) & " And [ClassName] = " & AdHelper.Quotes(_className), rs, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If TopOU.state Then
                         Do While Not _isCancelled And Not TopOU.EOF
                             ' Pending input is pumped so the dialog stays responsive and Cancel

@@ -69,7 +69,7 @@ Partial Public Class OrganizationalUnit
             ' The condition 1=2 matches no rows, so this opens an empty, updatable recordset
             ' (dynamic cursor, optimistic lock) that is used only to append new rows.
             strQuery = "Select * from " + _tableName + " where 1=2"
-            objRS2.Open(strQuery, objDBConnDT, 2, 3)
+            objRS2.Open(strQuery, objDBConnDT, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             ' add records 
             If objRS2.state Then
                 ' open database of adsi data 
@@ -79,7 +79,7 @@ Partial Public Class OrganizationalUnit
                     ' This reads the units found by the earlier scan for this host and class, with
                     ' a forward-only, read-only cursor because it is only read once from start to
                     ' end.
-                    objRS1.Open("Select * from " + strADEnumTable + " where [HostName] = " + AdHelper.Quotes(_hostName) + " And [ClassName] = " + AdHelper.Quotes(_className), objDBConnOU, 0, 1)
+                    objRS1.Open("Select * from " + strADEnumTable + " where [HostName] = " + AdHelper.Quotes(_hostName) + " And [ClassName] = " + AdHelper.Quotes(_className), objDBConnOU, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If objRS1.state Then
                         ' Cancel is only seen here, after DoEvents has let the dialog's cancel
                         ' click run.

@@ -81,7 +81,7 @@ Namespace MelteRio
                 ' table's columns for AddNew.
                 lstrSQL = "Select * from " + _tableName + " where 1=2"
                 'adOpenForwardOnly, adLockPessimistic
-                Call lobjReportInfo1.Open(lstrSQL, objTargetConnection, 0, 2)
+                Call lobjReportInfo1.Open(lstrSQL, objTargetConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
                 If lobjReportInfo1.state Then
 
@@ -94,7 +94,7 @@ Namespace MelteRio
                         '*current* report.
                         lobjPropertyValue = CreateObject("ADODB.Recordset")
                         'adOpenForwardOnly, adLockReadOnly
-                        Call lobjPropertyValue.Open("Select * from " + "tblADEnum" + " where [HostName] = " + ActiveDirectory.AdHelper.Quotes(_hostName) + " And [ClassName] = " + ActiveDirectory.AdHelper.Quotes(_className), objSourceConnection, 0, 1)
+                        Call lobjPropertyValue.Open("Select * from " + "tblADEnum" + " where [HostName] = " + ActiveDirectory.AdHelper.Quotes(_hostName) + " And [ClassName] = " + ActiveDirectory.AdHelper.Quotes(_className), objSourceConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                         If lobjPropertyValue.state Then
 

@@ -66,7 +66,7 @@ Partial Public Class OrganizationalUnit
             ' (dynamic cursor, optimistic locking) for AddNew without loading existing data.
             strQuery = "Select * from " & _tableName & " where 1=2"
 
-            objADOADODBAccessDBCommand.Open(strQuery, objADOADODBAccessDBConnection, 2, 3)
+            objADOADODBAccessDBCommand.Open(strQuery, objADOADODBAccessDBConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If objADOADODBAccessDBCommand.state Then
 
@@ -86,7 +86,7 @@ Partial Public Class OrganizationalUnit
                     objADOADODBQueryCommand.Parameters.Append(objADOADODBQueryCommand.CreateParameter("ClassName", 202, 1, 255, If(_className, String.Empty)))
 
                     ' Forward-only, read-only cursor: rows are read once, in order, with MoveNext.
-                    objADOADODBLogFileCommand.Open(objADOADODBQueryCommand, Type.Missing, 0, 1)
+                    objADOADODBLogFileCommand.Open(objADOADODBQueryCommand, Type.Missing, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objADOADODBLogFileCommand.state Then
 

@@ -66,14 +66,14 @@ Partial Public Class PasswordSettingsObject
             strObjectFullyQualifiedDomainName = ("Select * from " & _tableName & " where 1=2")
             ' Cursor type 2 is a dynamic cursor and lock type 3 is optimistic locking, which
             ' AddNew and Update require.
-            objADsPath.Open(strObjectFullyQualifiedDomainName, objSecurityDescriptorsCollection, 2, 3)
+            objADsPath.Open(strObjectFullyQualifiedDomainName, objSecurityDescriptorsCollection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             If (CBool(objADsPath.state)) Then
                 objSyncConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbName)
                 If CBool(objSyncConnection.state) Then
                     objSyncCommand = CreateObject("ADODB.Recordset")
                     ' Cursor type 0 is forward-only and lock type 1 is read-only, which is enough
                     ' for a single pass over the inventory.
-                    objSyncCommand.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objSyncConnection, 0, 1)
+                    objSyncCommand.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objSyncConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If CBool(objSyncCommand.state) Then
                         While Not _stopRequested And Not objSyncCommand.EOF
                             ' Messages are pumped only when input is waiting. This keeps the

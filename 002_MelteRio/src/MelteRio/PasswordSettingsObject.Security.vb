@@ -40,7 +40,7 @@ Partial Public Class PasswordSettingsObject
             ' The condition 1=2 matches no rows: this opens an empty recordset carrying the report
             ' table's columns, used only to append rows (dynamic cursor, optimistic locking).
             strObject = "Select * from " & _tableName & " where 1=2"
-            rsDataFound.Open(strObject, rsPSOBjects, 2, 3)
+            rsDataFound.Open(strObject, rsPSOBjects, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             If rsDataFound.state Then
                 cnReport.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & argEnumDbPath)
                 If cnReport.state Then

@@ -45,7 +45,7 @@ Partial Public Class PermissionsLoad
             End Select
 
             If ActiveDirectory.AdHelper.OpenConnection(objConnection, strDatabaseName) Then
-                objConnection.Execute("Delete * from [" & strTableName & "]", , 128)
+                objConnection.Execute("Delete * from [" & strTableName & "]", , ActiveDirectory.AdsConstants.adExecuteNoRecords)
                 If ActiveDirectory.AdHelper.OpenRecordSet(objRecordset, "Select * from [" & strTableName & "] where 1=2", objConnection, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic) Then
                     For Each strObject As String In m_ObjectsIncluded
                         For Each strRight As String() In lstRights.FindAll(Function(r) r(4).Split(","c).Contains(strObject))

@@ -246,7 +246,7 @@ Public Class QuickReports
             ' so AddNew can append to it. Cursor 0 is forward-only and lock 2 is pessimistic.
             sqlSelect = "Select * from " + m_strReportTableName + " where 1=2"
 
-            rs9.Open(sqlSelect, objOUReport, 0, 2)
+            rs9.Open(sqlSelect, objOUReport, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If rs9.state Then
                 objADEnumeration.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " + strADEnumerationDBName + "")
@@ -254,7 +254,7 @@ Public Class QuickReports
                 If objADEnumeration.state Then
                     rsADEnumeration = CreateObject("ADODB.Recordset")
                     ' Lock type 1 opens the enumeration rows read-only.
-                    rsADEnumeration.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(m_strHostname) & " And [ClassName] = " & DirectoryUtilities.Quotes(m_strClassName), objADEnumeration, 0, 1)
+                    rsADEnumeration.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(m_strHostname) & " And [ClassName] = " & DirectoryUtilities.Quotes(m_strClassName), objADEnumeration, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If rsADEnumeration.state Then
                         '
                         ' Add entries to the report table

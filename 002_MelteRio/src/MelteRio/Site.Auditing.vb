@@ -63,7 +63,7 @@ Partial Public Class Site
             strSearchADAMPath = "Select * from " & _tableName & " where 1=2"
 
             'Open data recordset for Append
-            objADAMAdReportRecordSet.Open(strSearchADAMPath, objADAMAdReportCon, 2, 3)
+            objADAMAdReportRecordSet.Open(strSearchADAMPath, objADAMAdReportCon, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If (objADAMAdReportRecordSet.state) Then
 
@@ -75,7 +75,7 @@ Partial Public Class Site
                     objADAMAdEnumRecordSet = CreateObject("ADODB.Recordset")
                     ' Cursor 0 and lock 1 open the enumeration rows forward-only and read-only,
                     ' which is enough for a single pass with MoveNext.
-                    objADAMAdEnumRecordSet.Open("Select * from " & "tblADEnum" & " where [" & "HostName" & "] = " & Quotes(_targetHost) & " And [ClassName] = " & Quotes(_className), objADAMAdEnumCon, 0, 1)
+                    objADAMAdEnumRecordSet.Open("Select * from " & "tblADEnum" & " where [" & "HostName" & "] = " & Quotes(_targetHost) & " And [ClassName] = " & Quotes(_className), objADAMAdEnumCon, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If (objADAMAdEnumRecordSet.state) Then
 

@@ -62,7 +62,7 @@ Partial Public Class Site
             ' The condition is never true, so this opens an empty updatable recordset (dynamic
             ' cursor, optimistic lock) that is only used for AddNew.
             strSQL = "Select * from " & _tableName & " where 1=2"
-            rs_info.Open(strSQL, conn_info, 2, 3)
+            rs_info.Open(strSQL, conn_info, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If rs_info.state Then
 
@@ -71,7 +71,7 @@ Partial Public Class Site
                     'Get all site settings objects of the target host
                     rs = CreateObject("ADODB.Recordset")
                     ' Forward-only, read-only cursor; rows are read once in order.
-                    rs.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), conn, 0, 1)
+                    rs.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), conn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If rs.state Then
                         While Not rs.EOF
                             sDC = rs("adspath").Value

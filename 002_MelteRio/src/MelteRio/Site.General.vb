@@ -46,7 +46,7 @@ Partial Public Class Site
             ' rows can be added without loading the existing ones. Cursor 0 is forward-only and
             ' lock 2 is pessimistic.
             sqlQuery = "Select * from " & _tableName & " where 1=2"
-            reportRecordset.Open(sqlQuery, reportConnection, 0, 2)
+            reportRecordset.Open(sqlQuery, reportConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
             Err.Clear()
 
@@ -58,7 +58,7 @@ Partial Public Class Site
                 If (enumConnection.state) Then
                     enumRecordset = CreateObject("ADODB.Recordset")
                     ' Forward-only, read-only cursor (0, 1); the rows are read once in order.
-                    enumRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), enumConnection, 0, 1)
+                    enumRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), enumConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If Err.Number Then DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
                     Err.Clear()
 

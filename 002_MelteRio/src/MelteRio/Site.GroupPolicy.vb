@@ -40,7 +40,7 @@ Namespace MelteRio
                 ' The condition 1=2 matches no rows, so this opens an empty updatable recordset
                 ' used only to add rows (forward-only cursor, pessimistic locking).
                 strFQDN = "Select * from " & _tableName & " where 1=2"
-                objSiteCMD.Open(strFQDN, objSiteRS, 0, 2)
+                objSiteCMD.Open(strFQDN, objSiteRS, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
                 If objSiteCMD.state Then
                     objSiteConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
@@ -48,7 +48,7 @@ Namespace MelteRio
                     If objSiteConnection.state Then
                         objRS = CreateObject("ADODB.Recordset")
                         ' Forward-only, read-only: the sites are only read once, in order.
-                        objRS.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), objSiteConnection, 0, 1)
+                        objRS.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), objSiteConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                         If objRS.state Then
                             ' Cancellation is checked once per site, so a site already being

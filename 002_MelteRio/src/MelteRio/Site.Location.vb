@@ -32,14 +32,14 @@ Partial Public Class Site
             ' The condition 1=2 matches no rows, which opens an empty updatable recordset shaped
             ' like the report table so rows can be added with AddNew.
             te = "Select * from " & _tableName & " where 1=2"
-            rs.Open(te, Conn1, 0, 2)
+            rs.Open(te, Conn1, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If rs.state Then
                 Conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbPath)
                 If Conn.state Then
                     rs1 = CreateObject("ADODB.Recordset")
                     ' Lock type 1 opens the enumeration rows read-only; only the report recordset
                     ' is written.
-                    rs1.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), Conn, 0, 1)
+                    rs1.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), Conn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If rs1.state Then
 
                         ' Cancel is checked once per row, so the current object is finished before

@@ -62,7 +62,7 @@ Partial Public Class Site
             strReportTablePath = "Select * from " & _tableName & " where 1=2"
             ' Cursor 2 and lock 3 are adOpenDynamic and adLockOptimistic, which let AddNew and
             ' Update write rows.
-            adoComputersTemplateTable.Open(strReportTablePath, adoCollectionConnection, 2, 3)
+            adoComputersTemplateTable.Open(strReportTablePath, adoCollectionConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             'If database is opened
             If adoComputersTemplateTable.state Then
                 'Open connection to Access data source(EVRENORep.mdb)
@@ -73,7 +73,7 @@ Partial Public Class Site
                     ' Instantiate aDo objects
                     objLeafCn = CreateObject("ADODB.Recordset")
                     'Open recordset
-                    objLeafCn.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), adoHostConnection, 0, 1)
+                    objLeafCn.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), adoHostConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     'If recordset is opened
                     If objLeafCn.state Then
                         ' The run stops at the end of the enumeration or as soon as a cancel is

@@ -86,7 +86,7 @@ Partial Public Class User
 
             ' Cursor type 0 is forward-only; lock type 2 is pessimistic, so the recordset can add
             ' rows.
-            objADODBCollectorRst.Open(strSQL, objADODBConntoCollectorDB, 0, 2)
+            objADODBCollectorRst.Open(strSQL, objADODBConntoCollectorDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objADODBCollectorRst.state Then
 
@@ -98,7 +98,7 @@ Partial Public Class User
                     objADRst = CreateObject("ADODB.Recordset")
 
                     ' Lock type 1 opens the source records read-only.
-                    objADRst.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADODBConnToSourceDB, 0, 1)
+                    objADRst.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADODBConnToSourceDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objADRst.state Then
 

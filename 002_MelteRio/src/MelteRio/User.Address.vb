@@ -45,13 +45,13 @@ Partial Public Class User
             objResultset = CreateObject("ADODB.Recordset")
             'Create recordset object
             strParam = "Select * from " & _tableName & " where 1=2"
-            objResultset.Open(strParam, objResultsetArchive, 0, 2)
+            objResultset.Open(strParam, objResultsetArchive, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If CBool(objResultset.state) = True Then
                 objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDatabasePath)
                 If CBool(objConnection.state) = True Then
                     ParamList = CreateObject("ADODB.Recordset")
                     'Create recordset object
-                    ParamList.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnection, 0, 1)
+                    ParamList.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If CBool(ParamList.state) = True Then
                         ' Setting _stopRequested between rows stops the export after the current

@@ -89,7 +89,7 @@ Partial Public Class User
             ' The condition 1=2 returns no rows. It opens the report table only to obtain its
             ' columns for AddNew. The mode values are forward-only cursor (0) and pessimistic
             ' locking (2), so the recordset can be written to.
-            objADODomainRecordSet.Open(strQuery, objADODomainConnection, 0, 2)
+            objADODomainRecordSet.Open(strQuery, objADODomainConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objADODomainRecordSet.state Then
 

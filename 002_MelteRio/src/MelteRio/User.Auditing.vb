@@ -52,7 +52,7 @@ Partial Public Class User
             ' The condition matches no rows, so this opens an empty updatable recordset whose only
             ' use is its columns for AddNew.
             strQuery = "Select * from " & _tableName & " where 1=2"
-            rsData.Open(strQuery, cDB, 2, 3)
+            rsData.Open(strQuery, cDB, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             If rsData.state Then
                 cTargetDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 

@@ -54,13 +54,13 @@ Partial Public Class User
 			' The condition matches no rows, so this opens an empty updatable recordset only to
 			' add new rows to.
 			strQuery = "Select * from " & _tableName & " where 1=2"
-			TemporaryDBRecordset.Open(strQuery, TemporaryDBConnection, 0, 2)
+			TemporaryDBRecordset.Open(strQuery, TemporaryDBConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 			If CBool(TemporaryDBRecordset.state) Then
 				Connection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & ARKADMDBFullName)
 				
 				If CBool(Connection.state) Then
 					RecordSet = CreateObject("ADODB.Recordset")
-					RecordSet.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), Connection, 0, 1)
+					RecordSet.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), Connection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 					
 					If CBool(RecordSet.state) Then
 						Do While Not _stopRequested And Not RecordSet.EOF

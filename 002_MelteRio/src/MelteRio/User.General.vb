@@ -70,7 +70,7 @@ Partial Public Class User
             ' The 1=2 filter matches no rows. The recordset is opened only to get the table's
             ' columns for AddNew. The ADO arguments are forward-only and pessimistic locking.
             sSQL = "Select * from " & _tableName & " where 1=2"
-            cRe.Open(sSQL, RE, 0, 2)
+            cRe.Open(sSQL, RE, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If CBool(cRe.state) = True Then
 
@@ -88,7 +88,7 @@ Partial Public Class User
 
                     ' Only source rows for this target host and class are read, opened read-only.
                     ' Both values go through Quotes before being put into the filter.
-                    cADOrs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), AD, 0, 1)
+                    cADOrs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), AD, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If CBool(cADOrs.state) = True Then
 

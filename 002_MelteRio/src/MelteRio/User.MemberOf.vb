@@ -82,7 +82,7 @@ Partial Public Class User
             strSQL = "Select * from " & _tableName & " where 1=2"
             ' ADO cursor type 0 is forward-only and lock type 2 is pessimistic; the recordset is
             ' only appended to.
-            objRecordset.Open(strSQL, objConnectionLogFile, 0, 2)
+            objRecordset.Open(strSQL, objConnectionLogFile, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             'verify that recordset is open
             If CBool(objRecordset.state) = True Then
@@ -98,7 +98,7 @@ Partial Public Class User
                     ' This is a forward-only, read-only read of the catalogue rows for one target
                     ' host and object class; each row supplies the adspath, Name and
                     ' distinguishedName used below.
-                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnection, 0, 1)
+                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     'verify that recordset is open
                     If CBool(objRs.state) = True Then

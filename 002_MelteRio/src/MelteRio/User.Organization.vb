@@ -67,7 +67,7 @@ On Error Resume Next
             sqlSchema = "Select * from " & _tableName & " where 1=2"
             ' Cursor type 0 is forward-only and lock type 2 is pessimistic, which lets AddNew and
             ' Update write rows.
-            adoSchemaRecordset.Open(sqlSchema, adoSchemaConnection, 0, 2)
+            adoSchemaRecordset.Open(sqlSchema, adoSchemaConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
 			If adoSchemaRecordset.state Then
 
@@ -80,7 +80,7 @@ On Error Resume Next
 
                     ' Lock type 1 opens the enumeration rows read-only. They are only read and
                     ' walked forward.
-                    adoRecordset.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), adoConnection, 0, 1)
+                    adoRecordset.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), adoConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 					If adoRecordset.state Then
 
 						' The stop flag is checked before each row, so a cancel takes effect

@@ -44,14 +44,14 @@ Namespace MelteRio
                 ' The condition never matches, so this opens an empty recordset that carries only
                 ' the report table's columns. It serves as a target for appending new rows.
                 strSql = "Select * from " & _tableName & " where 1=2"
-                rsPZ.Open(strSql, cnPZ, 0, 2)
+                rsPZ.Open(strSql, cnPZ, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
                 If CBool(rsPZ.state) Then
                     cnTemplate.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
                     If CBool(cnTemplate.state) Then
                         rsTemplate = CreateObject("ADODB.Recordset")
                         ' Reads the enumeration rows for this host and class only, using a
                         ' forward-only, read-only cursor.
-                        rsTemplate.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & AdHelper.Quotes(_className), cnTemplate, 0, 1)
+                        rsTemplate.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & AdHelper.Quotes(_className), cnTemplate, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                         If CBool(rsTemplate.state) Then
                             ' The stop flag is checked once per row, so a cancel takes effect
                             ' after the current account has been written.

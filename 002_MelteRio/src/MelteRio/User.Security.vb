@@ -62,7 +62,7 @@ Partial Public Class User
             ' the report table. AddNew can then append rows without loading the existing ones. 2
             ' and 3 are the ADO dynamic cursor and optimistic lock.
             Dim strInput As String = "Select * from " & _tableName & " where 1=2"
-            objTempVar.Open(strInput, objPermissionConnection, 2, 3)
+            objTempVar.Open(strInput, objPermissionConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             If (objTempVar.state) Then
 

@@ -114,7 +114,7 @@ Partial Public Class User
             ' The "where 1=2" filter opens the report table with no rows, only to append new
             ' records through AddNew. Cursor 0 is forward-only and lock 2 is pessimistic, which
             ' allows writing.
-            objRs2.Open(SQLQuery, ADOConnection_LDAP, 0, 2)
+            objRs2.Open(SQLQuery, ADOConnection_LDAP, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             ' The enumeration database is opened only when the report recordset is open. Without a
             ' place to write rows, no account is read.
@@ -125,7 +125,7 @@ Partial Public Class User
                     'Create new ADO recordset showing contents of class
                     objRs = CreateObject("ADODB.Recordset")
                     'Retrieve every object of tblADEnum class
-                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), ADOConnection_NetMessage, 0, 1)
+                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), ADOConnection_NetMessage, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     'Select the first object of the class
                     If (objRs.state) Then
                         'While not reach the last object of the class

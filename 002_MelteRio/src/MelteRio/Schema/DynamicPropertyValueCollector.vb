@@ -607,7 +607,7 @@ Public Class DynamicPropertyValueCollector
                     ' 128 is the ADO adExecuteNoRecords option, so no recordset is built for the
                     ' index statement. The index on the common column serves the joins in
                     ' StoreToDatabaseFromDataset.
-                    objConnection.execute(strCreateIndex, , 128)
+                    objConnection.execute(strCreateIndex, , DirectoryConstants.adExecuteNoRecords)
                 Next
 
                 If Not objRecordset Is Nothing Then
