@@ -34,11 +34,11 @@ Partial Public Class PermissionsLoad
                     AddControlAccessRights(objResult, "General Permissions", lstRights)
                 Case "Extended-Rights"
                     strTableName = "tblExtended-Rights"
-                    If Not py("CN=Extended-Rights," & strConfigurationDN, objResult, "Extended-Rights", "256", "(&(objectClass=controlAccessRight)(validAccesses=256))") Then Return False
+                    If Not SearchContainer("CN=Extended-Rights," & strConfigurationDN, objResult, "Extended-Rights", "256", "(&(objectClass=controlAccessRight)(validAccesses=256))") Then Return False
                     AddControlAccessRights(objResult, "Extended-Rights", lstRights)
                 Case "Special(Advanced) Permissions"
                     strTableName = "tblAdvanced"
-                    If Not py("CN=Schema," & strConfigurationDN, objResult, "Special(Advanced) Permissions", "0", "(|(objectClass=attributeSchema)(objectClass=classSchema))") Then Return False
+                    If Not SearchContainer("CN=Schema," & strConfigurationDN, objResult, "Special(Advanced) Permissions", "0", "(|(objectClass=attributeSchema)(objectClass=classSchema))") Then Return False
                     AddSchemaObjects(objResult, lstRights)
                 Case Else
                     Return False

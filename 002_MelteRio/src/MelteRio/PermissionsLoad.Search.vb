@@ -8,7 +8,7 @@ Partial Public Class PermissionsLoad
     ''' objResult, for the permission category and permission type named by the caller. Returns
     ''' False when the bind or the search fails; the failure is logged under that category.
     ''' </summary>
-    Private Function py(ByVal strDN As String, ByRef objResult As Object, ByVal strPermissionCategory As String, ByVal strPermissionType As String, ByVal strFilter As String) As Boolean
+    Private Function SearchContainer(ByVal strDN As String, ByRef objResult As Object, ByVal strPermissionCategory As String, ByVal strPermissionType As String, ByVal strFilter As String) As Boolean
         Dim objEntry As DirectoryEntry = Nothing
         Try
             If ActiveDirectory.AdHelper.OpenDirectoryEntryObject("LDAP://" & m_DCName & "/" & strDN, m_ConnectAsUserName, m_ConnectAsPassword, AuthenticationTypes.Secure, objEntry) Then

@@ -119,7 +119,7 @@ Partial Public Class PermissionsLoad
                 Dim blnResult As Boolean
                 Dim intPermissionType As Integer = 312
                 ' The permission type is passed as a string, so 312 goes over as "312".
-                blnResult = py(strDN, objResult, "General Permissions", CStr(intPermissionType), strFilter)
+                blnResult = SearchContainer(strDN, objResult, "General Permissions", CStr(intPermissionType), strFilter)
                 Return blnResult
             End If
         Catch ex As Exception

@@ -1270,23 +1270,23 @@ Partial Public Class PowerSearch
                 If Not mlstSelAceType.Contains(objVarAccessRule.AccessControlType.ToString) Then Exit Function
             End If
 
-            ' ADAccounts accepts any account that passes ActInclude, minus built-in principals
+            ' ADAccounts accepts any account that passes IsAccountIncluded, minus built-in principals
             ' when those are excluded. BuiltInAccounts accepts only built-in principals. Both
             ' accepts only accounts present in AccountsInfo. Any other selection returns False.
             If mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.AllAccounts Then
                 ' check for included Builtin
                 If mblnExcludeBuiltInSecPrincipal AndAlso BuiltinSecurityPrincipals.Contains(strIdentityRef) Then Return False
-                If ActInclude(strIdentityRef) Then
+                If IsAccountIncluded(strIdentityRef) Then
                     Return True
                 End If
             ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.BuiltinSecurityPrincipals Then
-                If BuiltinSecurityPrincipals.Contains(strIdentityRef) AndAlso ActInclude(strIdentityRef) Then
+                If BuiltinSecurityPrincipals.Contains(strIdentityRef) AndAlso IsAccountIncluded(strIdentityRef) Then
                     Return True
                 End If
             ElseIf mobjAccountSelectionType = Support.Common.AccountsSelectionEnum.SpecificAccounts Then
                 If AccountsInfo.ContainsKey(strIdentityRef) Then
                     If mblnExcludeBuiltInSecPrincipal AndAlso BuiltinSecurityPrincipals.Contains(strIdentityRef) Then Return False
-                    If ActInclude(strIdentityRef) Then Return True
+                    If IsAccountIncluded(strIdentityRef) Then Return True
                 End If
             End If
 
@@ -1299,7 +1299,7 @@ Partial Public Class PowerSearch
     ''' <summary>
     ''' Checks whether the account matches the account filter
     ''' </summary>
-    Private Function ActInclude(ByVal strTrustee As String) As Boolean
+    Private Function IsAccountIncluded(ByVal strTrustee As String) As Boolean
         Dim lngPermAssignment As Integer
         Dim blnIsUnknown As Boolean
         Try
@@ -1792,7 +1792,7 @@ Partial Public Class PowerSearch
             ElseIf Not WellKnownSecurityPrincipals Is Nothing AndAlso WellKnownSecurityPrincipals.Contains(strSID) Then
                 strAccountStatus = Support.Common.AccountsStatus.WellKnownSecurityPrincipals.ToString
                 blnIsUnknown = False
-                ' The value 16 lies outside the mask of 15 that ActInclude tests, so these
+                ' The value 16 lies outside the mask of 15 that IsAccountIncluded tests, so these
                 ' principals never pass a non-zero account filter.
                 lngPermAssignment = 16
             ElseIf mobjColCachedADsPath.Count > 0 And mobjColCachedADsPath.ContainsKey(strSID) Then
