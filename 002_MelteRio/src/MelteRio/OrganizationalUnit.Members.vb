@@ -55,7 +55,7 @@ Partial Public Class OrganizationalUnit
             ' target for AddNew.
             If ActiveDirectory.AdHelper.OpenRecordSet(mrstADOWrite, "Select * from tblOUMembers where 1=2", mconADOWrite, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
                 If ActiveDirectory.AdHelper.OpenConnection(mconADO, strEnumDbName) = True Then
-                    If ActiveDirectory.AdHelper.OpenRecordSet(mrstADO, "Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(CStr(_hostName)) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), mconADO, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
+                    If ActiveDirectory.AdHelper.OpenRecordSet(mrstADO, "Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), mconADO, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
                         ' Ends on cancel or at the end of the enumeration; a cancel mid-OU also
                         ' stops the inner loop.
                         Do While Not _isCancelled And Not mrstADO.EOF
@@ -66,7 +66,7 @@ Partial Public Class OrganizationalUnit
 
                             Err.Clear()
 
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strOUPath, strUserName, CStr(_password), objOU, objErrInfo) = True Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strOUPath, strUserName, _password, objOU, objErrInfo) = True Then
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & mrstADO("Name").Value)
 
@@ -140,7 +140,7 @@ Partial Public Class OrganizationalUnit
                                         strMemberName = Trim(objMemberOU.Get("cn"))
 
                                         ' An empty cn falls back to the object's name property.
-                                        If ActiveDirectory.AdHelper.ISEmpty(CStr(strMemberName)) = True Then
+                                        If ActiveDirectory.AdHelper.ISEmpty(strMemberName) = True Then
                                             Err.Clear()
                                             strMemberName = objMemberOU.name
                                         End If
@@ -204,7 +204,7 @@ Partial Public Class OrganizationalUnit
                             Else
                                 ' objErrInfo holds the bind error code at index 0 and its text at
                                 ' index 1.
-                                ActiveDirectory.AdHelper.SetErrorInfo(CStr(_componentName), CStr(_hostName), CStr(_hostName), CStr(_reportName), "Bind to: " & strOUPath, CInt(objErrInfo(0)), CStr(objErrInfo(1)), "OrganizationalUnit", GetReportTitle(_reportName))
+                                ActiveDirectory.AdHelper.SetErrorInfo(_componentName, _hostName, _hostName, _reportName, "Bind to: " & strOUPath, CInt(objErrInfo(0)), CStr(objErrInfo(1)), "OrganizationalUnit", GetReportTitle(_reportName))
                                 ' A critical code ends the whole run; any other code skips just
                                 ' this OU.
                                 If ActiveDirectory.AdHelper.IsCriticalErrorCode(objErrInfo(0)) = True Then
