@@ -217,7 +217,7 @@ Public Class QuickReports
         Dim objADEnumeration As Object
         Dim objOUReport As Object
         Dim rsADEnumeration As Object
-        Dim rs9 As Object
+        Dim rsReport As Object
         Dim objTempIn As Object
 
         Dim strObjectADsPath As String
@@ -226,7 +226,7 @@ Public Class QuickReports
         objADEnumeration = Nothing
         rsADEnumeration = Nothing
         objOUReport = Nothing
-        rs9 = Nothing
+        rsReport = Nothing
 
         objADEnumeration = CreateObject("ADODB.Connection")
         objOUReport = CreateObject("ADODB.Connection")
@@ -240,15 +240,15 @@ Public Class QuickReports
 
         If objOUReport.state Then
 
-            rs9 = CreateObject("ADODB.Recordset")
+            rsReport = CreateObject("ADODB.Recordset")
             Dim sqlSelect As String
             ' The "1=2" filter returns no rows. The open recordset only carries the table schema,
             ' so AddNew can append to it. Cursor 0 is forward-only and lock 2 is pessimistic.
             sqlSelect = "Select * from " + m_strReportTableName + " where 1=2"
 
-            rs9.Open(sqlSelect, objOUReport, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            rsReport.Open(sqlSelect, objOUReport, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
-            If rs9.state Then
+            If rsReport.state Then
                 objADEnumeration.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " + strADEnumerationDBName + "")
 
                 If objADEnumeration.state Then
@@ -353,30 +353,30 @@ Public Class QuickReports
                                 Err.Clear()
 
                                 ' save the object to the results database
-                                rs9.AddNew()
+                                rsReport.AddNew()
 
-                                rs9("DomainName") = m_strDomainName
-                                rs9("HostName") = m_strHostname
-                                rs9("Object Name") = strObjectName
-                                rs9("Object GUID") = strGUIDString
-                                rs9("Object SID") = strSid
-                                rs9("Fully qualified domain name of object") = strCanonicalName
-                                rs9("E-mail").Value = email
-                                rs9("Description").Value = strDescription
+                                rsReport("DomainName") = m_strDomainName
+                                rsReport("HostName") = m_strHostname
+                                rsReport("Object Name") = strObjectName
+                                rsReport("Object GUID") = strGUIDString
+                                rsReport("Object SID") = strSid
+                                rsReport("Fully qualified domain name of object") = strCanonicalName
+                                rsReport("E-mail").Value = email
+                                rsReport("Description").Value = strDescription
                                 If dtmDateCreated <> #1/1/1601# Then
-                                    rs9("Created") = dtmDateCreated
+                                    rsReport("Created") = dtmDateCreated
                                 End If
                                 If dtmLastModified <> #1/1/1601# Then
-                                    rs9("Modified") = dtmLastModified
+                                    rsReport("Modified") = dtmLastModified
                                 End If
-                                rs9.Update()
+                                rsReport.Update()
 
                                 ' Errors from the attribute reads are cleared above. Only a
                                 ' failure while filling or updating the row reaches this check.
                                 ' The row is then logged and cancelled, and the loop moves on.
                                 If Err.Number Then
                                     DirectoryUtilities.WriteToLog(Err.Number, Err.Description, MODULE_NAME, GetReportResultID(m_strClassName, m_strReportID))
-                                    rs9.CancelUpdate()
+                                    rsReport.CancelUpdate()
                                 End If
                             Else
                                 ' A failed bind is recorded with its path. A critical code ends
@@ -413,8 +413,8 @@ Public Class QuickReports
             objOUReport.Close()
         End If
 
-        If rs9.state Then
-            rs9.Close()
+        If rsReport.state Then
+            rsReport.Close()
         End If
 
 
@@ -432,7 +432,7 @@ Public Class QuickReports
         objADEnumeration = Nothing
         rsADEnumeration = Nothing
         objOUReport = Nothing
-        rs9 = Nothing
+        rsReport = Nothing
         Exit Sub
         MsgBox(Err.Description, , "GetCustomQueryGeneralProp - Error")
         Resume Next

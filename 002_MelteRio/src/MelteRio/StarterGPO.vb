@@ -289,9 +289,9 @@ ErrorHandler:
             Dim blnSuccess As Boolean
             Dim iReportCount As Integer
             Dim objSearchCriteria As Object
-            Dim varParam3 As Object
+            Dim colStarterGpos As Object
             Dim strReportTitle As String
-            Dim varParam4 As Object = Nothing
+            Dim varErrorInfo As Object = Nothing
 
             '-Disable the cancel button
             objProcessingDlg.EnableCancelButton(False)
@@ -308,7 +308,7 @@ ErrorHandler:
                                                              m_strConnectAsFullUserName, _
                                                              m_strConnectAsPassword, _
                                                              m_strDnsDomainName, _
-                                                             varParam4)
+                                                             varErrorInfo)
 
             If blnSuccess = True Then
 
@@ -319,7 +319,7 @@ ErrorHandler:
                                                                    0, _
                                                                    TEXT_32896_STRING, _
                                                                    m_objGPMStarterGPO, _
-                                                                   varParam4)
+                                                                   varErrorInfo)
 
                 If blnSuccess = True Then
 
@@ -345,25 +345,25 @@ ErrorHandler:
                         '- Passes the search criteria to the manager layer
                         If DirectoryUtilities.PrepareSearchCriteria(m_strReportID, _
                                                                     objSearchCriteria, _
-                                                                    varParam4, Nothing, Nothing, Nothing) = True Then
+                                                                    varErrorInfo, Nothing, Nothing, Nothing) = True Then
 
                             blnSuccess = EnumerateStarterGPOs(m_objGPMStarterGPO, _
                                                               objSearchCriteria, _
-                                                              varParam3, _
-                                                              varParam4)
+                                                              colStarterGpos, _
+                                                              varErrorInfo)
 
-                            ' varParam4 is set only when enumeration or search-criteria
+                            ' varErrorInfo is set only when enumeration or search-criteria
                             ' preparation reported an error. It is recorded against the "Starter
                             ' GPO list" step.
-                            If Not IsNothing(varParam4) = True Then
+                            If Not IsNothing(varErrorInfo) = True Then
 
                                 DirectoryUtilities.SetErrorInfo(m_strObjectName, _
                                              m_strHostName, _
                                              m_strTargetHostName, _
                                              m_strReportID, _
                                              "Starter GPO list", _
-                                             varParam4(0), _
-                                             varParam4(1), _
+                                             varErrorInfo(0), _
+                                             varErrorInfo(1), _
                                              TEXT_ID_STRING, _
                                              GetReportTextID(m_strReportID))
 
@@ -376,9 +376,9 @@ ErrorHandler:
                                 StoreGpoListInDatabase(m_strTargetHostName, _
                                                         m_strClassName, _
                                                         m_strADEnumerationDBName, _
-                                                        varParam3)
+                                                        colStarterGpos)
 
-                                varParam3 = Nothing
+                                colStarterGpos = Nothing
 
                             End If
 
@@ -389,21 +389,21 @@ ErrorHandler:
                             ' below does not run against the unfilled tblADEnum.
                             blnSuccess = False
 
-                            If Not IsNothing(varParam4) = True Then
+                            If Not IsNothing(varErrorInfo) = True Then
 
                                 DirectoryUtilities.SetErrorInfo(m_strObjectName, _
                                              m_strHostName, _
                                              m_strTargetHostName, _
                                              m_strReportID, _
                                              "Starter GPO list", _
-                                             varParam4(0), _
-                                             varParam4(1), _
+                                             varErrorInfo(0), _
+                                             varErrorInfo(1), _
                                              TEXT_ID_STRING, _
                                              GetReportTextID(m_strReportID))
 
-                                DirectoryUtilities.WriteToLog(varParam4(0), varParam4(1), _
+                                DirectoryUtilities.WriteToLog(varErrorInfo(0), varErrorInfo(1), _
                                             TEXT_ID_STRING, "PrepareReport")
-                                varParam4 = Nothing '-Clear the error
+                                varErrorInfo = Nothing '-Clear the error
 
                             End If
 
@@ -419,8 +419,8 @@ ErrorHandler:
                                     m_strTargetHostName, _
                                     m_strReportID, _
                                     "Bind to domain: " & m_strDnsDomainName, _
-                                    varParam4(0), _
-                                    varParam4(1), _
+                                    varErrorInfo(0), _
+                                    varErrorInfo(1), _
                                     TEXT_ID_STRING, _
                                     GetReportTextID(m_strReportID))
 
@@ -433,8 +433,8 @@ ErrorHandler:
                                       m_strTargetHostName, _
                                       m_strReportID, _
                                       "Domain DNS name", _
-                                      varParam4(0), _
-                                      varParam4(1), _
+                                      varErrorInfo(0), _
+                                      varErrorInfo(1), _
                                       TEXT_ID_STRING, _
                                       GetReportTextID(m_strReportID))
 
@@ -474,11 +474,11 @@ CleanUpCode:
 
             objSearchCriteria = Nothing
 
-            If Not IsNothing(varParam4) = True Then
-                varParam4 = Nothing
+            If Not IsNothing(varErrorInfo) = True Then
+                varErrorInfo = Nothing
             End If
 
-            varParam3 = Nothing
+            colStarterGpos = Nothing
 
             ' The GPM object is released here, so every run binds anew in PrepareReport.
             m_objGPMStarterGPO = Nothing
@@ -557,10 +557,10 @@ CleanUpCode:
             Dim dtCreatedDateTime As Date
             Dim dtModifiedDateTime As Date
             Dim lErrNumber As Integer
-            Dim varParam1 As Object = Nothing
+            Dim objEnumConnection As Object = Nothing
             Dim objGPMConnectADO As Object
             Dim objOUStarterGPO As Object
-            Dim varParam2 As Object = Nothing
+            Dim objEnumRecordset As Object = Nothing
             objGPMConnectADO = Nothing
             Dim objGPMAdoRecordSet As Object = Nothing
             Dim strAuthor As String
@@ -572,7 +572,7 @@ CleanUpCode:
             Dim strSql As String
             Dim strGpoType As String
             Dim strVersion As String
-            Dim varParam3 As Object = Nothing
+            Dim varErrorInfo As Object = Nothing
 
             objProcessingDlg.SetReportDescription("Collecting '" & _
                                                       GetReportTextID(m_strReportID) & "' report for '" & _
@@ -598,29 +598,29 @@ CleanUpCode:
                       DirectoryConstants.CursorLocation.adUseServer) = True Then
 
                     '--Connect to Database
-                    If DirectoryUtilities.OpenConnection(varParam1, _
+                    If DirectoryUtilities.OpenConnection(objEnumConnection, _
                                         strADEnumerationDBName) = True Then
 
                         '--Open ado recordset
-                        If DirectoryUtilities.OpenRecordSet(varParam2, _
+                        If DirectoryUtilities.OpenRecordSet(objEnumRecordset, _
                                          "SELECT * FROM " & _
                                          "[tblADEnum]" & " " & _
                                          "WHERE [HostName] = " & DirectoryUtilities.Quotes(m_strTargetHostName) & " " & _
                                          "And [ClassName] = " & DirectoryUtilities.Quotes(m_strClassName) & " " & _
-                                         "AND [Enumerator ID] = " & 2, varParam1, _
+                                         "AND [Enumerator ID] = " & 2, objEnumConnection, _
                                          DirectoryConstants.CursorType.adOpenForwardOnly, _
                                          DirectoryConstants.LockType.adLockReadOnly, _
                                          DirectoryConstants.CursorLocation.adUseServer) Then
 
                             '-Add a report for each eligible container
 
-                            Do While Not m_blnCancel And Not varParam2.EOF
+                            Do While Not m_blnCancel And Not objEnumRecordset.EOF
 
                                 'To check the pending windows messages and process them
                                 If DirectoryConstants.GetInputState Then Application.DoEvents()
 
                                 'Get UniqueId
-                                strUniqueId = varParam2("DistinguishedName").Value
+                                strUniqueId = objEnumRecordset("DistinguishedName").Value
 
                                 '-Enumerate the GPO properties
                                 Err.Clear()
@@ -653,7 +653,7 @@ CleanUpCode:
                                         If DirectoryUtilities.GetDnsDomainName(m_strTargetHostName, _
                                                            m_strConnectAsFullUserName, _
                                                            m_strConnectAsPassword, _
-                                                           m_strDnsDomainName, varParam3) = True Then
+                                                           m_strDnsDomainName, varErrorInfo) = True Then
 
                                             strDomainName = m_strDnsDomainName
                                         Else
@@ -757,8 +757,8 @@ CleanUpCode:
                                                                  m_strTargetHostName, _
                                                                  m_strReportID, _
                                                                  "Bind to GPO: " & strUniqueId, lErrNumber, strErrDescription, CLASS_TEXT_STRING, GetReportTextID(m_strReportID))
-                                    If IsNothing(varParam3) = False Then
-                                        varParam3 = Nothing
+                                    If IsNothing(varErrorInfo) = False Then
+                                        varErrorInfo = Nothing
                                     End If
 
                                 End If
@@ -766,7 +766,7 @@ CleanUpCode:
                                 ' Releases the COM reference on every pass. MoveNext has to stay
                                 ' last, or the loop never reaches EOF.
                                 objOUStarterGPO = Nothing
-                                varParam2.MoveNext()
+                                objEnumRecordset.MoveNext()
 
                             Loop
 
@@ -785,17 +785,17 @@ CleanUp:
 
             DirectoryUtilities.CloseRecordset(objGPMAdoRecordSet, True)
 
-            DirectoryUtilities.CloseRecordset(varParam2, True)
+            DirectoryUtilities.CloseRecordset(objEnumRecordset, True)
 
             '----Now Close database connection for ado recordset
 
             DirectoryUtilities.CloseConnection(objGPMConnectADO)
 
-            DirectoryUtilities.CloseConnection(varParam1)
+            DirectoryUtilities.CloseConnection(objEnumConnection)
 
             objOUStarterGPO = Nothing
-            If IsNothing(varParam3) = False Then
-                varParam3 = Nothing
+            If IsNothing(varErrorInfo) = False Then
+                varErrorInfo = Nothing
             End If
 
             Exit Sub
@@ -817,10 +817,10 @@ ErrorHandler:
             On Error Resume Next
 
             Dim lErrNumber As Integer
-            Dim varParam1 As Object = Nothing
+            Dim objEnumConnection As Object = Nothing
             Dim objGPMConnectADO As Object
             Dim objOUStarterGPO As Object
-            Dim varParam2 As Object = Nothing
+            Dim objEnumRecordset As Object = Nothing
             objGPMConnectADO = Nothing
             Dim objGPMAdoRecordSet As Object = Nothing
             Dim strComments As String
@@ -851,29 +851,29 @@ ErrorHandler:
                                   DirectoryConstants.CursorLocation.adUseServer) = True Then
 
                     '--Connect to Database
-                    If DirectoryUtilities.OpenConnection(varParam1, _
+                    If DirectoryUtilities.OpenConnection(objEnumConnection, _
                                        strADEnumerationDBName) = True Then
 
                         '--Open ado recordset
-                        If DirectoryUtilities.OpenRecordSet(varParam2, _
+                        If DirectoryUtilities.OpenRecordSet(objEnumRecordset, _
                                          "SELECT * FROM " & _
                                          "[tblADEnum]" & " " & _
                                          "WHERE [HostName] = " & DirectoryUtilities.Quotes(m_strTargetHostName) & " " & _
                                          "And [ClassName] = " & DirectoryUtilities.Quotes(m_strClassName) & " " & _
-                                         "AND [Enumerator ID] = " & 2, varParam1, _
+                                         "AND [Enumerator ID] = " & 2, objEnumConnection, _
                                          DirectoryConstants.CursorType.adOpenForwardOnly, _
                                          DirectoryConstants.LockType.adLockReadOnly, _
                                          DirectoryConstants.CursorLocation.adUseServer) Then
 
                             '-Add a report for each eligible container
 
-                            Do While Not m_blnCancel And Not varParam2.EOF
+                            Do While Not m_blnCancel And Not objEnumRecordset.EOF
 
                                 'To validate the queued windows based messages and process them
                                 If DirectoryConstants.GetInputState Then Application.DoEvents()
 
                                 'Get UniqueId
-                                strUniqueId = varParam2("DistinguishedName").Value
+                                strUniqueId = objEnumRecordset("DistinguishedName").Value
 
                                 '-Enumerate the GPO properties
                                 Err.Clear()
@@ -937,7 +937,7 @@ ErrorHandler:
                                 End If
 
                                 objOUStarterGPO = Nothing
-                                varParam2.MoveNext()
+                                objEnumRecordset.MoveNext()
 
                             Loop
 
@@ -954,10 +954,10 @@ ErrorHandler:
 CleanUp:
             '----Close ado recordset and the disconnected recordset
             DirectoryUtilities.CloseRecordset(objGPMAdoRecordSet, True)
-            DirectoryUtilities.CloseRecordset(varParam2, True)
+            DirectoryUtilities.CloseRecordset(objEnumRecordset, True)
             '----Now Close database connection for ado recordset
             DirectoryUtilities.CloseConnection(objGPMConnectADO)
-            DirectoryUtilities.CloseConnection(varParam1)
+            DirectoryUtilities.CloseConnection(objEnumConnection)
 
             objOUStarterGPO = Nothing
             If IsNothing(varParam3) = False Then
@@ -992,12 +992,12 @@ ErrorHandler:
             Dim iTrustee As Short
             Dim lErrNumber As Integer
             Dim iAce As Integer
-            Dim varParam1 As Object = Nothing
+            Dim objEnumConnection As Object = Nothing
             Dim objGPMConnectADO As Object
             Dim colSecurityDescriptor As Object
             Dim objOUStarterGPO As Object
             Dim objTrustee As Object
-            Dim varParam2 As Object = Nothing
+            Dim objEnumRecordset As Object = Nothing
             objGPMConnectADO = Nothing
             Dim objGPMAdoRecordSet As Object = Nothing
             Dim objAce As Object
@@ -1031,26 +1031,26 @@ ErrorHandler:
 
                     '--Connect to Database
 
-                    If DirectoryUtilities.OpenConnection(varParam1, _
+                    If DirectoryUtilities.OpenConnection(objEnumConnection, _
                                        strADEnumerationDBName) = True Then
 
                         '--Open ado recordset
-                        If DirectoryUtilities.OpenRecordSet(varParam2, _
+                        If DirectoryUtilities.OpenRecordSet(objEnumRecordset, _
                                          "SELECT * FROM " & _
                                          "[tblADEnum]" & " " & _
                                          "WHERE [HostName] = " & DirectoryUtilities.Quotes(m_strTargetHostName) & " " & _
                                          "And [ClassName] = " & DirectoryUtilities.Quotes(m_strClassName) & " " & _
-                                         "AND [Enumerator ID] = " & 2, varParam1, _
+                                         "AND [Enumerator ID] = " & 2, objEnumConnection, _
                                          DirectoryConstants.CursorType.adOpenForwardOnly, _
                                          DirectoryConstants.LockType.adLockReadOnly, DirectoryConstants.CursorLocation.adUseServer) Then
 
                             '-Add a report for each eligible container
-                            Do While Not m_blnCancel And Not varParam2.EOF
+                            Do While Not m_blnCancel And Not objEnumRecordset.EOF
 
                                 'To validate the windows message queued by mouse clicks or cursor activities
                                 If DirectoryConstants.GetInputState Then Application.DoEvents()
 
-                                strUniqueId = varParam2("DistinguishedName").Value
+                                strUniqueId = objEnumRecordset("DistinguishedName").Value
 
                                 '-Enumerate the GPO properties
                                 Err.Clear()
@@ -1285,7 +1285,7 @@ ErrorHandler:
                                 ' Released on every pass, and MoveNext advances to the next stored
                                 ' GPO.
                                 objOUStarterGPO = Nothing
-                                varParam2.MoveNext()
+                                objEnumRecordset.MoveNext()
 
                             Loop
 
@@ -1302,10 +1302,10 @@ ErrorHandler:
 CleanUp:
             '----Close ado recordset and the disconnected recordset
             DirectoryUtilities.CloseRecordset(objGPMAdoRecordSet, True)
-            DirectoryUtilities.CloseRecordset(varParam2, True)
+            DirectoryUtilities.CloseRecordset(objEnumRecordset, True)
             '----Now Close database connection for ado recordset
             DirectoryUtilities.CloseConnection(objGPMConnectADO)
-            DirectoryUtilities.CloseConnection(varParam1)
+            DirectoryUtilities.CloseConnection(objEnumConnection)
 
             objOUStarterGPO = Nothing
 
@@ -1336,7 +1336,7 @@ ErrorHandler:
         Private Function EnumerateStarterGPOs(ByRef objGpmStarterGpoCategory As Object, _
                                             ByRef objGpmSearchCriteria As Object, _
                                             ByRef colStarterGpoCollection As Object, _
-                                            ByRef varParam3 As Object) As Boolean
+                                            ByRef varErrorInfo As Object) As Boolean
 
             ' Unlike the collectors, this uses a jump to ErrorHandler, so a search failure becomes
             ' a False result with error info.
@@ -1348,7 +1348,7 @@ ErrorHandler:
 
             ' Returns True whenever the category object exists, even without search criteria. In
             ' that case the collection stays Nothing and StoreGpoListInDatabase writes nothing. If
-            ' the category object is Nothing, the result is the default False and varParam3 is
+            ' the category object is Nothing, the result is the default False and varErrorInfo is
             ' left unset, so the caller records no error.
             If objGpmStarterGpoCategory Is Nothing = False Then
 
@@ -1384,10 +1384,10 @@ ErrorHandler:
             strErrDescription = DirectoryUtilities.GetErrorMessage(lErrNumber, "Starter GPO")
             ' The error is returned as a two-element array: (0) is the error number and (1) is the
             ' message from GetErrorMessage. The raw Err.Description goes only to the log.
-            ' PrepareReport reads varParam4 in this same shape.
-            varParam3 = New Object(1) {}
-            varParam3(0) = lErrNumber
-            varParam3(1) = strErrDescription        '-Failed - error returned in varParam3
+            ' PrepareReport reads its own varErrorInfo in this same shape.
+            varErrorInfo = New Object(1) {}
+            varErrorInfo(0) = lErrNumber
+            varErrorInfo(1) = strErrDescription        '-Failed - error returned in varErrorInfo
 
             EnumerateStarterGPOs = False
 
@@ -1407,16 +1407,16 @@ ErrorHandler:
             ' again for this host and class.
             On Error GoTo ErrorHandler
 
-            Dim varParam1 As Object = Nothing
+            Dim objConnection As Object = Nothing
             Dim varGpo As Object
             Dim objRst As Object = Nothing
 
             If objGpoCollection Is Nothing = False Then
 
-                If DirectoryUtilities.OpenConnection(varParam1, strDbName) = True Then
+                If DirectoryUtilities.OpenConnection(objConnection, strDbName) = True Then
 
                     '-Open recordset
-                    If DirectoryUtilities.OpenRecordSet(objRst, "SELECT * FROM [tblADEnum] WHERE 1=2", varParam1, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer) = True Then
+                    If DirectoryUtilities.OpenRecordSet(objRst, "SELECT * FROM [tblADEnum] WHERE 1=2", objConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer) = True Then
 
                         ' Input messages are processed during a long list. Cancel is disabled
                         ' during this step, so this only keeps the dialog responsive.
@@ -1454,7 +1454,7 @@ ErrorHandler:
 
 ' Runs on both normal exit and error, so the connection and recordset are always closed.
 ErrorResumeHere:
-            DirectoryUtilities.CloseConnection(varParam1)
+            DirectoryUtilities.CloseConnection(objConnection)
             DirectoryUtilities.CloseRecordset(objRst, True)
 
             Exit Sub

@@ -85,7 +85,7 @@ Public Class TerminalServices
         Dim strTerminalUserName As String
         Dim strUserSIDString As String
         Dim strUserGUIDString As String = Nothing
-        Dim adoDefaultNamingContent As Object
+        Dim varErrorInfo As Object
         Dim objUserSearchResultCollection As System.DirectoryServices.SearchResultCollection
         Dim intTotalCount, intCurrentCount As Integer
         Dim bytUserGUID As Byte()
@@ -106,9 +106,9 @@ Public Class TerminalServices
 
         Try
             strDomainContainer = String.Empty
-            adoDefaultNamingContent = Nothing
+            varErrorInfo = Nothing
 
-            If GetDefaultNamingContext(strHostName, mstrUserName, mstrPassword, strDomainContainer, adoDefaultNamingContent) Then
+            If GetDefaultNamingContext(strHostName, mstrUserName, mstrPassword, strDomainContainer, varErrorInfo) Then
                 If OpenDirectoryEntryObject(strDomainContainer, mstrUserName, mstrPassword, System.DirectoryServices.AuthenticationTypes.Secure, objUserEntry) Then
                     objStatusUpdater.ReportProgress(msg, "Enumerating directory structure ...", 0)
 
@@ -190,10 +190,10 @@ Public Class TerminalServices
             Else
                 ' Error details are written only when the lookup returned them. Items 0 and 1 take
                 ' the places that the Catch below fills with the error number and message.
-                If Not adoDefaultNamingContent Is Nothing Then
+                If Not varErrorInfo Is Nothing Then
                     'write this information into error log file
                     WriteToLog(Err.Number, "Error occured while retreiving DefaultNamingContext", THIS_CLASS, "GetTerminalServicesReports")
-                    SetErrorInfo(mstrDatabasePath, strHostName, strHostName, mstrUniqueID, "Error occured while retreiving DefaultNamingContext", adoDefaultNamingContent(0), adoDefaultNamingContent(1), THIS_CLASS, "GetTerminalServicesReports")
+                    SetErrorInfo(mstrDatabasePath, strHostName, strHostName, mstrUniqueID, "Error occured while retreiving DefaultNamingContext", varErrorInfo(0), varErrorInfo(1), THIS_CLASS, "GetTerminalServicesReports")
                 End If
             End If
         Catch ex As Exception
