@@ -19,8 +19,8 @@ Partial Public Class Group
         Dim GroupObjectGUIDarr() As Byte
         Dim GroupObjectSIDarr() As Byte
         Dim GroupMemberOfFlags As Integer
-        Dim GroupsCollection As Object = Nothing
-        Dim CurrentComputer As Object = Nothing
+        Dim GroupObject As Object = Nothing
+        Dim ErrorInfo As Object = Nothing
         Dim adsPath As String
         Dim GroupHostFQDN As String
         Dim CurrentGroupHostCn As String
@@ -32,42 +32,42 @@ Partial Public Class Group
         Dim GroupMemberOfCN As String
         Dim GroupMemberOfSID As String
         Dim GroupHostCn As String
-        Dim CreateRepordDomainRecordset As String
+        Dim ReportQuery As String
         Dim GroupObjectSIDStr As String
         Dim Member As Object
         Dim GroupMemberOfProp As Object = Nothing
 
         Dim GroupRecordSet As Object = Nothing
-        Dim adoLocalHostConnection As Object = Nothing
-        Dim adoRepordDomainConnection As Object = Nothing
+        Dim adoEnumConnection As Object = Nothing
+        Dim adoReportConnection As Object = Nothing
         Dim objReportRecordset As Object = Nothing
 
-        adoLocalHostConnection = CreateObject("ADODB.Connection")
-        adoRepordDomainConnection = CreateObject("ADODB.Connection")
+        adoEnumConnection = CreateObject("ADODB.Connection")
+        adoReportConnection = CreateObject("ADODB.Connection")
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        adoRepordDomainConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & reportDbName)
+        adoReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & reportDbName)
 
-        If adoRepordDomainConnection.state Then
+        If adoReportConnection.state Then
 
             objReportRecordset = CreateObject("ADODB.Recordset")
 
             ' 1=2 matches no rows, which opens an empty, writable forward-only recordset used only
             ' to append rows with AddNew.
-            CreateRepordDomainRecordset = "Select * from " & _tableName & " where 1=2"
-            objReportRecordset.Open(CreateRepordDomainRecordset, adoRepordDomainConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            ReportQuery = "Select * from " & _tableName & " where 1=2"
+            objReportRecordset.Open(ReportQuery, adoReportConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If objReportRecordset.state Then
 
-                adoLocalHostConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbName)
+                adoEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbName)
 
-                If adoLocalHostConnection.state Then
+                If adoEnumConnection.state Then
 
                     GroupRecordSet = CreateObject("ADODB.Recordset")
 
                     ' Forward-only, read-only cursor; rows are read once in order.
-                    GroupRecordSet.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), adoLocalHostConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    GroupRecordSet.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & " And [ClassName] = " & AdHelper.Quotes(_className), adoEnumConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If GroupRecordSet.state Then
                         While Not _cancelRequested And Not GroupRecordSet.EOF
@@ -79,29 +79,29 @@ Partial Public Class Group
                             adsPath = GroupRecordSet("adspath").Value
 
                             Err.Clear()
-                            ' On failure the helper leaves the error code in CurrentComputer(0)
-                            ' and the description in CurrentComputer(1); the Else branch relies on
+                            ' On failure the helper leaves the error code in ErrorInfo(0)
+                            ' and the description in ErrorInfo(1); the Else branch relies on
                             ' this.
-                            If AdHelper.ADsOpenObject(adsPath, bindUserName, _password, GroupsCollection, CurrentComputer) Then
+                            If AdHelper.ADsOpenObject(adsPath, bindUserName, _password, GroupObject, ErrorInfo) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & GroupRecordSet("Name").Value)
                                 Err.Clear()
                                 ' Loads all five attributes into the property cache in one
                                 ' request. Its error is cleared because each attribute is checked
                                 ' separately below.
-                                GroupsCollection.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "memberOf"}, 0)
+                                GroupObject.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "memberOf"}, 0)
                                 Err.Clear()
                                 GroupHostCn = String.Empty
-                                GroupHostCn = Trim(GroupsCollection.Get("cn"))
+                                GroupHostCn = Trim(GroupObject.Get("cn"))
                                 ' Falls back to the object's name when cn is empty or could not be
                                 ' read.
                                 If AdHelper.ISEmpty(GroupHostCn) Then
                                     Err.Clear()
-                                    GroupHostCn = GroupsCollection.name
+                                    GroupHostCn = GroupObject.name
                                 End If
 
                                 Err.Clear()
                                 GroupObjectGUIDStr = String.Empty
-                                GroupObjectGUIDarr = GroupsCollection.Get("objectGUID")
+                                GroupObjectGUIDarr = GroupObject.Get("objectGUID")
                                 ' Converts only when the read succeeded; otherwise the GUID column
                                 ' is written empty.
                                 If Err.Number = 0 Then
@@ -113,7 +113,7 @@ Partial Public Class Group
 
                                 Err.Clear()
                                 GroupObjectSIDStr = String.Empty
-                                GroupObjectSIDarr = GroupsCollection.Get("objectSID")
+                                GroupObjectSIDarr = GroupObject.Get("objectSID")
                                 If Err.Number = 0 Then
                                     AdHelper.GetStringSID(GroupObjectSIDarr, GroupObjectSIDStr)
                                     If Not IsNothing(GroupObjectSIDarr) Then
@@ -123,7 +123,7 @@ Partial Public Class Group
 
                                 Err.Clear()
                                 GroupHostFQDN = String.Empty
-                                GroupHostFQDN = GroupsCollection.Get("canonicalName")
+                                GroupHostFQDN = GroupObject.Get("canonicalName")
                                 ' If canonicalName is not available, the distinguished name stored
                                 ' in the enumeration row is used instead.
                                 If Err.Number <> 0 Then
@@ -141,7 +141,7 @@ Partial Public Class Group
                                 GroupMemberOfFQDN = String.Empty
                                 ' GetEx returns an array even when memberOf has a single value, so
                                 ' the For Each works for one parent or many.
-                                GroupMemberOfProp = GroupsCollection.GetEx("memberOf")
+                                GroupMemberOfProp = GroupObject.GetEx("memberOf")
 
                                 If Err.Number = 0 Then
                                     For Each Member In GroupMemberOfProp
@@ -155,13 +155,13 @@ Partial Public Class Group
                                         ' than the raw DN.
                                         CurrentGroupHostCn = AdHelper.GetDisplayNameofDN(_targetHost, bindUserName, _password, GroupMemberOfDN)
 
-                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, bindUserName, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, CurrentComputer, "", "", "")
-                                        ' Lookup errors arrive in CurrentComputer, not Err. It is
+                                        Call AdHelper.GetObjectAttributesEx(GroupMemberOfDN, _targetHost, bindUserName, _password, GroupMemberOfCN, GroupMemberOfAttr, GroupMemberOfGUID, GroupMemberOfSID, GroupMemberOfFQDN, GroupMemberOfFlags, ErrorInfo, "", "", "")
+                                        ' Lookup errors arrive in ErrorInfo, not Err. It is
                                         ' cleared after logging so a stale error is not seen
                                         ' later.
-                                        If Not IsNothing(CurrentComputer) Then
-                                            Call AdHelper.WriteToLog(CurrentComputer(0), CurrentComputer(1), "Group", "GetObjectAttributesEx call - GetGroupMemberOfProp")
-                                            CurrentComputer = Nothing
+                                        If Not IsNothing(ErrorInfo) Then
+                                            Call AdHelper.WriteToLog(ErrorInfo(0), ErrorInfo(1), "Group", "GetObjectAttributesEx call - GetGroupMemberOfProp")
+                                            ErrorInfo = Nothing
                                         End If
 
                                         ' Cleared so the check after Update sees only errors from
@@ -219,17 +219,17 @@ Partial Public Class Group
                                                   _targetHost,
                                                   _reportName,
                                                   "Bind to: " & adsPath,
-                                                  CurrentComputer(0),
-                                                  CurrentComputer(1),
+                                                  ErrorInfo(0),
+                                                  ErrorInfo(1),
                                                   "Group",
                                                   GetReportName(_reportName))
                                 ' A critical code ends the whole enumeration. Any other bind error
                                 ' is logged and the loop moves to the next group.
-                                If AdHelper.IsCriticalErrorCode(CurrentComputer(0)) Then
+                                If AdHelper.IsCriticalErrorCode(ErrorInfo(0)) Then
                                     Exit While
                                 Else
-                                    If Not IsNothing(CurrentComputer) Then
-                                        CurrentComputer = Nothing
+                                    If Not IsNothing(ErrorInfo) Then
+                                        ErrorInfo = Nothing
                                     End If
                                 End If
                             End If
@@ -244,24 +244,24 @@ Partial Public Class Group
                     GroupRecordSet.Close()
                 End If
             End If
-            adoRepordDomainConnection.Close()
-            If adoLocalHostConnection.state Then
-                adoLocalHostConnection.Close()
+            adoReportConnection.Close()
+            If adoEnumConnection.state Then
+                adoEnumConnection.Close()
             End If
         End If
 
         ' This second round of closes runs however far the method got. Calls on objects never
         ' created or already closed fail and are skipped under Resume Next.
-        If adoLocalHostConnection.state Then
-            adoLocalHostConnection.Close()
+        If adoEnumConnection.state Then
+            adoEnumConnection.Close()
         End If
 
         If GroupRecordSet.state Then
             GroupRecordSet.Close()
         End If
 
-        If adoRepordDomainConnection.state Then
-            adoRepordDomainConnection.Close()
+        If adoReportConnection.state Then
+            adoReportConnection.Close()
         End If
 
         If objReportRecordset.state Then
@@ -272,8 +272,8 @@ Partial Public Class Group
             GroupMemberOfProp = Nothing
         End If
 
-        If Not IsNothing(CurrentComputer) Then
-            CurrentComputer = Nothing
+        If Not IsNothing(ErrorInfo) Then
+            ErrorInfo = Nothing
         End If
 
         If Not IsNothing(GroupObjectGUIDarr) Then
@@ -284,10 +284,10 @@ Partial Public Class Group
             GroupObjectSIDarr = Nothing
         End If
 
-        GroupsCollection = Nothing
-        adoLocalHostConnection = Nothing
+        GroupObject = Nothing
+        adoEnumConnection = Nothing
         GroupRecordSet = Nothing
-        adoRepordDomainConnection = Nothing
+        adoReportConnection = Nothing
         objReportRecordset = Nothing
         Exit Sub
 ShowError:

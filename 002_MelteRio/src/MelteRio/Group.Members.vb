@@ -162,7 +162,7 @@ Partial Public Class Group
                                 End If
                             End If
 
-                            'Move to next object in the Yukon recordset
+                            'Move to next object in the enumeration recordset
                             objADMembersADOCompatible.MoveNext()
                         End While
                     End If
@@ -175,11 +175,11 @@ Partial Public Class Group
             End If
             'Close the CSV                
             objADOfile.Close()
-            'Close the Yukon connection.                
+            'Close the enumeration connection.                
             If objADOConn.state Then objADOConn.Close()
         End If
 
-        'Close the Yukon connection.                
+        'Close the enumeration connection.                
         If objADOConn.state Then objADOConn.Close()
         ' Cleanup runs on every path. Under Resume Next, closing an object that is already closed
         ' is skipped.

@@ -16,14 +16,14 @@ Partial Public Class PasswordSettingsObject
 
         Dim objSingleACE, objSystemAcl, objSystemAcl1 As Object
 
-        Dim bHasComputerAuditingPermission As Boolean
+        Dim bHasCreateOrDeleteAuditing As Boolean
         Dim oConnection As Object = Nothing
         Dim oConnection1 As Object = Nothing
         Dim colUnresolvedAccounts As New List(Of AccessControlEntry)
         Dim rsOU As Object = Nothing
         Dim rsOU1 As Object = Nothing
         Dim dictAccountRights As New Dictionary(Of String, UserRightsEntry)
-        Dim oNetworkComputer As Object
+        Dim oContainerObject As Object
         Dim strSQL As String
         Dim strQuery, sContainerName, sContainerFullName, strFilter As String, strOwner As String
         Dim vEnumerationResults As Object = Nothing
@@ -75,19 +75,19 @@ Partial Public Class PasswordSettingsObject
                                     Err.Clear()
 
                                     'If we can bind the object successfully.
-                                    If DirectoryUtilities.ADsOpenObject(strQuery, strUserName, _password, oNetworkComputer, vEnumerationResults) Then
+                                    If DirectoryUtilities.ADsOpenObject(strQuery, strUserName, _password, oContainerObject, vEnumerationResults) Then
 
-                                        objProcessingDlg.SetReportItemDescription("Processing: " & oNetworkComputer.name)
+                                        objProcessingDlg.SetReportItemDescription("Processing: " & oContainerObject.name)
 
                                         Err.Clear()
                                         'Set the security option to retrieve system acl properties.
-                                        oNetworkComputer.SetOption(DirectoryConstants.AdsOption.ADS_OPTION_SECURITY_MASK, DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_SACL Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP)
+                                        oContainerObject.SetOption(DirectoryConstants.AdsOption.ADS_OPTION_SECURITY_MASK, DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_DACL Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_SACL Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_OWNER Or DirectoryConstants.SecurityInformation.ADS_SECURITY_INFO_GROUP)
 
                                         Err.Clear()
                                         'Get object attributes.
-                                        oNetworkComputer.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)
+                                        oContainerObject.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)
 
-                                        objSystemAcl1 = oNetworkComputer.Get("ntSecurityDescriptor")
+                                        objSystemAcl1 = oContainerObject.Get("ntSecurityDescriptor")
 
 
                                         ' A failure in GetInfoEx or Get skips the object with no
@@ -98,26 +98,26 @@ Partial Public Class PasswordSettingsObject
                                             sContainerName = String.Empty
                                             ' Falls back to the distinguished name when
                                             ' canonicalName cannot be read.
-                                            sContainerName = oNetworkComputer.Get("canonicalName")
+                                            sContainerName = oContainerObject.Get("canonicalName")
                                             If Err.Number <> 0 Then
                                                 sContainerName = rsOU("distinguishedName").Value
                                             End If
 
                                             strOwner = objSystemAcl1.Owner
                                             objSystemAcl = objSystemAcl1.SystemAcl
-                                            bHasComputerAuditingPermission = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemAcl, dictAccountRights)
+                                            bHasCreateOrDeleteAuditing = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemAcl, dictAccountRights)
 
                                             For Each objSingleACE In objSystemAcl
                                                 ' Process ACE for all required OUs
                                                 ProcessAce(objSingleACE, colUnresolvedAccounts, dictAccountRights)
                                                 Dim sObjectName As String = String.Empty
-                                                sObjectName = oNetworkComputer.Get("cn")
+                                                sObjectName = oContainerObject.Get("cn")
                                                 sObjectName = Trim(sObjectName)
                                                 ' An empty or blank cn falls back to the ADSI Name
                                                 ' of the object.
                                                 If DirectoryUtilities.ISEmpty(sObjectName) Then
                                                     Err.Clear()
-                                                    sObjectName = oNetworkComputer.name
+                                                    sObjectName = oContainerObject.name
                                                 End If
                                                 ' The list is drained from the front for every ACE,
                                                 ' so entries are never carried into the next ACE or
@@ -208,7 +208,7 @@ Partial Public Class PasswordSettingsObject
         End If
 
         colUnresolvedAccounts = Nothing
-        oNetworkComputer = Nothing
+        oContainerObject = Nothing
     End Sub
 End Class
 End Namespace

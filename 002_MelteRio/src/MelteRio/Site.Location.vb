@@ -11,11 +11,11 @@ Partial Public Class Site
         On Error Resume Next
         Dim Conn, Conn1 As Object 'ADODB.Connection
         Dim rs, rs1 As Object 'ADODB.Recordset
-        Dim objBasedWith As Object = Nothing
-        Dim adsPropList As Object = Nothing
+        Dim siteObject As Object = Nothing
+        Dim errorInfo As Object = Nothing
 
-        Dim te As String
-        Dim AuditTrailRecordString, vg, buf, location As String
+        Dim sqlQuery As String
+        Dim objectName, canonicalName, ldapPath, location As String
 
         Conn = Nothing
         rs1 = Nothing
@@ -31,8 +31,8 @@ Partial Public Class Site
             rs = CreateObject("ADODB.Recordset")
             ' The condition 1=2 matches no rows, which opens an empty updatable recordset shaped
             ' like the report table so rows can be added with AddNew.
-            te = "Select * from " & _tableName & " where 1=2"
-            rs.Open(te, Conn1, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            sqlQuery = "Select * from " & _tableName & " where 1=2"
+            rs.Open(sqlQuery, Conn1, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If rs.state Then
                 Conn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & enumDbPath)
                 If Conn.state Then
@@ -48,34 +48,34 @@ Partial Public Class Site
                             ' Pending input is pumped only when present, which keeps the dialog
                             ' and its cancel button responsive without slowing every row.
                             If CBool(ActiveDirectory.AdsConstants.GetInputState) Then System.Windows.Forms.Application.DoEvents()
-                            buf = rs1.Fields("adspath").Value
+                            ldapPath = rs1.Fields("adspath").Value
 
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(buf, userName, _password, objBasedWith, adsPropList) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(ldapPath, userName, _password, siteObject, errorInfo) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rs1.Fields("Name").Value)
                                 Err.Clear()
-                                objBasedWith.GetInfoEx(New Object() {"cn", "canonicalName", "Location"}, 0)
+                                siteObject.GetInfoEx(New Object() {"cn", "canonicalName", "Location"}, 0)
                                 Err.Clear()
 
                                 ' Each value is reset first because a failed Get leaves the
                                 ' variable untouched, which would carry over the previous object's
                                 ' value.
-                                AuditTrailRecordString = String.Empty
-                                AuditTrailRecordString = objBasedWith.Get("cn")
+                                objectName = String.Empty
+                                objectName = siteObject.Get("cn")
                                 Err.Clear()
 
-                                vg = String.Empty
+                                canonicalName = String.Empty
 
-                                vg = objBasedWith.Get("canonicalName")
+                                canonicalName = siteObject.Get("canonicalName")
                                 ' When canonicalName cannot be read, the distinguishedName from
                                 ' the enumeration row is stored instead.
                                 If Err.Number <> 0 Then
-                                    vg = rs1.Fields("distinguishedName").Value
+                                    canonicalName = rs1.Fields("distinguishedName").Value
                                 End If
                                 Err.Clear()
 
                                 location = String.Empty
-                                location = objBasedWith.Get("Location")
+                                location = siteObject.Get("Location")
                                 Err.Clear()
 
                                 rs.AddNew()
@@ -85,8 +85,8 @@ Partial Public Class Site
                                 rs.Fields("TargetHostName").Value = _targetHost
 
                                 rs.Fields("Domain Name").Value = _domainName
-                                rs.Fields("Object Name").Value = AuditTrailRecordString
-                                rs.Fields("Fully qualified domain name of object").Value = vg
+                                rs.Fields("Object Name").Value = objectName
+                                rs.Fields("Fully qualified domain name of object").Value = canonicalName
                                 rs.Fields("Location").Value = location
 
                                 rs.Update()
@@ -101,13 +101,13 @@ Partial Public Class Site
                                 Err.Clear()
                             Else
 
-                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & buf, adsPropList(0), adsPropList(1), "Site", GetReportName(_reportName))
+                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & ldapPath, errorInfo(0), errorInfo(1), "Site", GetReportName(_reportName))
 
                                 ' A critical bind error ends the whole run, and the remaining rows
                                 ' are skipped.
-                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(adsPropList(0)) Then Exit Do
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(errorInfo(0)) Then Exit Do
 
-                                If Not IsNothing(adsPropList) Then adsPropList = Nothing
+                                If Not IsNothing(errorInfo) Then errorInfo = Nothing
 
                             End If
 
@@ -128,9 +128,9 @@ Partial Public Class Site
         If Conn1.state Then Conn1.Close()
         If rs.state Then rs.Close()
 
-        If Not IsNothing(adsPropList) Then adsPropList = Nothing
+        If Not IsNothing(errorInfo) Then errorInfo = Nothing
 
-        objBasedWith = Nothing
+        siteObject = Nothing
 
         Conn = Nothing
         rs1 = Nothing
