@@ -68,7 +68,7 @@ Namespace MelteRio
                                     "where " &
                                     "[HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And " &
                                     "[ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className),
-                                     cnADEnum, 0, 1)
+                                     cnADEnum, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                         If rsADsRecordset.state Then
                             Do While Not _cancelRequested And Not rsADsRecordset.EOF
                                 ' Pending input is pumped only when some is waiting, so the cancel

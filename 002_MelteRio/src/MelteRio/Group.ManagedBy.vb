@@ -44,7 +44,7 @@ Partial Public Class Group
                     obADsPath = CreateObject("ADODB.Recordset")
                     obADsPath.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & _
                                    " And [ClassName] = " & AdHelper.Quotes(_className), _
-                                    rs, 0, 1)
+                                    rs, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If obADsPath.state Then
                         ' Cancellation is checked once per entry, so the entry being processed
                         ' finishes before the loop stops.

@@ -50,7 +50,7 @@ Partial Public Class PasswordSettingsObject
                     rsRecordset.Open("Select * from tblADEnum where [HostName] = " _
                                      & DirectoryUtilities.Quotes(_hostName) _
                                      & " And [ClassName] = " _
-                                     & DirectoryUtilities.Quotes(_className), cnReport, 0, 1)
+                                     & DirectoryUtilities.Quotes(_className), cnReport, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If rsRecordset.state Then
                         While Not _stopRequested And Not rsRecordset.EOF

@@ -73,13 +73,13 @@ Partial Public Class Site
             ' locked recordset on the report table, used only for AddNew inserts.
             sqlQuery = "Select * from " & Me._tableName & " where 1=2"
             objADOAccessInsertRecordSet.Open(sqlQuery, _
-                                             objADOAccessConnection, 0, 2)
+                                             objADOAccessConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If objADOAccessInsertRecordSet.state Then
                 objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDBName)
                 If objADOConnection.state Then
                     objADOAccessRecordSet = CreateObject("ADODB.Recordset")
                     objADOAccessRecordSet.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(Me._targetHost) & _
-                                               " And [ClassName] = " & AdHelper.Quotes(Me._className), objADOConnection, 0, 1)
+                                               " And [ClassName] = " & AdHelper.Quotes(Me._className), objADOConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If objADOAccessRecordSet.state Then
                         While Not Me._cancelRequested And Not objADOAccessRecordSet.EOF
                             ' Messages are pumped only when input is pending, so the dialog and

@@ -103,7 +103,7 @@ Partial Public Class User
                     'OPEN CONNECTION TO USERS CURRENT DOMAIN IN ORDER TO ACCESS CURRENT DOMAIN AD INFORMATION
 
                     objADOADRecordSet.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & _
-                                            " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objADOADConnection, 0, 1)
+                                            " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objADOADConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     If objADOADRecordSet.state Then
 

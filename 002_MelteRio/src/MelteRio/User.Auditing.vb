@@ -60,7 +60,7 @@ Partial Public Class User
                     rsTargetData = CreateObject("ADODB.Recordset")
                     rsTargetData.Open("Select * from tblADEnum where [HostName] = " &
                                       DirectoryUtilities.Quotes(_targetHostName) & " And [ClassName] = " &
-                                      DirectoryUtilities.Quotes(_className), cTargetDB, 0, 1)
+                                      DirectoryUtilities.Quotes(_className), cTargetDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If rsTargetData.state Then
                         ' A cancel from the dialog stops the loop before the next object.
                         Do While Not _stopRequested And Not rsTargetData.EOF

@@ -78,7 +78,7 @@ Partial Public Class User
                     ' enumeration can only be walked once with MoveNext.
                     objPermissionResultset.Open("Select * from tblADEnum" & " where [HostName] = " & _
                                                 ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & _
-                                                ActiveDirectory.AdHelper.Quotes(_className), objADOResultSet, 0, 1)
+                                                ActiveDirectory.AdHelper.Quotes(_className), objADOResultSet, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
 
                     If (objPermissionResultset.state) Then
