@@ -120,7 +120,6 @@ Partial Friend Class PermissionsReportWizard
         varADODRangeArray = Nothing
         mFormActivated = False
 
-        ''To resolve the updation issue in the permissions report wizard.
         ReportConstants.LockWindowUpdate(Me.Handle.ToInt32) 'freeze control
 
         UpdateActionLabel()

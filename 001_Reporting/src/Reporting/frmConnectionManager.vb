@@ -211,7 +211,6 @@ Partial Friend Class frmConnectionManager
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click
 
         blnCancelConnection = False
-        'AL-4384
         objTempDomainSelectionInfo.IsDialogCanceled = True
         Close()
 
@@ -253,7 +252,6 @@ Partial Friend Class frmConnectionManager
                     End If
 
                     'Get the domain of the user name, if specified
-                    'AL-4805
                     '------------------------------------------
                     Dim TempUserName As String = String.Empty
                     TempUserName = Environ("USERDOMAIN") & "\" & Environ("USERNAME")
@@ -265,7 +263,6 @@ Partial Friend Class frmConnectionManager
                     iActionType = 6
 
                     If Not String.IsNullOrEmpty(strUserName) Then
-                        'AL-4757
                         objTempDomainSelectionInfo.UserName = Trim(objSelectedRow.Cells(USER_COLUMN_NAME).Value)
                         If Not String.IsNullOrEmpty(struserDomain) Then
                             struserName11 = struserDomain
@@ -348,7 +345,6 @@ Partial Friend Class frmConnectionManager
 
 
                     If objTempDomainSelectionInfo.IsDomainSelectionValid Then
-                        'AL-4386
                         'By using the column name we can eliminate the column no changes
                         '----------------------------------------------------------
                         If dgvConnectionManager.SelectedRows.Count > 0 Then
@@ -408,7 +404,6 @@ Partial Friend Class frmConnectionManager
             End Try
         ElseIf cmdConnect.Text = "&OK" Then
 
-            'AL-4847
             'Validate the SMTP server and From Address
             '-----------------------------------------------------------------------
             If ValidateInputs() Then
@@ -424,7 +419,6 @@ Partial Friend Class frmConnectionManager
 
     Private Function ValidateInputs() As Boolean
 
-        'AL-4847
         'Validate the SMTP server and From Address
         '-----------------------------------------------------------------------
         Try
@@ -484,7 +478,6 @@ Partial Friend Class frmConnectionManager
             UpdateConnectionMGREntries()
             UpdateAzureConnectionMGREntries()
 
-            'AL-4512
             'Once the connection manager form is closed the connection manager entries are stored in mdiEVRENO property
             My.Forms.MainForm.ConnectionMGRFromXMLtoDataTable = ConnectionMGREntries
             My.Forms.MainForm.ConnectionAzureMGRFromXMLtoDataTable = AzureConnectionMGREntries
@@ -883,7 +876,6 @@ Partial Friend Class frmConnectionManager
 
                 objDCSelection.ShowDialog()
                 objDCSelection.Dispose()
-                'AL-4832
                 My.Forms.DomainSelectionForm = Nothing
                 If Not objDomainSelectionInfo.IsDialogCanceled Then
                     AddOrUpdateGrid(objDomainSelectionInfo.DCName, objDomainSelectionInfo.DomainName, objDomainSelectionInfo.UserName, objDomainSelectionInfo.AuthInfo, objDomainSelectionInfo.DCInputOption, objDomainSelectionInfo.ConnectAs, objDomainSelectionInfo.SaveAs, objDomainSelectionInfo.ConnectionStatus, IsConnectorMode)
