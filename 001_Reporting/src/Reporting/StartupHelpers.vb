@@ -300,7 +300,7 @@ ErrRoutine:
 
     Public Sub CreateDefaultADDatabases()
 
-        Dim objADEGMM As Object
+        Dim objADObjectInfo As Object
 
         On Error Resume Next
 
@@ -310,15 +310,15 @@ ErrRoutine:
 
         ' Under On Error Resume Next a failed construction skips the assignment, so the variable
         ' stays Nothing. That is what the check below detects.
-        objADEGMM = New EVRENOManager60.ADObjectInfoBase
+        objADObjectInfo = New EVRENOManager60.ADObjectInfoBase
 
         ' End terminates the whole application, not just this routine.
-        If objADEGMM Is Nothing Then
+        If objADObjectInfo Is Nothing Then
             MsgBox("The dependency file, EVRENOManager60.dll is missing", MsgBoxStyle.Critical, "EVRENO")
             End
         End If
 
-        With objADEGMM
+        With objADObjectInfo
 
             .AppPath = CurrentPath("")
             .AppInstallFolderPath = CurrentPath("")
@@ -333,7 +333,7 @@ ErrRoutine:
             .CheckDB("PermissionsReports")
 
         End With
-        objADEGMM = Nothing
+        objADObjectInfo = Nothing
 
     End Sub
 
