@@ -126,8 +126,8 @@ Partial Friend Class PowerExportForm
 
     End Sub
 
-    Private Sub CollectExportSettings(ByRef ExpBat As ReportExportSettings)
-        With ExpBat
+    Private Sub CollectExportSettings(ByRef ExportSetting As ReportExportSettings)
+        With ExportSetting
             .ExportReport = ChkExport.CheckState = CheckState.Checked
             .ExportPath = txtExportPath.Text
             .ExportFormat = _exportFormat
