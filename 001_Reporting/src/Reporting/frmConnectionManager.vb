@@ -225,7 +225,7 @@ Partial Friend Class frmConnectionManager
         Dim struserDomain As String
         Dim strUserName As String
         Dim strPassword As String
-        Dim struserName11 As String
+        Dim strQualifiedUserName As String
         Dim myCon As System.Windows.Forms.DialogResult
         Dim objPasswordForm As PasswordForm
 
@@ -235,7 +235,7 @@ Partial Friend Class frmConnectionManager
             'object with the selected grid row and close the form
 
             struserDomain = String.Empty
-            struserName11 = String.Empty
+            strQualifiedUserName = String.Empty
             strPassword = String.Empty
             strUserName = String.Empty
             Dim flag As Boolean = False
@@ -265,8 +265,8 @@ Partial Friend Class frmConnectionManager
                     If Not String.IsNullOrEmpty(strUserName) Then
                         objTempDomainSelectionInfo.UserName = Trim(objSelectedRow.Cells(USER_COLUMN_NAME).Value)
                         If Not String.IsNullOrEmpty(struserDomain) Then
-                            struserName11 = struserDomain
-                            struserName11 = struserName11 + "\" + Mid(Trim(objSelectedRow.Cells(2).Value), InStr((Trim(objSelectedRow.Cells(USER_COLUMN_NAME).Value)), "\") + 1)
+                            strQualifiedUserName = struserDomain
+                            strQualifiedUserName = strQualifiedUserName + "\" + Mid(Trim(objSelectedRow.Cells(2).Value), InStr((Trim(objSelectedRow.Cells(USER_COLUMN_NAME).Value)), "\") + 1)
                         End If
 
                         strPassword = objSelectedRow.Cells(PASSWORD_COLUMN_NAME).Tag
@@ -935,7 +935,7 @@ Partial Friend Class frmConnectionManager
         strPassword = String.Empty
         strConnect = String.Empty
 
-        Dim shtCNI As Integer = 0
+        Dim intDCInputOption As Integer = 0
         blnConnectAsInfo = False
         blnSaveasprofile = False
 
@@ -965,7 +965,7 @@ Partial Friend Class frmConnectionManager
                 strPassword = strExistingPassword
             End If
 
-            shtCNI = CType(objSelectedRow.Cells(OPTIONS_COLUMN_NAME).Value, Integer)
+            intDCInputOption = CType(objSelectedRow.Cells(OPTIONS_COLUMN_NAME).Value, Integer)
             blnSaveasprofile = CType(objSelectedRow.Cells(SAVE_COLUMN_NAME).Value, Boolean)
             blnConnectAsInfo = CType(objSelectedRow.Cells(CONNECT_COLUMN_NAME).Value, Boolean)
             strConnect = CType(objSelectedRow.Cells(STATUS_COLUMN_NAME).Value, String)
@@ -979,7 +979,7 @@ Partial Friend Class frmConnectionManager
                 .DomainName = strDomainName
                 .UserName = strUserName
                 .AuthInfo = strPassword
-                .DCInputOption = CType(shtCNI, DomainSelectionInfo.DcNameInputOption)
+                .DCInputOption = CType(intDCInputOption, DomainSelectionInfo.DcNameInputOption)
                 .ConnectAs = blnConnectAsInfo
                 .ConnectionStatus = strConnect
                 .SaveAs = blnSaveasprofile
