@@ -262,7 +262,7 @@ GetRepositionDetailsError:
         ' and stays one literal.
         Return Chr(34) & Replace(Value, Chr(34), Chr(34) & Chr(34)) & Chr(34)
     End Function
-    Private Sub AddFieldsFromDatabase(ByVal rS As String, ByVal prs As String)
+    Private Sub AddFieldsFromDatabase(ByVal strReportName As String, ByVal strDBPath As String)
 
         'Purpose : Moves the saved report fields from the "lvwAvailableFields" GUI component to the selected fields
 
@@ -276,8 +276,8 @@ GetRepositionDetailsError:
         ' opening fails.
         DBConnection = Nothing
         Recordset = Nothing
-        If OpenConnection(DBConnection, prs) Then
-            If OpenRecordSet(Recordset, "SELECT [Field Name] FROM [tblpermissionRptFieldDetails] WHERE [Report Name] = " & SqlStringLiteral(rS) & " ORDER BY [Sno]", DBConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True) Then
+        If OpenConnection(DBConnection, strDBPath) Then
+            If OpenRecordSet(Recordset, "SELECT [Field Name] FROM [tblpermissionRptFieldDetails] WHERE [Report Name] = " & SqlStringLiteral(strReportName) & " ORDER BY [Sno]", DBConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly, ReportConstants.CursorLocation.adUseServer, True) Then
                 Do While Not Recordset.EOF
 
                     ' Keys are lowercased to match the keys written by LoadFieldItems. A saved
