@@ -78,7 +78,7 @@ Partial Friend Class PowerExportForm
     End Sub
     Public Sub CollectForUserPermissionReport()
         Dim DS As DomainSelectionInfo
-        Dim PL As frmConnectionManager
+        Dim objConnectionManager As frmConnectionManager
         Dim Str As String
         Dim arr As String()
         Dim objDatatable As DataTable
@@ -104,23 +104,23 @@ Partial Friend Class PowerExportForm
             If ReportFunctions.AzureUserName Is Nothing Then
                 If String.IsNullOrEmpty(ReportFunctions.AzureUserName) Then
                     DS = New DomainSelectionInfo()
-                    PL = New frmConnectionManager
-                    PL.lblDescription.Text = String.Empty
-                    PL.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
-                    PL.DomainSelectionObject = DS
+                    objConnectionManager = New frmConnectionManager
+                    objConnectionManager.lblDescription.Text = String.Empty
+                    objConnectionManager.lblDescription.Text = "Use this Configuration Settings to manage Azure AD through EVRENO. Click Add to add a new Azure AD Tenant. Select an Azure AD Tenant in the list to Edit/Delete connection and connect to Azure AD."
+                    objConnectionManager.DomainSelectionObject = DS
                     ' Removing these nodes leaves only the Azure AD branch in the settings tree,
                     ' which is then preselected.
-                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("ADReport"))
-                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("EMailSettings"))
-                    PL.TvwADReportConfiguration.Nodes.Remove(PL.TvwADReportConfiguration.Nodes("ProfileManager"))
-                    PL.SelectedNode = "AzureADReport"
-                    PL.TvwADReportConfiguration.Select()
-                    PL.ShowDialog()
+                    objConnectionManager.TvwADReportConfiguration.Nodes.Remove(objConnectionManager.TvwADReportConfiguration.Nodes("ADReport"))
+                    objConnectionManager.TvwADReportConfiguration.Nodes.Remove(objConnectionManager.TvwADReportConfiguration.Nodes("EMailSettings"))
+                    objConnectionManager.TvwADReportConfiguration.Nodes.Remove(objConnectionManager.TvwADReportConfiguration.Nodes("ProfileManager"))
+                    objConnectionManager.SelectedNode = "AzureADReport"
+                    objConnectionManager.TvwADReportConfiguration.Select()
+                    objConnectionManager.ShowDialog()
                     'check that a user and a tenant were connected
-                    If String.IsNullOrEmpty(PL.AzureConnectedUser) Or String.IsNullOrEmpty(PL.AzureConnectedTenant) Then
+                    If String.IsNullOrEmpty(objConnectionManager.AzureConnectedUser) Or String.IsNullOrEmpty(objConnectionManager.AzureConnectedTenant) Then
                         MessageBox.Show("No users found. Check the tenant connection", "User Permission", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                     Else
-                        ReportFunctions.AzureUserName = PL.AzureConnectedUser
+                        ReportFunctions.AzureUserName = objConnectionManager.AzureConnectedUser
                     End If
                 End If
             End If
