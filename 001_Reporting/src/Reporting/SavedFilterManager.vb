@@ -506,17 +506,17 @@ LocalErrHandler:
                 strSQLQuery = "Delete * from [tblSavedFilters] where [Filter Name] = " & _
                     ReportFunctions.Quotes(strFilterName)
                 strSQLQuery = strSQLQuery & SavedFilters
-                objConnection.Execute(strSQLQuery, , 128)
+                objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                 strSQLQuery = "Delete * from [tblSavedFilterConditions] where [Filter Name] = " & _
                     ReportFunctions.Quotes(strFilterName)
                 strSQLQuery = strSQLQuery & SavedFilters
-                objConnection.Execute(strSQLQuery, , 128)
+                objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                 strSQLQuery = "Delete * from [tblSavedFilterColumnsList] where [Filter Name] = " & _
                     ReportFunctions.Quotes(strFilterName)
                 strSQLQuery = strSQLQuery & SavedFilters
-                objConnection.Execute(strSQLQuery, , 128)
+                objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                 objConnection.Close()
                 blnRetVal = True
@@ -565,17 +565,17 @@ LocalErrHandler:
                     strSQLQuery = "Delete * from [tblSavedFilters] where [Report ID] = " & _
                         ReportFunctions.Quotes(strReportID)
                     strSQLQuery = strSQLQuery & ReportFilter
-                    objConnection.Execute(strSQLQuery, , 128)
+                    objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                     strSQLQuery = "Delete * from [tblSavedFilterConditions] where [Report ID] = " & _
                         ReportFunctions.Quotes(strReportID)
                     strSQLQuery = strSQLQuery & ReportFilter
-                    objConnection.Execute(strSQLQuery, , 128)
+                    objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                     strSQLQuery = "Delete * from [tblSavedFilterColumnsList] where [Report ID] = " & _
                         ReportFunctions.Quotes(strReportID)
                     strSQLQuery = strSQLQuery & ReportFilter
-                    objConnection.Execute(strSQLQuery, , 128)
+                    objConnection.Execute(strSQLQuery, , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
 
                     objConnection.Close()
                     blnRetVal = True
@@ -623,7 +623,7 @@ LocalErrHandler:
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.CursorLocation = 3
+                objADORecordSet.CursorLocation = ReportConstants.CursorLocation.adUseClient
                 intReportType = CShort(ReportType)
                 strSQLQuery = "Select [Filter Name],[Filter Type] from [tblSavedFilters] where [Obsolete] = False AND [Report Type] = " & CInt(intReportType)
                 If LookupField = LookupField2.SavedFilterLookupFieldTableName Then
@@ -631,7 +631,7 @@ LocalErrHandler:
                 ElseIf LookupField = LookupField2.SavedFilterLookupFieldReportID Then
                     strSQLQuery = strSQLQuery & " And [Report ID] = " & ReportFunctions.Quotes(strLookupFieldValue)
                 End If
-                objADORecordSet.Open(strSQLQuery, objADOConnection, 0, 1)
+                objADORecordSet.Open(strSQLQuery, objADOConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly)
                 If objADORecordSet.State Then
                     If Not objADORecordSet.EOF Then
                         ReDim varListofSavedFilters(objADORecordSet.RecordCount - 1)
@@ -693,7 +693,7 @@ LocalErrHandler:
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strFilterDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.CursorLocation = 3
+                objADORecordSet.CursorLocation = ReportConstants.CursorLocation.adUseClient
                 intReportType = CShort(ReportType)
                 strSQLQuery = "Select [Filter Type] from [tblSavedFilters] where [Filter Name] = " & ReportFunctions.Quotes(strFilterName)
                 If LookupFieldName = LookupField2.SavedFilterLookupFieldTableName Then
@@ -701,7 +701,7 @@ LocalErrHandler:
                 ElseIf LookupFieldName = LookupField2.SavedFilterLookupFieldReportID Then
                     strSQLQuery = strSQLQuery & " And [Report ID] = " & ReportFunctions.Quotes(strLookupFieldValue) & " AND [Report Type] = " & CInt(ReportType)
                 End If
-                objADORecordSet.Open(strSQLQuery, objADOConnection, 0, 1)
+                objADORecordSet.Open(strSQLQuery, objADOConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly)
                 If objADORecordSet.State Then
                     If Not objADORecordSet.EOF Then
                         FilterTypeValue = CType(objADORecordSet("Filter Type").Value, FilterCategory)
@@ -777,11 +777,11 @@ LocalErrHandler:
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.CursorLocation = 3
-                objADORecordSet.Open(strSQLQuery, objADOConnection, 0, 1)
+                objADORecordSet.CursorLocation = ReportConstants.CursorLocation.adUseClient
+                objADORecordSet.Open(strSQLQuery, objADOConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly)
                 If objADORecordSet.State Then
                     objClonedRecordSet = CreateObject("ADODB.Recordset")
-                    objClonedRecordSet.CursorLocation = 3
+                    objClonedRecordSet.CursorLocation = ReportConstants.CursorLocation.adUseClient
                     objClonedRecordSet = objADORecordSet.Clone(ReportConstants.LockType.adLockReadOnly)
                     objClonedRecordSet.ActiveConnection = Nothing
                     objADORecordSet.Close()
@@ -1021,8 +1021,8 @@ LocalErrHandler:
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strSavedFilterDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.CursorLocation = 3
-                objADORecordSet.Open(strSQLQuery, objADOConnection, 0, 1)
+                objADORecordSet.CursorLocation = ReportConstants.CursorLocation.adUseClient
+                objADORecordSet.Open(strSQLQuery, objADOConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly)
                 If Not objADORecordSet Is Nothing Then
                     If objADORecordSet.State Then
                         If OutputFormat = ConditionOutputFormat.FilterConditionOutputFormatString Then
@@ -1583,7 +1583,7 @@ LocalErrHandler:
                     " and [Report ID] = " & _
                     ReportFunctions.Quotes(strLookupFieldValue) & " and [Report Type] = " & CInt(ReportType)
                 End If
-                objADORecordSet.Open(strSQLQuery, objADOConnection, 0, 1)
+                objADORecordSet.Open(strSQLQuery, objADOConnection, ReportConstants.CursorType.adOpenForwardOnly, ReportConstants.LockType.adLockReadOnly)
                 If objADORecordSet.State Then
                     If Not objADORecordSet.EOF Then
                         strFilterTableName = CStr(objADORecordSet("Table Name").Value)
@@ -1738,7 +1738,7 @@ LocalErrHandler:
                     ReportFunctions.Quotes(strTableName), , 128)
                 End If
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.Open("Select * from [tblSavedFilterConditions] where 1=2", objADOConnection, 2, 3)
+                objADORecordSet.Open("Select * from [tblSavedFilterConditions] where 1=2", objADOConnection, ReportConstants.CursorType.adOpenDynamic, ReportConstants.LockType.adLockOptimistic)
                 If objADORecordSet.State Then
                     intMaxLoopCount = CShort(UBound(varFilterConditions))
                     For intLoop = 0 To intMaxLoopCount
@@ -1816,7 +1816,7 @@ LocalErrHandler:
                 End If
 
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.Open("Select * from [tblSavedFilterConditions] where 1=2", objADOConnection, 2, 3)
+                objADORecordSet.Open("Select * from [tblSavedFilterConditions] where 1=2", objADOConnection, ReportConstants.CursorType.adOpenDynamic, ReportConstants.LockType.adLockOptimistic)
                 If objADORecordSet.State Then
                     intMaxLoopCount = CShort(objFilterConditionsListBox.Items.Count - 1)
                     For intLoop = 0 To intMaxLoopCount
@@ -1891,7 +1891,7 @@ LocalErrHandler:
                     ReportFunctions.Quotes(strTableName), , 128)
                 End If
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.Open("Select * from tblSavedFilterColumnsList Where 1=2", objADOConnection, 2, 3)
+                objADORecordSet.Open("Select * from tblSavedFilterColumnsList Where 1=2", objADOConnection, ReportConstants.CursorType.adOpenDynamic, ReportConstants.LockType.adLockOptimistic)
                 If objADORecordSet.State Then
                     objADORecordSet.AddNew()
                     objADORecordSet("Filter Name") = strFilterName
@@ -1972,7 +1972,7 @@ LocalErrHandler:
                 If Len(strFields) > 0 Then
                     strFields = Left(strFields, Len(strFields) - 2)
                     objADORecordSet = CreateObject("ADODB.Recordset")
-                    objADORecordSet.Open("Select * from tblSavedFilterColumnsList Where 1=2", objADOConnection, 2, 3)
+                    objADORecordSet.Open("Select * from tblSavedFilterColumnsList Where 1=2", objADOConnection, ReportConstants.CursorType.adOpenDynamic, ReportConstants.LockType.adLockOptimistic)
                     If objADORecordSet.State Then
                         objADORecordSet.AddNew()
                         objADORecordSet("Filter Name") = strFilterName
@@ -2030,7 +2030,7 @@ LocalErrHandler:
             objADOConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source = " & strSavedFilterDBName)
             If objADOConnection.State Then
                 objADORecordSet = CreateObject("ADODB.Recordset")
-                objADORecordSet.Open("Select * from tblSavedFilters Where 1=2", objADOConnection, 2, 3)
+                objADORecordSet.Open("Select * from tblSavedFilters Where 1=2", objADOConnection, ReportConstants.CursorType.adOpenDynamic, ReportConstants.LockType.adLockOptimistic)
                 If objADORecordSet.State Then
                     objADORecordSet.AddNew()
                     objADORecordSet("Filter Name") = strFilterName
