@@ -262,7 +262,7 @@ Friend Class ConnectAsForm
 
         varTempinfo = Nothing
 
-        iConnectOption = 1
+        iConnectOption = ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser
         sUserName = Trim(txtUserName.Text)
 
         If Not gUserContextInfoEx Is Nothing Then

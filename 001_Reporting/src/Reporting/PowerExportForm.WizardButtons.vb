@@ -201,7 +201,7 @@ Partial Friend Class PowerExportForm
 					strAuthInfo = EVRENOManager60.Support.ProfileManagerBase.GetPasswordForProfile(strAccount)
 				End If
 
-				iActionType = 4
+				iActionType = DomainSelectionInfo.DomainSelectionAction.ActionTypeValidateAndInitConnMGRForDC
 				Dim oDirSearchForm As New DomainSelectionInfo()
 				oDirSearchForm.DomainName = strDomainName
 				oDirSearchForm.DCName = strDCName

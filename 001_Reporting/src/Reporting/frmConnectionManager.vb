@@ -260,7 +260,7 @@ Partial Friend Class frmConnectionManager
                         strUserName = String.Empty
                     End If
                     '-----------------------------------------
-                    iActionType = 6
+                    iActionType = DomainSelectionInfo.DomainSelectionAction.ActionTypeGetNETBIOSNameValidateAndInitConnMGRForDC
 
                     If Not String.IsNullOrEmpty(strUserName) Then
                         objTempDomainSelectionInfo.UserName = Trim(objSelectedRow.Cells(USER_COLUMN_NAME).Value)
