@@ -418,7 +418,7 @@ Partial Class PowerExportForm
                                 LoadPermissionsReports(EVRENOManager60.Support.Common.CurrentPath("EVRENOPermissionsRpt.src"))
                             ElseIf gTaskSettings.ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.BuiltinReportTypeObject Then
                                 If ReportObjectKind = ReportConstants.BuiltinReportType.BuiltinReportTypeObject Then
-                                    LoadAllObjectReports2(ReportConstants.ReportListFilter.ListForObjectBasedBuiltinReports)
+                                    LoadBuiltinObjectReports(ReportConstants.ReportListFilter.ListForObjectBasedBuiltinReports)
                                 Else
                                     LoadBuiltinSecurityReports(tvwReports)
                                 End If

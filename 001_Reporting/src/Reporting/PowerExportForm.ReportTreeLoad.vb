@@ -343,7 +343,7 @@ L1:
     End Sub
 
 
-    Private Sub LoadAllObjectReports2(ByRef filter As ReportConstants.ReportListFilter)
+    Private Sub LoadBuiltinObjectReports(ByRef filter As ReportConstants.ReportListFilter)
         Dim typeIndex, reportIndex, separatorPos As Short
         Dim objectInfo As EVRENOManager60.ADObjectInfoBase
         Dim reportObject As Object
