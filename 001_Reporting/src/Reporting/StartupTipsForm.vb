@@ -88,7 +88,7 @@ Friend Class StartupTipsForm
     End Sub
 	
 	
-    Private Sub Form_Load1(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+    Private Sub Form_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 
         bAllowSelect = False
         Me.Text = "Tips"
@@ -149,7 +149,7 @@ Friend Class StartupTipsForm
     ''' The setting is saved on FormClosed, so it is written however the dialog is closed, not only
     ''' through cmdClose. The value is True only when the box is Checked.
     ''' </summary>
-    Private Sub Form_Unload1(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    Private Sub Form_Unload(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
 
         WriteApplicationStartUpSettingsValueToTable("ShowTips", (chkShowTip.CheckState = System.Windows.Forms.CheckState.Checked), gdtStartUpTable)
 
