@@ -256,7 +256,7 @@ Partial Class frmConnectionManager
         Me.Invoke(New MethodInvoker(AddressOf Process_CModuleStatusMsg))
 
         If Me.InvokeRequired Then
-            Me.Invoke(New MethodInvoker(AddressOf Process_CModuleStatusMsg1))
+            Me.Invoke(New MethodInvoker(AddressOf Process_ShowMarqueeProgress))
         Else
             process.ShowProgressBar = True
             process.MarqueeStyle = True
@@ -308,7 +308,7 @@ Partial Class frmConnectionManager
     Private Sub Process_CModuleStatusMsg()
         process.OnProcessStatusUpdate("Connecting to '" + AzureTempUserName + "'...")
     End Sub
-    Private Sub Process_CModuleStatusMsg1()
+    Private Sub Process_ShowMarqueeProgress()
         process.ShowProgressBar = True
         process.MarqueeStyle = True
     End Sub
