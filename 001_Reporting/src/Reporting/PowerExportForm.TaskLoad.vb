@@ -4,38 +4,38 @@ Namespace Reporting
 Partial Friend Class PowerExportForm
     Inherits System.Windows.Forms.Form
 
-    Private Sub PruneScheduledReports(ByRef cnExportClauseConnection As Object, Optional ByRef eploadTaskName As String = "")
+    Private Sub PruneScheduledReports(ByRef cboReportIDs As Object, Optional ByRef sTaskName As String = "")
         On Error GoTo ErrorHandler
         ' i is a Short, so a list with more than 32767 items overflows and goes to ErrorHandler
         ' before anything is deleted.
         Dim i As Short
-        Dim rsTemp As Object
+        Dim cnTemp As Object
         Dim sReportIDs As String = String.Empty
-        rsTemp = Nothing
+        cnTemp = Nothing
         ' With an empty list, nothing is deleted at all.
-        If cnExportClauseConnection.Items.Count > 0 Then
-            For i = 0 To cnExportClauseConnection.Items.Count - 1
-                sReportIDs = sReportIDs & Quotes(cnExportClauseConnection.Items(i)) & ","
+        If cboReportIDs.Items.Count > 0 Then
+            For i = 0 To cboReportIDs.Items.Count - 1
+                sReportIDs = sReportIDs & Quotes(cboReportIDs.Items(i)) & ","
             Next
             ' Strips the trailing comma left by the loop.
             sReportIDs = Strings.Left(sReportIDs, Len(sReportIDs) - 1)
-            rsTemp = CreateObject("ADODB.Connection")
-            If OpenConnection(rsTemp, EVRENOManager60.Support.Common.CurrentPath("EVRENOTmpScheduleInfo.ark")) Then
+            cnTemp = CreateObject("ADODB.Connection")
+            If OpenConnection(cnTemp, EVRENOManager60.Support.Common.CurrentPath("EVRENOTmpScheduleInfo.ark")) Then
                 ' With a task name, only that task's rows are pruned. Without one, rows of every
                 ' task not in the list are removed.
-                If Not String.IsNullOrEmpty(eploadTaskName) Then
-                    rsTemp.Execute("Delete from tblScheduledReports where [Task Name] = " & Quotes(eploadTaskName) & " and  [Report ID] not in (" & sReportIDs & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
+                If Not String.IsNullOrEmpty(sTaskName) Then
+                    cnTemp.Execute("Delete from tblScheduledReports where [Task Name] = " & Quotes(sTaskName) & " and  [Report ID] not in (" & sReportIDs & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
                 Else
-                    rsTemp.Execute("Delete from tblScheduledReports where [Report ID] not in (" & sReportIDs & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
+                    cnTemp.Execute("Delete from tblScheduledReports where [Report ID] not in (" & sReportIDs & ")", , ReportConstants.AsyncExecuteOptions.adExecuteNoRecords)
                 End If
 
-                Call CloseConnection(rsTemp)
+                Call CloseConnection(cnTemp)
             End If
         End If
 ExitProc:
-        If Not rsTemp Is Nothing Then
-            Call CloseConnection(rsTemp)
-            rsTemp = Nothing
+        If Not cnTemp Is Nothing Then
+            Call CloseConnection(cnTemp)
+            cnTemp = Nothing
         End If
         Exit Sub
 ErrorHandler:
