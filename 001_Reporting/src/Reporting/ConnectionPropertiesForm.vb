@@ -108,7 +108,7 @@ Friend Class ConnectionPropertiesForm
 
             StartupHelpers.WriteToLog(Err.Number, Err.Description, mstrSource, "GetDNSName", "")
         End Try
-        GetDNSName = CType(strDomainName, String)
+        GetDNSName = strDomainName
     End Function
 #End Region
 

@@ -281,7 +281,7 @@ ErrRoutine:
             ' put in parentheses. Example: "q1,q2," becomes "(q1,q2)". A blank value is returned
             ' as it was passed in.
             If Len(Trim$(CStr(varDomainsForWhichContextSet))) Then
-                varDomainsForWhichContextSet = CStr("(" & Left$(CStr(varDomainsForWhichContextSet), Len(varDomainsForWhichContextSet) - 1) & ")")
+                varDomainsForWhichContextSet = "(" & Left$(CStr(varDomainsForWhichContextSet), Len(varDomainsForWhichContextSet) - 1) & ")"
             End If
 
         End If
