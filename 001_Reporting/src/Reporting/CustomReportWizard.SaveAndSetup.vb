@@ -643,7 +643,7 @@ ExitHere:
 
     Private Sub HandleAttributeMouseDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles tvwAllAttributes.MouseDown
 
-        Dim ClsGcon As ConnectionDetails
+        Dim objConnectionDetails As ConnectionDetails
 
         Try
 
@@ -665,13 +665,13 @@ ExitHere:
                     _isAttributesLoaded = True
                     _isNameValid = False
 
-                    ''Bind the node's connection details to ClsGcon
-                    ClsGcon = _lastSelectedNode.Tag
+                    ''Bind the node's connection details to objConnectionDetails
+                    objConnectionDetails = _lastSelectedNode.Tag
 
                     tvwAllAttributes.SelectedNode = _lastSelectedNode
                     ''We must also check whether the current Tabposition
                     ''has an ActiveDirectory profile saved or not.
-                    With ClsGcon
+                    With objConnectionDetails
 
                         If .IsConnected _
                             OrElse .IsProfileSaved _

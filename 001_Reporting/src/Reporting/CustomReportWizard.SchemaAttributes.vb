@@ -537,24 +537,24 @@ Partial Friend Class CustomReportWizard
     ''' </summary>
     Private Function AddListViewItem(ByVal strLvwItemText As String, ByVal strLvwItemKey As String, ByVal objLvwItemTag As Object, Optional ByVal blnDoDuplicateCheck As Boolean = False) As Object
 
-        Dim tlvwitSelfServices As ListViewItem
+        Dim lvwItem As ListViewItem
 
         Try
             'Add listviewitem with present text and key
-            tlvwitSelfServices = New ListViewItem(strLvwItemText)
-            tlvwitSelfServices.Name = strLvwItemKey
+            lvwItem = New ListViewItem(strLvwItemText)
+            lvwItem.Name = strLvwItemKey
 
-            tlvwitSelfServices.Tag = objLvwItemTag
+            lvwItem.Tag = objLvwItemTag
 
 
             'If not present then add item
             If Not ListItemPresent(lvwSelectedFields, strLvwItemKey) Then
 
                 With lvwSelectedFields
-                    .Items.Add(tlvwitSelfServices)
+                    .Items.Add(lvwItem)
 
                     If Not blnDoDuplicateCheck Then
-                        .Items.Item(tlvwitSelfServices.Name).Selected = True
+                        .Items.Item(lvwItem.Name).Selected = True
                     End If
                 End With
 

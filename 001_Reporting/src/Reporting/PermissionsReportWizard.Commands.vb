@@ -169,14 +169,14 @@ Partial Friend Class PermissionsReportWizard
         On Error GoTo err_cmdBrowseContainer_Click
 
         Dim objContainerInfo As ContainerInfo
-        Dim objACRItem As Object
+        Dim objContainerSelection As Object
         Dim lstrObjectClass As String
         Dim lstrDistinguishedName As String
         Dim lvntError As Object = Nothing
 
         ' Late-bound COM object. Its DistinguishedName and ObjectClass are resolved at run time
         ' after the picker fills them.
-        objACRItem = CreateObject("VSSADOBJSEL.ContainerSelectionInfo", "")
+        objContainerSelection = CreateObject("VSSADOBJSEL.ContainerSelectionInfo", "")
 
         ' If the selected object types do not allow container selection, the scan option is reset
         ' to optScanOption0. Step 3 requires containers only when optScanOption1 is checked.
@@ -240,10 +240,10 @@ Partial Friend Class PermissionsReportWizard
             ' above was cancelled.
             If Not String.IsNullOrEmpty(Trim(_namingContext)) Then
 
-                If ReportFunctions.ShowContainerPicker(_namingContext, _reportCriteria, _password, Me.Handle.ToInt32, _domainName, "", objACRItem) Then
+                If ReportFunctions.ShowContainerPicker(_namingContext, _reportCriteria, _password, Me.Handle.ToInt32, _domainName, "", objContainerSelection) Then
 
-                    lstrDistinguishedName = objACRItem.DistinguishedName
-                    lstrObjectClass = objACRItem.ObjectClass
+                    lstrDistinguishedName = objContainerSelection.DistinguishedName
+                    lstrObjectClass = objContainerSelection.ObjectClass
 
                     ' Containers are de-duplicated by distinguished name.
                     If Not ListItemPresent(lvwContainerList, lstrDistinguishedName) Then

@@ -377,12 +377,12 @@ Partial Friend Class PowerExportForm
                                 ByRef aParamType As Short, ByRef aParamValue As Object)
         'fetches the built-in report setting info based on the ID and Param Name
         aParamValue = Nothing
-        Dim polclsDBFuncs As Object = Nothing
+        Dim objConn As Object = Nothing
         Dim pSetRecordSet As Object = Nothing
 
-        If OpenConnection(polclsDBFuncs, aSettingDB) Then
+        If OpenConnection(objConn, aSettingDB) Then
             If OpenRecordSet(pSetRecordSet, "SELECT [Parameter Type], [Parameter Value] FROM [tblBuiltinReportSettings] WHERE [Task Name] = " & Quotes(pTaskName) _
-                                & " AND [Report ID] = " & Quotes(pBuiltinReportID) & " AND [Parameter Name] = " & Quotes(pParamName), polclsDBFuncs, adOpenForwardOnly, adLockOptimistic, adUseServer, True) Then
+                                & " AND [Report ID] = " & Quotes(pBuiltinReportID) & " AND [Parameter Name] = " & Quotes(pParamName), objConn, adOpenForwardOnly, adLockOptimistic, adUseServer, True) Then
                 ' With no matching row, aParamType keeps the caller's value and aParamValue stays
                 ' Nothing.
                 If Not pSetRecordSet.EOF Then
@@ -391,7 +391,7 @@ Partial Friend Class PowerExportForm
                 End If
                 CloseRecordset(pSetRecordSet, True)
             End If
-            CloseConnection(polclsDBFuncs)
+            CloseConnection(objConn)
         End If
 
     End Sub
