@@ -1241,7 +1241,7 @@ ErrorHandler:
             cboAdvancedFilters.BackColor = System.Drawing.SystemColors.Control
         End If
 
-        ' These assignments replace whatever 1887 and 1895 set for newfilter. All four
+        ' These assignments replace whatever the two assignments above set for newfilter. All four
         ' saved-filter controls need the quick filter field combo to be enabled, so they stay
         ' disabled while the grid has no rows.
         tbrAdvFilter.Items.Item("newfilter").Enabled = ((blnEnabled) And (IsReportNodeSelected) And (Me.cboField.Enabled))
