@@ -56,12 +56,12 @@ Partial Friend Class CustomReportWizard
             ReportConstants.LockWindowUpdate(0)
             ' The text is trimmed, so a name of only spaces counts as empty.
             If Len(Trim(txtCustomReportName.Text)) = 0 Then
-                MsgBox("Specify a name for the report.", 48, "EVRENO")
+                MsgBox("Specify a name for the report.", MsgBoxStyle.Exclamation, "EVRENO")
                 If txtCustomReportName.Enabled Then txtCustomReportName.Focus()
                 Exit Sub
             End If
             If Len(Trim(txtCustomReportDesc.Text)) = 0 Then
-                MsgBox("Specify a description for custom report.", 48, "EVRENO")
+                MsgBox("Specify a description for custom report.", MsgBoxStyle.Exclamation, "EVRENO")
                 If txtCustomReportDesc.Enabled Then txtCustomReportDesc.Focus()
                 Exit Sub
             End If
@@ -69,11 +69,11 @@ Partial Friend Class CustomReportWizard
             ' goes straight to the save calls.
             If WizardMode = WizardEditModeEnum.ModeCreate Then
                 If ReportFunctions.IsCustomReportExists(CurrentPath("EVRENOCustom.src"), sReportName) Then
-                    MsgBox("A custom report called " & ReportFunctions.Quotes(sReportName) & " already exists.", 48, "EVRENO")
+                    MsgBox("A custom report called " & ReportFunctions.Quotes(sReportName) & " already exists.", MsgBoxStyle.Exclamation, "EVRENO")
                     If txtCustomReportName.Enabled Then txtCustomReportName.Focus()
                     Exit Sub
                 ElseIf ReportFunctions.IsReservedReportName(sReportName) Then
-                    MsgBox("The specified report name is reserved for EVRENO use. Specify a different name for the custom report.", 48, _
+                    MsgBox("The specified report name is reserved for EVRENO use. Specify a different name for the custom report.", MsgBoxStyle.Exclamation, _
                            "EVRENO")
                     If txtCustomReportName.Enabled Then txtCustomReportName.Focus()
                     Exit Sub
@@ -107,7 +107,7 @@ Partial Friend Class CustomReportWizard
                         End If
                         ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
                         bSaved = True
-                        MsgBox("Custom report created successfully.", 64, "EVRENO")
+                        MsgBox("Custom report created successfully.", MsgBoxStyle.Information, "EVRENO")
                         RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                     End If
                 End If
@@ -123,14 +123,14 @@ Partial Friend Class CustomReportWizard
                     If String.IsNullOrEmpty(txtReportCriteria.Text) Then sFilterCriteriaName = String.Empty
                     ReportFunctions.SetReportCriteriaInfo(String.Empty, sReportName, 2, sFilterCriteriaName)
                     bSaved = True
-                    MsgBox(ReportFunctions.Quotes(sReportName) & " has been updated.", 64, "EVRENO")
+                    MsgBox(ReportFunctions.Quotes(sReportName) & " has been updated.", MsgBoxStyle.Information, "EVRENO")
                     RaiseEvent OnCustomReportSave(_objectClassName, _adObjectDisplayName, sReportName)
                 End If
             End If
             Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
             ReportConstants.LockWindowUpdate(0)
             If Not bSaved Then
-                MsgBox("The custom report could not be saved.", 48, "EVRENO")
+                MsgBox("The custom report could not be saved.", MsgBoxStyle.Exclamation, "EVRENO")
                 Exit Sub
             End If
             ' The form only closes from here. Every validation failure above exits earlier and
