@@ -8,7 +8,7 @@ Partial Public Class User
 #Region "Properties retrieval"
 #Region "Report"
 
-    Private Sub StoreDefaultParamsForBRItem(ByRef e As Object)
+    Private Sub StoreDefaultParamsForBRItem(ByRef objBRItem As Object)
         '++
         'StoreDefaultParamsForBRItem
         'For the report parameters, the default values are given. But if no values are given
@@ -31,22 +31,22 @@ Partial Public Class User
         Dim varParamValueString As Object = Nothing
         Dim strContainerName As String = String.Empty
         Dim strIncludeSubContainers As String = String.Empty
-        Dim strDisplayName As String
+        Dim strReportID As String
         Dim objADInfoBase As ADObjectInfoBase
         Try
-            If Not e Is Nothing Then
-                If e.IsParameterized Then
+            If Not objBRItem Is Nothing Then
+                If objBRItem.IsParameterized Then
                     Dim vntParamArray As Object
                     Dim vntParamType As Object
                     Dim intReportItemParamType As Integer
-                    vntParamArray = e.ParameterName
-                    vntParamType = e.ParameterType
-                    intReportItemParamType = e.ReportItemParameterType
-                    strDisplayName = e.ReportID
+                    vntParamArray = objBRItem.ParameterName
+                    vntParamType = objBRItem.ParameterType
+                    intReportItemParamType = objBRItem.ReportItemParameterType
+                    strReportID = objBRItem.ReportID
                     If (Not vntParamArray Is Nothing) And (Not vntParamType Is Nothing) Then
                         Select Case intReportItemParamType
                             Case 1
-                                Select Case strDisplayName
+                                Select Case strReportID
                                     ' Offset of -7 in the default time stamp offset type.
                                     Case "BRUserReportItem1", "BRUserReportItem2", "BRUserReportItem3", "BRUserReportItem19", "BRUserReportItem20"
                                         udtOffsetDateType = EvrenoReporting.EvrenoConstants.DEFAULT_TIME_STAMP_DATE_OFFSET_TYPE
@@ -61,13 +61,13 @@ Partial Public Class User
                                         strTo = Now
                                 End Select
                             Case 2
-                                Select Case strDisplayName
+                                Select Case strReportID
                                     Case "BRUserReportItem18"
                                         ' Parameter type 2 stores the short value 1.
                                         varParamValueString = CShort(1)
                                 End Select
                             Case 3
-                                Select Case strDisplayName
+                                Select Case strReportID
                                     ' Parameter type 3 stores an empty container name and includes
                                     ' subcontainers.
                                     Case "BRUserReportItem27"
@@ -111,9 +111,7 @@ Partial Public Class User
                             ' This runs before every parameter write, not once per report item.
                             objADInfoBase.CheckDB("BuiltinReports")
                             objADInfoBase = Nothing
-                            ' The report name is passed as strDisplayName, which holds ReportID,
-                            ' not a display name.
-                            EvrenoReporting.ReportDatabaseUtilities.StoreBuiltinReportItemParamValueInDB(GetEnumFilePath("ARKADBRRpt.ark"), strDisplayName, LogSourceName, CType(vntParamArray(lngIndex), Object), CType(vntParamType(lngIndex), Object), varParamValueString)
+                            EvrenoReporting.ReportDatabaseUtilities.StoreBuiltinReportItemParamValueInDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, LogSourceName, CType(vntParamArray(lngIndex), Object), CType(vntParamType(lngIndex), Object), varParamValueString)
                         Next
                     End If
                 End If
@@ -125,7 +123,7 @@ Partial Public Class User
         End Try
     End Sub
 
-    Private Sub InitPrimaryReportInfoForBRItem(ByRef e As Object)
+    Private Sub InitPrimaryReportInfoForBRItem(ByRef objBRItem As Object)
         '++
         'InitPrimaryReportInfoForBRItem
         'In this the primary report of the report item and its full name are identified
@@ -136,15 +134,15 @@ Partial Public Class User
         Try
             ' PrimaryReportID and PrimaryReportFullName are set only when the ID maps to a primary
             ' report. Otherwise they keep their current values.
-            If GetPrimaryReportNameForBRItem(e.ReportID, varntBuiltnReportName) Then
+            If GetPrimaryReportNameForBRItem(objBRItem.ReportID, varntBuiltnReportName) Then
 
                 TranslateItems(varntBuiltnReportName, varntArkADBRRptPrimaryReportID)
-                e.PrimaryReportID = varntArkADBRRptPrimaryReportID
+                objBRItem.PrimaryReportID = varntArkADBRRptPrimaryReportID
 
                 ' Full names are derived from the translated IDs, so this must follow
                 ' TranslateItems.
                 ConvertArrayValues(varntArkADBRRptPrimaryReportID, varntArkADBRRptPrimaryReportFullName)
-                e.PrimaryReportFullName = varntArkADBRRptPrimaryReportFullName
+                objBRItem.PrimaryReportFullName = varntArkADBRRptPrimaryReportFullName
 
             End If
         Catch ex As Exception
@@ -211,7 +209,7 @@ Partial Public Class User
         End Try
     End Function
 
-    Private Sub StoreDefaultFieldsForBRItem(ByRef e As Object)
+    Private Sub StoreDefaultFieldsForBRItem(ByRef objBRItem As Object)
         '++
         'StoreDefaultFieldsForBRItem
         'Storing the default fields. Deafult fields are not visible to the user. It is system defined concept.
@@ -223,30 +221,30 @@ Partial Public Class User
 
         Dim lngCnt01, lngCnt02, lngSize01 As Integer
         Dim strDefaultReportValues As String
-        Dim ListOfDefaultFields, ListOfAllFields, ListOfSelectedFields As Object
+        Dim ListOfDefaultFields, ListOfAllFields, ListOfTableNames As Object
         Dim strReportID As String
         ListOfDefaultFields = Nothing
-        ListOfSelectedFields = Nothing
+        ListOfTableNames = Nothing
         strDefaultReportValues = String.Empty
 
         Try
             'In the arkdefault file for each table a set of default fields are defined 
-            FillAllFields(e.PrimaryReportID, ListOfDefaultFields)
+            FillAllFields(objBRItem.PrimaryReportID, ListOfDefaultFields)
             ' PrimaryReportID must already be set by InitPrimaryReportInfoForBRItem. If it is
             ' Nothing, FillAllFields logs the error and leaves the list Nothing. The UBound
             ' below then throws, the error is logged, and no default fields are stored.
-            e.DefaultFields = ListOfDefaultFields
+            objBRItem.DefaultFields = ListOfDefaultFields
             'According to spec there should not be a provision for the user to add default fields.
             'This is kept to centralize the adition of fields which should be in the database.
-            e.DefaultSelectFields = GetReportItemColumns(e.ReportID)
+            objBRItem.DefaultSelectFields = GetReportItemColumns(objBRItem.ReportID)
 
             'Identify the tablename which holds both the fields..
-            FillTableNames(e.PrimaryReportID, ListOfSelectedFields)
+            FillTableNames(objBRItem.PrimaryReportID, ListOfTableNames)
 
             ' Holds one table name per primary report ID, in the same order.
-            e.PrimaryReportTableName = ListOfSelectedFields
+            objBRItem.PrimaryReportTableName = ListOfTableNames
 
-            strReportID = e.ReportID
+            strReportID = objBRItem.ReportID
 
             For lngCnt01 = 0 To UBound(ListOfDefaultFields)
                 ListOfAllFields = (ListOfDefaultFields(lngCnt01))
@@ -275,7 +273,7 @@ Partial Public Class User
 
     End Sub
 
-    Private Sub FillTableNames(ByVal e As Object, ByRef o As Object)
+    Private Sub FillTableNames(ByVal varPrimaryReportID As Object, ByRef varTableNames As Object)
         '++
         'FillTableNames
         'Identify the tablename which holds both the fields.. First ellement in the ListofAllFields array is table name
@@ -283,16 +281,16 @@ Partial Public Class User
         Dim lngCnt As Integer
 
         'Pass ListOfFields Array back to calling procedure...
-        If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(o) Then o = Nothing
+        If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(varTableNames) Then varTableNames = Nothing
 
         Try
-            ' Errors below are logged, and o can be left partly filled or holding Nothing
+            ' Errors below are logged, and varTableNames can be left partly filled or holding Nothing
             ' entries.
-            ReDim o(0 To UBound(e))
+            ReDim varTableNames(0 To UBound(varPrimaryReportID))
 
-            For lngCnt = 0 To UBound(e)
+            For lngCnt = 0 To UBound(varPrimaryReportID)
                 ' Only the first element returned by GetTableName is kept as the table name.
-                o(lngCnt) = GetTableName(e(lngCnt))(0)
+                varTableNames(lngCnt) = GetTableName(varPrimaryReportID(lngCnt))(0)
             Next
         Catch ex As Exception
             EvrenoReporting.ReportDatabaseUtilities.WriteToLog(0, ex.Message, LogSourceName, "FillTableNames")
@@ -300,7 +298,7 @@ Partial Public Class User
     End Sub
 
 
-    Private Sub FillAllFields(ByVal e As Object, ByRef o As Object)
+    Private Sub FillAllFields(ByVal varPrimaryReportID As Object, ByRef varDefaultFields As Object)
         '++
         'FillAllFields
         'This is to get the set of default fields defined in the arkdefault.inifor the primary report of current report
@@ -308,13 +306,13 @@ Partial Public Class User
         Dim lngCnt2 As Integer
 
         'Pass ListOfFields Array back to calling procedure...
-        If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(o) Then o = Nothing
+        If Not EvrenoReporting.ReportDatabaseUtilities.ISEmpty(varDefaultFields) Then varDefaultFields = Nothing
 
         Try
-            ' Errors below are logged. The caller then sees o as Nothing or only partly filled.
-            ReDim o(0 To UBound(e))
-            For lngCnt2 = 0 To UBound(e)
-                o(lngCnt2) = GetAllFields(e(lngCnt2), -1)
+            ' Errors below are logged. The caller then sees varDefaultFields as Nothing or only partly filled.
+            ReDim varDefaultFields(0 To UBound(varPrimaryReportID))
+            For lngCnt2 = 0 To UBound(varPrimaryReportID)
+                varDefaultFields(lngCnt2) = GetAllFields(varPrimaryReportID(lngCnt2), -1)
             Next
 
         Catch ex As Exception
