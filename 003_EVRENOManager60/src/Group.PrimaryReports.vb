@@ -95,7 +95,7 @@ Partial Public Class Group
     'Returns        : None
     'Date           : 7th March 2012
     '************************************************************************************
-    Private Sub RunInsightReportTasks(ByRef e As Object, _
+    Private Sub RunInsightReportTasks(ByRef objReportItems As Object, _
                                      ByVal eReportFlag As Short, _
                                      ByVal DomainName As String, _
                                      ByVal DateTime As String)
@@ -112,7 +112,7 @@ Partial Public Class Group
         ' step.
         If (eReportFlag And 1) = 1 Then
             'Load the report items
-            LoadInsightReportItems(e, strTableName(0))
+            LoadInsightReportItems(objReportItems, strTableName(0))
         End If
 
         ' This step and steps 4, 8, 16 and 64 do not use the table name. Bits 1 and 32 need
@@ -120,28 +120,28 @@ Partial Public Class Group
         If (eReportFlag And 2) = 2 Then
             'Check if the data for given domain has been already written. If its not written, then store it.
             If Not ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(DomainName), strSourceDatabaseName) Then
-                StoreReportParameters(DomainName, e, strSourceDatabaseName)
+                StoreReportParameters(DomainName, objReportItems, strSourceDatabaseName)
             End If
         End If
 
         If (eReportFlag And 4) = 4 Then
-            LoadReportParameterInfo(e, strSourceDatabaseName, DomainName)
+            LoadReportParameterInfo(objReportItems, strSourceDatabaseName, DomainName)
         End If
 
         If (eReportFlag And 8) = 8 Then
-            ProcessReportItems(e, DomainName, DateTime)
+            ProcessReportItems(objReportItems, DomainName, DateTime)
         End If
 
         If (eReportFlag And 16) = 16 Then
-            SetSourceSqlQueries(e, DomainName, DateTime, LogSourceName)
+            SetSourceSqlQueries(objReportItems, DomainName, DateTime, LogSourceName)
         End If
 
         If (eReportFlag And 32) = 32 Then
-            SetDisplaySqlQueries(e, DomainName, DateTime, strTableName(0))
+            SetDisplaySqlQueries(objReportItems, DomainName, DateTime, strTableName(0))
         End If
 
         If (eReportFlag And 64) = 64 Then
-            SetDetailDisplaySqlQueries(e, DomainName, DateTime)
+            SetDetailDisplaySqlQueries(objReportItems, DomainName, DateTime)
         End If
 
         If Not IsNothing(strTableName) Then
@@ -165,13 +165,13 @@ Partial Public Class Group
     ' Outputs					:	None.
     ' Date						:	4th July 2012
     '**********************************************************************************************************
-    Private Function CollectPrimaryReportForInsightReportItems(ByRef e As Object,
+    Private Function CollectPrimaryReportForInsightReportItems(ByRef objReportItems As Object,
                                                                ByRef strFullReportName As String,
                                                                ByRef DomainName As String,
                                                                ByRef iCollectDataIfUncollected As Integer,
                                                                ByRef bRecollect As Boolean,
                                                                ByVal Summarize As Boolean) As Boolean
-        ' Any runtime error, including a non-array e or PrimaryReportID reaching UBound, is logged
+        ' Any runtime error, including a non-array objReportItems or PrimaryReportID reaching UBound, is logged
         ' and ends the scan early. The result then still reports whether anything was collected
         ' before the error.
         On Error GoTo ErrHndlr
@@ -189,17 +189,17 @@ Partial Public Class Group
         Dim j As Short
         Dim sReportID As String
 
-        If Not IsNothing(e) Then
+        If Not IsNothing(objReportItems) Then
             sServerName = GetDbName()
             ' Keeps the text after the last directory separator of the database path, so "C:\Data\Rep.mdb"
             ' gives "Rep.mdb". With no separator InStrRev returns 0 and the whole path is kept.
             sShortReportName = Mid(sServerName, InStrRev(sServerName, IO.Path.DirectorySeparatorChar) + 1)
             nCollectedCount = 0
             bUserRespRecd = False
-            For i = 0 To UBound(e)
+            For i = 0 To UBound(objReportItems)
                 ' An item with prerequisites must hold an array of report IDs here, since its
                 ' bounds are walked below.
-                sPrimaryReportID = e(i).PrimaryReportID
+                sPrimaryReportID = objReportItems(i).PrimaryReportID
 
                 'Check the dependent report(s) of the current item
                 If Not IsNothing(sPrimaryReportID) Then
@@ -316,7 +316,7 @@ Partial Public Class Group
 
                         ' The status is recorded for duplicates too, using the status just read
                         ' for this report ID.
-                        e(i).SetPrimaryReportCollectionStatus(j, sCollectStatus)
+                        objReportItems(i).SetPrimaryReportCollectionStatus(j, sCollectStatus)
                         If bIsCollected Then
                             nCollectedCount = nCollectedCount + 1
                         End If
@@ -340,7 +340,7 @@ Partial Public Class Group
 
 ExitFunct:
         ' The result is True only if at least one prerequisite was collected in this call. It is
-        ' False when e is Nothing, nothing needed collecting, or the user declined.
+        ' False when objReportItems is Nothing, nothing needed collecting, or the user declined.
         If nCollectedCount > 0 Then
             CollectPrimaryReportForInsightReportItems = True
         Else
