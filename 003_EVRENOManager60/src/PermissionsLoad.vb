@@ -247,8 +247,8 @@ Public Class PermissionsLoad
     ''' </summary>
     Private Sub CreatePermissionLoadTables(ByRef objConn As Object)
         If objConn Is Nothing Then Return
-        ' A State of 0 is the ADO closed state. No tables are created and no error is raised.
-        If objConn.State = 0 Then Return
+        ' No tables are created and no error is raised.
+        If objConn.State = EvrenoConstants.ConnectionState.adStateClosed Then Return
 
         'Create added objects
         objConn.execute("Create Table [tblExtended-Rights] ([Permission Name] Text(255), [Permission Type] Text(255),[ValidAccesses] Integer, [Object GUID] Text(255),[Applies To] Text(255), [Created] Date, [Modified] Date)", , ExecuteOptions.adExecuteNoRecords)

@@ -113,8 +113,8 @@ E0:
         On Error GoTo E0
 
         If (objConnection Is Nothing) Then Exit Sub
-        ' 1 is adStateOpen. A connection that is closed or still connecting is not closed here.
-        If (objConnection.State = 1) Then
+        ' A connection that is closed or still connecting is not closed here.
+        If (objConnection.State = EvrenoConstants.ConnectionState.adStateOpen) Then
             objConnection.Close()
         End If
         ' The reference is ByRef, so the caller's variable becomes Nothing. Callers rely on this
@@ -267,7 +267,7 @@ E0:
 
         If (objConnection Is Nothing) Then Exit Sub
 
-        If objConnection.State = 0 Then Exit Sub
+        If objConnection.State = EvrenoConstants.ConnectionState.adStateClosed Then Exit Sub
 
         ' There is no error handler here, so creating a table that already exists raises an error
         ' to the caller. A closed connection (State 0) or Nothing does nothing.
@@ -279,7 +279,7 @@ E0:
 
         If (objConnection Is Nothing) Then Exit Sub
 
-        If objConnection.State = 0 Then Exit Sub
+        If objConnection.State = EvrenoConstants.ConnectionState.adStateClosed Then Exit Sub
 
         objConnection.execute("Create Table [tblError]  ([Src] Text(255), [TargetHost] Text(255), [ReportName] Text(100), ErrorNumber Long, ErrorItemName Memo, ErrorMessage Memo)", , EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
         ' This tblStatus adds TableName, which GetReportStatusForPowerSearch filters on. A
@@ -374,7 +374,7 @@ E0:
 
         If objRecordset Is Nothing Then Exit Sub
 
-        If objRecordset.State = 1 Then
+        If objRecordset.State = EvrenoConstants.ConnectionState.adStateOpen Then
             objRecordset.Close()
             If Err.Number <> 0 Then
                 objRecordset.CancelUpdate()
