@@ -146,7 +146,7 @@ Imports EvrenoReporting
                                             "No Override", "SOM Order"}
                     GetAllFields = sFields
                 Case Else
-                    Return CObj("")
+                    Return ""
             End Select
         End Get
     End Property
@@ -405,12 +405,12 @@ Imports EvrenoReporting
             ReportDatabaseUtilities.Zap("tblError", ReportDatabaseUtilities.CurrentPath(strDatabaseName), "[Src]=" & ReportDatabaseUtilities.Quotes(m_strHostName) & " and [ReportName] =" & ReportDatabaseUtilities.Quotes(strReportID))
             objRSoPReport = New MelteRio.RSopReport
             objRSoPReport.ErrorLogFile = ReportDatabaseUtilities.CurrentPath("EVRENOErrorLog.Log")
-            objRSoPReport.HostName = CObj(m_strHostName)
-            objRSoPReport.TargetHostName = CObj(m_strTargetHostName)
-            objRSoPReport.DomainName = CObj(m_strDomain)
-            objRSoPReport.ConnectAsUser = CObj(m_strConnectAS)
-            objRSoPReport.ConnectAsPassword = CObj(m_strConnectASPwd)
-            objRSoPReport.AppPath = CObj(m_strPath)
+            objRSoPReport.HostName = m_strHostName
+            objRSoPReport.TargetHostName = m_strTargetHostName
+            objRSoPReport.DomainName = m_strDomain
+            objRSoPReport.ConnectAsUser = m_strConnectAS
+            objRSoPReport.ConnectAsPassword = m_strConnectASPwd
+            objRSoPReport.AppPath = m_strPath
             ' GetTableName always returns one element, so bytArr(0) is the single target table.
             ' For an unknown report ID it is Nothing.
             objRSoPReport.CollectData(strReportID, iReportType, ReportDatabaseUtilities.CurrentPath("EVRENOEnum.ark"), _

@@ -111,7 +111,7 @@ Partial Public Class User
                             ' This runs before every parameter write, not once per report item.
                             objADInfoBase.CheckDB("BuiltinReports")
                             objADInfoBase = Nothing
-                            EvrenoReporting.ReportDatabaseUtilities.StoreBuiltinReportItemParamValueInDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, LogSourceName, CType(vntParamArray(lngIndex), Object), CType(vntParamType(lngIndex), Object), varParamValueString)
+                            EvrenoReporting.ReportDatabaseUtilities.StoreBuiltinReportItemParamValueInDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, LogSourceName, vntParamArray(lngIndex), vntParamType(lngIndex), varParamValueString)
                         Next
                     End If
                 End If
