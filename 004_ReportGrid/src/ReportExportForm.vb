@@ -1642,7 +1642,7 @@ ErrOut:
 
             If CreateMDB(strPermissionsReportFullDBName) = True Then
                 If OpenConnection(varConnection, strPermissionsReportFullDBName) = True Then
-                    varConnection.execute(strTableCreationQuery, , CShort(128))
+                    varConnection.execute(strTableCreationQuery, , adExecuteNoRecords)
                     ' WHERE 1=2 returns no rows, only an updatable recordset carrying the table's
                     ' fields for AddNew.
                     If OpenRecordSet(varRecordset, "SELECT * FROM [tblPermissions] WHERE 1=2", varConnection, CursorType.adOpenForwardOnly, LockType.adLockOptimistic, CursorLocation.adUseServer) = True Then

@@ -292,9 +292,9 @@ ErrLine:
 		DeleteRecords = False
 		
 		If OpenConnection(lobjConnect, strDatabaseName) Then
-			' 128 is adExecuteNoRecords, which tells ADO not to build a recordset for the DELETE.
+			' adExecuteNoRecords tells ADO not to build a recordset for the DELETE.
 			' An empty condition deletes every row.
-			lobjConnect.Execute("Delete from " & strTableName & IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , CShort(128)) 'Execute, and delete records without showing confirmation message
+			lobjConnect.Execute("Delete from " & strTableName & IIf(Len(strCondition) > 0, " WHERE " & strCondition, ""), , adExecuteNoRecords) 'Execute, and delete records without showing confirmation message
 			' True means the statement ran without error, not that any row matched.
 			DeleteRecords = True
 		End If

@@ -1185,8 +1185,8 @@ ErrHandler:
                 If (oDBObj.OpenConnection(oConn, strDBLocation)) Then
                     ' 128 is the ADO adExecuteNoRecords option, because these DDL statements
                     ' return no rows.
-                    oConn.Execute("Create table [tblReportFilterCriteria] ([Filter Criteria Name] Text(200), [Report ID] Text(100), [Report Type] Integer, [Filter Condition] Memo, [Sno] Integer)", , CShort(128))
-                    oConn.Execute("Create Table [tblReportFilterCriteriaFields]  ([Filter Criteria Name] Text(200), [Report ID] Text(100), [Report Type] Integer, [Field] Memo)", , CShort(128))
+                    oConn.Execute("Create table [tblReportFilterCriteria] ([Filter Criteria Name] Text(200), [Report ID] Text(100), [Report Type] Integer, [Filter Condition] Memo, [Sno] Integer)", , adExecuteNoRecords)
+                    oConn.Execute("Create Table [tblReportFilterCriteriaFields]  ([Filter Criteria Name] Text(200), [Report ID] Text(100), [Report Type] Integer, [Field] Memo)", , adExecuteNoRecords)
                     CreateReportCriteriaDatabase = True
                 End If
             End If
