@@ -682,9 +682,9 @@ Namespace ReportComparison
 				If objCn.State = ConnectionState.Open Then
 					objRs = CreateObject("ADODB.Recordset")
 					' "where 1=2" opens an empty recordset on the table's columns so rows can be
-					' added. The 0 and 2 are ADO adOpenForwardOnly and adLockPessimistic.
+					' added.
 					strSqlQuery = "Select * from [" & strTableName & "] where 1=2"
-					objRs.Open(strSqlQuery, objCn, 0, 2)
+					objRs.Open(strSqlQuery, objCn, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockPessimistic)
 
 					If objRs.State AndAlso dTable IsNot Nothing AndAlso dTable.Rows.Count > 0 Then
 						For Each dRowObj As DataRow In dTable.Rows
@@ -856,7 +856,7 @@ Namespace ReportComparison
 				dModifiedDataTable = OverAllChangesTable.Clone()
 				dQueryModifiedTable = OverAllChangesTable.Clone()
 				strSql = "SELECT * FROM [" & mGlob.RESULTANT_TABLE & "]"
-				objRs.Open(strSql, ObjCon, 0, 2)
+				objRs.Open(strSql, ObjCon, CursorTypeEnum.adOpenForwardOnly, LockTypeEnum.adLockPessimistic)
 
 				' ADO's open state value 1 equals ConnectionState.Open.
 				If objRs.State = ConnectionState.Open Then
