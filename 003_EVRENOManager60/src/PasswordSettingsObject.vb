@@ -546,7 +546,7 @@ Imports EvrenoReporting
                 ReportDatabaseUtilities.Zap(CStr(aryTableNames(lngTableCounter)), CStr(DBPath(strDatabaseName)), "[DomainName] = " & ReportDatabaseUtilities.Quotes(CStr(m_strDomainName)) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(CStr(m_strHostName)))
             Next
             'delete the status flag.
-            ReportDatabaseUtilities.Zap(CStr("tblStatus"), CStr(DBPath(strDatabaseName)), "[DomainName]=" & ReportDatabaseUtilities.Quotes(m_strDomainName) & " And [HostName]=" & ReportDatabaseUtilities.Quotes(m_strHostName) & " And [ReportID]=" & ReportDatabaseUtilities.Quotes(strReportID))
+            ReportDatabaseUtilities.Zap("tblStatus", DBPath(strDatabaseName), "[DomainName]=" & ReportDatabaseUtilities.Quotes(m_strDomainName) & " And [HostName]=" & ReportDatabaseUtilities.Quotes(m_strHostName) & " And [ReportID]=" & ReportDatabaseUtilities.Quotes(strReportID))
 
             ' The tblADEnum rows for this host and class are kept when the Deleted Objects report
             ' is refreshed.
