@@ -1,5 +1,5 @@
 Imports EVRENOManager60.Support.Common
-Imports BlksDB = EvrenoReporting.ReportDatabaseUtilities
+Imports ReportDatabaseUtilities = EvrenoReporting.ReportDatabaseUtilities
 
 Partial Public Class User
     Inherits EVRENOManager60.BaseClasses.SchemaAttributeManager
@@ -108,7 +108,7 @@ Partial Public Class User
             ' Parameters are stored only when the domain has no row yet, so repeated calls do
             ' not add duplicates. The domain name goes through Quotes before it is put into
             ' the SQL text.
-            If BlksDB.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & BlksDB.Quotes(pDomainName), vDBName) = False Then
+            If ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pDomainName), vDBName) = False Then
                 StoreReportParameters(pDomainName, pColl, vDBName)
             End If
         End If
@@ -126,9 +126,9 @@ Partial Public Class User
     ''' Returns True only if at least one Collect call succeeded. An error is logged, and the
     ''' result then reflects the collections that finished before it.
     ''' </summary>
-    Private Function CollectPrimaryReports(ByRef pArrAttributes As Object, ByRef pDomainName As String, ByRef pUserName As String _
-                                 , ByRef pQueryLimit As Integer, ByRef pRefreshData As Boolean _
-                                 , ByVal pSubsequentUserCollection As Boolean) As Boolean
+    Private Function CollectPrimaryReports(ByRef pReportItems As Object, ByRef pDomainName As String, ByRef pHostName As String _
+                                 , ByRef pWndHandle As Integer, ByRef pRefreshData As Boolean _
+                                 , ByVal pIsScheduleMode As Boolean) As Boolean
 
         On Error GoTo ErrHandler
 
@@ -157,15 +157,15 @@ Partial Public Class User
         ' several items is collected only for its first occurrence.
         Dim vAlreadyCollectedList As Object = Nothing
 
-        If Not IsNothing(pArrAttributes) Then
+        If Not IsNothing(pReportItems) Then
             vDBName = GetDbName()
             ' File name part of the database path. For example, "C:\Data\x.mdb" gives "x.mdb".
             ' With no directory separator, the whole path is kept.
             vBaseName = Mid(vDBName, InStrRev(vDBName, IO.Path.DirectorySeparatorChar) + 1)
 
-            vUBound1 = UBound(pArrAttributes)
+            vUBound1 = UBound(pReportItems)
             For vIndex1 = 0 To vUBound1
-                Dim vArrReportIDs As Object = pArrAttributes(vIndex1).PrimaryReportID
+                Dim vArrReportIDs As Object = pReportItems(vIndex1).PrimaryReportID
 
                 If Not IsNothing(vArrReportIDs) Then
                     vUBound2 = UBound(vArrReportIDs)
@@ -175,24 +175,24 @@ Partial Public Class User
                         vSubResult = False
                         vReportID = vArrReportIDs(vIndex2)
 
-                        vStatus = BlksDB.GetReportStatus(vReportID, vDBName, pDomainName, pUserName)
+                        vStatus = ReportDatabaseUtilities.GetReportStatus(vReportID, vDBName, pDomainName, pHostName)
 
                         If Not IsNothing(vAlreadyCollectedList) Then
-                            If BlksDB.IsReportIDPresentInArray(vReportID, vAlreadyCollectedList) Then
+                            If ReportDatabaseUtilities.IsReportIDPresentInArray(vReportID, vAlreadyCollectedList) Then
                                 vCollectPrimaryReport = False
                             Else
-                                BlksDB.AddReportIDToArray(vReportID, vAlreadyCollectedList)
+                                ReportDatabaseUtilities.AddReportIDToArray(vReportID, vAlreadyCollectedList)
                                 vCollectPrimaryReport = True
                             End If
                         Else
-                            BlksDB.AddReportIDToArray(vReportID, vAlreadyCollectedList)
+                            ReportDatabaseUtilities.AddReportIDToArray(vReportID, vAlreadyCollectedList)
                             vCollectPrimaryReport = True
                         End If
 
                         If vCollectPrimaryReport = True Then
                             If vStatus = "Not collected" Then
-                                ' A query limit of 0 collects without asking.
-                                If pQueryLimit <> 0 Then
+                                ' A window handle of 0 collects without asking.
+                                If pWndHandle <> 0 Then
                                     If Not vHasUserSeenDataCollectionMessageForPrimaryReport Then
                                         If ReportTypeSetting = ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                                             ' Object-based built-in reports never prompt here.
@@ -215,7 +215,7 @@ Partial Public Class User
                                 ' DialogResult and MsgBoxResult share the same numeric values,
                                 ' so Yes compares equal in both.
                                 If vResult = MsgBoxResult.Yes Then
-                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pQueryLimit, False, pSubsequentUserCollection, Nothing, False)
+                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pWndHandle, False, pIsScheduleMode, Nothing, False)
                                 Else
                                     ' Declining leaves this item's loop before its status is
                                     ' recorded. The stored No then stops the remaining items
@@ -224,7 +224,7 @@ Partial Public Class User
                                 End If
 
                             ElseIf vStatus = "Canceled" Then
-                                If pQueryLimit <> 0 Then
+                                If pWndHandle <> 0 Then
                                     If Not vHasUserSeenDataCollectionMessageForPrimaryReport Then
                                         vHasUserSeenDataCollectionMessageForPrimaryReport = True
                                         vResult = MessageBox.Show("Data for some of the Insight report(s) has not been collected yet. Data Collection will now start. This may take several minutes to complete depending on number of objects in the directory. " & vbCrLf & vbCrLf & "Do you wish to proceed?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -234,16 +234,16 @@ Partial Public Class User
                                 End If
 
                                 If vResult = MsgBoxResult.Yes Then
-                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pQueryLimit, True, pSubsequentUserCollection, Nothing, False)
+                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pWndHandle, True, pIsScheduleMode, Nothing, False)
                                 Else
                                     Exit For
                                 End If
 
                             ElseIf vStatus = "Done" Then
-                                ' With a query limit of 0, vResult is not set here. A
+                                ' With a window handle of 0, vResult is not set here. A
                                 ' completed report is then recollected only if an earlier
                                 ' report in this call left vResult at Yes.
-                                If pQueryLimit <> 0 Then
+                                If pWndHandle <> 0 Then
                                     If Not vHasUserSeenDataCollectionMessageForPrimaryReport Then
                                         vHasUserSeenDataCollectionMessageForPrimaryReport = True
                                         If pRefreshData Then
@@ -259,7 +259,7 @@ Partial Public Class User
                                 End If
 
                                 If vResult = MsgBoxResult.Yes Then
-                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pQueryLimit, pRefreshData, pSubsequentUserCollection, Nothing, False)
+                                    vSubResult = Collect(vStatus, vReportID, 1, vBaseName, pWndHandle, pRefreshData, pIsScheduleMode, Nothing, False)
                                 Else
                                     Exit For
                                 End If
@@ -268,7 +268,7 @@ Partial Public Class User
 
                         ' The status recorded is the one read before collection. It is
                         ' recorded even for a duplicate report that was skipped.
-                        pArrAttributes(vIndex1).SetPrimaryReportCollectionStatus(vIndex2, vStatus)
+                        pReportItems(vIndex1).SetPrimaryReportCollectionStatus(vIndex2, vStatus)
                         If vSubResult Then vSuccessFullAttempts = vSuccessFullAttempts + 1
 
                         ' A cancelled report is collected once and ends the scan of this item.
@@ -292,7 +292,7 @@ ExitHere:
 ErrHandler:
         ' The error is logged, and control continues at ExitHere so the success count still
         ' decides the result.
-        BlksDB.WriteToLog(Err.Number, Err.Description, LogSourceName, "CollectPrimaryReportForInsightReportItems")
+        ReportDatabaseUtilities.WriteToLog(Err.Number, Err.Description, LogSourceName, "CollectPrimaryReportForInsightReportItems")
         Resume ExitHere
 
     End Function
