@@ -434,15 +434,16 @@ Partial Public Class ComputerAccount
 
         For index = 0 To UBound(itemNames)
             reportItems(index) = New InsightReportItem()
-            ' Each name has the form "id;caption". Only the first ';' splits it, so a caption may
+            ' Each name has the form "caption;id". Only the first ';' splits it, so an ID may
             ' itself contain ';'. With no ';', InStr returns 0 and Mid gets a length of -1, which
             ' throws.
             separatorPos = InStr(itemNames(index), ";")
-            ' For "ComputerAccountInsightReportItem2;Created", separatorPos is 34, giving id
-            ' "ComputerAccountInsightReportItem2" and caption "Created".
-            reportId = Mid(itemNames(index), 1, separatorPos - 1)
-            reportCaption = Mid(itemNames(index), separatorPos + 1)
-            SetReportProperties(reportId, reportCaption, domain, reportItems(index))
+            ' For "Number of recently created Computer Accounts;ComputerAccountInsightReportItem2",
+            ' separatorPos is 45, giving caption "Number of recently created Computer Accounts" and
+            ' id "ComputerAccountInsightReportItem2".
+            reportCaption = Mid(itemNames(index), 1, separatorPos - 1)
+            reportId = Mid(itemNames(index), separatorPos + 1)
+            SetReportProperties(reportCaption, reportId, domain, reportItems(index))
         Next
 
     End Sub

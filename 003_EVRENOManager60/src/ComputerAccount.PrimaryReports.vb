@@ -9,7 +9,7 @@ Partial Public Class ComputerAccount
     ''' empty, the result ends in a space, e.g. "Select ... from T where [DomainName] = ... and
     ''' [Report ID] = ... ".
     ''' </summary>
-    Private Function BuildReportQuery(ByVal ReportID As String, ByVal DomainName As String, ByVal ComputerName As String, ByVal TableName As String) As String
+    Private Function BuildReportQuery(ByVal ReportID As String, ByVal DomainName As String, ByVal HostName As String, ByVal TableName As String) As String
         Dim strQuery As String
         Dim strWhereClause As String
         Dim strOrderClause As String
@@ -29,7 +29,7 @@ Partial Public Class ComputerAccount
         End Select
 
         If ReportDatabaseUtilities.ISEmpty(strSQL) = False Then
-            strWhereClause = "where [DomainName] = " & ReportDatabaseUtilities.Quotes(DomainName) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(ComputerName) & " and [Report ID] = " & ReportDatabaseUtilities.Quotes(ReportID)
+            strWhereClause = "where [DomainName] = " & ReportDatabaseUtilities.Quotes(DomainName) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(HostName) & " and [Report ID] = " & ReportDatabaseUtilities.Quotes(ReportID)
             strQuery = strSQL & Strings.Space(1) & strWhereClause & Strings.Space(1) & strOrderClause
         End If
 
@@ -40,7 +40,7 @@ Partial Public Class ComputerAccount
     ''' Does nothing when theItem is Nothing. An unknown ReportID still sets the ID, name and
     ''' parameters, but with an empty source database, report type 0 and no parameterization.
     ''' </summary>
-    Private Sub SetReportProperties(ByVal ReportName As String, ByVal ReportID As String, ByVal ComputerName As String, ByRef theItem As Object)
+    Private Sub SetReportProperties(ByVal ReportName As String, ByVal ReportID As String, ByVal DomainName As String, ByRef theItem As Object)
         Dim objParamValue As Object
         Dim objParamPrompt As Object
         Dim strSourceDBName As String
@@ -98,8 +98,8 @@ Partial Public Class ComputerAccount
     End Sub
 
     'with SQL query for Insight report item
-    Private Sub ApplyReportOptions(ByRef objParam As Object, ByVal ItemCount As Short, ByVal ComputerFQDN As String, ByVal ComputerName As String)
-        ' ItemCount is a bit mask, and each set bit runs one step in fixed order. For example, 33
+    Private Sub ApplyReportOptions(ByRef objReportItems As Object, ByVal ReportFlags As Short, ByVal DomainName As String, ByVal HostName As String)
+        ' ReportFlags is a bit mask, and each set bit runs one step in fixed order. For example, 33
         ' loads the report items (1) and sets display queries (32). Bits 1 and 32 read
         ' strTableNames(0), so GetTableName must return at least one name for them.
         Dim strTableNames() As String
@@ -111,36 +111,36 @@ Partial Public Class ComputerAccount
         strEnumDBName = GetDbName()
 
         'Params for Computer Account Insight 
-        If (ItemCount And 1) = 1 Then
-            LoadInsightReportItems(objParam, strTableNames(0))
+        If (ReportFlags And 1) = 1 Then
+            LoadInsightReportItems(objReportItems, strTableNames(0))
         End If
 
-        If (ItemCount And 2) = 2 Then
+        If (ReportFlags And 2) = 2 Then
             ' Parameter values are filled only when tblInsightParameters has no rows for this
             ' domain, so existing rows are not replaced here.
-            If Not ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(ComputerFQDN), strEnumDBName) Then
-                FillReportParameterValues(ComputerFQDN, objParam, strEnumDBName)
+            If Not ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(DomainName), strEnumDBName) Then
+                FillReportParameterValues(DomainName, objReportItems, strEnumDBName)
             End If
         End If
 
-        If (ItemCount And 4) = 4 Then
-            ApplyDateParameterInfo(objParam, strEnumDBName, ComputerFQDN)
+        If (ReportFlags And 4) = 4 Then
+            ApplyDateParameterInfo(objReportItems, strEnumDBName, DomainName)
         End If
 
-        If (ItemCount And 8) = 8 Then
-            UpdateReportSources(objParam, ComputerFQDN, ComputerName)
+        If (ReportFlags And 8) = 8 Then
+            UpdateReportSources(objReportItems, DomainName, HostName)
         End If
 
-        If (ItemCount And 16) = 16 Then
-            SetSourceSqlQueries(objParam, ComputerFQDN, ComputerName, ClassName)
+        If (ReportFlags And 16) = 16 Then
+            SetSourceSqlQueries(objReportItems, DomainName, HostName, ClassName)
         End If
 
-        If (ItemCount And 32) = 32 Then
-            SetReportDisplaySqlQueries(objParam, ComputerFQDN, ComputerName, strTableNames(0))
+        If (ReportFlags And 32) = 32 Then
+            SetReportDisplaySqlQueries(objReportItems, DomainName, HostName, strTableNames(0))
         End If
 
-        If (ItemCount And 64) = 64 Then
-            SetDetailReportDisplaySqlQueries(objParam, ComputerFQDN, ComputerName)
+        If (ReportFlags And 64) = 64 Then
+            SetDetailReportDisplaySqlQueries(objReportItems, DomainName, HostName)
         End If
 
         If Not IsNothing(strTableNames) Then
@@ -149,7 +149,7 @@ Partial Public Class ComputerAccount
     End Sub
 
     'set the primary report collection status for the insight report items for a computer
-    Private Function CollectPrimaryReports(ByRef objInsightParam As Object, ByRef ComputerFQDN As String, ByRef ComputerName As String, ByRef intCollectionStatus As Integer, ByRef hasDataModeling As Boolean, ByVal blnIsReportItemPrimaryForAllParent As Boolean) As Boolean
+    Private Function CollectPrimaryReports(ByRef objReportItems As Object, ByRef strDomainName As String, ByRef strHostName As String, ByRef lngWndHandle As Integer, ByRef blnRefreshData As Boolean, ByVal blnIsScheduleMode As Boolean) As Boolean
         ' Walks every insight item's primary report IDs and collects data that is not yet
         ' available. It asks the user before a long collection starts.
         Dim blnIsPrimaryReportCollectionRequired As Boolean
@@ -159,7 +159,7 @@ Partial Public Class ComputerAccount
         Dim intPrimaryReportsIndex As Short
         Dim strReportID As String
         Dim strEnumDBName As String
-        Dim strComputerAccountName As String
+        Dim strDBFileName As String
         Dim strReportCollectionStatus As String
         Dim objPrimaryReportIDs As Object
         Dim objSummaryReportIDs As Object
@@ -168,25 +168,25 @@ Partial Public Class ComputerAccount
         Dim bLogContinueDataCollection As Boolean
 
         On Error GoTo PROC_ERR
-        strComputerAccountName = ""
+        strDBFileName = ""
 
-        If Not IsNothing(objInsightParam) Then
+        If Not IsNothing(objReportItems) Then
             strEnumDBName = GetDbName()
             ' Takes the file name after the last directory separator, e.g. "C:\Data\Site.db" gives
             ' "Site.db". With no separator the whole string is kept.
-            strComputerAccountName = Strings.Mid(strEnumDBName, InStrRev(strEnumDBName, IO.Path.DirectorySeparatorChar) + 1)
+            strDBFileName = Strings.Mid(strEnumDBName, InStrRev(strEnumDBName, IO.Path.DirectorySeparatorChar) + 1)
 
             intPrimaryReportsCount = 0
             bLogContinueDataCollection = False
 
-            For intInsightReportIndex = 0 To UBound(objInsightParam)
-                objPrimaryReportIDs = objInsightParam(intInsightReportIndex).PrimaryReportID
+            For intInsightReportIndex = 0 To UBound(objReportItems)
+                objPrimaryReportIDs = objReportItems(intInsightReportIndex).PrimaryReportID
                 If Not IsNothing(objPrimaryReportIDs) Then
                     For intPrimaryReportsIndex = 0 To UBound(objPrimaryReportIDs)
                         blnItemCollectionStatus = False
                         strReportID = CStr(objPrimaryReportIDs(intPrimaryReportsIndex))
 
-                        strReportCollectionStatus = ReportDatabaseUtilities.GetReportStatus(strReportID, strEnumDBName, ComputerFQDN, ComputerName)
+                        strReportCollectionStatus = ReportDatabaseUtilities.GetReportStatus(strReportID, strEnumDBName, strDomainName, strHostName)
 
                         ' objSummaryReportIDs starts as Nothing on every call. Only the first
                         ' occurrence of a primary report ID within this call is collected. Later
@@ -206,8 +206,8 @@ Partial Public Class ComputerAccount
                         If blnIsPrimaryReportCollectionRequired = True Then
                             'Report info is not available in the ADInfo
                             If strReportCollectionStatus = "Not collected" Then
-                                ' When intCollectionStatus is 0, collection runs without asking.
-                                If intCollectionStatus <> 0 Then
+                                ' When lngWndHandle is 0, collection runs without asking.
+                                If lngWndHandle <> 0 Then
                                     ' The prompt is shown at most once per call. After the first
                                     ' answer, intMbResponse keeps that answer for every later
                                     ' primary report that needs collection.
@@ -216,7 +216,7 @@ Partial Public Class ComputerAccount
                                         ' They proceed only when data modeling is available;
                                         ' otherwise the loop for this item stops.
                                         If ReportType = Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
-                                            If hasDataModeling = False Then
+                                            If blnRefreshData = False Then
                                                 intMbResponse = DialogResult.No
                                             Else
                                                 bLogContinueDataCollection = True
@@ -232,7 +232,7 @@ Partial Public Class ComputerAccount
                                     intMbResponse = DialogResult.Yes
                                 End If
                                 If intMbResponse = DialogResult.Yes Then
-                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, False, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strDBFileName, lngWndHandle, False, blnIsScheduleMode, Nothing, False)
                                 Else
                                     ' Exit For leaves only this item's primary-report loop. The
                                     ' outer loop still moves on to the next insight item.
@@ -240,7 +240,7 @@ Partial Public Class ComputerAccount
                                 End If
                                 'Report collection is canceled by the user in EVRENO
                             ElseIf strReportCollectionStatus = "Canceled" Then
-                                If intCollectionStatus <> 0 Then
+                                If lngWndHandle <> 0 Then
                                     If bLogContinueDataCollection = False Then
                                         bLogContinueDataCollection = True
                                         intMbResponse = MessageBox.Show("Data for some of the Insight report(s) has not been collected yet. Data Collection will now start. This may take several minutes to complete depending on number of objects in the directory. " & vbNewLine & vbNewLine & "Do you wish to proceed?", "EVRENO", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
@@ -251,15 +251,15 @@ Partial Public Class ComputerAccount
                                 If intMbResponse = DialogResult.Yes Then
                                     ' The sixth Collect argument depends on the status: True after
                                     ' a cancel, False for reports not yet collected, and
-                                    ' hasDataModeling for "Done".
-                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, True, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                    ' blnRefreshData for "Done".
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strDBFileName, lngWndHandle, True, blnIsScheduleMode, Nothing, False)
                                 Else
                                     Exit For
                                 End If
                             ElseIf strReportCollectionStatus = "Done" Then
-                                If intCollectionStatus <> 0 Then
+                                If lngWndHandle <> 0 Then
                                     If bLogContinueDataCollection = False Then
-                                        If hasDataModeling = True Then
+                                        If blnRefreshData = True Then
                                             bLogContinueDataCollection = True
                                             If ReportType = Support.Common.ReportTypeEnum.ReportTypeObjectBasedBuiltinReport Then
                                                 intMbResponse = DialogResult.Yes
@@ -274,7 +274,7 @@ Partial Public Class ComputerAccount
                                     intMbResponse = DialogResult.Yes
                                 End If
                                 If intMbResponse = DialogResult.Yes Then
-                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strComputerAccountName, intCollectionStatus, hasDataModeling, blnIsReportItemPrimaryForAllParent, Nothing, False)
+                                    blnItemCollectionStatus = Collect(strReportCollectionStatus, strReportID, 1, strDBFileName, lngWndHandle, blnRefreshData, blnIsScheduleMode, Nothing, False)
                                 Else
                                     Exit For
                                 End If
@@ -283,7 +283,7 @@ Partial Public Class ComputerAccount
 
                         ' This status is stored for skipped duplicate IDs as well as for collected
                         ' ones.
-                        objInsightParam(intInsightReportIndex).SetPrimaryReportCollectionStatus(intPrimaryReportsIndex, strReportCollectionStatus)
+                        objReportItems(intInsightReportIndex).SetPrimaryReportCollectionStatus(intPrimaryReportsIndex, strReportCollectionStatus)
 
                         ' The function returns True when at least one Collect call succeeded. With
                         ' no items or no primary IDs it returns False.
