@@ -12,7 +12,7 @@ Partial Public Class ComputerAccount
     ''' access on Object. An array with UBound -1 skips the loop. The Short index limits the array
     ''' to 32767 items.
     ''' </summary>
-    Private Sub SetSourceSqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal SysName As String, ByVal strreportID_Del As Object, ByVal strPrimaryreportID_del As String)
+    Private Sub SetSourceSqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As Object, ByVal strClassName As String)
         Dim i As Short
         Dim PRReportID As String
         Dim InsightSQL As String
@@ -21,23 +21,23 @@ Partial Public Class ComputerAccount
             For i = 0 To UBound(arrMainReportsSourceInfo)
                 PRReportID = arrMainReportsSourceInfo(i).ReportID
                 PRPrimaryReportID = arrMainReportsSourceInfo(i).PrimaryReportID
-                InsightSQL = BuildInsightItemQuery(PRReportID, SysName, strreportID_Del, strPrimaryreportID_del, PRPrimaryReportID)
+                InsightSQL = BuildInsightItemQuery(PRReportID, strDomainName, strHostName, strClassName, PRPrimaryReportID)
                 arrMainReportsSourceInfo(i).SourceSQLQuery = InsightSQL
             Next
         End If
     End Sub
     ''' <summary>
     ''' Same pattern as SetSourceSqlQueries. Here the query depends only on the report ID, the
-    ''' system name and the two IDs passed in, not on PrimaryReportID.
+    ''' domain, the host and the table name passed in, not on PrimaryReportID.
     ''' </summary>
-    Private Sub SetReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal SysName As String, ByVal strreportID_del As String, ByVal spID As String)
+    Private Sub SetReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As String, ByVal strTableName As String)
         Dim i As Short
         Dim PRReportID As String
         Dim InsightSQL As String
         If Not IsNothing(arrMainReportsSourceInfo) Then
             For i = 0 To UBound(arrMainReportsSourceInfo)
                 PRReportID = arrMainReportsSourceInfo(i).ReportID
-                InsightSQL = BuildReportQuery(PRReportID, SysName, strreportID_del, spID)
+                InsightSQL = BuildReportQuery(PRReportID, strDomainName, strHostName, strTableName)
                 arrMainReportsSourceInfo(i).ReportDisplaySQLQuery = InsightSQL
             Next
         End If
@@ -46,7 +46,7 @@ Partial Public Class ComputerAccount
     ''' <summary>
     ''' Unlike SetReportDisplaySqlQueries, the detail query also passes each item's PrimaryReportID.
     ''' </summary>
-    Private Sub SetDetailReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal SysName As String, ByVal strreportID_del As String)
+    Private Sub SetDetailReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As String)
 
         Dim i As Short
         Dim PRReportID As String
@@ -55,7 +55,7 @@ Partial Public Class ComputerAccount
             For i = 0 To UBound(arrMainReportsSourceInfo)
                 PRReportID = arrMainReportsSourceInfo(i).ReportID
                 Dim PRPrimaryReportID As Object = arrMainReportsSourceInfo(i).PrimaryReportID
-                InsightSQL = BuildInsightQuery(PRReportID, SysName, strreportID_del, PRPrimaryReportID)
+                InsightSQL = BuildInsightQuery(PRReportID, strDomainName, strHostName, PRPrimaryReportID)
                 arrMainReportsSourceInfo(i).DetailReportDisplaySQLQuery = InsightSQL
             Next
         End If
@@ -67,7 +67,7 @@ Partial Public Class ComputerAccount
     ''' each date in the current culture, so the text varies by locale. Items without a stored From
     ''' value are left unchanged.
     ''' </summary>
-    Private Sub ApplyDateParameterInfo(ByRef arrMainReportsSourceInfo As Object, ByVal SysName As String, ByVal strreportID_del As String)
+    Private Sub ApplyDateParameterInfo(ByRef arrMainReportsSourceInfo As Object, ByVal strDBName As String, ByVal strDomainName As String)
         Dim Exactdate As Date
         Dim i As Short
         Dim ParamValueType As Short
@@ -84,13 +84,13 @@ Partial Public Class ComputerAccount
                     ' items 1 to 3. Item 15 uses type 3, so its container parameters never produce
                     ' a caption here.
                     If ParameterType = 1 Then 'Date
-                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(SysName, reportID, strreportID_del, "From", ParamValueType, ParamValue)
+                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, reportID, strDomainName, "From", ParamValueType, ParamValue)
                         If Not IsNothing(ParamValue) Then
                             Exactdate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(ParamValue))
                             Str_From = "From" & Space(1) & CStr(Exactdate)
                             ' The To value is read only after a From value was found. If only From
                             ' is stored, the caption is "(From <date>)".
-                            ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(SysName, reportID, strreportID_del, "To", ParamValueType, ParamValue)
+                            ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, reportID, strDomainName, "To", ParamValueType, ParamValue)
                             If Not IsNothing(ParamValue) Then
                                 Exactdate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(ParamValue))
                                 Str_From = Str_From & Space(1) & "To" & Space(1) & CStr(Exactdate)
