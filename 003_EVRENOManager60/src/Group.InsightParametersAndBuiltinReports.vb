@@ -8,7 +8,7 @@ Partial Public Class Group
 #Region "Options and Query Methods"
 
     ' Stores the default parameter values of each parameterized report item in the database
-    Private Sub StoreReportParameters(ByVal strReportID As String, ByRef varReportItemObj As Object, ByVal strItemName As String)
+    Private Sub StoreReportParameters(ByVal strDomainName As String, ByRef varReportItemObj As Object, ByVal strDBName As String)
         Dim dtParamDate As Date
         Dim iGroupItemCounter As Short
         Dim iParamCounter As Short
@@ -54,7 +54,7 @@ Partial Public Class Group
                             ' The call writes one row per parameter name. ParameterType is read at
                             ' the same index as ParameterName, so the two arrays must stay
                             ' parallel and ParameterType needs at least as many entries.
-                            Call StoreInsightReportItemParamValueInDB(strItemName, strReportID, strItemReportID, varParamNames(iParamCounter), varGroupParamType(iParamCounter), varParamValue)
+                            Call StoreInsightReportItemParamValueInDB(strDBName, strDomainName, strItemReportID, varParamNames(iParamCounter), varGroupParamType(iParamCounter), varParamValue)
                         Next
                     End If
                 End If
@@ -63,24 +63,24 @@ Partial Public Class Group
     End Sub
 
     ' Reads the stored parameter values and sets the parameter information of each report item
-    Private Sub LoadReportParameterInfo(ByRef varReportItemObj As Object, ByVal strReportID As String, ByVal strItemName As String)
+    Private Sub LoadReportParameterInfo(ByRef varReportItemObj As Object, ByVal strDBName As String, ByVal strDomainName As String)
         Dim dtParamDate As Date
         Dim iGroupItemCounter As Short
         Dim iParamDataType As Short
         Dim iGroupParamType As Short
-        Dim strParamName As String
+        Dim strItemReportID As String
         Dim strTemp2 As String
         Dim intFromToDatePeriod As Object = Nothing
 
         If Not IsNothing(varReportItemObj) Then
             For iGroupItemCounter = 0 To UBound(varReportItemObj, 1)
                 If varReportItemObj(iGroupItemCounter).IsParameterized Then
-                    strParamName = varReportItemObj(iGroupItemCounter).ReportID
+                    strItemReportID = varReportItemObj(iGroupItemCounter).ReportID
                     iGroupParamType = varReportItemObj(iGroupItemCounter).ReportItemParameterType
                     ' Items whose ReportItemParameterType is neither 1 nor 2 keep their
                     ' ParameterInfo unchanged.
                     If iGroupParamType = 1 Then
-                        Call GetInsightReportItemParamValueFromDB(strReportID, strParamName, strItemName, "From", iParamDataType, intFromToDatePeriod)
+                        Call GetInsightReportItemParamValueFromDB(strDBName, strItemReportID, strDomainName, "From", iParamDataType, intFromToDatePeriod)
                         ' The To date is looked up only when a From value exists. The result reads
                         ' "(From <date> To <date>)", and each date is turned into text in the
                         ' current culture's format.
@@ -88,7 +88,7 @@ Partial Public Class Group
                             dtParamDate = ConvertANSIDateStringToDate(intFromToDatePeriod)
                             strTemp2 = "From" & Space(1) & dtParamDate
                             'Get the To date from the DB
-                            Call GetInsightReportItemParamValueFromDB(strReportID, strParamName, strItemName, "To", iParamDataType, intFromToDatePeriod)
+                            Call GetInsightReportItemParamValueFromDB(strDBName, strItemReportID, strDomainName, "To", iParamDataType, intFromToDatePeriod)
                             If Not (IsNothing(intFromToDatePeriod)) Then
                                 dtParamDate = ConvertANSIDateStringToDate(intFromToDatePeriod)
                                 strTemp2 = strTemp2 & Space(1) & "To" & Space(1) & dtParamDate
@@ -99,7 +99,7 @@ Partial Public Class Group
                         End If
                     ElseIf iGroupParamType = 2 Then
                         'Get the N value from DB
-                        Call GetInsightReportItemParamValueFromDB(strReportID, strParamName, strItemName, "N", iParamDataType, intFromToDatePeriod)
+                        Call GetInsightReportItemParamValueFromDB(strDBName, strItemReportID, strDomainName, "N", iParamDataType, intFromToDatePeriod)
                         If Not (IsNothing(intFromToDatePeriod)) Then
                             ' A stored N of 30 shows as "(N = 30)".
                             strTemp2 = "N = " & intFromToDatePeriod
@@ -112,7 +112,7 @@ Partial Public Class Group
     End Sub
 
     ' Sets the primary report details of each report item
-    Private Sub ProcessReportItems(ByRef varReportItemObject As Object, ByVal strDatabaseName As String, ByVal strhostname As String)
+    Private Sub ProcessReportItems(ByRef varReportItemObject As Object, ByVal strDomainName As String, ByVal strhostname As String)
         Dim iCount As Short
         Dim strReportID As String
         Dim strSourceDBName As String
@@ -121,7 +121,7 @@ Partial Public Class Group
             For iCount = 0 To UBound(varReportItemObject, 1)
                 strReportID = varReportItemObject(iCount).ReportID
                 strSourceDBName = varReportItemObject(iCount).SourceDBName
-                Call SetPrimaryReportDetails(strReportID, strDatabaseName, strhostname, strSourceDBName, varReportItemObject(iCount))
+                Call SetPrimaryReportDetails(strReportID, strDomainName, strhostname, strSourceDBName, varReportItemObject(iCount))
             Next iCount
         End If
     End Sub
@@ -312,11 +312,11 @@ PROC_ERR:
     'SetPrimaryReportDetails sets the primary report ID, full name and collection status of a report item
     '</Summary>
     '<Param Name="strReportID">String</Param>
-    '<Param Name="strDatabaseName">String</Param>
+    '<Param Name="strDomainName">String</Param>
     '<Param Name="strhostname">String</Param>
     '<Param Name="strSourceDBName">String</Param>
     '<Param Name="varReportItemObject">Object </Param>
-    Private Sub SetPrimaryReportDetails(ByRef strReportID As String, ByRef strDatabaseName As String, ByRef strhostname As String, ByRef strSourceDBName As String, ByRef varReportItemObject As Object)
+    Private Sub SetPrimaryReportDetails(ByRef strReportID As String, ByRef strDomainName As String, ByRef strhostname As String, ByRef strSourceDBName As String, ByRef varReportItemObject As Object)
 
         Dim varInsightDependencyTokens As Object = Nothing
         Dim varPrimaryReportID As Object
@@ -336,7 +336,7 @@ PROC_ERR:
             varReportItemObject.PrimaryReportFullName = varPrimaryReportFullName
             ' Collection status is looked up per primary report ID in the source database given
             ' for this item.
-            FillReportStatuses(varPrimaryReportID, strSourceDBName, strDatabaseName, strhostname, varCollectionStatus)
+            FillReportStatuses(varPrimaryReportID, strSourceDBName, strDomainName, strhostname, varCollectionStatus)
             varReportItemObject.PrimaryReportCollectionStatus = varCollectionStatus
         End If
 
@@ -347,10 +347,10 @@ PROC_ERR:
     '</Summary>
 
     '<Param Name="varReportItemObject">Object</Param>
-    '<Param Name="strDatabaseName">String</Param>
-    '<Param Name="objSourceSQLQuery">Object</Param>
-    '<Param Name="strhostname">String</Param>
-    Private Sub SetSourceSqlQueries(ByRef varReportItemObject As Object, ByVal strDatabaseName As String, ByVal objSourceSQLQuery As Object, ByVal strhostname As String)
+    '<Param Name="strDomainName">String</Param>
+    '<Param Name="strHostName">Object</Param>
+    '<Param Name="strClassName">String</Param>
+    Private Sub SetSourceSqlQueries(ByRef varReportItemObject As Object, ByVal strDomainName As String, ByVal strHostName As Object, ByVal strClassName As String)
 
         Dim strSourceSQLQuery As String
         Dim strReportID As String
@@ -362,7 +362,7 @@ PROC_ERR:
                 varPrimaryReportID = varReportItemObject(iCount).PrimaryReportID
                 ' This reads PrimaryReportID, so ProcessReportItems must run on the same items
                 ' first. Otherwise the count query is built from an unset primary ID.
-                strSourceSQLQuery = BuildInsightCountQuery(strReportID, strDatabaseName, objSourceSQLQuery, strhostname, varPrimaryReportID)
+                strSourceSQLQuery = BuildInsightCountQuery(strReportID, strDomainName, strHostName, strClassName, varPrimaryReportID)
                 varReportItemObject(iCount).SourceSQLQuery = strSourceSQLQuery
             Next iCount
         End If
@@ -373,10 +373,10 @@ PROC_ERR:
     '</Summary>
 
     '<Param Name="varReportItemObject">Object</Param>
-    '<Param Name="strDatabaseName">String</Param>
-    '<Param Name="strParentReportID">String</Param>
-    '<Param Name="strhostname">String</Param>
-    Private Sub SetDisplaySqlQueries(ByRef varReportItemObject As Object, ByVal strDatabaseName As String, ByVal strParentReportID As String, ByVal strhostname As String)
+    '<Param Name="strDomainName">String</Param>
+    '<Param Name="strHostName">String</Param>
+    '<Param Name="strTableName">String</Param>
+    Private Sub SetDisplaySqlQueries(ByRef varReportItemObject As Object, ByVal strDomainName As String, ByVal strHostName As String, ByVal strTableName As String)
         Dim strReportID As String
         Dim strDisplaySQLQuery As String
         Dim iCount As Short
@@ -384,7 +384,7 @@ PROC_ERR:
         If Not IsNothing(varReportItemObject) Then
             For iCount = 0 To UBound(varReportItemObject, 1)
                 strReportID = varReportItemObject(iCount).ReportID
-                strDisplaySQLQuery = BuildInsightPropertyQuery(strReportID, strDatabaseName, strParentReportID, strhostname)
+                strDisplaySQLQuery = BuildInsightPropertyQuery(strReportID, strDomainName, strHostName, strTableName)
                 varReportItemObject(iCount).ReportDisplaySQLQuery = strDisplaySQLQuery
             Next iCount
         End If
@@ -395,9 +395,9 @@ PROC_ERR:
     'SetDetailDisplaySqlQueries is used to Form the SQL Query
     '</Summary>
     '<Param Name="varReportItemObject">Object</Param>
-    '<Param Name="strDatabaseName">String</Param>
+    '<Param Name="strDomainName">String</Param>
     '<Param Name="strhostname">String</Param>
-    Private Sub SetDetailDisplaySqlQueries(ByRef varReportItemObject As Object, ByVal strDatabaseName As String, ByVal strhostname As String)
+    Private Sub SetDetailDisplaySqlQueries(ByRef varReportItemObject As Object, ByVal strDomainName As String, ByVal strhostname As String)
         Dim iCount As Short
         Dim strReportID As String
         Dim varPrimaryReportID As Object
@@ -408,7 +408,7 @@ PROC_ERR:
                 varPrimaryReportID = varReportItemObject(iCount).PrimaryReportID
                 ' As with the source queries, this depends on PrimaryReportID already being set by
                 ' SetPrimaryReportDetails.
-                strDetailReportSourceSQL = BuildReportQuery(strReportID, strDatabaseName, strhostname, varPrimaryReportID)
+                strDetailReportSourceSQL = BuildReportQuery(strReportID, strDomainName, strhostname, varPrimaryReportID)
                 varReportItemObject(iCount).DetailReportDisplaySQLQuery = strDetailReportSourceSQL
             Next iCount
         End If

@@ -90,7 +90,7 @@ Partial Public Class Group
 
     'Inputs         : eReportFlag -> Report flag
     '                 DomainName -> Domain name
-    '                 DateTime -> DateTime
+    '                 HostName -> Host name
     'Outputs        : None
     'Returns        : None
     'Date           : 7th March 2012
@@ -98,7 +98,7 @@ Partial Public Class Group
     Private Sub RunInsightReportTasks(ByRef objReportItems As Object, _
                                      ByVal eReportFlag As Short, _
                                      ByVal DomainName As String, _
-                                     ByVal DateTime As String)
+                                     ByVal HostName As String)
         'Get Table Name
         Dim strTableName() As String = GetTableName(GroupData("Insight Summary"))
         Dim strSourceDatabaseName As String
@@ -129,19 +129,19 @@ Partial Public Class Group
         End If
 
         If (eReportFlag And 8) = 8 Then
-            ProcessReportItems(objReportItems, DomainName, DateTime)
+            ProcessReportItems(objReportItems, DomainName, HostName)
         End If
 
         If (eReportFlag And 16) = 16 Then
-            SetSourceSqlQueries(objReportItems, DomainName, DateTime, LogSourceName)
+            SetSourceSqlQueries(objReportItems, DomainName, HostName, LogSourceName)
         End If
 
         If (eReportFlag And 32) = 32 Then
-            SetDisplaySqlQueries(objReportItems, DomainName, DateTime, strTableName(0))
+            SetDisplaySqlQueries(objReportItems, DomainName, HostName, strTableName(0))
         End If
 
         If (eReportFlag And 64) = 64 Then
-            SetDetailDisplaySqlQueries(objReportItems, DomainName, DateTime)
+            SetDetailDisplaySqlQueries(objReportItems, DomainName, HostName)
         End If
 
         If Not IsNothing(strTableName) Then
