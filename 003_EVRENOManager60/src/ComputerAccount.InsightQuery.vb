@@ -418,7 +418,7 @@ Partial Public Class ComputerAccount
     ''' </summary>
     Private Sub LoadInsightReportItems( _
         ByRef reportItems As Object, _
-        ByVal domain As String _
+        ByVal tableName As String _
     )
 
         Dim index As Short
@@ -443,7 +443,7 @@ Partial Public Class ComputerAccount
             ' id "ComputerAccountInsightReportItem2".
             reportCaption = Mid(itemNames(index), 1, separatorPos - 1)
             reportId = Mid(itemNames(index), separatorPos + 1)
-            SetReportProperties(reportCaption, reportId, domain, reportItems(index))
+            SetReportProperties(reportCaption, reportId, tableName, reportItems(index))
         Next
 
     End Sub

@@ -40,7 +40,7 @@ Partial Public Class ComputerAccount
     ''' Does nothing when theItem is Nothing. An unknown ReportID still sets the ID, name and
     ''' parameters, but with an empty source database, report type 0 and no parameterization.
     ''' </summary>
-    Private Sub SetReportProperties(ByVal ReportName As String, ByVal ReportID As String, ByVal DomainName As String, ByRef theItem As Object)
+    Private Sub SetReportProperties(ByVal ReportName As String, ByVal ReportID As String, ByVal TableName As String, ByRef theItem As Object)
         Dim objParamValue As Object
         Dim objParamPrompt As Object
         Dim strSourceDBName As String

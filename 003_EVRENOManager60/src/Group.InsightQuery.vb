@@ -262,29 +262,29 @@ Partial Public Class Group
 	End Sub
 	
 	''' <summary>
-	''' Creates one InsightReportItem per report name and fills its parameters for the given domain.
+	''' Creates one InsightReportItem per report name and fills its parameters.
 	''' </summary>
-	Private Sub LoadInsightReportItems(ByRef vParamNames As Object, ByVal sDomain As String)
+	Private Sub LoadInsightReportItems(ByRef vReportItems As Object, ByVal sTableName As String)
 		Dim oGroupInsightReportItemNames() As String = VB6.CopyArray(GetInsightReportItemNames())
 		Dim i As Short
 		Dim iIndex As Short
 		Dim sInsightReportItemName As String
-		Dim sInsightReportItemDisplayName As String
+		Dim sInsightReportItemID As String
 
-		ReDim vParamNames(UBound(oGroupInsightReportItemNames))
+		ReDim vReportItems(UBound(oGroupInsightReportItemNames))
 
 		For i = 0 To UBound(oGroupInsightReportItemNames)
-			vParamNames(i) = New InsightReportItem
+			vReportItems(i) = New InsightReportItem
 
-			' Entries have the form "name;display name". An entry without ";" gives 0 here, and
+			' Entries have the form "name;ID". An entry without ";" gives 0 here, and
 			' Mid with length -1 throws.
 			iIndex = InStr(oGroupInsightReportItemNames(i), ";")
 			sInsightReportItemName = Mid(oGroupInsightReportItemNames(i), 1, iIndex - 1)
-			' Everything after the first ";" is the display name, even if it contains further
+			' Everything after the first ";" is the ID, even if it contains further
 			' semicolons.
-			sInsightReportItemDisplayName = Mid(oGroupInsightReportItemNames(i), iIndex + 1)
+			sInsightReportItemID = Mid(oGroupInsightReportItemNames(i), iIndex + 1)
 
-			ApplyReportParameters(sInsightReportItemName, sInsightReportItemDisplayName, sDomain, vParamNames(i))
+			ApplyReportParameters(sInsightReportItemName, sInsightReportItemID, sTableName, vReportItems(i))
 		Next
 	End Sub
 	

@@ -12,16 +12,16 @@ Partial Public Class Group
 
     'Inputs         : ReportName -> Report name
     '                 ReportID -> Report ID
-    '                 DomainName -> Domain Name
-    '                 DataValues -> Datavalues structure
-    'Outputs        : DataValues
+    '                 TableName -> Table name
+    '                 ReportItem -> Report item
+    'Outputs        : ReportItem
     'Returns        : None
     'Date           : 7th March 2012
     '************************************************************************************
     Private Sub ApplyReportParameters(ByVal ReportName As String,
                                       ByVal ReportID As String,
-                                      ByVal DomainName As String,
-                                      ByRef DataValues As Object)
+                                      ByVal TableName As String,
+                                      ByRef ReportItem As Object)
         ' A ReportID matching no case still gets filled, with an empty SourceDBName, ReportType 0
         ' and IsParameterized False.
         Dim strSourceDBPath As String = ""
@@ -35,9 +35,9 @@ Partial Public Class Group
         Dim strParameterType As Object = Nothing
         Dim nReportType As Short
 
-        ' With DataValues Nothing no member is touched. Members are bound late, so a DataValues
+        ' With ReportItem Nothing no member is touched. Members are bound late, so a ReportItem
         ' object without one of these members fails at run time.
-        If DataValues IsNot Nothing Then
+        If ReportItem IsNot Nothing Then
             Select Case ReportID
                 Case "GroupInsightReportItem1"
                     strSourceDBPath = Path.Combine(_appPath, "EVRENOEnum.ark")
@@ -64,18 +64,18 @@ Partial Public Class Group
             TryGetReportParameters(ReportID, strParameterName, strParameterType)
 
             'Fill the data values
-            DataValues.ReportID = ReportID
-            DataValues.ReportName = ReportName
-            DataValues.SourceDBName = strSourceDBPath
+            ReportItem.ReportID = ReportID
+            ReportItem.ReportName = ReportName
+            ReportItem.SourceDBName = strSourceDBPath
             ' A Nothing PrimaryReportID is skipped by the prerequisite check in
             ' CollectPrimaryReportForInsightReportItems.
-            DataValues.PrimaryReportID = Nothing
-            DataValues.ReportType = nReportType
-            DataValues.SetGridSortOrder = bSetGridSortOrder
-            DataValues.IsParameterized = bParameterized
-            DataValues.ReportItemParameterType = nReportItemParameterType
-            DataValues.ParameterName = strParameterName
-            DataValues.ParameterType = strParameterType
+            ReportItem.PrimaryReportID = Nothing
+            ReportItem.ReportType = nReportType
+            ReportItem.SetGridSortOrder = bSetGridSortOrder
+            ReportItem.IsParameterized = bParameterized
+            ReportItem.ReportItemParameterType = nReportItemParameterType
+            ReportItem.ParameterName = strParameterName
+            ReportItem.ParameterType = strParameterType
 
         End If
 

@@ -368,13 +368,13 @@ Partial Public Class User
     ''' Rebuilds pvntQueryDefn from scratch with one InsightReportItem per definition returned by
     ''' GetInsightReportItemNames. Any earlier contents are discarded.
     ''' </summary>
-    Private Sub LoadInsightReportItems(ByRef pvntQueryDefn As Object, ByVal pstrColumnList As String)
+    Private Sub LoadInsightReportItems(ByRef pvntQueryDefn As Object, ByVal pstrTableName As String)
         'Load the fields
 
         Dim lstrInsightReportItemDef() As String
         Dim lintSymbolIndex As Short
-        Dim lstrFieldName As String
-        Dim lstrDisplayName As String
+        Dim lstrReportName As String
+        Dim lstrReportID As String
         Dim lintLoop As Short
 
         lstrInsightReportItemDef = VB6.CopyArray(GetInsightReportItemNames())
@@ -382,14 +382,14 @@ Partial Public Class User
 
         For lintLoop = 0 To UBound(lstrInsightReportItemDef)
             pvntQueryDefn(lintLoop) = New InsightReportItem
-            ' Each definition has the form "field;display" and is split at the first ';', so the
-            ' display name may itself contain ';'. For example, "Name;Display" gives index 5,
-            ' field "Name" and display "Display". A definition without ';' gives index 0, and Mid
+            ' Each definition has the form "name;ID" and is split at the first ';', so the
+            ' ID may itself contain ';'. For example, "Name;ID" gives index 5,
+            ' name "Name" and ID "ID". A definition without ';' gives index 0, and Mid
             ' is then called with a length of -1, which raises an error.
             lintSymbolIndex = InStr(lstrInsightReportItemDef(lintLoop), ";")
-            lstrFieldName = Mid(lstrInsightReportItemDef(lintLoop), 1, lintSymbolIndex - 1)
-            lstrDisplayName = Mid(lstrInsightReportItemDef(lintLoop), lintSymbolIndex + 1)
-            ConfigureReportItem(lstrFieldName, lstrDisplayName, pstrColumnList, pvntQueryDefn(lintLoop))
+            lstrReportName = Mid(lstrInsightReportItemDef(lintLoop), 1, lintSymbolIndex - 1)
+            lstrReportID = Mid(lstrInsightReportItemDef(lintLoop), lintSymbolIndex + 1)
+            ConfigureReportItem(lstrReportName, lstrReportID, pstrTableName, pvntQueryDefn(lintLoop))
         Next
 
     End Sub

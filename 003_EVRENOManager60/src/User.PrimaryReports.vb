@@ -14,7 +14,7 @@ Partial Public Class User
     ''' Does nothing when pReportItem is Nothing. An unlisted report ID still gets written, with
     ''' an empty SourceDBName, ReportType 0, not parameterized and parameter type 0.
     ''' </summary>
-    Private Sub ConfigureReportItem(ByVal pReportName As String, ByVal pReportID As String, ByVal pDomainName As String, ByRef pReportItem As Object)
+    Private Sub ConfigureReportItem(ByVal pReportName As String, ByVal pReportID As String, ByVal pTableName As String, ByRef pReportItem As Object)
 
         Dim vIsReportOrdered As Boolean
 
