@@ -60,9 +60,9 @@ Partial Public Class User
     ''' Procedure   : StoreReportParameters
     ''' Description : Initialize parameter
     ''' -----------------------------------------------------------------------------
-    Private Sub StoreReportParameters(ByVal ParameterScope As String,
-                                      ByRef varInfo As Object,
-                                      ByVal strReportID As String)
+    Private Sub StoreReportParameters(ByVal strDomainName As String,
+                                      ByRef varReportItems As Object,
+                                      ByVal strDBName As String)
 
         Dim strReportItemID As String
         Dim varParamName As Object
@@ -75,16 +75,16 @@ Partial Public Class User
         Dim eDateIntervalType As EvrenoConstants.DateInterval
         Dim nDateIntervalValue As Double
 
-        ' Writes a default value for every parameter of each parameterized item in varInfo.
-        ' Each value is stored in the database under strReportID, the given scope and the
+        ' Writes a default value for every parameter of each parameterized item in varReportItems.
+        ' Each value is stored in strDBName under the given domain and the
         ' item's ID.
-        If Not IsNothing(varInfo) Then
-            For i As Short = 0 To UBound(varInfo)
-                If varInfo(i).IsParameterized Then
-                    varParamName = varInfo(i).ParameterName
-                    varParamType = varInfo(i).ParameterType
-                    iParamType = varInfo(i).ReportItemParameterType
-                    strReportItemID = varInfo(i).ReportID
+        If Not IsNothing(varReportItems) Then
+            For i As Short = 0 To UBound(varReportItems)
+                If varReportItems(i).IsParameterized Then
+                    varParamName = varReportItems(i).ParameterName
+                    varParamType = varReportItems(i).ParameterType
+                    iParamType = varReportItems(i).ReportItemParameterType
+                    strReportItemID = varReportItems(i).ReportID
                     ' `And` evaluates both sides. An item with no name array or no type array
                     ' is skipped without storing anything.
                     If Not IsNothing(varParamName) And Not IsNothing(varParamType) Then
@@ -157,8 +157,8 @@ Partial Public Class User
 
                             ' Called once for each parameter name, so a date item writes two
                             ' rows ("From", "To") and item 16 writes one ("N").
-                            StoreInsightReportItemParamValueInDB(strReportID,
-                                                                 ParameterScope,
+                            StoreInsightReportItemParamValueInDB(strDBName,
+                                                                 strDomainName,
                                                                  strReportItemID,
                                                                  varParamName(j),
                                                                  varParamType(j),
@@ -174,9 +174,9 @@ Partial Public Class User
     ''' Procedure   : LoadParameterInfo
     ''' Description : Get Parameterised insight report item
     ''' -----------------------------------------------------------------------------
-    Private Sub LoadParameterInfo(ByRef varInfo As Object,
-                                  ByVal strScope As String,
-                                  ByVal strReportID As String)
+    Private Sub LoadParameterInfo(ByRef varReportItems As Object,
+                                  ByVal strDBName As String,
+                                  ByVal strDomainName As String)
 
         Dim strItemID As String
         Dim varParamValue As Object = Nothing
@@ -187,17 +187,17 @@ Partial Public Class User
 
         ' Builds the display text stored in each item's ParameterInfo, for example "(From
         ' <date> To <date>)" or "(N = 1)".
-        If Not IsNothing(varInfo) Then
-            For i As Short = 0 To UBound(varInfo)
-                If varInfo(i).IsParameterized Then
-                    strItemID = varInfo(i).ReportID
-                    iParamType = varInfo(i).ReportItemParameterType
+        If Not IsNothing(varReportItems) Then
+            For i As Short = 0 To UBound(varReportItems)
+                If varReportItems(i).IsParameterized Then
+                    strItemID = varReportItems(i).ReportID
+                    iParamType = varReportItems(i).ReportItemParameterType
                     If iParamType = 1 Then
                         ' "To" is only read once a "From" value is found. An item with only a
                         ' "To" value gets no ParameterInfo.
-                        GetInsightReportItemParamValueFromDB(strScope,
+                        GetInsightReportItemParamValueFromDB(strDBName,
                                                              strItemID,
-                                                             strReportID,
+                                                             strDomainName,
                                                              "From",
                                                              iValueStatus,
                                                              varParamValue)
@@ -209,9 +209,9 @@ Partial Public Class User
                             ' shown text depends on the machine's regional settings.
                             strValue = "From" & Space(1) & dtValue
 
-                            GetInsightReportItemParamValueFromDB(strScope,
+                            GetInsightReportItemParamValueFromDB(strDBName,
                                                                  strItemID,
-                                                                 strReportID,
+                                                                 strDomainName,
                                                                  "To",
                                                                  iValueStatus,
                                                                  varParamValue)
@@ -223,22 +223,22 @@ Partial Public Class User
                             End If
 
                             If Not ISEmpty(strValue) Then
-                                varInfo(i).ParameterInfo = "(" & strValue & ")"
+                                varReportItems(i).ParameterInfo = "(" & strValue & ")"
                             End If
                         End If
 
                     ElseIf iParamType = 2 Then
 
-                        GetInsightReportItemParamValueFromDB(strScope,
+                        GetInsightReportItemParamValueFromDB(strDBName,
                                                              strItemID,
-                                                             strReportID,
+                                                             strDomainName,
                                                              "N",
                                                              iValueStatus,
                                                              varParamValue)
 
                         If Not IsNothing(varParamValue) Then
                             strValue = "N" & " = " & varParamValue
-                            varInfo(i).ParameterInfo = "(" & strValue & ")"
+                            varReportItems(i).ParameterInfo = "(" & strValue & ")"
                         End If
                     End If
                 End If
@@ -251,8 +251,8 @@ Partial Public Class User
     '----- Description : Set the primary report details of each report item
     '-----------------------------------------------------------------------------
     Private Sub ApplyReportDetails(ByRef objReportItemList As Object,
-                                   ByVal strReportScope As String,
-                                   ByVal strPrimaryReportID As String)
+                                   ByVal strDomainName As String,
+                                   ByVal strHostName As String)
 
         Dim strSelectedItem As String
         Dim strSourceDBName As String
@@ -265,8 +265,8 @@ Partial Public Class User
                 strSourceDBName = objReportItemList(i).SourceDBName
 
                 SetPrimaryReportInfo(strSelectedItem,
-                                     strReportScope,
-                                     strPrimaryReportID,
+                                     strDomainName,
+                                     strHostName,
                                      strSourceDBName,
                                      objReportItemList(i))
             Next
@@ -278,8 +278,8 @@ Partial Public Class User
     ''' Description : Set primary report id, full name and collection status
     ''' -----------------------------------------------------------------------------
     Private Sub SetPrimaryReportInfo(ByRef strReportID As String,
-                                     ByRef strReportScope As String,
-                                     ByRef strPrimaryReportID As String,
+                                     ByRef strDomainName As String,
+                                     ByRef strHostName As String,
                                      ByRef strSourceDBName As String,
                                      ByRef objReportItem As Object)
 
@@ -299,8 +299,8 @@ Partial Public Class User
             objReportItem.PrimaryReportFullName = varFullName
             FillReportStatuses(varPrimaryID,
                                strSourceDBName,
-                               strReportScope,
-                               strPrimaryReportID,
+                               strDomainName,
+                               strHostName,
                                varStatus)
             objReportItem.PrimaryReportCollectionStatus = varStatus
         End If
@@ -311,9 +311,9 @@ Partial Public Class User
     ''' Description : Set the source SQL query of each report item
     ''' -----------------------------------------------------------------------------
     Private Sub BuildSourceSqlQueries(ByRef objReportItemList As Object,
-                                      ByVal strReportScope As String,
-                                      ByVal varDatabaseName As Object,
-                                      ByVal strPrimaryReportID As String)
+                                      ByVal strDomainName As String,
+                                      ByVal varHostName As Object,
+                                      ByVal strClassName As String)
 
         Dim strSelectedItem As String
         Dim strSQL As String
@@ -323,12 +323,12 @@ Partial Public Class User
             For i As Short = 0 To UBound(objReportItemList)
                 strSelectedItem = objReportItemList(i).ReportID
                 varPrimaryReportID = objReportItemList(i).PrimaryReportID
-                ' This uses the overload that takes the database name. The detail query below
+                ' This uses the overload that takes the class name. The detail query below
                 ' uses the one without it.
                 strSQL = BuildInsightReportQuery(strSelectedItem,
-                                                 strReportScope,
-                                                 CStr(varDatabaseName),
-                                                 strPrimaryReportID,
+                                                 strDomainName,
+                                                 CStr(varHostName),
+                                                 strClassName,
                                                  varPrimaryReportID)
 
                 objReportItemList(i).SourceSQLQuery = strSQL
@@ -341,9 +341,9 @@ Partial Public Class User
     ''' Description : Set the display SQL query of each report item
     ''' -----------------------------------------------------------------------------
     Private Sub BuildDisplaySqlQueries(ByRef objReportItemList As Object,
-                                       ByVal strReportScope As String,
-                                       ByVal strDatabaseName As String,
-                                       ByVal strPrimaryReportID As String)
+                                       ByVal strDomainName As String,
+                                       ByVal strHostName As String,
+                                       ByVal strTableName As String)
 
         Dim strSelectedItem As String
         Dim strSQL As String
@@ -352,9 +352,9 @@ Partial Public Class User
             For i As Short = 0 To UBound(objReportItemList)
                 strSelectedItem = objReportItemList(i).ReportID
                 strSQL = BuildPropertyValueQuery(strSelectedItem,
-                                                 strReportScope,
-                                                 strDatabaseName,
-                                                 strPrimaryReportID)
+                                                 strDomainName,
+                                                 strHostName,
+                                                 strTableName)
 
                 objReportItemList(i).ReportDisplaySQLQuery = strSQL
             Next
@@ -366,8 +366,8 @@ Partial Public Class User
     ''' Description : Set the detail display SQL query of each report item
     ''' -----------------------------------------------------------------------------
     Private Sub BuildDetailDisplayQueries(ByRef objReportItemList As Object,
-                                          ByVal strReportScope As String,
-                                          ByVal strPrimaryReportID As String)
+                                          ByVal strDomainName As String,
+                                          ByVal strHostName As String)
 
         Dim strSelectedItem As String
         Dim strSQL As String
@@ -377,11 +377,11 @@ Partial Public Class User
             For i As Short = 0 To UBound(objReportItemList)
                 strSelectedItem = objReportItemList(i).ReportID
                 varPrimaryReportID = objReportItemList(i).PrimaryReportID
-                ' This four-argument overload takes no database name, unlike the source query
+                ' This four-argument overload takes no class name, unlike the source query
                 ' above.
                 strSQL = BuildInsightReportQuery(strSelectedItem,
-                                                 strReportScope,
-                                                 strPrimaryReportID,
+                                                 strDomainName,
+                                                 strHostName,
                                                  varPrimaryReportID)
 
                 objReportItemList(i).DetailReportDisplaySQLQuery = strSQL

@@ -90,11 +90,11 @@ Partial Public Class User
     End Sub
 
     ''' <summary>
-    ''' pLevel is a bit mask, and each set bit adds one step. The steps always run in this fixed
+    ''' pReportFlags is a bit mask, and each set bit adds one step. The steps always run in this fixed
     ''' order. For example, 6 (2 + 4) stores the parameters and then loads them back, and 5 (1 +
     ''' 4) loads the items and then the parameter info. Bits above 64 are ignored.
     ''' </summary>
-    Private Sub ProcessReportFlags(ByRef pColl As Object, ByVal pLevel As Short, ByVal pDomainName As String, ByVal pSourceID As String)
+    Private Sub ProcessReportFlags(ByRef pReportItems As Object, ByVal pReportFlags As Short, ByVal pDomainName As String, ByVal pHostName As String)
 
         Dim vTableName() As String
         Dim vDBName As String
@@ -103,20 +103,20 @@ Partial Public Class User
         vTableName = GetTableName(ReportIdFromCaption("Insight Summary"))
         vDBName = GetDbName()
 
-        If (pLevel And 1) = 1 Then LoadInsightReportItems(pColl, vTableName(0))
-        If (pLevel And 2) = 2 Then
+        If (pReportFlags And 1) = 1 Then LoadInsightReportItems(pReportItems, vTableName(0))
+        If (pReportFlags And 2) = 2 Then
             ' Parameters are stored only when the domain has no row yet, so repeated calls do
             ' not add duplicates. The domain name goes through Quotes before it is put into
             ' the SQL text.
             If ReportDatabaseUtilities.HasData("SELECT [Report ID] from [tblInsightParameters] WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pDomainName), vDBName) = False Then
-                StoreReportParameters(pDomainName, pColl, vDBName)
+                StoreReportParameters(pDomainName, pReportItems, vDBName)
             End If
         End If
-        If (pLevel And 4) = 4 Then LoadParameterInfo(pColl, vDBName, pDomainName)
-        If (pLevel And 8) = 8 Then ApplyReportDetails(pColl, pDomainName, pSourceID)
-        If (pLevel And 16) = 16 Then BuildSourceSqlQueries(pColl, pDomainName, pSourceID, LogSourceName)
-        If (pLevel And 32) = 32 Then BuildDisplaySqlQueries(pColl, pDomainName, pSourceID, vTableName(0))
-        If (pLevel And 64) = 64 Then BuildDetailDisplayQueries(pColl, pDomainName, pSourceID)
+        If (pReportFlags And 4) = 4 Then LoadParameterInfo(pReportItems, vDBName, pDomainName)
+        If (pReportFlags And 8) = 8 Then ApplyReportDetails(pReportItems, pDomainName, pHostName)
+        If (pReportFlags And 16) = 16 Then BuildSourceSqlQueries(pReportItems, pDomainName, pHostName, LogSourceName)
+        If (pReportFlags And 32) = 32 Then BuildDisplaySqlQueries(pReportItems, pDomainName, pHostName, vTableName(0))
+        If (pReportFlags And 64) = 64 Then BuildDetailDisplayQueries(pReportItems, pDomainName, pHostName)
 
         If Not IsNothing(vTableName) Then Erase vTableName
 
