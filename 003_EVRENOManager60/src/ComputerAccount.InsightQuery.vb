@@ -355,9 +355,9 @@ Partial Public Class ComputerAccount
     ''' </summary>
     Private Sub FillReportStatuses( _
         ByRef reportIds As Object, _
+        ByRef sourceDbName As String, _
         ByRef domain As String, _
         ByRef host As String, _
-        ByRef sourceDbName As String, _
         ByRef statuses As Object _
     )
 
@@ -373,7 +373,7 @@ Partial Public Class ComputerAccount
             statuses = New Object(UBound(reportIds)) {}
             For index = 0 To UBound(reportIds)
                 reportId = reportIds(index)
-                status = ReportDatabaseUtilities.GetReportStatus(reportId, domain, host, sourceDbName)
+                status = ReportDatabaseUtilities.GetReportStatus(reportId, sourceDbName, domain, host)
                 statuses(index) = status
             Next
         End If

@@ -213,10 +213,10 @@ Partial Public Class Group
 	End Sub
 	
 	''' <summary>
-	''' Looks up one status per report name for the given domain, host and user. The output keeps
+	''' Looks up one status per report name for the given database, domain and host. The output keeps
 	''' the same bounds as vParamNames.
 	''' </summary>
-	Private Sub FillReportStatuses(ByRef vParamNames As Object, ByRef sDomainName As String, ByRef sHostName As String, ByRef sUserName As String, ByRef vParamStatus As Object)
+	Private Sub FillReportStatuses(ByRef vParamNames As Object, ByRef sDBName As String, ByRef sDomainName As String, ByRef sHostName As String, ByRef vParamStatus As Object)
 		Dim i As Short
 
 		If Not IsNothing(vParamStatus) Then vParamStatus = Nothing
@@ -225,7 +225,7 @@ Partial Public Class Group
 			ReDim vParamStatus(UBound(vParamNames))
 
 			For i = 0 To UBound(vParamNames)
-				vParamStatus(i) = ReportDatabaseUtilities.GetReportStatus(CStr(vParamNames(i)), sDomainName, sHostName, sUserName)
+				vParamStatus(i) = ReportDatabaseUtilities.GetReportStatus(CStr(vParamNames(i)), sDBName, sDomainName, sHostName)
 			Next 
 		End If
 	End Sub

@@ -316,7 +316,7 @@ Partial Public Class User
     ''' Produces one status per report name, index for index, all looked up in the same domain, host
     ''' and database. A Nothing input leaves rvntStatuses Nothing.
     ''' </summary>
-    Private Sub FillReportStatuses(ByRef pvntReportNames As Object, ByRef rstrDomainName As String, ByRef rstrHostName As String, ByRef rstrDatabase As String, ByRef rvntStatuses As Object)
+    Private Sub FillReportStatuses(ByRef pvntReportNames As Object, ByRef rstrDatabase As String, ByRef rstrDomainName As String, ByRef rstrHostName As String, ByRef rvntStatuses As Object)
         Dim intLoopCounter As Short
         Dim strItem As String
         Dim strStatus As String
@@ -328,7 +328,7 @@ Partial Public Class User
             ReDim rvntStatuses(UBound(pvntReportNames))
             For intLoopCounter = 0 To UBound(pvntReportNames)
                 strItem = pvntReportNames(intLoopCounter)
-                strStatus = ReportDatabaseUtilities.GetReportStatus(strItem, rstrDomainName, rstrHostName, rstrDatabase)
+                strStatus = ReportDatabaseUtilities.GetReportStatus(strItem, rstrDatabase, rstrDomainName, rstrHostName)
                 rvntStatuses(intLoopCounter) = strStatus
             Next
         End If
