@@ -248,8 +248,8 @@ ERR_HANDLER:
     Private Function BuildInsightCountQuery(ByVal strReportItemName As String, _
                                                     ByVal strDomainName As String, _
                                                     ByVal strHostName As String, _
-                                                    ByVal strDBName As String, _
-                                                    ByRef m_strColumns As Object) As String
+                                                    ByVal strClassName As String, _
+                                                    ByRef varPrimaryReportIDs As Object) As String
 
         Dim strWhere As String = ""
         Dim strJOIN As String = ""
@@ -262,17 +262,16 @@ ERR_HANDLER:
 
         ' strTableName stays Nothing when no columns were set. Every item except 1 indexes
         ' strTableName(0), so those items require SetInsightItemColumns to have succeeded first.
-        If IsNothing(m_strColumns) = False Then
-            CollectTableNames(m_strColumns, strTableName)
+        If IsNothing(varPrimaryReportIDs) = False Then
+            CollectTableNames(varPrimaryReportIDs, strTableName)
         End If
         Select Case strReportItemName
 
             Case "GroupInsightReportItem1"
 
                 strSelect = "SELECT COUNT(*) AS CountofItems FROM [tblADEnum]"
-                ' strDBName is compared against [ClassName] here, not used as a file name. The
-                ' filter is by host only, with no domain condition.
-                strWhere = " WHERE [ClassName] = " & ReportDatabaseUtilities.Quotes(strDBName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
+                ' The filter is by host only, with no domain condition.
+                strWhere = " WHERE [ClassName] = " & ReportDatabaseUtilities.Quotes(strClassName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
 
             Case "GroupInsightReportItem2"
                 ' Date-range items get their complete query from the helper. strSelect stays
@@ -407,7 +406,7 @@ ERR_HANDLER:
     Private Function BuildInsightPropertyQuery(ByVal strReportItemName As String, _
                                                    ByVal strDomainName As String, _
                                                    ByVal strHostName As String, _
-                                                   ByVal strDBName As String) As String
+                                                   ByVal strTableName As String) As String
 
         Dim strSelect As String = ""
         Dim strWhere As String
@@ -419,9 +418,7 @@ ERR_HANDLER:
                 "GroupInsightReportItem5", "GroupInsightReportItem6", "GroupInsightReportItem7", "GroupInsightReportItem8", _
                 "GroupInsightReportItem9", "GroupInsightReportItem10", "GroupInsightReportItem11", "GroupInsightReportItem12", _
                 "GroupInsightReportItem13", "GroupInsightReportItem14"
-                ' strDBName is used as the table name in FROM here, so callers must pass a table,
-                ' not a database path.
-                strSelect = "SELECT [Property Name], [Property ValueText]" & " FROM " & strDBName
+                strSelect = "SELECT [Property Name], [Property ValueText]" & " FROM " & strTableName
 
         End Select
 
