@@ -131,8 +131,8 @@ Partial Public Class User
     ''' Builds one COUNT query for a report item, scoped to one domain and host. Returns "" for an
     ''' unknown class name.
     ''' </summary>
-    Private Function BuildInsightReportQuery(ByVal strClassName As String, _
-            ByVal strDomainName As String, ByVal strHostName As String, ByVal strCriteria As String, ByRef ObjectofCriteria As Object) As String
+    Private Function BuildInsightReportQuery(ByVal strReportItemID As String, _
+            ByVal strDomainName As String, ByVal strHostName As String, ByVal strClassName As String, ByRef varPrimaryReportIDs As Object) As String
 
         Dim strQuery As String
         Dim strCondition As String
@@ -140,7 +140,7 @@ Partial Public Class User
         Dim strcriteriaValueANDCondition As String
         Dim lCriteriaValue As Short
         Dim strDateRangeCondition As String
-        Dim strListObject() As String
+        Dim strTableNames() As String
 
         Dim strfrom As String = ""
 
@@ -152,82 +152,82 @@ Partial Public Class User
 
         strQuery = ""
 
-        ' Every case except UserInsightReportItem1 reads strListObject(0). Callers must therefore
+        ' Every case except UserInsightReportItem1 reads strTableNames(0). Callers must therefore
         ' pass the criteria filled by PrepareInsightItemParameters, whose first entry becomes the
         ' table name.
-        If IsNothing(ObjectofCriteria) = False Then
-            CollectTableNames(ObjectofCriteria, strListObject)
+        If IsNothing(varPrimaryReportIDs) = False Then
+            CollectTableNames(varPrimaryReportIDs, strTableNames)
         End If
 
-        Select Case strClassName
+        Select Case strReportItemID
             Case "UserInsightReportItem1"
                 strfrom = "SELECT COUNT(*) AS CountofItems FROM [tblADEnum]"
                 ' Only this item reads the enumeration table directly and filters on the class
-                ' passed in strCriteria rather than on DomainName. It needs no table list from
-                ' ObjectofCriteria.
-                strCondition = " WHERE [ClassName] = " & ReportDatabaseUtilities.Quotes(strCriteria) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
+                ' passed in strClassName rather than on DomainName. It needs no table list from
+                ' varPrimaryReportIDs.
+                strCondition = " WHERE [ClassName] = " & ReportDatabaseUtilities.Quotes(strClassName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
             Case "UserInsightReportItem2"
                 ' The shared helper builds the whole query from the date column and the column
                 ' used to identify each object.
-                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strListObject(0), strClassName, strDomainName, strHostName, "[Created]", "[Fully qualified domain name of object]")
+                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strTableNames(0), strReportItemID, strDomainName, strHostName, "[Created]", "[Fully qualified domain name of object]")
             Case "UserInsightReportItem3"
-                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strListObject(0), strClassName, strDomainName, strHostName, "[Modified]", "[Fully qualified domain name of object]")
+                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strTableNames(0), strReportItemID, strDomainName, strHostName, "[Modified]", "[Fully qualified domain name of object]")
             Case "UserInsightReportItem4"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 ' Flag columns are compared with the text 'True', not a boolean, so the stored
                 ' values must be that exact string.
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [user must change password at next logon] = 'True'"
             Case "UserInsightReportItem5"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [user cannot change password] = 'True'"
             Case "UserInsightReportItem6"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [password never expires] = 'True'"
             Case "UserInsightReportItem7"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [account is disabled] = 'True'"
             Case "UserInsightReportItem8"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [account is locked out] = 'True'"
             Case "UserInsightReportItem9"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [account expires] = 'True'"
             Case "UserInsightReportItem10"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Store password using reversible encryption] = 'True'"
             Case "UserInsightReportItem11"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Smart card is required for interactive logon] = 'True'"
             Case "UserInsightReportItem12"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Account is trusted for delegation] = 'True'"
             Case "UserInsightReportItem13"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Account is sensitive and cannot be delegated] = 'True'"
             Case "UserInsightReportItem14"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Use DES encryption types for this account] = 'True'"
             Case "UserInsightReportItem15"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM " & strTableNames(0)
                 strCondition = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                                " AND [Do not require Kerberos preauthentication] = 'True'"
             Case "UserInsightReportItem16"
-                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strClassName, strDomainName, "N", lCriteriaValue, key)
+                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strReportItemID, strDomainName, "N", lCriteriaValue, key)
                 ' The threshold is the stored "N" parameter of this report, read into key. With N
                 ' = 5, only objects with at least six non-empty [Member Of] rows pass the HAVING
                 ' clause and are counted.
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strTableNames(0)
                 strCondition = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & _
                                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
                               " AND [Member Of] <> ''" & _
@@ -237,8 +237,8 @@ Partial Public Class User
                 ' This opens a subquery with "(SELECT ... FROM". Its closing parenthesis is added
                 ' at the end of strCondition, so both branches below must append ")" or the
                 ' statement is unbalanced.
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strListObject(0)
-                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strClassName, strDomainName, "[Last Logon]")
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strTableNames(0)
+                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strReportItemID, strDomainName, "[Last Logon]")
                 strCondition = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & _
                                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
                 If ReportDatabaseUtilities.ISEmpty(strDateRangeCondition) = False Then
@@ -251,9 +251,9 @@ Partial Public Class User
                     strCondition = strCondition & ")"
                 End If
             Case "UserInsightReportItem18"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strTableNames(0)
                 ' Unlike item 17, this keeps the rows inside the stored [Last Logon] range.
-                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strClassName, strDomainName, "[Last Logon]")
+                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strReportItemID, strDomainName, "[Last Logon]")
                 strCondition = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & _
                                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
                 If ReportDatabaseUtilities.ISEmpty(strDateRangeCondition) = False Then
@@ -262,10 +262,10 @@ Partial Public Class User
                     strCondition = strCondition & ")"
                 End If
             Case "UserInsightReportItem19"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strTableNames(0)
                 ' Counts accounts whose [Account expiration date] lies inside the stored range for
                 ' this report.
-                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strClassName, strDomainName, "[Account expiration date]")
+                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strReportItemID, strDomainName, "[Account expiration date]")
                 strCondition = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & _
                                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
                 If ReportDatabaseUtilities.ISEmpty(strDateRangeCondition) = False Then
@@ -276,12 +276,12 @@ Partial Public Class User
             Case "UserInsightReportItem20"
                 ' Deleted objects are counted by [Object GUID] rather than by distinguished name,
                 ' unlike items 2 and 3.
-                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strListObject(0), strClassName, strDomainName, strHostName, "[Deleted]", "[Object GUID]")
+                strQuery = ReportDatabaseUtilities.GetSQLObjectCountQueryForDateRangeInsightReport(GetDbName(), strTableNames(0), strReportItemID, strDomainName, strHostName, "[Deleted]", "[Object GUID]")
             Case "UserInsightReportItem21"
-                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strListObject(0)
+                strfrom = "SELECT COUNT(*) AS CountOfItems FROM (SELECT [Fully qualified domain name of object] FROM  " & strTableNames(0)
                 ' Counts accounts whose [Password expiration date] lies inside the stored range
                 ' for this report.
-                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strClassName, strDomainName, "[Password expiration date]")
+                strDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), strReportItemID, strDomainName, "[Password expiration date]")
                 strCondition = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & _
                                " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName)
                 If ReportDatabaseUtilities.ISEmpty(strDateRangeCondition) = False Then
@@ -304,8 +304,8 @@ Partial Public Class User
     ''' Builds the query that reads the stored property names and values of one report item. The
     ''' rows are matched on [Report ID] equal to the class name.
     ''' </summary>
-    Private Function BuildPropertyValueQuery(ByVal strClassName As String, _
-        ByVal strDomainName As String, ByVal strHostName As String, ByVal strListObject As String) As String
+    Private Function BuildPropertyValueQuery(ByVal strReportItemID As String, _
+        ByVal strDomainName As String, ByVal strHostName As String, ByVal strTableName As String) As String
 
         Dim strQuery As String
         Dim strWhere As String
@@ -318,7 +318,7 @@ Partial Public Class User
 
         ' All 21 item names share the same query. Any other name leaves strcomingfrom empty, and
         ' the function returns "".
-        Select Case strClassName
+        Select Case strReportItemID
             Case "UserInsightReportItem1", "UserInsightReportItem2", _
             "UserInsightReportItem3", _
             "UserInsightReportItem4", "UserInsightReportItem5", _
@@ -326,12 +326,12 @@ Partial Public Class User
             "UserInsightReportItem10", "UserInsightReportItem11", "UserInsightReportItem12", "UserInsightReportItem13", _
             "UserInsightReportItem14", "UserInsightReportItem15", "UserInsightReportItem16", "UserInsightReportItem17", _
             "UserInsightReportItem18", "UserInsightReportItem19", "UserInsightReportItem20", "UserInsightReportItem21"
-                strcomingfrom = "SELECT [Property Name], [Property ValueText] FROM " & strListObject
+                strcomingfrom = "SELECT [Property Name], [Property ValueText] FROM " & strTableName
 
         End Select
         If ReportDatabaseUtilities.ISEmpty(strcomingfrom) = False Then
             strWhere = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHostName) & _
-                        " AND [Report ID] = " & ReportDatabaseUtilities.Quotes(strClassName)
+                        " AND [Report ID] = " & ReportDatabaseUtilities.Quotes(strReportItemID)
             ' strCondition is never set here, so the query ends with the WHERE clause and a
             ' trailing space.
             strQuery = strcomingfrom & Space(1) & strWhere & Space(1) & strCondition
