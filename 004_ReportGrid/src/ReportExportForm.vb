@@ -742,7 +742,6 @@ ErrOut:
         strTerminalServicesHdrDBName = ""
         Dim strDefaultQuery As String
         Dim strReportDisplayTitle As String
-        Dim xyz As Object = Nothing
 
         If OpenConnection(varConnection, CurrentPath("EVRENOSettings.src", True)) Then
             If OpenRecordSet(varRecordset, "Select [Task Name], [Report ID], [Object Name], [Report Title] from tblScheduledReports where [Task Name] = " & Quotes(objTaskInfo.TaskName) & " and [Report Type] = " & varReportTypeEnum, varConnection, CursorType.adOpenForwardOnly, LockType.adLockReadOnly, CursorLocation.adUseClient) Then
@@ -797,9 +796,6 @@ ErrOut:
         End If
 
         varTerminalServicesClass = Nothing
-        If Not IsNothing(xyz) Then
-            xyz = Nothing
-        End If
         Exit Sub
         Resume ErrOut
     End Sub
