@@ -148,7 +148,7 @@ Friend Class CleanupProcessView
       Dim soleConnectiontask As Data.OleDb.OleDbConnection = Nothing
       Dim AdapterEvent As Data.OleDb.OleDbDataAdapter = Nothing
       Dim DataSetEvent As Data.DataSet = Nothing
-      Dim teskTable As DataTable = Nothing
+      Dim taskTable As DataTable = Nothing
 
       Dim StatusOfCleanup As Boolean = True
       Dim TaskName As String = String.Empty
@@ -166,13 +166,13 @@ Friend Class CleanupProcessView
                DataSetEvent = New Data.DataSet
                AdapterEvent.Fill(DataSetEvent, "ResultTable")
                If DataSetEvent.Tables("ResultTable").Rows.Count > 0 Then
-                  teskTable = DataSetEvent.Tables("ResultTable")
+                  taskTable = DataSetEvent.Tables("ResultTable")
                   Obj = CreateObject("EVRENOScheduleMgr.JobScheduler")
                   Obj.ScheduleHandle = "EVRENOScheduleMgrLIB_1286"
 
                   ' Each row has its own Try, so one failing task is logged and the loop goes on
                   ' with the next.
-                  For Each row In teskTable.Rows
+                  For Each row In taskTable.Rows
                      Try
                         TaskName = row.Item("Task Name").ToString
                         If Not String.IsNullOrEmpty(TaskName) Then
@@ -200,8 +200,8 @@ Friend Class CleanupProcessView
          ErrorLog.ActiveErrorLogWriter.WriteToLog("TaskCleaner.Startup", "CleanScheduledTasks", ex.Message)
       Finally
          If soleConnectiontask.State <> ConnectionState.Closed Then soleConnectiontask.Close() : soleConnectiontask = Nothing
-         If teskTable IsNot Nothing Then teskTable.Dispose()
-         teskTable = Nothing
+         If taskTable IsNot Nothing Then taskTable.Dispose()
+         taskTable = Nothing
          DataSetEvent = Nothing
          AdapterEvent = Nothing
       End Try

@@ -1002,20 +1002,20 @@ ErrHandler:
     ''' </summary>
     Private Sub GetDurationForTimeSpan(ByRef strDOperatorCondition As String, ByVal str As String)
         Dim dDuration As Double
-        Dim ddSTr As String
+        Dim strDuration As String
         '
         Try
             Select Case str
                 Case "day(s)"
-                    ddSTr = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "day(s)".Length)
-                    ddSTr = ddSTr.Trim()
-                    dDuration = CInt(ddSTr)
+                    strDuration = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "day(s)".Length)
+                    strDuration = strDuration.Trim()
+                    dDuration = CInt(strDuration)
 
                     strDOperatorCondition = Date.Now.AddDays(-dDuration).ToString("yyyyMMddhhmmss").ToString()
                 Case "week(s)"
-                    ddSTr = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "week(s)".Length)
-                    ddSTr = ddSTr.Trim()
-                    dDuration = ddSTr
+                    strDuration = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "week(s)".Length)
+                    strDuration = strDuration.Trim()
+                    dDuration = strDuration
                     ' For weeks, months and years a count of zero leaves the original text in
                     ' place. Days are always converted, so "0 day(s)" becomes the current moment.
                     If (dDuration <> 0) Then
@@ -1024,16 +1024,16 @@ ErrHandler:
                     End If
 
                 Case "month(s)"
-                    ddSTr = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "month(s)".Length)
-                    ddSTr = ddSTr.Trim()
-                    dDuration = ddSTr
+                    strDuration = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "month(s)".Length)
+                    strDuration = strDuration.Trim()
+                    dDuration = strDuration
                     If (dDuration <> 0) Then
                         strDOperatorCondition = Date.Now.AddMonths(CInt(-dDuration)).ToString("yyyyMMddhhmmss").ToString()
                     End If
                 Case "year(s)"
-                    ddSTr = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "week(s)".Length)
-                    ddSTr = ddSTr.Trim()
-                    dDuration = ddSTr
+                    strDuration = strDOperatorCondition.Substring(0, strDOperatorCondition.Length - "week(s)".Length)
+                    strDuration = strDuration.Trim()
+                    dDuration = strDuration
                     If (dDuration <> 0) Then
                         strDOperatorCondition = Date.Now.AddYears(CInt(-dDuration)).ToString("yyyyMMddhhmmss").ToString()
                     End If
@@ -1222,20 +1222,20 @@ typ_exit:
         bRet = False
 
         Dim strDatabaseFullPathName As String
-        Dim adoxCatalogccPtrObj As Object = CreateObject("ADOX.Catalog")
+        Dim objCatalog As Object = CreateObject("ADOX.Catalog")
 
         strDatabaseFullPathName = strDBLocation
 
         ' ADOX Catalog.Create writes a new Jet 4.0 .mdb file at the given path. It fails if the
         ' file cannot be written.
-        adoxCatalogccPtrObj.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDatabaseFullPathName)
+        objCatalog.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDatabaseFullPathName)
 
         bRet = True
 
 typ_exit:
 
         CreateMDB = bRet
-        adoxCatalogccPtrObj = Nothing
+        objCatalog = Nothing
 
         Exit Function
 
