@@ -120,7 +120,7 @@ Namespace MelteRio
         ''' Handles only binds if objProcessingDlg is declared WithEvents. This handler just records
         ''' the cancel request and stops no work itself.
         ''' </summary>
-        Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+        Private Sub RequestStop() Handles objProcessingDlg.onReportCollectionCanceled
             ' Once set, the flag stays True until other code assigns False.
             _cancelRequested = True
         End Sub

@@ -107,7 +107,7 @@ Err_Handler:
 
     End Function
 
-    Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+    Private Sub RequestStop() Handles objProcessingDlg.onReportCollectionCanceled
         _cancelRequested = True
     End Sub
 

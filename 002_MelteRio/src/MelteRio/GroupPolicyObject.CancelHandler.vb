@@ -5,7 +5,7 @@ Partial Public Class GroupPolicyObject
     ''' Sets _cancelled once the processing dialog reports that report collection was cancelled.
     ''' Nothing here clears it again.
     ''' </summary>
-    Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+    Private Sub RequestStop() Handles objProcessingDlg.onReportCollectionCanceled
         _cancelled = True
     End Sub
 

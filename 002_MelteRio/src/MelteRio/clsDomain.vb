@@ -111,7 +111,7 @@ Partial Public Class Domain
     ''' Runs when report collection is cancelled and sets EndOfRecords. Nothing here sets it back to
     ''' False.
     ''' </summary>
-    Private Sub MarkInitialized() Handles objProcessingDlg.onReportCollectionCanceled
+    Private Sub RequestStop() Handles objProcessingDlg.onReportCollectionCanceled
         EndOfRecords = True
     End Sub
 
