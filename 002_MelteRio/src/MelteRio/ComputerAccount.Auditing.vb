@@ -11,7 +11,7 @@ Partial Public Class ComputerAccount
     ''' to each object and appends one report row per entry built from its system ACL. It runs until
     ''' the rows end, cancel is requested, or a bind fails with a critical error code.
     ''' </summary>
-    Private Sub CollectObjectPermissions(ByRef sEnumDBName As String, ByRef sTargetPath As String, ByRef sUserName As String)
+    Private Sub CollectComputerAuditing(ByRef sEnumDBName As String, ByRef sTargetPath As String, ByRef sUserName As String)
         ' Errors never stop the method, so each step clears Err first and then checks Err.Number
         ' for that step alone.
         On Error Resume Next

@@ -262,7 +262,7 @@ Partial Public Class ComputerAccount
     ''' Hands the whole computer report to a separate COM component. The dialog's window handles are
     ''' passed so that component can show progress and react to cancel.
     ''' </summary>
-    Private Sub LoadComputerInfo(ByVal strReportDBName As String, ByVal strUserName As String)
+    Private Sub GetComputerDeletedObjects(ByVal strReportDBName As String, ByVal strUserName As String)
 
         On Error GoTo ProcError
 

@@ -9,7 +9,7 @@ Partial Public Class ComputerAccount
     ''' Note objHostEnumConn opens the output database and objADSIConn opens the enumeration
     ''' database.
     ''' </summary>
-    Private Sub CollectComputerAccounts(ByRef strDBPathHostEnum As String, ByRef strDBPathOutput As String, ByRef strUserName As String)
+    Private Sub CollectComputerManagedBy(ByRef strDBPathHostEnum As String, ByRef strDBPathOutput As String, ByRef strUserName As String)
         ' Every failing call falls through to the next line, so Err is cleared before each call
         ' whose outcome is tested.
         On Error Resume Next

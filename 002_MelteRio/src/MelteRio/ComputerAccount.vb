@@ -294,7 +294,7 @@ CleanExit:
                         
                     Case "ComputerAccountReport5"
                         
-                        Call CollectComputerAccounts(_adEnumerationDbName, _reportDbName, _userName)
+                        Call CollectComputerManagedBy(_adEnumerationDbName, _reportDbName, _userName)
                         
                     Case "ComputerAccountReport6"
                         
@@ -322,7 +322,7 @@ CleanExit:
                             bSessionEstablished = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password)) 'establish a session
                         End If
                         
-                        Call CollectObjectPermissions(_adEnumerationDbName, _reportDbName, _userName)
+                        Call CollectComputerAuditing(_adEnumerationDbName, _reportDbName, _userName)
                         
                         If IsNothing(_connectAsUser) = False Then
                             If bSessionEstablished = True Then
@@ -332,7 +332,7 @@ CleanExit:
                         
                     Case "ComputerAccountReport9"
                         
-                        Call LoadComputerInfo(_reportDbName, _userName)
+                        Call GetComputerDeletedObjects(_reportDbName, _userName)
                         
                     Case "ComputerAccountReport10"
                         
@@ -381,7 +381,7 @@ CleanExit:
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "ComputerAccount", "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then 'entire domain
-                            CollectObjectPermissions(_adEnumerationDbName, _reportDbName, _userName)
+                            CollectComputerAuditing(_adEnumerationDbName, _reportDbName, _userName)
                         End If
                         If IsNothing(_connectAsUser) = False Then
                             If bSessionEstablished = True Then
