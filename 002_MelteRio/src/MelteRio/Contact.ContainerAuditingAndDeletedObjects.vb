@@ -17,7 +17,7 @@ Partial Public Class Contact
     ''' descriptor and writes one row per auditing entry. Errors do not stop the run: each step
     ''' clears Err and checks Err.Number itself.
     ''' </summary>
-    Private Sub GetComputerAuditingPermissions(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
+    Private Sub GetContactAuditingPermissions(ByRef strEnumDBName As String, ByRef strReportDBName As String, ByRef strUserName As String)
         On Error Resume Next
 
         Dim objADsPathADRootRecordset As Object = Nothing
@@ -240,7 +240,7 @@ Partial Public Class Contact
     ''' Hands contact collection to the support component. The dialog's window handles let it update
     ''' progress and see Cancel itself.
     ''' </summary>
-    Private Sub GetContactInfo(ByVal strReportDBName As String, ByVal strUserName As String)
+    Private Sub GetContactDeletedObjects(ByVal strReportDBName As String, ByVal strUserName As String)
         On Error GoTo ErrorHandler
 
         Dim lngCancelButtonHWND As Integer

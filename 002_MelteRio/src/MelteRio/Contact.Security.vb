@@ -22,7 +22,7 @@ Partial Public Class Contact
     ''' <param name="p_strReportDBPath">path of the report database</param>
     ''' <param name="p_strUserName">user name used to bind</param>
     ''' <remarks></remarks>
-    Private Sub CollectReport(ByRef p_strEnumDBPath As String, ByRef p_strReportDBPath As String, ByRef p_strUserName As String)
+    Private Sub CollectContactSecurity(ByRef p_strEnumDBPath As String, ByRef p_strReportDBPath As String, ByRef p_strUserName As String)
         ' Every failure below is ignored and execution goes on. Err is cleared before each call
         ' whose outcome is tested, so an older error cannot be mistaken for a new one.
         On Error Resume Next

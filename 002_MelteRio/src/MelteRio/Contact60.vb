@@ -293,7 +293,7 @@ ErrorHandler:
 						GetContactObjectProperties(_adEnumerationDbName, _reportDbName, _userName)
 					Case "ContactReport7"
 						If Not IsNothing(_connectAsUser) Then bolUserEstablishedSession = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
-						CollectReport(_adEnumerationDbName, _reportDbName, _userName)
+						CollectContactSecurity(_adEnumerationDbName, _reportDbName, _userName)
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
 						End If
@@ -304,7 +304,7 @@ ErrorHandler:
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
 						End If
 					Case "ContactReport9"
-						GetContactInfo(_reportDbName, _userName)
+						GetContactDeletedObjects(_reportDbName, _userName)
 				End Select
 				
 			Else
@@ -320,7 +320,7 @@ ErrorHandler:
 									DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "Contact", "PrepareReport")
 								End If
 							Case 0
-								CollectReport(_adEnumerationDbName, _reportDbName, _userName)
+								CollectContactSecurity(_adEnumerationDbName, _reportDbName, _userName)
 						End Select
 						If Not IsNothing(_connectAsUser) Then
 							If bolUserEstablishedSession = True Then DirectoryUtilities.RemoveSession(_hostName)
@@ -332,7 +332,7 @@ ErrorHandler:
 							Case 1
 								'Container Type Selected
 								If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-									GetComputerAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
+									GetContactAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
 								Else
 									DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", "Contact", "PrepareReport")
 								End If
