@@ -12,7 +12,7 @@ Partial Public Class ForeignSecurityPrincipal
     ''' <param name="strDataSource">Name passed to open the connection for the report table.</param>
     ''' <param name="strBindUser">User name used to bind to each Foreign Security Principal.</param>
     ''' <remarks></remarks>
-    Private Sub GetComputerAuditingPermissions(ByRef strEnumDBName As String, ByRef strDataSource As String, ByRef strBindUser As String)
+    Private Sub GetFSPAuditingPermissions(ByRef strEnumDBName As String, ByRef strDataSource As String, ByRef strBindUser As String)
         ' Errors never throw here. Each failing statement falls through to the next, so every step
         ' that matters clears Err first and checks Err.Number afterwards.
         On Error Resume Next

@@ -4,7 +4,7 @@ Namespace MelteRio
 
 Partial Public Class ForeignSecurityPrincipal
 
-    Private Sub GenerateReport(ByRef pstrEnumMDBPath As String, ByRef pstrMDBPath As String, ByRef pstrUserName As String)
+    Private Sub GetFSPSecurity(ByRef pstrEnumMDBPath As String, ByRef pstrMDBPath As String, ByRef pstrUserName As String)
         ' Every failing statement falls through to the next one, so errors are caught only where
         ' Err.Number is tested, and each tested step starts with Err.Clear so an older error is
         ' not seen as its own.

@@ -313,7 +313,7 @@ ErrorHandler:
                         If Not IsNothing(_connectAsUser) Then
                             blnIsSessionExist = DirectoryUtilities.EstablishSession(_hostName, Trim(DirectoryUtilities.QualifiedUserName(_domainName, _connectAsUser)), Trim(_password))
                         End If
-                        GenerateReport(_adEnumerationDbName, _reportDbName, _userName)
+                        GetFSPSecurity(_adEnumerationDbName, _reportDbName, _userName)
                         If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
                                 DirectoryUtilities.RemoveSession(_hostName)
@@ -350,7 +350,7 @@ ErrorHandler:
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ReportBaseName, "PrepareReport")
                             End If
                         ElseIf _scanOption = 0 Then
-                            GenerateReport(_adEnumerationDbName, _reportDbName, _userName)
+                            GetFSPSecurity(_adEnumerationDbName, _reportDbName, _userName)
                         End If
                         If Not IsNothing(_connectAsUser) Then
                             If blnIsSessionExist Then
@@ -365,7 +365,7 @@ ErrorHandler:
 
 
                             If Not IsNothing(_containerDnList) And Not IsNothing(_containerEnumLevel) And Not IsNothing(_includeChildContainers) Then
-                                GetComputerAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
+                                GetFSPAuditingPermissions(_adEnumerationDbName, _reportDbName, _userName)
                             Else
                                 DirectoryUtilities.WriteToLog(-1, "Invalid container list was passed.", ReportBaseName, "PrepareReport")
                             End If
