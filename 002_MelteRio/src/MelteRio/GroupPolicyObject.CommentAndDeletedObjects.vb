@@ -4,7 +4,7 @@ Namespace MelteRio
 Partial Public Class GroupPolicyObject
 
 
-    Private Sub CollectGroupPolicyObjects(ByRef pHostConnectionPath As String, ByRef pConnectionPath As String, ByRef pUserName As String)
+    Private Sub GetGpoComment(ByRef pHostConnectionPath As String, ByRef pConnectionPath As String, ByRef pUserName As String)
 
 
         Dim objHostADConnection As Object = Nothing
@@ -180,7 +180,7 @@ PROC_EXIT:
     ''' This hands collection to an external component. The processing dialog's window handles are
     ''' passed along with the filter settings.
     ''' </summary>
-    Private Sub RefreshGroupPolicyInfo(ByVal pReportDBName As String, ByVal pUserName As String)
+    Private Sub GetGpoDeletedObjects(ByVal pReportDBName As String, ByVal pUserName As String)
 
 
         Dim lngCancelDialogHWND As Integer

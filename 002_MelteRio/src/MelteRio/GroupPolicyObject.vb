@@ -352,9 +352,9 @@ Err_CollectData:
               End If
             End If
           Case CommentReportId
-            CollectGroupPolicyObjects(_adEnumerationDbName, _reportDbName, _connectAsAccount)
+            GetGpoComment(_adEnumerationDbName, _reportDbName, _connectAsAccount)
           Case DeletedObjectsReportId
-            RefreshGroupPolicyInfo(_reportDbName, _connectAsAccount)
+            GetGpoDeletedObjects(_reportDbName, _connectAsAccount)
         End Select
       Else
         Select Case _permissionsReportType
