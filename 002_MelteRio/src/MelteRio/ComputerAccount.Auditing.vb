@@ -21,8 +21,8 @@ Partial Public Class ComputerAccount
         Dim AD As Object = Nothing
         Dim objAclDetailReport As Object
         Dim objAclDetailsRS As Object
-        Dim objExcludeOuRS As Object
-        Dim objExcludeObjectsRS As Object
+        Dim objEnumRS As Object
+        Dim objEnumConnection As Object
         Dim sSearchPath As String
         Dim sADsPath As String
         Dim sCanonicalName As String
@@ -34,11 +34,11 @@ Partial Public Class ComputerAccount
         Dim sPermissionByTrustees As System.Collections.Generic.Dictionary(Of String, ActiveDirectory.AceCache)
         Dim sGroupName As String
 
-        objExcludeObjectsRS = Nothing
-        objExcludeOuRS = Nothing
+        objEnumConnection = Nothing
+        objEnumRS = Nothing
         objAclDetailsRS = Nothing
         objAclDetailReport = Nothing
-        objExcludeObjectsRS = CreateObject("ADODB.Connection")
+        objEnumConnection = CreateObject("ADODB.Connection")
         objAclDetailsRS = CreateObject("ADODB.Connection")
         aceList = New System.Collections.Generic.List(Of ActiveDirectory.AceEntry)
         sPermissionByTrustees = New System.Collections.Generic.Dictionary(Of String, ActiveDirectory.AceCache)
@@ -58,24 +58,24 @@ Partial Public Class ComputerAccount
             ' Update.
             objAclDetailReport.Open(sSearchPath, objAclDetailsRS, 2, 3)
             If CBool(objAclDetailReport.state) Then
-                objExcludeObjectsRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDBName)
-                If CBool(objExcludeObjectsRS.state) Then
-                    objExcludeOuRS = CreateObject("ADODB.Recordset")
+                objEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDBName)
+                If CBool(objEnumConnection.state) Then
+                    objEnumRS = CreateObject("ADODB.Recordset")
                     ' Forward-only (0) and read-only (1), because the rows are only read once, in
                     ' order.
-                    objExcludeOuRS.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objExcludeObjectsRS, 0, 1)
-                    If CBool(objExcludeOuRS.state) Then
-                        While Not _cancelRequested And Not objExcludeOuRS.EOF
+                    objEnumRS.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objEnumConnection, 0, 1)
+                    If CBool(objEnumRS.state) Then
+                        While Not _cancelRequested And Not objEnumRS.EOF
                             ' Lets the progress dialog handle pending input, such as the cancel
                             ' button, between objects.
                             If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then
                                 System.Windows.Forms.Application.DoEvents()
                             End If
-                            sADsPath = objExcludeOuRS("adspath").Value
+                            sADsPath = objEnumRS("adspath").Value
                             Err.Clear()
 
                             If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, AD, glGroupOBJ) Then
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objExcludeOuRS("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objEnumRS("Name").Value)
                                 Err.Clear()
 
                                 ' The SACL has to be part of the security mask for SystemAcl to be
@@ -98,7 +98,7 @@ Partial Public Class ComputerAccount
                                     If Err.Number <> 0 Then
                                         ' Falls back to the distinguished name stored in the
                                         ' source row when canonicalName cannot be read.
-                                        sCanonicalName = objExcludeOuRS("distinguishedName").Value
+                                        sCanonicalName = objEnumRS("distinguishedName").Value
                                     End If
 
                                     'Reset Owner value
@@ -166,28 +166,28 @@ Partial Public Class ComputerAccount
                                     End If
                                 End If
                             End If
-                            objExcludeOuRS.MoveNext()
+                            objEnumRS.MoveNext()
                         End While
                     End If
                 End If
                 objAclDetailReport.Close()
 
-                If CBool(objExcludeOuRS.state) Then
-                    objExcludeOuRS.Close()
+                If CBool(objEnumRS.state) Then
+                    objEnumRS.Close()
                 End If
             End If
             objAclDetailsRS.Close()
-            If CBool(objExcludeObjectsRS.state) Then
-                objExcludeObjectsRS.Close()
+            If CBool(objEnumConnection.state) Then
+                objEnumConnection.Close()
             End If
         End If
         ' The state checks let these closes run whether or not the closes above already happened.
         sPermissionByTrustees.Clear()
-        If CBool(objExcludeObjectsRS.state) Then
-            objExcludeObjectsRS.Close()
+        If CBool(objEnumConnection.state) Then
+            objEnumConnection.Close()
         End If
-        If CBool(objExcludeOuRS.state) Then
-            objExcludeOuRS.Close()
+        If CBool(objEnumRS.state) Then
+            objEnumRS.Close()
         End If
         If CBool(objAclDetailsRS.state) Then
             objAclDetailsRS.Close()
@@ -201,8 +201,8 @@ Partial Public Class ComputerAccount
 
         aceList = Nothing
         AD = Nothing
-        objExcludeObjectsRS = Nothing
-        objExcludeOuRS = Nothing
+        objEnumConnection = Nothing
+        objEnumRS = Nothing
         objAclDetailsRS = Nothing
         objAclDetailReport = Nothing
     End Sub

@@ -66,10 +66,10 @@ Partial Public Class ComputerAccount
     ''' </summary>
     Private Sub ExportComputerAccounts(ByRef sEnumDBName As String, ByRef sReportDBName As String, ByRef sUserName As String)
         On Error Resume Next
-        Dim objCmpExcludesConnection As Object = Nothing
+        Dim objCmpReportConnection As Object = Nothing
         Dim objComputerAdsPath As Object = Nothing
         Dim objCmpAccountConnection As Object = Nothing
-        Dim objCmpExcludeRecordset As Object = Nothing
+        Dim objCmpReportRecordset As Object = Nothing
         Dim objCmpCollectedProperties As Object = Nothing
         Dim objADSPath As Object = Nothing
         Dim strLdapServer As String = Nothing
@@ -91,20 +91,20 @@ Partial Public Class ComputerAccount
         Dim sErrorReport As String = String.Empty
 
         objCmpAccountConnection = CreateObject("ADODB.Connection")
-        objCmpExcludesConnection = CreateObject("ADODB.Connection")
+        objCmpReportConnection = CreateObject("ADODB.Connection")
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objCmpExcludesConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDBName)
-        If objCmpExcludesConnection.state Then
-            objCmpExcludeRecordset = CreateObject("ADODB.Recordset")
+        objCmpReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDBName)
+        If objCmpReportConnection.state Then
+            objCmpReportRecordset = CreateObject("ADODB.Recordset")
             ' The condition 1=2 is never true, so this opens an empty, updatable recordset with
             ' the table's columns for AddNew without loading any existing rows.
             sSearchString = "Select * from " & _tableName & " where 1=2"
-            objCmpExcludeRecordset.Open(sSearchString, objCmpExcludesConnection, 0, 2)
+            objCmpReportRecordset.Open(sSearchString, objCmpReportConnection, 0, 2)
 
-            If objCmpExcludeRecordset.state Then
+            If objCmpReportRecordset.state Then
                 objCmpAccountConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDBName)
                 If objCmpAccountConnection.state Then
                     objCmpCollectedProperties = CreateObject("ADODB.Recordset")
@@ -228,32 +228,32 @@ Partial Public Class ComputerAccount
                                 ' This clears Err so that the check after Update reflects only the
                                 ' write of this row.
                                 Err.Clear()
-                                objCmpExcludeRecordset.AddNew()
-                                objCmpExcludeRecordset("DomainName") = _domainName
-                                objCmpExcludeRecordset("HostName") = _hostName
-                                objCmpExcludeRecordset("Object Name") = sComputerObjectCN
-                                objCmpExcludeRecordset("Fully qualified domain name of object") = sObjFQDN
-                                objCmpExcludeRecordset("Distinguished Name") = sDN
+                                objCmpReportRecordset.AddNew()
+                                objCmpReportRecordset("DomainName") = _domainName
+                                objCmpReportRecordset("HostName") = _hostName
+                                objCmpReportRecordset("Object Name") = sComputerObjectCN
+                                objCmpReportRecordset("Fully qualified domain name of object") = sObjFQDN
+                                objCmpReportRecordset("Distinguished Name") = sDN
 
-                                objCmpExcludeRecordset("Computer name (pre-Windows 2000)") = sComputerName
-                                objCmpExcludeRecordset("DNS name") = strLdapServer
-                                objCmpExcludeRecordset("Role") = sComputerRole
-                                objCmpExcludeRecordset("Description") = sObjDescription
-                                objCmpExcludeRecordset("Trust computer for delegation") = sTrusted
-                                objCmpExcludeRecordset("Account is disabled") = sAccountDisabled
+                                objCmpReportRecordset("Computer name (pre-Windows 2000)") = sComputerName
+                                objCmpReportRecordset("DNS name") = strLdapServer
+                                objCmpReportRecordset("Role") = sComputerRole
+                                objCmpReportRecordset("Description") = sObjDescription
+                                objCmpReportRecordset("Trust computer for delegation") = sTrusted
+                                objCmpReportRecordset("Account is disabled") = sAccountDisabled
 
                                 ' When no date was read, Last Logon is left unset instead of
                                 ' storing the sentinel.
                                 If (dtPassword <> New DateTime(504911232000000000L)) Then
-                                    objCmpExcludeRecordset("Last Logon") = dtPassword
+                                    objCmpReportRecordset("Last Logon") = dtPassword
                                 End If
 
-                                objCmpExcludeRecordset.Update()
+                                objCmpReportRecordset.Update()
                                 ' The pending row is discarded so that a failed row does not block
                                 ' the next AddNew.
                                 If (Err.Number) Then
                                     AdHelper.WriteToLog(Err.Number, Err.Description, "ComputerAccount", GetReportTitle(_reportName))
-                                    objCmpExcludeRecordset.CancelUpdate()
+                                    objCmpReportRecordset.CancelUpdate()
                                 End If
                                 Err.Clear()
                             Else
@@ -269,12 +269,12 @@ Partial Public Class ComputerAccount
                         End While
                     End If
                 End If
-                objCmpExcludeRecordset.Close()
+                objCmpReportRecordset.Close()
                 If (objCmpCollectedProperties.state) Then
                     objCmpCollectedProperties.Close()
                 End If
             End If
-            objCmpExcludesConnection.Close()
+            objCmpReportConnection.Close()
             If (objCmpAccountConnection.state) Then
                 objCmpAccountConnection.Close()
             End If
@@ -287,18 +287,18 @@ Partial Public Class ComputerAccount
         If (objCmpCollectedProperties.state) Then
             objCmpCollectedProperties.Close()
         End If
-        If (objCmpExcludesConnection.state) Then
-            objCmpExcludesConnection.Close()
+        If (objCmpReportConnection.state) Then
+            objCmpReportConnection.Close()
         End If
-        If (objCmpExcludeRecordset.state) Then
-            objCmpExcludeRecordset.Close()
+        If (objCmpReportRecordset.state) Then
+            objCmpReportRecordset.Close()
         End If
         If Not IsNothing(objADSPath) Then objADSPath = Nothing
         objComputerAdsPath = Nothing
         objCmpAccountConnection = Nothing
         objCmpCollectedProperties = Nothing
-        objCmpExcludesConnection = Nothing
-        objCmpExcludeRecordset = Nothing
+        objCmpReportConnection = Nothing
+        objCmpReportRecordset = Nothing
         Exit Sub
 ErrorHandler:
         MsgBox(Err.Description, vbOKOnly, "GetComputerGeneralProp - Error")

@@ -14,7 +14,7 @@ Partial Public Class Contact
         ' each check or an older error would be read.
         On Error Resume Next
 
-        Dim adoExcludeConnection As Object
+        Dim adoEnumConnection As Object
         Dim adoRS As Object
         Dim sADPath As String
         Dim objContact As Object
@@ -33,13 +33,13 @@ Partial Public Class Contact
         Dim adoOutputRS As Object
 
         adoRS = Nothing
-        adoExcludeConnection = Nothing
+        adoEnumConnection = Nothing
         objContact = Nothing
         adsPath = Nothing
         adoOutputConnection = Nothing
         adoOutputRS = Nothing
 
-        adoExcludeConnection = CreateObject("ADODB.Connection")
+        adoEnumConnection = CreateObject("ADODB.Connection")
         adoOutputConnection = CreateObject("ADODB.Connection")
         colAllACEs = New List(Of AceEntry)
         dAceCache = New Dictionary(Of String, AceCache)
@@ -62,16 +62,16 @@ Partial Public Class Contact
 
             If adoOutputRS.state Then
 
-                'Connect to the exclude file
-                adoExcludeConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & EnumFileName)
-                If adoExcludeConnection.state Then
+                'Connect to the enumeration database
+                adoEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & EnumFileName)
+                If adoEnumConnection.state Then
 
                     'Open contact recordset
                     adoRS = CreateObject("ADODB.Recordset")
 
                     'Open recordset using a firehose cursor
                     'cursorType=0, lockType=1
-                    adoRS.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & AdHelper.Quotes(_className), adoExcludeConnection, 0, 1)
+                    adoRS.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & AdHelper.Quotes(_className), adoEnumConnection, 0, 1)
 
                     If adoRS.state Then
 
@@ -199,8 +199,8 @@ Partial Public Class Contact
                 End If
             End If
             adoOutputConnection.Close()
-            If adoExcludeConnection.state Then
-                adoExcludeConnection.Close()
+            If adoEnumConnection.state Then
+                adoEnumConnection.Close()
             End If
         End If
 
@@ -209,8 +209,8 @@ Partial Public Class Contact
 
         ' These closes repeat the earlier ones for paths where the nested block did not run. The
         ' state checks avoid closing an object twice.
-        If adoExcludeConnection.state Then
-            adoExcludeConnection.Close()
+        If adoEnumConnection.state Then
+            adoEnumConnection.Close()
         End If
         If adoRS.state Then
             adoRS.Close()
@@ -226,7 +226,7 @@ Partial Public Class Contact
         End If
         colAllACEs = Nothing
         objContact = Nothing
-        adoExcludeConnection = Nothing
+        adoEnumConnection = Nothing
         adoRS = Nothing
         adoOutputConnection = Nothing
         adoOutputRS = Nothing
