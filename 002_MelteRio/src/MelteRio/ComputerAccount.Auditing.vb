@@ -16,7 +16,7 @@ Partial Public Class ComputerAccount
         ' for that step alone.
         On Error Resume Next
 
-        Dim glGroupOBJ As Object = Nothing
+        Dim adsError As Object = Nothing
         Dim tdDiscretionary As Object
         Dim AD As Object = Nothing
         Dim objAclDetailReport As Object
@@ -74,7 +74,7 @@ Partial Public Class ComputerAccount
                             sADsPath = objEnumRS("adspath").Value
                             Err.Clear()
 
-                            If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, AD, glGroupOBJ) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, AD, adsError) Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objEnumRS("Name").Value)
                                 Err.Clear()
 
@@ -154,15 +154,15 @@ Partial Public Class ComputerAccount
                                     Next vSecDesc
                                 End If
                             Else
-                                ' glGroupOBJ holds the error details from the failed bind.
-                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & sADsPath, glGroupOBJ(0), glGroupOBJ(1), "ComputerAccount", GetReportTitle(_reportName))
-                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(glGroupOBJ(0)) Then
+                                ' adsError holds the error details from the failed bind.
+                                ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & sADsPath, adsError(0), adsError(1), "ComputerAccount", GetReportTitle(_reportName))
+                                If ActiveDirectory.AdHelper.IsCriticalErrorCode(adsError(0)) Then
                                     ' A critical error ends the whole scan; any other error moves
                                     ' on to the next row.
                                     Exit While
                                 Else
-                                    If Not IsNothing(glGroupOBJ) Then
-                                        glGroupOBJ = Nothing
+                                    If Not IsNothing(adsError) Then
+                                        adsError = Nothing
                                     End If
                                 End If
                             End If
@@ -195,8 +195,8 @@ Partial Public Class ComputerAccount
         If CBool(objAclDetailReport.state) Then
             objAclDetailReport.Close()
         End If
-        If Not IsNothing(glGroupOBJ) Then
-            glGroupOBJ = Nothing
+        If Not IsNothing(adsError) Then
+            adsError = Nothing
         End If
 
         aceList = Nothing

@@ -33,10 +33,10 @@ Partial Public Class ForeignSecurityPrincipal
         Dim objMember As Object
 
         'Database Connections
-        Dim xConn As Object
-        Dim xxConn As Object
+        Dim objReportConnection As Object
+        Dim objEnumConnection As Object
         'RecordSets
-        Dim xRs As Object
+        Dim objReportRS As Object
         Dim oRs As Object
         Dim pAdsPath As String
         Dim pName As String
@@ -63,14 +63,14 @@ Partial Public Class ForeignSecurityPrincipal
 
         pMemberOfList = Nothing
         amRC = Nothing
-        xxConn = Nothing
+        objEnumConnection = Nothing
         oRs = Nothing
-        xConn = Nothing
-        xRs = Nothing
+        objReportConnection = Nothing
+        objReportRS = Nothing
 
         'Setup Connections and RecordSets inside Output MDB
-        xConn = CreateObject("ADODB.Connection")
-        xxConn = CreateObject("ADODB.Connection")
+        objReportConnection = CreateObject("ADODB.Connection")
+        objEnumConnection = CreateObject("ADODB.Connection")
 
         'Report Description
         mstrReportDescription = "Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'"
@@ -78,13 +78,13 @@ Partial Public Class ForeignSecurityPrincipal
         'enable cancel button
         objProcessingDlg.EnableCancelButton(True)
 
-        'Open xConn Connection to Output.mdb
-        xConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & mDestinationMDBPath)
+        'Open objReportConnection Connection to Output.mdb
+        objReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & mDestinationMDBPath)
 
-        If (xConn.state) Then
+        If (objReportConnection.state) Then
 
             'create ADODB recordset object
-            xRs = CreateObject("ADODB.Recordset")
+            objReportRS = CreateObject("ADODB.Recordset")
 
             ' The condition is never true, so no rows are read; the recordset only supplies the
             ' table's columns so AddNew can append rows.
@@ -92,22 +92,22 @@ Partial Public Class ForeignSecurityPrincipal
 
             ' ADO cursor type 0 is forward-only and lock type 2 is pessimistic, which allows
             ' AddNew and Update on this recordset.
-            xRs.Open(mstrReportSQL, xConn, 0, 2)
+            objReportRS.Open(mstrReportSQL, objReportConnection, 0, 2)
 
-            If (xRs.state) Then
+            If (objReportRS.state) Then
 
                 'Open connection for oRs
-                xxConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & mSourceDatabase)
+                objEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & mSourceDatabase)
 
-                'if xxConn openned
-                If (xxConn.state) Then
+                'if objEnumConnection openned
+                If (objEnumConnection.state) Then
 
                     'create ADODB recordset object
                     oRs = CreateObject("ADODB.Recordset")
 
                     'now loop thru recordset
                     'Open recordset for oRs
-                    oRs.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), xxConn, 0, 1)
+                    oRs.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objEnumConnection, 0, 1)
 
                     If (oRs.state) Then
 
@@ -239,55 +239,55 @@ Partial Public Class ForeignSecurityPrincipal
                                         End If
 
                                         Err.Clear()
-                                        xRs.AddNew()
+                                        objReportRS.AddNew()
 
-                                        xRs("DomainName") = _domainName
-                                        xRs("HostName") = _hostName
-                                        xRs("Object Name") = pName
-                                        xRs("Readable Name") = pReadableName
+                                        objReportRS("DomainName") = _domainName
+                                        objReportRS("HostName") = _hostName
+                                        objReportRS("Object Name") = pName
+                                        objReportRS("Readable Name") = pReadableName
 
-                                        xRs("Object GUID") = strObjectGUID
-                                        xRs("Object SID") = strObjectSID
-                                        xRs("Fully qualified domain name of object") = pFSPObjectFQDN
+                                        objReportRS("Object GUID") = strObjectGUID
+                                        objReportRS("Object SID") = strObjectSID
+                                        objReportRS("Fully qualified domain name of object") = pFSPObjectFQDN
 
-                                        xRs("Member Of") = pMemberOfDisplayName
-                                        xRs("Membership group GUID") = pMemberOfGUID
-                                        xRs("Membership group SID") = pMemberOfSID
-                                        xRs("Membership group FQDN") = pMemberOfFQDN
+                                        objReportRS("Member Of") = pMemberOfDisplayName
+                                        objReportRS("Membership group GUID") = pMemberOfGUID
+                                        objReportRS("Membership group SID") = pMemberOfSID
+                                        objReportRS("Membership group FQDN") = pMemberOfFQDN
 
-                                        xRs.Update()
+                                        objReportRS.Update()
                                         ' CancelUpdate discards the pending new row so that the
                                         ' next AddNew starts clean; the loop moves on to the next
                                         ' group.
                                         If Err.Number <> 0 Then
                                             Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "ForeignSecurityPrincipal", GetReportTitle(_reportName))
-                                            xRs.CancelUpdate()
+                                            objReportRS.CancelUpdate()
                                         End If
                                         Err.Clear()
                                     Next
 
                                 Else
                                     Err.Clear()
-                                    xRs.AddNew()
+                                    objReportRS.AddNew()
 
-                                    xRs("DomainName") = _domainName
-                                    xRs("HostName") = _hostName
-                                    xRs("Object Name") = pName
-                                    xRs("Readable Name") = pReadableName
+                                    objReportRS("DomainName") = _domainName
+                                    objReportRS("HostName") = _hostName
+                                    objReportRS("Object Name") = pName
+                                    objReportRS("Readable Name") = pReadableName
 
-                                    xRs("Object GUID") = strObjectGUID
-                                    xRs("Object SID") = strObjectSID
-                                    xRs("Fully qualified domain name of object") = pFSPObjectFQDN
+                                    objReportRS("Object GUID") = strObjectGUID
+                                    objReportRS("Object SID") = strObjectSID
+                                    objReportRS("Fully qualified domain name of object") = pFSPObjectFQDN
 
-                                    xRs("Member Of") = pMemberofCN
-                                    xRs("Membership group GUID") = pMemberOfGUID
-                                    xRs("Membership group SID") = pMemberOfSID
-                                    xRs("Membership group FQDN") = pMemberOfFQDN
+                                    objReportRS("Member Of") = pMemberofCN
+                                    objReportRS("Membership group GUID") = pMemberOfGUID
+                                    objReportRS("Membership group SID") = pMemberOfSID
+                                    objReportRS("Membership group FQDN") = pMemberOfFQDN
 
-                                    xRs.Update()
+                                    objReportRS.Update()
                                     If Err.Number <> 0 Then
                                         Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "ForeignSecurityPrincipal", GetReportTitle(_reportName))
-                                        xRs.CancelUpdate()
+                                        objReportRS.CancelUpdate()
                                     End If
                                     Err.Clear()
                                 End If
@@ -321,7 +321,7 @@ Partial Public Class ForeignSecurityPrincipal
                 End If
 
                 'cleanup
-                xRs.Close()
+                objReportRS.Close()
 
                 If (oRs.state) Then
                     oRs.Close()
@@ -329,30 +329,30 @@ Partial Public Class ForeignSecurityPrincipal
 
             End If
 
-            xConn.Close()
+            objReportConnection.Close()
 
-            If (xxConn.state) Then
-                xxConn.Close()
+            If (objEnumConnection.state) Then
+                objEnumConnection.Close()
             End If
 
         End If
 
         ' Closes whatever is still open when an earlier open failed partway through. Errors from
         ' objects that are already closed or Nothing are ignored under Resume Next.
-        If (xxConn.state) Then
-            xxConn.Close()
+        If (objEnumConnection.state) Then
+            objEnumConnection.Close()
         End If
 
         If (oRs.state) Then
             oRs.Close()
         End If
 
-        If (xConn.state) Then
-            xConn.Close()
+        If (objReportConnection.state) Then
+            objReportConnection.Close()
         End If
 
-        If (xRs.state) Then
-            xRs.Close()
+        If (objReportRS.state) Then
+            objReportRS.Close()
         End If
 
         'release variables
@@ -373,10 +373,10 @@ Partial Public Class ForeignSecurityPrincipal
         End If
 
         amEnumObject = Nothing
-        xxConn = Nothing
+        objEnumConnection = Nothing
         oRs = Nothing
-        xConn = Nothing
-        xRs = Nothing
+        objReportConnection = Nothing
+        objReportRS = Nothing
         Exit Sub
 errexit:
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "GetGroupMemberOfProp - Error")
