@@ -16,7 +16,7 @@ Partial Public Class Domain
 
         Dim IsGC As Boolean
         Dim blnGotFSMOValues As Boolean
-        Dim NumOfNumOfListedRoles As Short
+        Dim NumOfListedRoles As Short
         Dim PingReturnCode As Integer
         Dim conADs As Object
         Dim ADSIDcObject As Object = Nothing
@@ -349,15 +349,15 @@ Partial Public Class Domain
                                                         If ArrayIndex >= 0 Then
                                                             If _
                                                                 UBound(FsmoRoleFlagValue) >= ArrayIndex Then
-                                                                NumOfNumOfListedRoles = UBound(FsmoRoleFlagValue)
+                                                                NumOfListedRoles = UBound(FsmoRoleFlagValue)
                                                             ElseIf ArrayIndex > UBound(FsmoRoleFlagValue) Then
-                                                                NumOfNumOfListedRoles = ArrayIndex
+                                                                NumOfListedRoles = ArrayIndex
                                                             End If
                                                         Else
-                                                            NumOfNumOfListedRoles = UBound(FsmoRoleFlagValue)
+                                                            NumOfListedRoles = UBound(FsmoRoleFlagValue)
                                                         End If
 
-                                                        For Role = 0 To NumOfNumOfListedRoles
+                                                        For Role = 0 To NumOfListedRoles
                                                             'insert each row into "tblDomainDomainControllers" w/ gc property
                                                             TempString = String.Empty
 

@@ -13,7 +13,7 @@ Partial Public Class ForeignSecurityPrincipal
         Dim objEnumeratedDACL As Object
         Dim objSecurityDescriptor As Object
         Dim blnCreateOrDeleteRightsExist As Boolean
-        Dim collibrary_TrusteePermissionRights As Dictionary(Of String, AceCache)
+        Dim colTrusteePermissionRights As Dictionary(Of String, AceCache)
         Dim colTrustees As List(Of AceEntry)
         Dim intDS As Short
         Dim intCount As Short
@@ -43,7 +43,7 @@ Partial Public Class ForeignSecurityPrincipal
         colTrustees = New List(Of AceEntry)
 
         'Dictionary that helps in keeping unique the Action Trustee Combination - create or delete.
-        collibrary_TrusteePermissionRights = New Dictionary(Of String, AceCache)
+        colTrusteePermissionRights = New Dictionary(Of String, AceCache)
 
         With objProcessingDlg
             .SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
@@ -144,13 +144,13 @@ Partial Public Class ForeignSecurityPrincipal
 
                                             objEnumeratedDACL = objSecurityDescriptor.DiscretionaryAcl
 
-                                            blnCreateOrDeleteRightsExist = AdHelper.IsCreateOrDeleteRightPresentInACL(objEnumeratedDACL, collibrary_TrusteePermissionRights)
+                                            blnCreateOrDeleteRightsExist = AdHelper.IsCreateOrDeleteRightPresentInACL(objEnumeratedDACL, colTrusteePermissionRights)
 
 
                                             For Each lngTrustee In objEnumeratedDACL
 
 
-                                                BuildAceDescriptions(lngTrustee, colTrustees, collibrary_TrusteePermissionRights)
+                                                BuildAceDescriptions(lngTrustee, colTrustees, colTrusteePermissionRights)
                                                 ' Reset for the same reason as the owner. If cn is
                                                 ' blank or unreadable, the object's name is used.
                                                 varTemp = String.Empty
@@ -243,7 +243,7 @@ Partial Public Class ForeignSecurityPrincipal
 
         End If
 
-        collibrary_TrusteePermissionRights.Clear()
+        colTrusteePermissionRights.Clear()
 
         ' close database objects
         AdHelper.CloseRecordset(objRecordset_SourceDatabase, True)
