@@ -9,10 +9,10 @@ Partial Public Class User
     ''' <summary>
     ''' Builds the SQL for one insight report item and returns "" when pstrName matches none of the
     ''' handled items. Only the first report item and the first collected table are used. If
-    ''' rvntQueryDefn is Nothing, strTables stays Nothing and every handled item fails at
+    ''' pvntPrimaryReportIDs is Nothing, strTables stays Nothing and every handled item fails at
     ''' strTables(0).
     ''' </summary>
-    Private Function BuildInsightReportQuery(ByVal pstrName As String, ByVal pstrDomainName As String, ByVal pstrHostName As String, ByRef rvntQueryDefn As Object) As String
+    Private Function BuildInsightReportQuery(ByVal pstrName As String, ByVal pstrDomainName As String, ByVal pstrHostName As String, ByRef pvntPrimaryReportIDs As Object) As String
         Dim strTables() As String
 
         Dim strReportItemFields As String
@@ -33,11 +33,11 @@ Partial Public Class User
         strQuery = ""
         strTables = Nothing
         strReportItemValue = Nothing
-        If Not IsNothing(rvntQueryDefn) Then
-            CollectTableNames(rvntQueryDefn, strTables)
+        If Not IsNothing(pvntPrimaryReportIDs) Then
+            CollectTableNames(pvntPrimaryReportIDs, strTables)
         End If
         If pstrName = "UserInsightReportItem2" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -54,7 +54,7 @@ Partial Public Class User
             'Order BY
             strOrderBy = "ORDER BY [Created] DESC"
         ElseIf pstrName = "UserInsightReportItem3" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -68,7 +68,7 @@ Partial Public Class User
             'Order BY
             strOrderBy = "ORDER BY [Modified] DESC"
         ElseIf pstrName = "UserInsightReportItem4" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -77,77 +77,77 @@ Partial Public Class User
             ' the literal 'true' text for a row to be selected.
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[user must change password at next logon] = 'true'"
         ElseIf pstrName = "UserInsightReportItem5" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[user cannot change password] = 'true'"
         ElseIf pstrName = "UserInsightReportItem6" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[password never expires] = 'true'"
         ElseIf pstrName = "UserInsightReportItem7" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[account is disabled] = 'true'"
         ElseIf pstrName = "UserInsightReportItem8" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[account is locked out] = 'true'"
         ElseIf pstrName = "UserInsightReportItem9" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[account expires] = 'true'"
         ElseIf pstrName = "UserInsightReportItem10" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Store password using reversible encryption] = " & "'True'"
         ElseIf pstrName = "UserInsightReportItem11" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Smart card is required for interactive logon] = '" & "True'"
         ElseIf pstrName = "UserInsightReportItem12" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Account is trusted for delegation] = '" & "True'"
         ElseIf pstrName = "UserInsightReportItem13" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Account is sensitive and cannot be delegated] = '" & "True'"
         ElseIf pstrName = "UserInsightReportItem14" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
 
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Use DES encryption types for this account] = '" & "True'"
         ElseIf pstrName = "UserInsightReportItem15" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -155,7 +155,7 @@ Partial Public Class User
             strConditions = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & "[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName) & " AND " & "[Do not require Kerberos preauthentication] = '" & "True'"
         ElseIf pstrName = "UserInsightReportItem16" Then
             strLeafLevelReportItemCalculated = "T1"
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             'Get the Report Item Value Condition
@@ -184,7 +184,7 @@ Partial Public Class User
                 " HAVING COUNT([Member Of]) > " & strReportItemValue & ")" & strLeafLevelReportItemCalculated & _
                 " WHERE " & strTables(0) & ".[Fully qualified domain name of object]" & " = " & strLeafLevelReportItemCalculated & ".[Fully qualified domain name of object]" & " AND " & strTables(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(pstrDomainName) & " AND " & strTables(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(pstrHostName)
         ElseIf pstrName = "UserInsightReportItem17" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -199,7 +199,7 @@ Partial Public Class User
                 strConditions = strConditions & " AND ( NOT (" & strDateCriterion & "))"
             End If
         ElseIf pstrName = "UserInsightReportItem18" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -213,7 +213,7 @@ Partial Public Class User
             'Order BY
             strOrderBy = "ORDER BY [Last Logon] DESC"
         ElseIf pstrName = "UserInsightReportItem19" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -227,7 +227,7 @@ Partial Public Class User
             'Order BY
             strOrderBy = "ORDER BY [Account expiration date] ASC"
         ElseIf pstrName = "UserInsightReportItem20" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -241,7 +241,7 @@ Partial Public Class User
             'Order BY
             strOrderBy = "ORDER BY [Deleted] DESC"
         ElseIf pstrName = "UserInsightReportItem21" Then
-            strReportItem = rvntQueryDefn(0)
+            strReportItem = pvntPrimaryReportIDs(0)
             strReportItemFields = Fields(strReportItem, "")
 
             strSelect = "SELECT " & strReportItemFields & " FROM " & strTables(0)
@@ -267,22 +267,22 @@ Partial Public Class User
     End Function
 
     ''' <summary>
-    ''' Replaces strReportItemFields with an array the same size as rvntQueryDefn, each entry read
+    ''' Replaces rvntReportIDs with an array the same size as pvntReportNames, each entry read
     ''' through ReportIdFromCaption by item name. A Nothing input leaves the output
     ''' Nothing.
     ''' </summary>
-    Private Sub TranslateItems(ByRef rvntQueryDefn As Object, ByRef strReportItemFields As Object)
+    Private Sub TranslateItems(ByRef pvntReportNames As Object, ByRef rvntReportIDs As Object)
         Dim intLoopCounter As Short
         Dim strValue As String
-        If Not IsNothing(strReportItemFields) Then
-            strReportItemFields = Nothing
+        If Not IsNothing(rvntReportIDs) Then
+            rvntReportIDs = Nothing
         End If
 
-        If Not IsNothing(rvntQueryDefn) Then
-            ReDim strReportItemFields(UBound(rvntQueryDefn))
-            For intLoopCounter = 0 To UBound(rvntQueryDefn)
-                strValue = ReportIdFromCaption(CStr(rvntQueryDefn(intLoopCounter)))
-                strReportItemFields(intLoopCounter) = strValue
+        If Not IsNothing(pvntReportNames) Then
+            ReDim rvntReportIDs(UBound(pvntReportNames))
+            For intLoopCounter = 0 To UBound(pvntReportNames)
+                strValue = ReportIdFromCaption(CStr(pvntReportNames(intLoopCounter)))
+                rvntReportIDs(intLoopCounter) = strValue
             Next
         End If
 
@@ -291,23 +291,23 @@ Partial Public Class User
 
     ''' <summary>
     ''' Maps each query item to its report title at the same index. A Nothing input leaves
-    ''' rstrCriteriaExpression Nothing.
+    ''' rvntReportTitles Nothing.
     ''' </summary>
-    Private Sub ConvertArrayValues(ByRef pvntQueryDefn As Object, ByRef rstrCriteriaExpression As Object)
+    Private Sub ConvertArrayValues(ByRef pvntReportIDs As Object, ByRef rvntReportTitles As Object)
         Dim intLoopCounter As Short
         Dim strItem As String
         Dim strValue As String
-        If Not IsNothing(rstrCriteriaExpression) Then
-            rstrCriteriaExpression = Nothing
+        If Not IsNothing(rvntReportTitles) Then
+            rvntReportTitles = Nothing
         End If
 
-        If Not IsNothing(pvntQueryDefn) Then
+        If Not IsNothing(pvntReportIDs) Then
 
-            ReDim rstrCriteriaExpression(UBound(pvntQueryDefn))
-            For intLoopCounter = 0 To UBound(pvntQueryDefn)
-                strItem = pvntQueryDefn(intLoopCounter)
+            ReDim rvntReportTitles(UBound(pvntReportIDs))
+            For intLoopCounter = 0 To UBound(pvntReportIDs)
+                strItem = pvntReportIDs(intLoopCounter)
                 strValue = GetReportTitle(strItem)
-                rstrCriteriaExpression(intLoopCounter) = strValue
+                rvntReportTitles(intLoopCounter) = strValue
             Next
         End If
     End Sub
@@ -316,7 +316,7 @@ Partial Public Class User
     ''' Produces one status per report name, index for index, all looked up in the same domain, host
     ''' and database. A Nothing input leaves rvntStatuses Nothing.
     ''' </summary>
-    Private Sub FillReportStatuses(ByRef pvntReportNames As Object, ByRef rstrDatabase As String, ByRef rstrDomainName As String, ByRef rstrHostName As String, ByRef rvntStatuses As Object)
+    Private Sub FillReportStatuses(ByRef pvntReportIDs As Object, ByRef rstrDatabase As String, ByRef rstrDomainName As String, ByRef rstrHostName As String, ByRef rvntStatuses As Object)
         Dim intLoopCounter As Short
         Dim strItem As String
         Dim strStatus As String
@@ -324,10 +324,10 @@ Partial Public Class User
             rvntStatuses = Nothing
         End If
 
-        If Not IsNothing(pvntReportNames) Then
-            ReDim rvntStatuses(UBound(pvntReportNames))
-            For intLoopCounter = 0 To UBound(pvntReportNames)
-                strItem = pvntReportNames(intLoopCounter)
+        If Not IsNothing(pvntReportIDs) Then
+            ReDim rvntStatuses(UBound(pvntReportIDs))
+            For intLoopCounter = 0 To UBound(pvntReportIDs)
+                strItem = pvntReportIDs(intLoopCounter)
                 strStatus = ReportDatabaseUtilities.GetReportStatus(strItem, rstrDatabase, rstrDomainName, rstrHostName)
                 rvntStatuses(intLoopCounter) = strStatus
             Next
@@ -336,10 +336,10 @@ Partial Public Class User
 
     ''' <summary>
     ''' Gathers the first table name of each item that has one. Items without a table are skipped,
-    ''' so positions in rstrTables need not match positions in rvntQueryDefn. If no item has a
+    ''' so positions in rstrTables need not match positions in pvntReportIDs. If no item has a
     ''' table, rstrTables stays Nothing.
     ''' </summary>
-    Private Sub CollectTableNames(ByRef rvntQueryDefn As Object, ByRef rstrTables() As String)
+    Private Sub CollectTableNames(ByRef pvntReportIDs As Object, ByRef rstrTables() As String)
         Dim intLoopCounter As Short
         Dim intTableCount As Short
         Dim strItem As String
@@ -348,10 +348,10 @@ Partial Public Class User
             rstrTables = Nothing
         End If
 
-        If Not IsNothing(rvntQueryDefn) Then
+        If Not IsNothing(pvntReportIDs) Then
             intTableCount = -1
-            For intLoopCounter = 0 To UBound(rvntQueryDefn)
-                strItem = rvntQueryDefn(intLoopCounter)
+            For intLoopCounter = 0 To UBound(pvntReportIDs)
+                strItem = pvntReportIDs(intLoopCounter)
                 strTableNames = GetTableName(strItem)
                 If Not IsNothing(strTableNames) Then
                     intTableCount = intTableCount + 1
@@ -365,10 +365,10 @@ Partial Public Class User
     End Sub
 
     ''' <summary>
-    ''' Rebuilds pvntQueryDefn from scratch with one InsightReportItem per definition returned by
+    ''' Rebuilds rvntReportItems from scratch with one InsightReportItem per definition returned by
     ''' GetInsightReportItemNames. Any earlier contents are discarded.
     ''' </summary>
-    Private Sub LoadInsightReportItems(ByRef pvntQueryDefn As Object, ByVal pstrTableName As String)
+    Private Sub LoadInsightReportItems(ByRef rvntReportItems As Object, ByVal pstrTableName As String)
         'Load the fields
 
         Dim lstrInsightReportItemDef() As String
@@ -378,10 +378,10 @@ Partial Public Class User
         Dim lintLoop As Short
 
         lstrInsightReportItemDef = VB6.CopyArray(GetInsightReportItemNames())
-        pvntQueryDefn = New Object(UBound(lstrInsightReportItemDef)) {}
+        rvntReportItems = New Object(UBound(lstrInsightReportItemDef)) {}
 
         For lintLoop = 0 To UBound(lstrInsightReportItemDef)
-            pvntQueryDefn(lintLoop) = New InsightReportItem
+            rvntReportItems(lintLoop) = New InsightReportItem
             ' Each definition has the form "name;ID" and is split at the first ';', so the
             ' ID may itself contain ';'. For example, "Name;ID" gives index 5,
             ' name "Name" and ID "ID". A definition without ';' gives index 0, and Mid
@@ -389,7 +389,7 @@ Partial Public Class User
             lintSymbolIndex = InStr(lstrInsightReportItemDef(lintLoop), ";")
             lstrReportName = Mid(lstrInsightReportItemDef(lintLoop), 1, lintSymbolIndex - 1)
             lstrReportID = Mid(lstrInsightReportItemDef(lintLoop), lintSymbolIndex + 1)
-            ConfigureReportItem(lstrReportName, lstrReportID, pstrTableName, pvntQueryDefn(lintLoop))
+            ConfigureReportItem(lstrReportName, lstrReportID, pstrTableName, rvntReportItems(lintLoop))
         Next
 
     End Sub
