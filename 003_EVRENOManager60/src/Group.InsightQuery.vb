@@ -15,7 +15,7 @@ Partial Public Class Group
 	''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 	'the code under this comment is more related to reports
 	''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-	Private Function BuildReportQuery(ByVal sInsightReportItemName As String, ByVal sDomainName As String, ByVal sHostName As String, ByRef vParamNames As Object) As String
+	Private Function BuildReportQuery(ByVal sInsightReportItemName As String, ByVal sDomainName As String, ByVal sHostName As String, ByRef vPrimaryReportIDs As Object) As String
 		Dim sGetGroupInsightReportItemSQL As String = ""
 		
 		Dim sWhere As String = ""
@@ -31,15 +31,15 @@ Partial Public Class Group
 		Dim sWhereDateRangeCondition As String
 		Dim sTableAlias As String
 		
-		' Each case indexes sGetTableName directly. The parameters must therefore resolve to as
+		' Each case indexes sGetTableName directly. The primary report IDs must therefore resolve to as
 		' many tables as the case reads.
-		If Not IsNothing(vParamNames) Then
-			CollectTableNames(vParamNames, sGetTableName)
+		If Not IsNothing(vPrimaryReportIDs) Then
+			CollectTableNames(vPrimaryReportIDs, sGetTableName)
 		End If
 
 		Select Case sInsightReportItemName
 			Case "GroupInsightReportItem2" 'Groups created between *FromDate* to *ToDate* (Sorted by creation date)
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 				' The date condition is optional. When it comes back empty, every row for the
@@ -49,7 +49,7 @@ Partial Public Class Group
 				If Not ReportDatabaseUtilities.ISEmpty(sWhereDateRangeCondition) Then sWhere = sWhere & " AND (" & sWhereDateRangeCondition & ")"
 				sOrderBy = "ORDER BY [Created] DESC"
 			Case "GroupInsightReportItem3" 'Groups modified between *FromDate* TO *ToDate* (Sorted by modification date)
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 				sWhereDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), sInsightReportItemName, sDomainName, "[Modified]")
@@ -57,7 +57,7 @@ Partial Public Class Group
 				If Not ReportDatabaseUtilities.ISEmpty(sWhereDateRangeCondition) Then sWhere = sWhere & " AND (" & sWhereDateRangeCondition & ")"
 				sOrderBy = "ORDER BY [Modified] DESC"
 			Case "GroupInsightReportItem4" 'Groups with no members
-				sGetFields = Fields(vParamNames(1))
+				sGetFields = Fields(vPrimaryReportIDs(1))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(1)
 
@@ -66,7 +66,7 @@ Partial Public Class Group
 				sWhere = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND [Fully qualified domain name of object] IN (SELECT [Fully qualified domain name of object] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND ([Members] = '' OR [Members] Is NULL))"
 			Case "GroupInsightReportItem5" 'Groups with more than *Number* members
 				sTableAlias = "T1"
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				' "N" is the parameter name set up in TryGetReportParameters. When no stored value
 				' exists, the default on the next line applies.
@@ -87,7 +87,7 @@ Partial Public Class Group
 				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 			Case "GroupInsightReportItem6" 'Groups with less than *Number* members
 				sTableAlias = "T1"
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), sInsightReportItemName, sDomainName, "N", iParamDataType, lParamValue)
 				If IsNothing(lParamValue) Then lParamValue = 5S
@@ -99,7 +99,7 @@ Partial Public Class Group
 				' rows are kept. Groups with none appear only in report 4.
 				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(_hostName) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) < " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 			Case "GroupInsightReportItem7" 'Empty groups (groups without members and not members of other groups)
-				sGetFields = Fields(vParamNames(1))
+				sGetFields = Fields(vPrimaryReportIDs(1))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(1)
 
@@ -108,7 +108,7 @@ Partial Public Class Group
 				sWhere = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND [Fully qualified domain name of object] IN (SELECT [Fully qualified domain name of object] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND ([Member Of] = '' OR [Member Of] IS NULL))"
 			Case "GroupInsightReportItem8" 'Groups which are member of more than *Number* groups
 				sTableAlias = "T1"
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				GetInsightReportItemParamValueFromDB(GetDbName(), sInsightReportItemName, sDomainName, "N", iParamDataType, lParamValue)
 				If IsNothing(lParamValue) Then lParamValue = 1S
@@ -121,14 +121,14 @@ Partial Public Class Group
 				sWhere = " (SELECT [Fully qualified domain name of object], COUNT([Member Of]) AS [Number of groups] FROM " & sGetTableName(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " GROUP BY [Fully qualified domain name of object]" & " HAVING COUNT([Member Of]) > " & Val(lParamValue) & ")" & sTableAlias & " WHERE " & sGetTableName(0) & ".[Fully qualified domain name of object]" & " = " & sTableAlias & ".[Fully qualified domain name of object]" & " AND " & sGetTableName(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND " & sGetTableName(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(sHostName)
 
 			Case "GroupInsightReportItem9" 'Groups with type *Type* (Universal)
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 
 				sWhere = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND [Group Scope] = 'Universal'"
 				sOrderBy = "ORDER BY [Object Name]"
 			Case "GroupInsightReportItem10" 'Groups with type *Type* (Global)
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 
@@ -136,7 +136,7 @@ Partial Public Class Group
 				sOrderBy = "ORDER BY [Object Name]"
 			Case "GroupInsightReportItem11" 'Groups with type *Type* (Domain local)
 
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 
@@ -144,7 +144,7 @@ Partial Public Class Group
 				sOrderBy = "ORDER BY [Object Name]"
 			Case "GroupInsightReportItem12" 'Groups with type *Type* (Distribution Group)
 
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 
@@ -152,14 +152,14 @@ Partial Public Class Group
 				sOrderBy = "ORDER BY [Object Name]"
 			Case "GroupInsightReportItem13" 'Groups with type *Type* (Security Group)
 
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 
 				sWhere = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(sDomainName) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(sHostName) & " AND [Group Type] = 'Security Group'"
 				sOrderBy = "ORDER BY [Object Name]"
 			Case "GroupInsightReportItem14" 'Groups deleted between *FromDate* to *ToDate*
-				sGetFields = Fields(vParamNames(0))
+				sGetFields = Fields(vPrimaryReportIDs(0))
 
 				sGetGroupInsightReportItemSQL = "SELECT " & sGetFields & " FROM " & sGetTableName(0)
 				sWhereDateRangeCondition = ReportDatabaseUtilities.GetSQLDateRangeCondition(GetDbName(), sInsightReportItemName, sDomainName, "[Deleted]")
@@ -177,76 +177,76 @@ Partial Public Class Group
 	End Function
 	
 	''' <summary>
-	''' Produces one description per parameter name, with the same bounds. When vParamNames is
+	''' Produces one report ID per tab name, with the same bounds. When vTabNames is
 	''' Nothing, the output is left as Nothing.
 	''' </summary>
-	Private Sub MapArrayValues(ByRef vParamNames As Object, ByRef vParamDescriptions As Object)
+	Private Sub MapArrayValues(ByRef vTabNames As Object, ByRef vReportIDs As Object)
 		Dim i As Short
 
-		If Not IsNothing(vParamDescriptions) Then vParamDescriptions = Nothing
+		If Not IsNothing(vReportIDs) Then vReportIDs = Nothing
 
-		If IsNothing(vParamNames) = False Then
-			ReDim vParamDescriptions(UBound(vParamNames))
+		If IsNothing(vTabNames) = False Then
+			ReDim vReportIDs(UBound(vTabNames))
 
-			For i = 0 To UBound(vParamNames)
-				vParamDescriptions(i) = GroupData(vParamNames(i))
+			For i = 0 To UBound(vTabNames)
+				vReportIDs(i) = GroupData(vTabNames(i))
 			Next 
 		End If
 	End Sub
 	
 	''' <summary>
 	''' Each output entry receives the report display name for the matching input entry, with the
-	''' same bounds as vParamNames.
+	''' same bounds as vReportIDs.
 	''' </summary>
-	Private Sub ConvertStringArray(ByRef vParamNames As Object, ByRef vParamDataTypes As Object)
+	Private Sub ConvertStringArray(ByRef vReportIDs As Object, ByRef vReportDisplayNames As Object)
 		Dim i As Short
 
-		If Not IsNothing(vParamDataTypes) Then vParamDataTypes = Nothing
+		If Not IsNothing(vReportDisplayNames) Then vReportDisplayNames = Nothing
 
-		If IsNothing(vParamNames) = False Then
-			ReDim vParamDataTypes(UBound(vParamNames))
+		If IsNothing(vReportIDs) = False Then
+			ReDim vReportDisplayNames(UBound(vReportIDs))
 
-			For i = 0 To UBound(vParamNames)
-				vParamDataTypes(i) = GetReportDisplayName(CStr(vParamNames(i)))
+			For i = 0 To UBound(vReportIDs)
+				vReportDisplayNames(i) = GetReportDisplayName(CStr(vReportIDs(i)))
 			Next 
 		End If
 	End Sub
 	
 	''' <summary>
-	''' Looks up one status per report name for the given database, domain and host. The output keeps
-	''' the same bounds as vParamNames.
+	''' Looks up one status per report ID for the given database, domain and host. The output keeps
+	''' the same bounds as vReportIDs.
 	''' </summary>
-	Private Sub FillReportStatuses(ByRef vParamNames As Object, ByRef sDBName As String, ByRef sDomainName As String, ByRef sHostName As String, ByRef vParamStatus As Object)
+	Private Sub FillReportStatuses(ByRef vReportIDs As Object, ByRef sDBName As String, ByRef sDomainName As String, ByRef sHostName As String, ByRef vReportStatuses As Object)
 		Dim i As Short
 
-		If Not IsNothing(vParamStatus) Then vParamStatus = Nothing
+		If Not IsNothing(vReportStatuses) Then vReportStatuses = Nothing
 
-		If IsNothing(vParamNames) = False Then
-			ReDim vParamStatus(UBound(vParamNames))
+		If IsNothing(vReportIDs) = False Then
+			ReDim vReportStatuses(UBound(vReportIDs))
 
-			For i = 0 To UBound(vParamNames)
-				vParamStatus(i) = ReportDatabaseUtilities.GetReportStatus(CStr(vParamNames(i)), sDBName, sDomainName, sHostName)
+			For i = 0 To UBound(vReportIDs)
+				vReportStatuses(i) = ReportDatabaseUtilities.GetReportStatus(CStr(vReportIDs(i)), sDBName, sDomainName, sHostName)
 			Next 
 		End If
 	End Sub
 	
 	''' <summary>
-	''' Builds a compact list of table names. Parameters that resolve to no table are skipped.
+	''' Builds a compact list of table names. Report IDs that resolve to no table are skipped.
 	''' Output index j can therefore trail input index i, and the list stays Nothing when none
 	''' resolve.
 	''' </summary>
-	Private Sub CollectTableNames(ByRef vParamNames As Object, ByRef asGetTableNames() As String)
+	Private Sub CollectTableNames(ByRef vReportIDs As Object, ByRef asGetTableNames() As String)
 		Dim i As Short
 		Dim sGetTableName() As String
 		Dim j As Short
 
 		If Not IsNothing(asGetTableNames) Then asGetTableNames = Nothing
 
-		If IsNothing(vParamNames) = False Then
+		If IsNothing(vReportIDs) = False Then
 			' j starts at -1 so the first hit grows the array to a single element.
 			j = -1
-			For i = 0 To UBound(vParamNames)
-				sGetTableName = GetTableName(vParamNames(i))
+			For i = 0 To UBound(vReportIDs)
+				sGetTableName = GetTableName(vReportIDs(i))
 
 				If Not IsNothing(sGetTableName) Then
 					j = j + 1

@@ -125,10 +125,10 @@ Partial Public Class Group
     ''' so "Groups-Members" and "Members" both give "GroupReport2". An unknown name gives an empty
     ''' string.
     ''' </summary>
-    Private ReadOnly Property GroupData(ByVal strReportID As String) As String
+    Private ReadOnly Property GroupData(ByVal strTabName As String) As String
         Get
             Dim strKey As String = String.Empty
-            Dim strValue As String = Trim(strReportID)
+            Dim strValue As String = Trim(strTabName)
 
             If (InStr(strValue, "-") <> 0) Then
                 strValue = Mid(strValue, InStr(strValue, "-") + 1)
