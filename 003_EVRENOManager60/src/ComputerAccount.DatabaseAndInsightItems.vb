@@ -149,25 +149,25 @@ errHandler:
     End Function
 
     ''' <summary>
-    ''' Gives each insight item a one-element array holding its category name. Item1 and unknown IDs
+    ''' Gives each insight item a one-element array holding its tab name. Item1 and unknown IDs
     ''' return False and leave the array as Nothing, because it is cleared on entry.
     ''' </summary>
-    Private Function SetInsightItemCategory(ByVal strReportID As String, ByRef arrReportNames As Object) As Boolean
-        If Not IsNothing(arrReportNames) Then arrReportNames = Nothing
+    Private Function SetInsightItemCategory(ByVal strReportID As String, ByRef arrTabNames As Object) As Boolean
+        If Not IsNothing(arrTabNames) Then arrTabNames = Nothing
         SetInsightItemCategory = True
         Select Case strReportID
             Case "ComputerAccountInsightReportItem2", "ComputerAccountInsightReportItem3"
-                ReDim arrReportNames(0)
-                arrReportNames(0) = "Object"
+                ReDim arrTabNames(0)
+                arrTabNames(0) = "Object"
             Case "ComputerAccountInsightReportItem8", "ComputerAccountInsightReportItem9", "ComputerAccountInsightReportItem10", "ComputerAccountInsightReportItem11", "ComputerAccountInsightReportItem12", "ComputerAccountInsightReportItem14", "ComputerAccountInsightReportItem15", "ComputerAccountInsightReportItem16"
-                ReDim arrReportNames(0)
-                arrReportNames(0) = "Operating System"
+                ReDim arrTabNames(0)
+                arrTabNames(0) = "Operating System"
             Case "ComputerAccountInsightReportItem13"
-                ReDim arrReportNames(0)
-                arrReportNames(0) = "Deleted Objects"
+                ReDim arrTabNames(0)
+                arrTabNames(0) = "Deleted Objects"
             Case "ComputerAccountInsightReportItem4", "ComputerAccountInsightReportItem5", "ComputerAccountInsightReportItem6", "ComputerAccountInsightReportItem7"
-                ReDim arrReportNames(0)
-                arrReportNames(0) = "General"
+                ReDim arrTabNames(0)
+                arrTabNames(0) = "General"
             Case Else
                 SetInsightItemCategory = False
         End Select
@@ -221,10 +221,10 @@ errHandler:
 
     ''' <summary>
     ''' Returns a COUNT query for one insight item, or an empty string for an unknown item. Every
-    ''' item except Item1 reads arrTableNames(0). arrReportNames must therefore be set, or
+    ''' item except Item1 reads arrTableNames(0). arrPrimaryReportIDs must therefore be set, or
     ''' arrTableNames stays Nothing and indexing it fails.
     ''' </summary>
-    Private Function BuildInsightItemQuery(ByVal strReportItem As String, ByVal strDomainName As String, ByVal strHostName As String, ByVal strClassName As String, ByRef arrReportNames As Object) As String
+    Private Function BuildInsightItemQuery(ByVal strReportItem As String, ByVal strDomainName As String, ByVal strHostName As String, ByVal strClassName As String, ByRef arrPrimaryReportIDs As Object) As String
 
         Dim strSelect, strWhere, strOrderBy, strTableName As String
         Dim arrTableNames() As String
@@ -236,7 +236,7 @@ errHandler:
         Dim strQuery As String = ""
         arrTableNames = Nothing
 
-        If Not IsNothing(arrReportNames) Then CollectTableNames(arrReportNames, arrTableNames)
+        If Not IsNothing(arrPrimaryReportIDs) Then CollectTableNames(arrPrimaryReportIDs, arrTableNames)
 
         Select Case strReportItem
             Case "ComputerAccountInsightReportItem1"

@@ -12,17 +12,17 @@ Partial Public Class ComputerAccount
     ''' access on Object. An array with UBound -1 skips the loop. The Short index limits the array
     ''' to 32767 items.
     ''' </summary>
-    Private Sub SetSourceSqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As Object, ByVal strClassName As String)
+    Private Sub SetSourceSqlQueries(ByRef arrReportItems As Object, ByVal strDomainName As String, ByVal strHostName As Object, ByVal strClassName As String)
         Dim i As Short
         Dim PRReportID As String
         Dim InsightSQL As String
         Dim PRPrimaryReportID As Object
-        If Not IsNothing(arrMainReportsSourceInfo) Then
-            For i = 0 To UBound(arrMainReportsSourceInfo)
-                PRReportID = arrMainReportsSourceInfo(i).ReportID
-                PRPrimaryReportID = arrMainReportsSourceInfo(i).PrimaryReportID
+        If Not IsNothing(arrReportItems) Then
+            For i = 0 To UBound(arrReportItems)
+                PRReportID = arrReportItems(i).ReportID
+                PRPrimaryReportID = arrReportItems(i).PrimaryReportID
                 InsightSQL = BuildInsightItemQuery(PRReportID, strDomainName, strHostName, strClassName, PRPrimaryReportID)
-                arrMainReportsSourceInfo(i).SourceSQLQuery = InsightSQL
+                arrReportItems(i).SourceSQLQuery = InsightSQL
             Next
         End If
     End Sub
@@ -30,15 +30,15 @@ Partial Public Class ComputerAccount
     ''' Same pattern as SetSourceSqlQueries. Here the query depends only on the report ID, the
     ''' domain, the host and the table name passed in, not on PrimaryReportID.
     ''' </summary>
-    Private Sub SetReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As String, ByVal strTableName As String)
+    Private Sub SetReportDisplaySqlQueries(ByRef arrReportItems As Object, ByVal strDomainName As String, ByVal strHostName As String, ByVal strTableName As String)
         Dim i As Short
         Dim PRReportID As String
         Dim InsightSQL As String
-        If Not IsNothing(arrMainReportsSourceInfo) Then
-            For i = 0 To UBound(arrMainReportsSourceInfo)
-                PRReportID = arrMainReportsSourceInfo(i).ReportID
+        If Not IsNothing(arrReportItems) Then
+            For i = 0 To UBound(arrReportItems)
+                PRReportID = arrReportItems(i).ReportID
                 InsightSQL = BuildReportQuery(PRReportID, strDomainName, strHostName, strTableName)
-                arrMainReportsSourceInfo(i).ReportDisplaySQLQuery = InsightSQL
+                arrReportItems(i).ReportDisplaySQLQuery = InsightSQL
             Next
         End If
     End Sub
@@ -46,17 +46,17 @@ Partial Public Class ComputerAccount
     ''' <summary>
     ''' Unlike SetReportDisplaySqlQueries, the detail query also passes each item's PrimaryReportID.
     ''' </summary>
-    Private Sub SetDetailReportDisplaySqlQueries(ByRef arrMainReportsSourceInfo As Object, ByVal strDomainName As String, ByVal strHostName As String)
+    Private Sub SetDetailReportDisplaySqlQueries(ByRef arrReportItems As Object, ByVal strDomainName As String, ByVal strHostName As String)
 
         Dim i As Short
         Dim PRReportID As String
         Dim InsightSQL As String
-        If Not IsNothing(arrMainReportsSourceInfo) Then
-            For i = 0 To UBound(arrMainReportsSourceInfo)
-                PRReportID = arrMainReportsSourceInfo(i).ReportID
-                Dim PRPrimaryReportID As Object = arrMainReportsSourceInfo(i).PrimaryReportID
+        If Not IsNothing(arrReportItems) Then
+            For i = 0 To UBound(arrReportItems)
+                PRReportID = arrReportItems(i).ReportID
+                Dim PRPrimaryReportID As Object = arrReportItems(i).PrimaryReportID
                 InsightSQL = BuildInsightQuery(PRReportID, strDomainName, strHostName, PRPrimaryReportID)
-                arrMainReportsSourceInfo(i).DetailReportDisplaySQLQuery = InsightSQL
+                arrReportItems(i).DetailReportDisplaySQLQuery = InsightSQL
             Next
         End If
     End Sub
@@ -67,7 +67,7 @@ Partial Public Class ComputerAccount
     ''' each date in the current culture, so the text varies by locale. Items without a stored From
     ''' value are left unchanged.
     ''' </summary>
-    Private Sub ApplyDateParameterInfo(ByRef arrMainReportsSourceInfo As Object, ByVal strDBName As String, ByVal strDomainName As String)
+    Private Sub ApplyDateParameterInfo(ByRef arrReportItems As Object, ByVal strDBName As String, ByVal strDomainName As String)
         Dim Exactdate As Date
         Dim i As Short
         Dim ParamValueType As Short
@@ -75,11 +75,11 @@ Partial Public Class ComputerAccount
         Dim reportID As String
         Dim Str_From As String
         Dim ParamValue As Object = Nothing
-        If Not IsNothing(arrMainReportsSourceInfo) Then
-            For i = 0 To UBound(arrMainReportsSourceInfo)
-                If arrMainReportsSourceInfo(i).IsParameterized Then
-                    reportID = arrMainReportsSourceInfo(i).ReportID
-                    ParameterType = CShort(arrMainReportsSourceInfo(i).ReportItemParameterType)
+        If Not IsNothing(arrReportItems) Then
+            For i = 0 To UBound(arrReportItems)
+                If arrReportItems(i).IsParameterized Then
+                    reportID = arrReportItems(i).ReportID
+                    ParameterType = CShort(arrReportItems(i).ReportItemParameterType)
                     ' Type 1 matches the intReportParameterType that InitInsightReportItem gives
                     ' items 1 to 3. Item 15 uses type 3, so its container parameters never produce
                     ' a caption here.
@@ -96,7 +96,7 @@ Partial Public Class ComputerAccount
                                 Str_From = Str_From & Space(1) & "To" & Space(1) & CStr(Exactdate)
                             End If
                             If Not ReportDatabaseUtilities.ISEmpty(Str_From) Then
-                                arrMainReportsSourceInfo(i).ParameterInfo = "(" & Str_From & ")"
+                                arrReportItems(i).ParameterInfo = "(" & Str_From & ")"
                             End If
                         End If
                     End If

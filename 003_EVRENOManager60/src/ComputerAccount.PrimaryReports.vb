@@ -326,18 +326,18 @@ PROC_ERR:
         ' Leaves the child item unchanged unless SetInsightItemCategory returns True. Primary IDs,
         ' full names and collection statuses are set in that order, and the names and statuses are
         ' both derived from the primary IDs.
-        Dim objParentReportID As Object
+        Dim objTabNames As Object
         Dim objPrimaryReportID As Object
         Dim strPrimaryReportFullName As Object
         Dim strCollectionStatus As Object
 
-        objParentReportID = Nothing
+        objTabNames = Nothing
         objPrimaryReportID = Nothing
         strPrimaryReportFullName = Nothing
         strCollectionStatus = Nothing
 
-        If SetInsightItemCategory(strReportID, objParentReportID) Then
-            CopyIndexedValues(objParentReportID, objPrimaryReportID)
+        If SetInsightItemCategory(strReportID, objTabNames) Then
+            CopyIndexedValues(objTabNames, objPrimaryReportID)
             objChildReportItem.PrimaryReportID = objPrimaryReportID
 
             CopyTransformedValues(objPrimaryReportID, strPrimaryReportFullName)

@@ -120,15 +120,15 @@ Partial Public Class ComputerAccount
 	Private Sub InitPrimaryReportInfoForBRItemObject(ByRef BRItemObject As Object)
 		Dim strPrimaryReportName As Object = Nothing
 		Dim strPrimaryReportID As Object = Nothing
-		Dim strPrimaryFieldName As Object = Nothing
+		Dim strPrimaryReportFullName As Object = Nothing
 		Dim strTableName As Object = Nothing
 		Try
 
 			If (GetPrimaryReportNameForBRItem(BRItemObject.ReportID, strPrimaryReportName)) Then
 				CopyIndexedValues(strPrimaryReportName, strPrimaryReportID)
 				BRItemObject.PrimaryReportID = strPrimaryReportID
-				CopyTransformedValues(strPrimaryReportID, strPrimaryFieldName)
-				BRItemObject.PrimaryReportFullName = strPrimaryFieldName
+				CopyTransformedValues(strPrimaryReportID, strPrimaryReportFullName)
+				BRItemObject.PrimaryReportFullName = strPrimaryReportFullName
 			End If
 
 		Catch ex As Exception
@@ -136,7 +136,7 @@ Partial Public Class ComputerAccount
 		Finally
 			strPrimaryReportName = Nothing
 			strPrimaryReportID = Nothing
-			strPrimaryFieldName = Nothing
+			strPrimaryReportFullName = Nothing
 			strTableName = Nothing
 		End Try
 
