@@ -193,21 +193,21 @@ Partial Public Class ComputerAccount
 		Dim intRootLoop1 As Integer
 		Dim intRootLoop2 As Integer
 		Dim intRootLoop3 As Integer
-		Dim ApplicationDBName As String
-		Dim strPrimaryReportFullName As Object = Nothing
-		Dim strExtDBConnectionString As Object = Nothing
+		Dim strReportID As String
+		Dim strDefaultFields As Object = Nothing
+		Dim strTableNames As Object = Nothing
 		Dim strFieldName As String = String.Empty
 		Try
 
-			FillAllFields(BRItemObject.PrimaryReportID, strPrimaryReportFullName)
-			BRItemObject.DefaultFields = strPrimaryReportFullName
+			FillAllFields(BRItemObject.PrimaryReportID, strDefaultFields)
+			BRItemObject.DefaultFields = strDefaultFields
 			BRItemObject.DefaultSelectFields = GetReportColumnHeaders(BRItemObject.ReportID)
-			Call FillTableNames(BRItemObject.PrimaryReportID, strExtDBConnectionString)
-			BRItemObject.PrimaryReportTableName = strExtDBConnectionString
+			Call FillTableNames(BRItemObject.PrimaryReportID, strTableNames)
+			BRItemObject.PrimaryReportTableName = strTableNames
 			' The report ID is the key under which the field list is stored.
-			ApplicationDBName = BRItemObject.ReportID
-			For intRootLoop3 = LBound(strPrimaryReportFullName) To UBound(strPrimaryReportFullName)
-				Dim strFields As Object = strPrimaryReportFullName(intRootLoop3)
+			strReportID = BRItemObject.ReportID
+			For intRootLoop3 = LBound(strDefaultFields) To UBound(strDefaultFields)
+				Dim strFields As Object = strDefaultFields(intRootLoop3)
 				If Not (IsNothing(strFields)) Then
 					intRootLoop2 = UBound(strFields)
 					For intRootLoop1 = LBound(strFields) To intRootLoop2
@@ -223,29 +223,29 @@ Partial Public Class ComputerAccount
 					Next
 				End If
 			Next
-			Call StoreBRItemDefaultFieldsInDB(Me.BuildReportPath("ARKADBRRpt.ark"), ApplicationDBName, "ComputerAccount", strFieldName)
+			Call StoreBRItemDefaultFieldsInDB(Me.BuildReportPath("ARKADBRRpt.ark"), strReportID, "ComputerAccount", strFieldName)
 
 		Catch exception As Exception
 			WriteToLog(0, exception.Message, "ComputerAccount", "StoreDefaultFieldsForBRItemObject")
 		Finally
-			strPrimaryReportFullName = Nothing
+			strDefaultFields = Nothing
 		End Try
 	End Sub
 	''' <summary>
 	''' Keeps the first table name for each primary report ID. Errors are swallowed, so entries
 	''' after a failure stay Nothing.
 	''' </summary>
-	Private Sub FillTableNames(ByVal strPrimaryReportID As Object, ByRef strExtDBConnectionString As Object)
-		If Not (ISEmpty(strExtDBConnectionString)) Then strExtDBConnectionString = Nothing
+	Private Sub FillTableNames(ByVal strPrimaryReportID As Object, ByRef strTableNames As Object)
+		If Not (ISEmpty(strTableNames)) Then strTableNames = Nothing
 		Dim intRootLoop1 As Integer
 
 		Try
 			' The output is sized to match the input's upper bound, so indexes line up with the
 			' report IDs.
-			strExtDBConnectionString = New Object(UBound(strPrimaryReportID)) {}
+			strTableNames = New Object(UBound(strPrimaryReportID)) {}
 
 			For intRootLoop1 = 0 To UBound(strPrimaryReportID)
-				strExtDBConnectionString(intRootLoop1) = Me.GetTableName(strPrimaryReportID(intRootLoop1))(0)
+				strTableNames(intRootLoop1) = Me.GetTableName(strPrimaryReportID(intRootLoop1))(0)
 			Next intRootLoop1
 
 		Catch exception As Exception
@@ -255,15 +255,15 @@ Partial Public Class ComputerAccount
 	''' Gets one field array per primary report ID. Errors are swallowed, and entries after a
 	''' failure stay Nothing.
 	''' </summary>
-	Private Sub FillAllFields(ByVal strPrimaryReportID As Object, ByRef strPrimaryReportFullName As Object)
-		If Not (ISEmpty(strPrimaryReportFullName)) Then strPrimaryReportFullName = Nothing
+	Private Sub FillAllFields(ByVal strPrimaryReportID As Object, ByRef strDefaultFields As Object)
+		If Not (ISEmpty(strDefaultFields)) Then strDefaultFields = Nothing
 		Dim intRootLoop1 As Integer
 
 		Try
-			strPrimaryReportFullName = New Object(UBound(strPrimaryReportID)) {}
+			strDefaultFields = New Object(UBound(strPrimaryReportID)) {}
 
 			For intRootLoop1 = 0 To UBound(strPrimaryReportID)
-				strPrimaryReportFullName(intRootLoop1) = Me.GetAllFields(strPrimaryReportID(intRootLoop1))
+				strDefaultFields(intRootLoop1) = Me.GetAllFields(strPrimaryReportID(intRootLoop1))
 			Next intRootLoop1
 		Catch exception As Exception
 		End Try
