@@ -67,7 +67,7 @@ Partial Public Class ComputerAccount
         Dim strSQLDateRangeCon As String = String.Empty
         Dim strDataType As String = String.Empty
 
-        Dim intOpt As Int16
+        Dim intParamType As Int16
 
         Const IncludeSubContainerParam = "Includesubcontainers"
         Dim oParamVal As Object = Nothing
@@ -183,7 +183,7 @@ Partial Public Class ComputerAccount
                 Dim strIncludeSubContainers As String = String.Empty
 
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strReportName, strBRParametersDBName, strFieldNames)
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strReportName, IncludeSubContainerParam, intOpt, oParamVal)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strReportName, IncludeSubContainerParam, intParamType, oParamVal)
 
                 ' If the parameter is missing, the flag stays empty and is treated like any value
                 ' other than "True", so only direct children are listed.
@@ -193,7 +193,7 @@ Partial Public Class ComputerAccount
                 ' This is cleared so the null check below depends only on the container lookup and
                 ' not on the subcontainer value read above.
                 oParamVal = Nothing
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strReportName, "Container Name", intOpt, oParamVal)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strReportName, "Container Name", intParamType, oParamVal)
 
                 strSQLQuery = "SELECT " & strFieldNames & " FROM " & oPrimReportTable(0)
                 ' When no container is configured, the report covers every computer for the domain

@@ -151,28 +151,28 @@ Partial Public Class Group
     ''' </summary>
     Private Sub ApplyParameterInfo(ByRef objBRItem As BuiltinReportItem)
         Dim dtTmp As Date
-        Dim intTmp As Object = Nothing
+        Dim varParamValue As Object = Nothing
         Dim strReportID As String
         Dim strValue1 As String
-        Dim retVal As Short
+        Dim intParamType As Short
         If Not IsNothing(objBRItem) Then
             If objBRItem.IsParameterized Then
                 strReportID = objBRItem.ReportID
                 Select Case objBRItem.ReportItemParameterType
                     Case 1 'Date
                         'From Date param string
-                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "From", retVal, intTmp)
+                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "From", intParamType, varParamValue)
                         ' The "To" value is read only when a "From" value exists. A range with
                         ' only an end date shows nothing.
-                        If Not IsNothing(intTmp) Then
-                            dtTmp = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(intTmp))
+                        If Not IsNothing(varParamValue) Then
+                            dtTmp = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(varParamValue))
                             ' The Date is turned into text in the current culture's short date
                             ' format, giving "(From <date> To <date>)".
                             strValue1 = "From" & Space(1) & dtTmp
                             'To date param string
-                            ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "To", retVal, intTmp)
-                            If Not IsNothing(intTmp) Then
-                                dtTmp = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(intTmp))
+                            ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "To", intParamType, varParamValue)
+                            If Not IsNothing(varParamValue) Then
+                                dtTmp = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(varParamValue))
                                 strValue1 = strValue1 & Space(1) & "To" & Space(1) & dtTmp
                             End If
                             'Set the parameter info in the BR item object.
@@ -182,20 +182,20 @@ Partial Public Class Group
                         End If
                     Case 2 'N
                         'Fetch the value for parameter N from the database.
-                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "N", retVal, intTmp)
-                        If Not IsNothing(intTmp) Then
+                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "N", intParamType, varParamValue)
+                        If Not IsNothing(varParamValue) Then
                             ' A stored count of 10 gives "(N = 10)".
-                            strValue1 = "N = " & intTmp
+                            strValue1 = "N = " & varParamValue
                             objBRItem.ParameterInfo = "(" & strValue1 & ")"
                         End If
                     Case 3 'Container Name
                         'Fetch the value for parameter ContainerName from the database.
-                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "Container Name", retVal, intTmp)
+                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(BuildAppFilePath("ARKADBRRpt.ark"), strReportID, "Container Name", intParamType, varParamValue)
                         ' A Nothing value leaves ParameterInfo unchanged. An empty string still
                         ' shows "(Container Name = Not Specified)".
-                        If Not IsNothing(intTmp) Then
-                            If Not ReportDatabaseUtilities.ISEmpty(CStr(intTmp)) Then
-                                strValue1 = "Container Name = " & ReportDatabaseUtilities.Quotes(intTmp)
+                        If Not IsNothing(varParamValue) Then
+                            If Not ReportDatabaseUtilities.ISEmpty(CStr(varParamValue)) Then
+                                strValue1 = "Container Name = " & ReportDatabaseUtilities.Quotes(varParamValue)
                             Else
                                 strValue1 = "Container Name = Not Specified"
                             End If

@@ -17,7 +17,7 @@ Partial Public Class Group
         'Generate SQL Query here
         Dim strBuiltinReportName As String
         Dim strI1 As String, strWHERE As String, strValues As String, strOrderCols As String
-        Dim intlen As Int16
+        Dim intParamType As Int16
         Dim varDateConds As String, varParam As Object, strfnt As String
         strfnt = ""
         strWHERE = ""
@@ -82,7 +82,7 @@ Partial Public Class Group
                 strI1 = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intlen, varParam)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
                 If IsNothing(varParam) Then
                     ' This default applies only when no "N" value is stored for the report. The
                     ' value is concatenated straight into the HAVING clause, so it must be
@@ -110,7 +110,7 @@ Partial Public Class Group
                 strI1 = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intlen, varParam)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
                 If IsNothing(varParam) Then
                     ' The rows are filtered on [Members] <> '' before counting. A group with no
                     ' members has no rows left, so it never appears here, even though 0 is less
@@ -137,7 +137,7 @@ Partial Public Class Group
                 strI1 = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intlen, varParam)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
                 If IsNothing(varParam) Then
                     ' With the default of 1, a group is listed only when it has at least 2 rows
                     ' with a non-null [Member Of].
@@ -192,14 +192,14 @@ Partial Public Class Group
             Case "BRGroupReportItem14"  'Groups in a specific container
                 Dim strcontainer As String = ""
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "Includesubcontainers", intlen, varParam)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "Includesubcontainers", intParamType, varParam)
                 If (Not IsNothing(varParam)) Then
                     strcontainer = CType(varParam, String)
                 End If
                 ' varParam is cleared so that a value left over from the Includesubcontainers
                 ' lookup cannot be mistaken for the container name in the IsNothing test below.
                 varParam = Nothing
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "Container Name", intlen, varParam)
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "Container Name", intParamType, varParam)
 
                 strSQLQuery = "SELECT " & strValues & " FROM "
                 strSQLQuery = strSQLQuery & tablename(0)

@@ -1452,7 +1452,7 @@ CheckDB_Err:
     ''' </summary>
     Private Sub GetBuiltinReportItemParameterInfo(ByRef objBRItemObject As BuiltinReportItem)
         Dim dtParamDate As DateTime
-        Dim iFieldVal As Short
+        Dim iParamValueType As Short
         Dim iParamType As Short
         Dim strReportID As String
         Dim strParamInfo As String
@@ -1465,12 +1465,12 @@ CheckDB_Err:
 
             Select Case iParamType
                 Case 1            'Default DateRange
-                    GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "From", iFieldVal, varParamFieldVal)
+                    GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "From", iParamValueType, varParamFieldVal)
                     If Not IsNothing(varParamFieldVal) Then
                         dtParamDate = ConvertANSIDateStringToDate(CType(varParamFieldVal, String))
                         strParamInfo = "From" & Space(1) & CType(dtParamDate, String)
 
-                        GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "To", iFieldVal, varParamFieldVal)
+                        GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "To", iParamValueType, varParamFieldVal)
                         If Not IsNothing(varParamFieldVal) Then
                             dtParamDate = ConvertANSIDateStringToDate(CType(varParamFieldVal, String))
                             strParamInfo = strParamInfo & Space(1) & "To" & Space(1) & CType(dtParamDate, String)
@@ -1481,7 +1481,7 @@ CheckDB_Err:
                         End If
                     End If
                 Case 2
-                    GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "N", iFieldVal, varParamFieldVal)
+                    GetBRItemParamValueFromDB(GetAppPath("ARKADBRRpt.ark"), strReportID, "N", iParamValueType, varParamFieldVal)
                     If Not IsNothing(varParamFieldVal) Then
                         strParamInfo = "N = " & varParamFieldVal
                         objBRItemObject.ParameterInfo = "(" & strParamInfo & ")"

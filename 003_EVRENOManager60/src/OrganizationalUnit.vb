@@ -1063,7 +1063,7 @@ ErrHandler:
                         ByVal strHost As String, ByVal strOUClassName As String, ByRef objPrimaryReportID As Object) As String
 
         Dim strQuery As String
-        Dim SelectedOption As Short
+        Dim intParamValueType As Short
         Dim strOUQuery, strOULeftJoinQuery, strOUWhereQuery As String
         Dim arrOUTableNames() As String
 
@@ -1105,7 +1105,7 @@ ErrHandler:
             ' COUNT(*) counts those OUs.
             Case "organizationalUnitInsightReportItem5"
                 'OUs that have more than N members
-                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName, strITEMID, strDomain, "N", SelectedOption, objParamValue)
+                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName, strITEMID, strDomain, "N", intParamValueType, objParamValue)
                 strQuery = "SELECT COUNT(*) AS CountOfItems FROM " & _
                             "(SELECT [Fully qualified domain name of object] FROM " & arrOUTableNames(0)
                 strOUWhereQuery = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & _
@@ -1116,7 +1116,7 @@ ErrHandler:
             ' counted and one with 0 is not.
             Case "organizationalUnitInsightReportItem6"
                 'OUs that have less than N members
-                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName, strITEMID, strDomain, "N", SelectedOption, objParamValue)
+                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName, strITEMID, strDomain, "N", intParamValueType, objParamValue)
                 strQuery = "SELECT COUNT(*) AS CountOfItems FROM " & _
                            "(SELECT [Fully qualified domain name of object] FROM  " & arrOUTableNames(0)
                 strOUWhereQuery = " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & _
@@ -1735,7 +1735,7 @@ ErrHandler:
     Private Sub UpdateParameterInfoForInsightReportItems(ByRef objInsightReportItemObjects As Object, ByVal strDBName As String, _
                 ByVal strDomainName As String)
         Dim dtParamDate As Date
-        Dim intCount, SelectedOption, intParamType As Short
+        Dim intCount, intParamValueType, intParamType As Short
         Dim strItemID, strParameterInfo As String
         Dim objParamValue As Object = Nothing
 
@@ -1745,11 +1745,11 @@ ErrHandler:
                     strItemID = objInsightReportItemObjects(intCount).ReportID
                     intParamType = objInsightReportItemObjects(intCount).ReportItemParameterType
                     If intParamType = 1 Then
-                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "From", SelectedOption, objParamValue)
+                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "From", intParamValueType, objParamValue)
                         If Not IsNothing(objParamValue) Then
                             dtParamDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(objParamValue))
                             strParameterInfo = "From" & Space(1) & CStr(dtParamDate)
-                            ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "To", SelectedOption, objParamValue)
+                            ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "To", intParamValueType, objParamValue)
                             If Not IsNothing(objParamValue) Then
                                 dtParamDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(objParamValue))
                                 strParameterInfo = strParameterInfo & Space(1) & "To" & Space(1) & CStr(dtParamDate)
@@ -1759,7 +1759,7 @@ ErrHandler:
                             End If
                         End If
                     ElseIf intParamType = 2 Then
-                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "N", SelectedOption, objParamValue)
+                        ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(strDBName, strItemID, strDomainName, "N", intParamValueType, objParamValue)
                         If Not IsNothing(objParamValue) Then
                             strParameterInfo = "N = " & objParamValue
                             objInsightReportItemObjects(intCount).ParameterInfo = "(" & strParameterInfo & ")"
@@ -1871,7 +1871,7 @@ ErrHandler:
     ''' </summary>
     Private Function GetDetailsDefaultQueryForInsightReportItem(ByVal strITEMID As String, ByVal strDomain As String, ByVal strHost As String, ByRef objPrimaryReportID As Object) As String
 
-        Dim SelectedOption As Short
+        Dim intParamValueType As Short
         Dim strFields As String
         Dim strTABLENAME As String
         Dim strCompleteClassName As String
@@ -1956,7 +1956,7 @@ ErrHandler:
                 strCompleteClassName = CStr(objPrimaryReportID(0))
 
                 strFields = Me.Fields(strCompleteClassName)
-                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strITEMID, strDomain, "N", SelectedOption, objMaxNum)
+                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strITEMID, strDomain, "N", intParamValueType, objMaxNum)
                 ' Falls back to the default N of 30 when no value is stored. Item 6 falls back to
                 ' 5.
                 If IsNothing(objMaxNum) = True Then
@@ -1988,7 +1988,7 @@ ErrHandler:
                 strCompleteClassName = CStr(objPrimaryReportID(0))
 
                 strFields = Me.Fields(strCompleteClassName)
-                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strITEMID, strDomain, "N", SelectedOption, objMaxNum)
+                ReportDatabaseUtilities.GetInsightReportItemParamValueFromDB(GetDbName(), strITEMID, strDomain, "N", intParamValueType, objMaxNum)
                 If IsNothing(objMaxNum) = True Then
                     objMaxNum = DEFAULT_USER_COUNT_FOR_EMPTY_OU
                 End If
@@ -2595,11 +2595,11 @@ ErrHandler:
     ''' </summary>
     Private Sub StoreBRParamsForBRItemObject(ByRef objBRItemObject As BuiltinReportItem)
         Dim objReportDate As Date
-        Dim SelectedOption As Short
+        Dim intParamValueType As Short
         Dim intParameterType As Short
         Dim strItemID As String
         Dim strParameterName As String
-        Dim intParamValue As Object = Nothing
+        Dim objParamValue As Object = Nothing
 
         If Not IsNothing(objBRItemObject) Then
             If objBRItemObject.IsParameterized = True Then
@@ -2607,16 +2607,16 @@ ErrHandler:
                 intParameterType = objBRItemObject.ReportItemParameterType
 
                 If intParameterType = 1 Then
-                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "From", SelectedOption, intParamValue)
+                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "From", intParamValueType, objParamValue)
 
-                    If Not IsNothing(intParamValue) Then
-                        objReportDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(intParamValue))
+                    If Not IsNothing(objParamValue) Then
+                        objReportDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(objParamValue))
 
                         strParameterName = "From" & Space(1) & CStr(objReportDate)
 
-                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "To", SelectedOption, intParamValue)
-                        If Not IsNothing(intParamValue) Then
-                            objReportDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(intParamValue))
+                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "To", intParamValueType, objParamValue)
+                        If Not IsNothing(objParamValue) Then
+                            objReportDate = ReportDatabaseUtilities.ConvertANSIDateStringToDate(CStr(objParamValue))
 
                             strParameterName = strParameterName & Space(1) & _
                                 "To" & Space(1) & CStr(objReportDate)
@@ -2628,9 +2628,9 @@ ErrHandler:
                     End If
 
                 ElseIf intParameterType = 2 Then
-                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "N", SelectedOption, intParamValue)
-                    If Not IsNothing(intParamValue) Then
-                        strParameterName = "N = " & intParamValue
+                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetProjectDBName("ARKADBRRpt.ark"), strItemID, "N", intParamValueType, objParamValue)
+                    If Not IsNothing(objParamValue) Then
+                        strParameterName = "N = " & objParamValue
                         objBRItemObject.ParameterInfo = "(" & strParameterName & ")"
                     End If
 
@@ -2772,8 +2772,8 @@ ErrHandler:
 
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strItemID, strBRParametersDBName, strFields)
 
-                Dim SelectedOption As Short
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strItemID, "N", SelectedOption, objMaxNum)
+                Dim intParamValueType As Short
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strItemID, "N", intParamValueType, objMaxNum)
                 ' Falls back to N = 30 when no value is stored. Item 6 falls back to 5.
                 If IsNothing(objMaxNum) = True Then
                     objMaxNum = DEFAULT_TOTAL_USERS_IN_OU
@@ -2800,8 +2800,8 @@ ErrHandler:
                 Dim strTabName As String
                 strTabName = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strItemID, strBRParametersDBName, strFields)
-                Dim SelectedOption As Short
-                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strItemID, "N", SelectedOption, objMaxNum)
+                Dim intParamValueType As Short
+                ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strItemID, "N", intParamValueType, objMaxNum)
                 If IsNothing(objMaxNum) = True Then
                     objMaxNum = DEFAULT_USER_COUNT_FOR_EMPTY_OU
                 End If

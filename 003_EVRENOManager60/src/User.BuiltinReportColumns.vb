@@ -28,14 +28,14 @@ Partial Public Class User
 
                 strValue = Nothing
 
-                Dim intDateCriteriaType As Short
-                intDateCriteriaType = 0
+                Dim intParamType As Short
+                intParamType = 0
 
                 Dim dtDate As Date
 
                 If objBRItem.ReportItemParameterType = 1 Then
                     'Get From date
-                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "From", intDateCriteriaType, strValue)
+                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "From", intParamType, strValue)
                     ' If no From value is stored, ParameterInfo is not set at all, even when a To
                     ' value exists.
                     If Not IsNothing(strValue) Then
@@ -47,7 +47,7 @@ Partial Public Class User
                         strParamInfo = "From" & Space(1) & dtDate
 
                         'Get to date
-                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "To", intDateCriteriaType, strValue)
+                        ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "To", intParamType, strValue)
                         ' The To date is optional. Without it, the text reads "(From <date>)" with
                         ' no upper bound.
                         If Not IsNothing(strValue) Then
@@ -63,7 +63,7 @@ Partial Public Class User
                 ElseIf objBRItem.ReportItemParameterType = 2 Then
                     ' A stored value of 30 gives "(N = 30)". Nothing stored leaves ParameterInfo
                     ' unchanged.
-                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "N", intDateCriteriaType, strValue)
+                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "N", intParamType, strValue)
                     If Not IsNothing(strValue) Then
                         Dim strParamInfo As String
                         strParamInfo = "N = " & strValue
@@ -71,7 +71,7 @@ Partial Public Class User
                     End If
 
                 ElseIf objBRItem.ReportItemParameterType = 3 Then
-                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "Container Name", intDateCriteriaType, strValue)
+                    ReportDatabaseUtilities.GetBRItemParamValueFromDB(GetEnumFilePath("ARKADBRRpt.ark"), strReportID, "Container Name", intParamType, strValue)
                     Dim strParamInfo As String
                     ' Unlike types 1 and 2, this branch always writes ParameterInfo. An empty
                     ' container value is shown as "Not Specified" rather than hidden.
