@@ -28,7 +28,7 @@ Partial Public Class ComputerAccount
 		Dim varParamName As Object
 		Dim varParamType As Object
 		Dim varParamValue As Object = Nothing
-		Dim strControllingDomain As String = String.Empty
+		Dim strContainerName As String = String.Empty
 		Dim strIncludesubcontainers As String = String.Empty
 		Dim pBRItemObj As ADObjectInfoBase
 
@@ -65,7 +65,7 @@ Partial Public Class ComputerAccount
 										' Report 15 stores an empty container name, which
 										' SetParameterInfo shows as "Not Specified", and includes
 										' subcontainers.
-										strControllingDomain = ""
+										strContainerName = ""
 										strIncludesubcontainers = "True"
 								End Select
 						End Select
@@ -92,7 +92,7 @@ Partial Public Class ComputerAccount
 									End If
 									varParamValue = ConvertDateToANSIDateString(lngCalculatedRelativeDate)
 								Case "Container Name"
-									varParamValue = strControllingDomain
+									varParamValue = strContainerName
 								Case "Includesubcontainers"
 									varParamValue = strIncludesubcontainers
 							End Select

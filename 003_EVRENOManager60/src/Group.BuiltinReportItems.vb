@@ -206,7 +206,7 @@ Partial Public Class Group
         Dim objParamValue As Object = Nothing
         Dim objCurrentADObjInfo As EVRENOManager60.ADObjectInfoBase
         Dim szBRItemContainerName As String = String.Empty
-        Dim szIsContainerReportItem As String = ""
+        Dim szIncludeSubContainers As String = ""
         Dim objParamNames As Object
         Dim objParamTypes As Object
         Dim szBRItemID As String
@@ -258,7 +258,7 @@ Partial Public Class Group
                                         ' subcontainers included. The flag is stored as the string
                                         ' "True", not as a Boolean.
                                         szBRItemContainerName = ""
-                                        szIsContainerReportItem = "True"
+                                        szIncludeSubContainers = "True"
                                 End Select
                         End Select
 
@@ -297,7 +297,7 @@ Partial Public Class Group
                                     objParamValue = szBRItemContainerName
 
                                 Case "Includesubcontainers"
-                                    objParamValue = szIsContainerReportItem
+                                    objParamValue = szIncludeSubContainers
 
 
                             End Select
