@@ -69,38 +69,38 @@ Partial Public Class Group
         End Try
     End Sub
 
-    Private Sub FillTableNames(ByVal objParamFieldsFromOM As Object, ByRef objParamNewFields As Object)
-        If Not ReportDatabaseUtilities.ISEmpty(CStr(objParamNewFields)) Then
-            objParamNewFields = Nothing
+    Private Sub FillTableNames(ByVal objPrimaryReportIDs As Object, ByRef objTableNames As Object)
+        If Not ReportDatabaseUtilities.ISEmpty(CStr(objTableNames)) Then
+            objTableNames = Nothing
         End If
 
         Dim i As Integer
         Try
             ' The output array has one slot per entry of the input, with matching indexes.
-            ReDim objParamNewFields(UBound(objParamFieldsFromOM))
+            ReDim objTableNames(UBound(objPrimaryReportIDs))
 
-            For i = 0 To UBound(objParamFieldsFromOM)
+            For i = 0 To UBound(objPrimaryReportIDs)
                 ' Only the first element of GetTableName's result is kept for each entry.
-                objParamNewFields(i) = GetTableName(CStr(objParamFieldsFromOM(i)))(0)
+                objTableNames(i) = GetTableName(CStr(objPrimaryReportIDs(i)))(0)
             Next i
         Catch ex As Exception
             Throw
         End Try
     End Sub
 
-    Private Sub FillAllFields(ByVal objParamFieldsFromOM As Object, ByRef objParamNewFields As Object)
-        If Not ReportDatabaseUtilities.ISEmpty(CStr(objParamNewFields)) Then
-            objParamNewFields = Nothing
+    Private Sub FillAllFields(ByVal objPrimaryReportIDs As Object, ByRef objDefaultFields As Object)
+        If Not ReportDatabaseUtilities.ISEmpty(CStr(objDefaultFields)) Then
+            objDefaultFields = Nothing
         End If
 
         Dim i As Integer
         Try
             ' The output array has one slot per primary report ID, with matching indexes. A
             ' failure partway is passed on to the caller, which stores nothing.
-            ReDim objParamNewFields(UBound(objParamFieldsFromOM))
+            ReDim objDefaultFields(UBound(objPrimaryReportIDs))
 
-            For i = 0 To UBound(objParamFieldsFromOM)
-                objParamNewFields(i) = GetAllFields(CStr(objParamFieldsFromOM(i)), -1)
+            For i = 0 To UBound(objPrimaryReportIDs)
+                objDefaultFields(i) = GetAllFields(CStr(objPrimaryReportIDs(i)), -1)
             Next i
         Catch ex As Exception
             Throw

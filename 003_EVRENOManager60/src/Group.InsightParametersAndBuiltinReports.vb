@@ -318,7 +318,7 @@ PROC_ERR:
     '<Param Name="varReportItemObject">Object </Param>
     Private Sub SetPrimaryReportDetails(ByRef strReportID As String, ByRef strDomainName As String, ByRef strhostname As String, ByRef strSourceDBName As String, ByRef varReportItemObject As Object)
 
-        Dim varInsightDependencyTokens As Object = Nothing
+        Dim varTabNames As Object = Nothing
         Dim varPrimaryReportID As Object
         Dim varPrimaryReportFullName As Object
         Dim varCollectionStatus As Object
@@ -327,8 +327,8 @@ PROC_ERR:
         varCollectionStatus = Nothing
         ' The primary report fields are set only when SetInsightItemColumns returns True.
         ' Otherwise the item keeps its previous values.
-        If SetInsightItemColumns(strReportID, varInsightDependencyTokens) Then
-            MapArrayValues(varInsightDependencyTokens, varPrimaryReportID)
+        If SetInsightItemColumns(strReportID, varTabNames) Then
+            MapArrayValues(varTabNames, varPrimaryReportID)
             varReportItemObject.PrimaryReportID = varPrimaryReportID
             ' The full names are built from the primary IDs, so they must be set after
             ' PrimaryReportID.

@@ -16,45 +16,45 @@ Partial Public Class User
 
     ''' <summary>
     ''' Maps a report item name to the one-element array of table groups its query reads. Returns
-    ''' False for names not listed, including UserInsightReportItem1, and then ObjectofCriteria
+    ''' False for names not listed, including UserInsightReportItem1, and then objReportNames
     ''' stays Nothing.
     ''' </summary>
-    Private Function PrepareInsightItemParameters(ByVal strClassName As String, ByRef ObjectofCriteria As Object) As Boolean
+    Private Function PrepareInsightItemParameters(ByVal strReportID As String, ByRef objReportNames As Object) As Boolean
         ' Clearing any earlier value first means a False return never leaves a stale array from a
         ' previous item.
-        If IsNothing(ObjectofCriteria) = False Then
-            ObjectofCriteria = Nothing
+        If IsNothing(objReportNames) = False Then
+            objReportNames = Nothing
         End If
 
         PrepareInsightItemParameters = True
-        Select Case strClassName
+        Select Case strReportID
             Case "UserInsightReportItem2", _
                  "UserInsightReportItem3"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Object"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Object"
 
             Case "UserInsightReportItem4", "UserInsightReportItem5", _
             "UserInsightReportItem6", "UserInsightReportItem7", "UserInsightReportItem8", "UserInsightReportItem9", _
             "UserInsightReportItem10", "UserInsightReportItem11", "UserInsightReportItem12", "UserInsightReportItem13", _
             "UserInsightReportItem14", "UserInsightReportItem15"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Account"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Account"
             Case "UserInsightReportItem16"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Member Of"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Member Of"
 
             Case "UserInsightReportItem17"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Additional Account Info"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Additional Account Info"
             Case "UserInsightReportItem18", "UserInsightReportItem21"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Additional Account Info"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Additional Account Info"
             Case "UserInsightReportItem19"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Account"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Account"
             Case "UserInsightReportItem20"
-                ReDim ObjectofCriteria(0)
-                ObjectofCriteria(0) = "Deleted Objects"
+                ReDim objReportNames(0)
+                objReportNames(0) = "Deleted Objects"
 
             Case Else
                 PrepareInsightItemParameters = False

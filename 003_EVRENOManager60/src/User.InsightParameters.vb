@@ -283,17 +283,17 @@ Partial Public Class User
                                      ByRef strSourceDBName As String,
                                      ByRef objReportItem As Object)
 
-        Dim varItemParams As Object = Nothing
+        Dim varReportNames As Object = Nothing
         Dim varPrimaryID As Object = Nothing
         Dim varFullName As Object = Nothing
         Dim varStatus As Object = Nothing
 
         ' When PrepareInsightItemParameters returns False, the item's primary report ID, full
         ' name and collection status are left unchanged.
-        If PrepareInsightItemParameters(strReportID, varItemParams) Then
+        If PrepareInsightItemParameters(strReportID, varReportNames) Then
             ' The primary IDs produced here feed both the full-name lookup and the status
             ' lookup, so this call must come first.
-            TranslateItems(varItemParams, varPrimaryID)
+            TranslateItems(varReportNames, varPrimaryID)
             objReportItem.PrimaryReportID = varPrimaryID
             ConvertArrayValues(varPrimaryID, varFullName)
             objReportItem.PrimaryReportFullName = varFullName
