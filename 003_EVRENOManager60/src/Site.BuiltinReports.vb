@@ -177,10 +177,10 @@ Partial Public Class Site
       ' The lookup goes in three steps. The built-in ID gives short names ("Location"), those give
       ' report IDs ("SiteReport2"), and those give full names ("Sites-Location"). PrimaryReportID
       ' ends up holding the report IDs.
-      If InitPrimaryReportIDForBuiltinReportItem(CStr(objBuiltinReportItem.ReportID), varArrReportID) Then
-        SetPrimaryReportIDListForBuiltinReportItemObj(varArrReportID, varArrReportName)
-        objBuiltinReportItem.PrimaryReportID = varArrReportName
-        MapPrimaryReportIDListWithReportNamesOfBuiltinReports(varArrReportName, varArrFullQualString)
+      If InitPrimaryReportIDForBuiltinReportItem(CStr(objBuiltinReportItem.ReportID), varArrReportName) Then
+        SetPrimaryReportIDListForBuiltinReportItemObj(varArrReportName, varArrReportID)
+        objBuiltinReportItem.PrimaryReportID = varArrReportID
+        MapPrimaryReportIDListWithReportNamesOfBuiltinReports(varArrReportID, varArrFullQualString)
         objBuiltinReportItem.PrimaryReportFullName = varArrFullQualString
       End If
     Catch ex As Exception
@@ -196,28 +196,28 @@ Partial Public Class Site
 
     'Description: This function will assign the IDs of the Primary report(s) (such as SiteReport2)
     '             to be used for this builtin report to the Array passed in.
-    'Parameters: *IN varPrimaryReportID (Array of variant Primary report names)
-    '            *IN/OUT varPrimaryReportName (Array of variant Primary report ID)
-    Private Sub SetPrimaryReportIDListForBuiltinReportItemObj(ByRef varPrimaryReportID As Object, _
-                                                                    ByRef varPrimaryReportName As Object)
+    'Parameters: *IN varPrimaryReportName (Array of variant Primary report names)
+    '            *IN/OUT varPrimaryReportID (Array of variant Primary report ID)
+    Private Sub SetPrimaryReportIDListForBuiltinReportItemObj(ByRef varPrimaryReportName As Object, _
+                                                                    ByRef varPrimaryReportID As Object)
 
         ' The output is reset first, so when the input is Nothing the output stays Nothing.
-        If Not IsNothing(varPrimaryReportName) Then
-            varPrimaryReportName = Nothing
+        If Not IsNothing(varPrimaryReportID) Then
+            varPrimaryReportID = Nothing
         End If
 
-        If Not IsNothing(varPrimaryReportID) Then
+        If Not IsNothing(varPrimaryReportName) Then
 
-            ReDim varPrimaryReportName(UBound(varPrimaryReportID))
+            ReDim varPrimaryReportID(UBound(varPrimaryReportName))
             Dim count As Short
             Dim strPrimaryReportName As String
             Dim strPrimaryReportID As String
-            For count = 0 To UBound(varPrimaryReportID)
-                strPrimaryReportID = CStr(varPrimaryReportID(count))
+            For count = 0 To UBound(varPrimaryReportName)
+                strPrimaryReportName = CStr(varPrimaryReportName(count))
                 ' For example, "Location" becomes "SiteReport2"; an unmatched name becomes an
                 ' empty string.
-                strPrimaryReportName = GetPrimaryReportNameForBRItem(CStr(varPrimaryReportID(count)))
-                varPrimaryReportName(count) = strPrimaryReportName
+                strPrimaryReportID = GetPrimaryReportNameForBRItem(CStr(varPrimaryReportName(count)))
+                varPrimaryReportID(count) = strPrimaryReportID
             Next
 
         End If
@@ -226,25 +226,25 @@ Partial Public Class Site
 
     'Description: This function will come up with the names of the Primary report(s) (such as Sites-Location)
     '             to be used for this builtin report.
-    'Parameters: *IN VarPrimaryReportName (Array of variant Primary report ID)
+    'Parameters: *IN varPrimaryReportID (Array of variant Primary report ID)
     '            *IN/OUT varPrimaryReportFullName (Array of variant Primary Report Names)
-    Private Sub MapPrimaryReportIDListWithReportNamesOfBuiltinReports(ByRef VarPrimaryReportName As Object, _
+    Private Sub MapPrimaryReportIDListWithReportNamesOfBuiltinReports(ByRef varPrimaryReportID As Object, _
                                                                             ByRef varPrimaryReportFullName As Object)
 
         If Not IsNothing(varPrimaryReportFullName) Then
             varPrimaryReportFullName = Nothing
         End If
 
-        If Not IsNothing(VarPrimaryReportName) Then
+        If Not IsNothing(varPrimaryReportID) Then
 
-            ReDim varPrimaryReportFullName(UBound(VarPrimaryReportName))
+            ReDim varPrimaryReportFullName(UBound(varPrimaryReportID))
             Dim count As Short
             Dim strPrimaryReportFullName As String
-            Dim strPrimaryReportName As String
-            For count = 0 To UBound(VarPrimaryReportName)
-                strPrimaryReportName = CStr(VarPrimaryReportName(count))
+            Dim strPrimaryReportID As String
+            For count = 0 To UBound(varPrimaryReportID)
+                strPrimaryReportID = CStr(varPrimaryReportID(count))
                 ' For example, "SiteReport2" becomes "Sites-Location".
-                strPrimaryReportFullName = GetPrimaryReportFullName(strPrimaryReportName)
+                strPrimaryReportFullName = GetPrimaryReportFullName(strPrimaryReportID)
                 varPrimaryReportFullName(count) = strPrimaryReportFullName
             Next
 
@@ -286,22 +286,22 @@ Partial Public Class Site
 
     'Description: This function will fill in the primary report(s) used by the builtin report.
     'Parameters: *IN strReportID (builtin report ID)
-    '            *IN/OUT varPrimaryReportID (array of variant primary report names)
+    '            *IN/OUT varPrimaryReportName (array of variant primary report names)
     'Return:     True or False depending on success or failure.
     Private Function InitPrimaryReportIDForBuiltinReportItem(ByVal strReportID As String, _
-                                                                ByRef varPrimaryReportID As Object) As Boolean
+                                                                ByRef varPrimaryReportName As Object) As Boolean
         Dim blnRetVal As Boolean = True
 
-        If Not IsNothing(varPrimaryReportID) Then
-            varPrimaryReportID = Nothing
+        If Not IsNothing(varPrimaryReportName) Then
+            varPrimaryReportName = Nothing
         End If
 
         Try
             Select Case strReportID
                 Case "BRSiteReportItem1"
                     ' The Location tab is the only primary report behind this built-in report.
-                    ReDim varPrimaryReportID(0)
-                    varPrimaryReportID(0) = "Location"
+                    ReDim varPrimaryReportName(0)
+                    varPrimaryReportName(0) = "Location"
                 Case Else
                     blnRetVal = False
             End Select

@@ -395,33 +395,33 @@ PROC_ERR:
   End Function
 
     'Description: Gets the primary report name.
-    'Parameters: *IN strReportName (Report name)
+    'Parameters: *IN strReportID (Report ID)
     'Return:     Primary report name
-    Private Function GetPrimaryReportFullName(ByRef strReportName As String) As String
-        Dim colsArr As String
+    Private Function GetPrimaryReportFullName(ByRef strReportID As String) As String
+        Dim strFullName As String
 
         ' Reports 1 and 2 use the prefix "Sites-" and the others use "Site-".
         ' GetPrimaryReportNameForBRItem matches only the text after the first hyphen, so both
         ' prefixes map back to the right report. An unknown ID gives "Site-" followed by the ID.
-        Select Case strReportName
+        Select Case strReportID
             Case "SiteReport1"
-                colsArr = "Sites-General"
+                strFullName = "Sites-General"
             Case "SiteReport2"
-                colsArr = "Sites-Location"
+                strFullName = "Sites-Location"
             Case "SiteReport3"
-                colsArr = "Site-Object"
+                strFullName = "Site-Object"
             Case "SiteReport4"
-                colsArr = "Site-Security"
+                strFullName = "Site-Security"
             Case "SiteReport5"
-                colsArr = "Site-Auditing"
+                strFullName = "Site-Auditing"
             Case "SiteReport6"
-                colsArr = "Site-Group Policy"
+                strFullName = "Site-Group Policy"
             Case "SiteReport7"
-                colsArr = "Site-Delegated Permissions"
+                strFullName = "Site-Delegated Permissions"
             Case Else
-                colsArr = "Site-" & strReportName
+                strFullName = "Site-" & strReportID
         End Select
-        GetPrimaryReportFullName = colsArr
+        GetPrimaryReportFullName = strFullName
 
     End Function
 
