@@ -361,11 +361,11 @@ ErrorHandler:
         End Get
     End Property 'Fields
 
-    Private ReadOnly Property SQLFrom(ByVal strSTR As String) As String
+    Private ReadOnly Property SQLFrom(ByVal strReportID As String) As String
         Get
             Dim strFromSTR As String
 
-            Select Case strSTR
+            Select Case strReportID
                 ' The domain and host filter is built here rather than in SQLWhere.
                 Case SUM_Domain : strFromSTR = " From tblDomainSummary where [DomainName] = " & ReportDatabaseUtilities.Quotes(mstrDomain) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(mstrHostName)
                 Case SUM_OU : strFromSTR = " From tblOUSummary where [DomainName] = " & ReportDatabaseUtilities.Quotes(mstrDomain) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(mstrHostName)

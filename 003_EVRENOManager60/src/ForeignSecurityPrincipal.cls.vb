@@ -126,12 +126,12 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' "ForeignSecurityPrincipal-Member Of" gives ForeignSecurityPrincipalReport2. An unknown name
     ''' gives an empty string.
     ''' </summary>
-    Private ReadOnly Property ReportIDFromTab(ByVal strFieldName As String) As String
+    Private ReadOnly Property ReportIDFromTab(ByVal strTabName As String) As String
         Get
             Dim strName As String = String.Empty
             Dim strMod As String
 
-            strMod = Trim(strFieldName)
+            strMod = Trim(strTabName)
 
             If InStr(strMod, "-") Then
                 strMod = Mid(strMod, InStr(strMod, "-") + 1)
@@ -304,11 +304,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' Each clause starts with a space so it can follow the field list directly. It keeps only rows
     ''' for the current domain and host, the same pair Collect clears.
     ''' </summary>
-    Private ReadOnly Property WhereCondition(ByVal strMod As String) As String
+    Private ReadOnly Property WhereCondition(ByVal strReportID As String) As String
         Get
             Dim strQuery As String
 
-            Select Case strMod
+            Select Case strReportID
                 Case Is = mcREPORT_GENERAL
                     strQuery = " From [tblFSPGeneral] where [DomainName] = " & ReportDatabaseUtilities.Quotes(mstrDomain) & " and [HostName] = " & ReportDatabaseUtilities.Quotes(mstrHost)
                 Case Is = mcREPORT_MEMBER_OF
@@ -333,11 +333,11 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' Only Security and Auditing are sorted, by object and then by the Name column, so rows of one
     ''' object stay together.
     ''' </summary>
-    Private ReadOnly Property OrderBy(ByVal strQuery As String) As String
+    Private ReadOnly Property OrderBy(ByVal strReportID As String) As String
         Get
             Dim strOrder As String = String.Empty
 
-            Select Case strQuery
+            Select Case strReportID
                 Case "ForeignSecurityPrincipalReport4", "ForeignSecurityPrincipalReport5" : strOrder = " ORDER BY [OBJECT NAME],[NAME]"
             End Select
 

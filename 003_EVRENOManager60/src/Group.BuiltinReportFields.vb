@@ -211,9 +211,9 @@ Partial Public Class Group
     ''' Returns the column titles for a report ID, or Nothing for an ID not listed. Items 14, 15 and
     ''' 16 have no parameter type of their own here, but each still has its own set of titles.
     ''' </summary>
-    Private ReadOnly Property GetColumnHeaders(ByVal strParam As Object) As Object
+    Private ReadOnly Property GetColumnHeaders(ByVal strReportID As Object) As Object
         Get
-            Select Case strParam
+            Select Case strReportID
                 'Group Reports
                 Case "BRGroupReportItem1"
                     GetColumnHeaders = New Object() {"Object Name", "Object GUID", "Object SID", _

@@ -138,12 +138,12 @@ Partial Public Class User
     ''' an unknown caption returns an empty string. A new report needs matching cases here, in
     ''' GetAllFields, GetTableName and BuildFromClause.
     ''' </summary>
-    Private ReadOnly Property ReportIdFromCaption(ByVal iReportOption As String) As String
+    Private ReadOnly Property ReportIdFromCaption(ByVal strCaption As String) As String
         ' To return report name based on Insight list selection
         Get
             Dim strTemp As String = String.Empty ' should return null string
 
-            Dim strSelectedOption As String = Trim(iReportOption)
+            Dim strSelectedOption As String = Trim(strCaption)
             ' "Dial-in" is the one caption that itself contains a hyphen, so it is kept whole. Any
             ' other caption keeps only the text after its first hyphen, e.g. "User-Account"
             ' becomes "Account". InStr returns 0 when there is no hyphen, which counts as False
