@@ -121,7 +121,7 @@ Public Class BuiltinSecurityReports
         Dim varObjectType As Object
         Dim varContDn As Object
         Dim varIncludeSubContainers As Object
-        Dim varReportUseTypeInfo As Object
+        Dim varADObjectFilter As Object
         Dim varContainerLevel As Object
         Dim iSelectedFieldNames As Object
         Dim varObjectScanOption As Short
@@ -241,7 +241,7 @@ Public Class BuiltinSecurityReports
                         End If
 
                         If Not objADObject Is Nothing Then
-                            Call CreateFieldList(strADEnumeration, strReportID, varReportUseTypeInfo)
+                            Call CreateFieldList(strADEnumeration, strReportID, varADObjectFilter)
                             If blnActivateReportHdrDB = False Then
                                 If Len(Dir$(CurrentPath(strReportHdrDatabaseName), FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System Or FileAttribute.Archive)) = 0 Then
                                     blnActivateReportHdrDB = CheckDB(CurrentPath(strReportHdrDatabaseName))
@@ -283,7 +283,7 @@ Public Class BuiltinSecurityReports
                                 objADObject.AppPath = mstrAppPath
                                 objADObject.ErrorLogFile = CurrentPath("EVRENOErrorLog.Log")
                                 Call objADObject.CollectPermissionsReportData(Me.moBuiltInSelInfo.ReportID, _
-                                          iReportType, iSelReportType, varReportUseTypeInfo, _
+                                          iReportType, iSelReportType, varADObjectFilter, _
                                           CurrentPath("EVRENOEnum.ark"), _
                                           CurrentPath(strCreateDBName), _
                                           arrDBName(0), _
@@ -349,9 +349,9 @@ Public Class BuiltinSecurityReports
                 arrDBName = Nothing
             End If
 
-            If Not IsNothing(varReportUseTypeInfo) Then
-                If IsArray(varReportUseTypeInfo) = True Then
-                    varReportUseTypeInfo = Nothing
+            If Not IsNothing(varADObjectFilter) Then
+                If IsArray(varADObjectFilter) = True Then
+                    varADObjectFilter = Nothing
                 End If
             End If
         End Try
@@ -415,7 +415,7 @@ ErrGetDatabaseNameList:
     End Function
 
     Private Function CreateFieldList(ByVal strADEnumeration As String, ByVal strReportID As String, _
-            ByRef varReportUseTypeExpression As Object) As Boolean
+            ByRef varADObjectFilter As Object) As Boolean
         'This function prepares the complex field name list for filtering and field selection
         'from existing created fields and lookup fields information
 
@@ -424,9 +424,9 @@ ErrGetDatabaseNameList:
         Dim objFltrCrtObj As Object
         Call GetFilterClassObject(strADEnumeration, objFltrCrtObj)
         If Not objFltrCrtObj Is Nothing Then
-            varReportUseTypeExpression = objFltrCrtObj.GetPermissionsReportFilterClassName(strReportID)
-            If IsArray(varReportUseTypeExpression) Then
-                If Not IsNothing(varReportUseTypeExpression) Then CreateFieldList = True
+            varADObjectFilter = objFltrCrtObj.GetPermissionsReportFilterClassName(strReportID)
+            If IsArray(varADObjectFilter) Then
+                If Not IsNothing(varADObjectFilter) Then CreateFieldList = True
             Else
                 CreateFieldList = True
             End If

@@ -1085,7 +1085,7 @@ LocalError:
         Resume L2
     End Function
     
-    Private Function GetPermissionReportDomainScanOption(ByVal strDBName As String, ByVal strReportID As String, ByVal strDomainName As String, ByRef vargrFilterSubGroup As Short) As Boolean
+    Private Function GetPermissionReportDomainScanOption(ByVal strDBName As String, ByVal strReportID As String, ByVal strDomainName As String, ByRef shFilterSubGroup As Short) As Boolean
         On Error GoTo LocalError
         Dim blnRetVal As Boolean
         Dim cnConnection As Object
@@ -1093,12 +1093,12 @@ LocalError:
         
         cnConnection = Nothing
         rsReportID = Nothing
-        vargrFilterSubGroup = -1
+        shFilterSubGroup = -1
         If OpenConnection(cnConnection, strDBName) Then
             If OpenRecordSet(rsReportID, "SELECT [Scan Option] FROM [tblPermissionRptDomainScanOption]" & _
                                           " WHERE [Report Name] = " & Quotes(strReportID) & " AND [Domain Name] = " & Quotes(strDomainName), cnConnection, EvrenoConstants.CursorType.adOpenForwardOnly, EvrenoConstants.RecordsetLockType.adLockReadOnly, EvrenoConstants.CursorLocation.adUseServer) Then
                 If Not rsReportID.EOF Then
-                    vargrFilterSubGroup = rsReportID("Scan Option").Value
+                    shFilterSubGroup = rsReportID("Scan Option").Value
                     blnRetVal = True
                 End If
             End If
