@@ -12,7 +12,7 @@ Public Class AccountSearch
     ''' first call gives tblAccountSearch1, the next tblAccountSearch2.
     ''' </summary>
     Private Shared iD As Integer = 0
-    Dim strTableHopper As String
+    Dim strSearchTableName As String
     Dim strDCName, strDomainName, strUserName, strPassword As String
     Dim StrModuleName As String = "evrenoManager.AccountSearch"
     Dim sAppPath, sAppInstallFolderPath, sReportID, sReportName As String
@@ -142,12 +142,12 @@ Public Class AccountSearch
     End Property
 
     ''' <summary>
-    ''' strTableHopper is set only by CheckDBForAccountsLoad or a refresh. Before that the query
+    ''' strSearchTableName is set only by CheckDBForAccountsLoad or a refresh. Before that the query
     ''' ends with no table name.
     ''' </summary>
     Public ReadOnly Property DefaultQuery() As String
         Get
-            DefaultQuery = "Select * from " + strTableHopper
+            DefaultQuery = "Select * from " + strSearchTableName
         End Get
     End Property
 #End Region
@@ -171,7 +171,7 @@ Public Class AccountSearch
                     GoTo RefreshData
                 End If
 
-                strReportStatus = EvrenoReporting.ReportDatabaseUtilities.GetReportStatusForPowerSearch(strTableHopper, CurrentPath, strDomainName, strDCName)
+                strReportStatus = EvrenoReporting.ReportDatabaseUtilities.GetReportStatusForPowerSearch(strSearchTableName, CurrentPath, strDomainName, strDCName)
                 If strReportStatus = "Done" Then
                     ' Leaves without collecting. strTableName keeps the caller's value.
                     GoTo OnErrExit
@@ -192,9 +192,9 @@ Public Class AccountSearch
 RefreshData:
             If blnRefreshData Then
                 ' A refresh writes into the caller's table, replacing any generated name.
-                strTableHopper = strTableName
+                strSearchTableName = strTableName
                 'Clear the tables from the database for the refresh option
-                EvrenoReporting.ReportDatabaseUtilities.Zap(strTableHopper, CurrentPath, "")
+                EvrenoReporting.ReportDatabaseUtilities.Zap(strSearchTableName, CurrentPath, "")
                 ' Status and error rows are cleared with the data, so the status read after
                 ' collection comes only from this run.
                 EvrenoReporting.ReportDatabaseUtilities.Zap("tblStatus", CurrentPath, "")
@@ -205,16 +205,16 @@ RefreshData:
             objAccount = New MelteRio.AccountSearch(strDCName, strDomainName, strUserName, strPassword)
             objAccount.AppPath = AppPath
             objAccount.AppInstallFolderPath = AppInstallFolderPath
-            objAccount.ReportTableName = strTableHopper
+            objAccount.ReportTableName = strSearchTableName
             objAccount.ReportID = sReportID
             objAccount.DataBasePath = CurrentPath
             ' Set before collecting, so the caller gets the table name even if CollectData throws.
-            strTableName = strTableHopper
+            strTableName = strSearchTableName
             objAccount.SelectedAccount = SelectedAccount
             objAccount.SearchFilterList = SearchFilterList
             objAccount.CollectData(strReportStatus, lngWndHandle, blnRefreshData, IsScheduleMode)
             ' Re-read from the database, replacing whatever CollectData put into strReportStatus.
-            strReportStatus = EvrenoReporting.ReportDatabaseUtilities.GetReportStatusForPowerSearch(strTableHopper, CurrentPath, strDomainName, strDCName)
+            strReportStatus = EvrenoReporting.ReportDatabaseUtilities.GetReportStatusForPowerSearch(strSearchTableName, CurrentPath, strDomainName, strDCName)
             Collect = True
         Catch ex As Exception
             EvrenoReporting.ReportDatabaseUtilities.WriteToLog(Err.Number, ex.Message, StrModuleName, "Collect")
@@ -240,7 +240,7 @@ OnErrExit:
                 GetNewID()
                 ' GetTableFields returns an empty string for unknown types, and this statement
                 ' then fails and gives False.
-                strSql = "Create table [" & strTableHopper & "] " & GetTableFields(SelectedAccount)
+                strSql = "Create table [" & strSearchTableName & "] " & GetTableFields(SelectedAccount)
                 objConn.execute(strSql, , EvrenoReporting.EvrenoConstants.ExecuteOptions.adExecuteNoRecords)
 
                 If blnException Then
@@ -262,7 +262,7 @@ OnErrExit:
 #Region "Private Methods"
     Private Sub GetNewID()
         iD = iD + 1
-        strTableHopper = "tblAccountSearch" & iD.ToString
+        strSearchTableName = "tblAccountSearch" & iD.ToString
     End Sub
 
     Private Function GetTableFields(ByVal Account As EVRENOManager60.Support.Common.AccountType) As String

@@ -16,7 +16,7 @@ Partial Public Class Group
 
         'Generate SQL Query here
         Dim strBuiltinReportName As String
-        Dim strI1 As String, strWHERE As String, strValues As String, strOrderCols As String
+        Dim strTableAlias As String, strWHERE As String, strValues As String, strOrderCols As String
         Dim intParamType As Int16
         Dim varDateConds As String, varParam As Object, strfnt As String
         strfnt = ""
@@ -79,7 +79,7 @@ Partial Public Class Group
                 strWHERE = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND ([Members] IS Null OR [Members] ='')"
 
             Case "BRGroupReportItem5"  'Groups with more than n members
-                strI1 = "T1"
+                strTableAlias = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
                 ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
@@ -104,10 +104,10 @@ Partial Public Class Group
                 strSQLQuery = strSQLQuery & tablename(0) & ","
 
                 'Subquery counting the members of each group
-                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND NOT ([Members] IS NULL)" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) > " & varParam & ")" & strI1 & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strI1 & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
+                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND NOT ([Members] IS NULL)" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) > " & varParam & ")" & strTableAlias & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strTableAlias & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "BRGroupReportItem6"  'Groups with less than n members
-                strI1 = "T1"
+                strTableAlias = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
                 ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
@@ -124,7 +124,7 @@ Partial Public Class Group
                 strSQLQuery = strSQLQuery & tablename(0) & ","
 
                 'Subquery counting the members of each group
-                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) < " & varParam & ")" & strI1 & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strI1 & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
+                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Members]) AS [Number of members] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND [Members] <> ''" & " Group By [Fully qualified domain name of object]" & " HAVING COUNT([Members]) < " & varParam & ")" & strTableAlias & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strTableAlias & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "BRGroupReportItem7"  'Groups that are not a member of any other group
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
@@ -134,7 +134,7 @@ Partial Public Class Group
                 strWHERE = "WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " AND ([Member Of] IS NULL OR [Member Of]='')"
 
             Case "BRGroupReportItem8"  'Groups that are member of more than n Groups
-                strI1 = "T1"
+                strTableAlias = "T1"
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)
 
                 ReportDatabaseUtilities.GetBRItemParamValueFromDB(strBRParametersDBName, strBuiltinReportName, "N", intParamType, varParam)
@@ -150,7 +150,7 @@ Partial Public Class Group
                 strSQLQuery = strSQLQuery & tablename(0) & ","
 
                 'Subquery counting the group memberships of each group
-                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Member Of]) AS [Number of groups] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " GROUP BY [Fully qualified domain name of object]" & " HAVING COUNT([Member Of]) > " & varParam & ")" & strI1 & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strI1 & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
+                strWHERE = " (SELECT [Fully qualified domain name of object], COUNT([Member Of]) AS [Number of groups] FROM " & tablename(0) & " WHERE [DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND [HostName] = " & ReportDatabaseUtilities.Quotes(strHost) & " GROUP BY [Fully qualified domain name of object]" & " HAVING COUNT([Member Of]) > " & varParam & ")" & strTableAlias & " WHERE " & tablename(0) & ".[Fully qualified domain name of object]" & " = " & strTableAlias & ".[Fully qualified domain name of object]" & " AND " & tablename(0) & ".[DomainName] = " & ReportDatabaseUtilities.Quotes(strDomain) & " AND " & tablename(0) & ".[HostName] = " & ReportDatabaseUtilities.Quotes(strHost)
 
             Case "BRGroupReportItem9"  'Groups with scope Universal
                 ReportDatabaseUtilities.GetConsolidatedFieldsForBuiltinReport(strBuiltinReportName, strBRParametersDBName, strValues)

@@ -704,7 +704,7 @@ Imports EvrenoReporting
 
             If strReportID <> REPORTNAME_INSIGHTSUMMARY And strReportID <> REPORTNAME_ORGANIZATIONALUNITS_DELETED_OBJECTS Then
                 'Delete the enumerated objects so that the data collection starts clean every time.
-                Dim strEnumIdDomainFilterPresent As Boolean
+                Dim blnEnumIdDomainFilterPresent As Boolean
 
                 ' During an Insight run several primary reports are collected through nested
                 ' Collect calls. Only the first of them clears the enumerated objects. After that
@@ -713,15 +713,15 @@ Imports EvrenoReporting
                 ' enumeration is always cleared.
                 If m_blnIsInsightReportCollectionCalled Then
                     If Not m_blnIsPrimaryEnumIDCollectionCompleted Then
-                        strEnumIdDomainFilterPresent = True
+                        blnEnumIdDomainFilterPresent = True
                     Else
-                        strEnumIdDomainFilterPresent = False
+                        blnEnumIdDomainFilterPresent = False
                     End If
                 Else
-                    strEnumIdDomainFilterPresent = True
+                    blnEnumIdDomainFilterPresent = True
                 End If
 
-                If strEnumIdDomainFilterPresent Then
+                If blnEnumIdDomainFilterPresent Then
                     For i = 0 To UBound(strClass) Step 1
                         If LCase(strClass(i)) <> "group" Then
                             ' Enumerated objects are held in EVRENOEnum.ark, keyed by host and

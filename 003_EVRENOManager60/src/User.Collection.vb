@@ -56,7 +56,7 @@ Partial Public Class User
         Dim intClassFlags As Short
         Dim vConn As MelteRio.User
         Dim arrTblName() As String
-        Dim blnMediate As Boolean
+        Dim blnResult As Boolean
         Dim blnStatus As Boolean
         Dim bolForceCollect2 As Boolean
         On Error GoTo ERR_Collect
@@ -78,7 +78,7 @@ Partial Public Class User
         ' tables.
         If CheckDB(GetEnumFilePath(strDatabaseName)) Then
             blnStatus = False
-            blnMediate = False
+            blnResult = False
             ' This is set before any early exit, so every Exit Function below reports that nothing
             ' was collected.
             Collect = False
@@ -210,10 +210,10 @@ Partial Public Class User
                 strCollectionStatus = ReportDatabaseUtilities.GetReportStatus(strReportID, GetEnumFilePath(strDatabaseName), _domainName, _hostName)
                 ' True means collection was attempted without a trapped error. It does not mean
                 ' the status is Done; callers read strCollectionStatus for that.
-                blnMediate = True
+                blnResult = True
             End If
 LeaveFunction:
-            Collect = blnMediate
+            Collect = blnResult
             vConn = Nothing
             If Not IsNothing(arrTblName) Then
                 Erase arrTblName
@@ -227,7 +227,7 @@ LeaveFunction:
 ' function returns False. The component reference is still released on this path.
 ERR_Collect:
         ReportDatabaseUtilities.WriteToLog(Err.Number, Err.Description, LogSourceName, "Collect")
-        blnMediate = False
+        blnResult = False
         Resume LeaveFunction
     End Function
 
