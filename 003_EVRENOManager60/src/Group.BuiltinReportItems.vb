@@ -337,20 +337,20 @@ Partial Public Class Group
     ' Output Parameters:
     '   objBRItem       - BR Item object with its PrimaryReportID set to the primary report ID of this object, if any
     Private Sub InitPrimaryReportInfoForBRItemObject(ByRef objBRItem As Object)
-        Dim objPrimaryReportRS As Object = Nothing
-        Dim objPrimaryReportRec As Object = Nothing
+        Dim objPrimaryReportNames As Object = Nothing
+        Dim objPrimaryReportIDs As Object = Nothing
         Dim objPrimaryReportFullName As Object = Nothing
 
         Try
             ' A Nothing objBRItem throws here. The exception is logged and the item is left
             ' unchanged.
-            If GetPrimaryReportNameForBRItem(objBRItem.ReportID, objPrimaryReportRS) Then
-                Call MapArrayValues(objPrimaryReportRS, objPrimaryReportRec)
+            If GetPrimaryReportNameForBRItem(objBRItem.ReportID, objPrimaryReportNames) Then
+                Call MapArrayValues(objPrimaryReportNames, objPrimaryReportIDs)
                 ' This replaces the String.Empty set by InitInsightReportItem. It only happens
                 ' when a primary report is found, so an unknown ID keeps the empty value.
-                objBRItem.PrimaryReportID = objPrimaryReportRec
+                objBRItem.PrimaryReportID = objPrimaryReportIDs
 
-                Call ConvertStringArray(objPrimaryReportRec, objPrimaryReportFullName)
+                Call ConvertStringArray(objPrimaryReportIDs, objPrimaryReportFullName)
                 objBRItem.PrimaryReportFullName = objPrimaryReportFullName
             End If
 
@@ -358,8 +358,8 @@ Partial Public Class Group
         Catch objExcep As Exception
             ReportDatabaseUtilities.WriteToLog(0, objExcep.Message, LogSourceName, "InitPrimaryReportInfoForBRItemObject")
         Finally
-            objPrimaryReportRS = Nothing
-            objPrimaryReportRec = Nothing
+            objPrimaryReportNames = Nothing
+            objPrimaryReportIDs = Nothing
             objPrimaryReportFullName = Nothing
         End Try
 
@@ -369,43 +369,43 @@ Partial Public Class Group
     ' Input Parameters:
     '   szBRItemID      - The BR item ID for which primary report type needs to found out
     ' Output Parameters:
-    '   objPrimaryReportRS   - Array containing the primary report type name
-    Private Function GetPrimaryReportNameForBRItem(ByVal szBRItemID As String, ByRef objPrimaryReportRS As Object) As Boolean
+    '   objPrimaryReportNames   - Array containing the primary report type name
+    Private Function GetPrimaryReportNameForBRItem(ByVal szBRItemID As String, ByRef objPrimaryReportNames As Object) As Boolean
         Dim bPrimaryReportFound As Boolean = True
 
         ' This clears any earlier array. An ID that matches no case then returns False with
         ' Nothing, not an earlier report's name.
-        If Not (IsNothing(objPrimaryReportRS)) Then
-            objPrimaryReportRS = Nothing
+        If Not (IsNothing(objPrimaryReportNames)) Then
+            objPrimaryReportNames = Nothing
         End If
 
         Try
             Select Case szBRItemID
                 Case "BRGroupReportItem1", "BRGroupReportItem2"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "Object"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "Object"
                 Case "BRGroupReportItem4"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "Members"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "Members"
                 Case "BRGroupReportItem5", "BRGroupReportItem6", "BRGroupReportItem15", "BRGroupReportItem16"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "Members"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "Members"
                 Case "BRGroupReportItem7"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "Member Of"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "Member Of"
                 Case "BRGroupReportItem8"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "Member Of"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "Member Of"
                 Case "BRGroupReportItem9", "BRGroupReportItem10", "BRGroupReportItem11", "BRGroupReportItem12", _
                      "BRGroupReportItem13", "BRGroupReportItem14"
-                    ReDim objPrimaryReportRS(0)
-                    objPrimaryReportRS(0) = "General"
+                    ReDim objPrimaryReportNames(0)
+                    objPrimaryReportNames(0) = "General"
                 ' Deleted-group reports are based on the deleted-objects report, not on the
                 ' general object report used by items 1 and 2.
                 Case "BRGroupReportItem3"
-                    ReDim objPrimaryReportRS(0)
+                    ReDim objPrimaryReportNames(0)
 
-                    objPrimaryReportRS(0) = "Deleted Objects"
+                    objPrimaryReportNames(0) = "Deleted Objects"
 
                 Case Else
                     bPrimaryReportFound = False

@@ -1255,38 +1255,38 @@ CheckDB_Err:
     'Init Primary Report Info ID and Name
     Private Sub InitPrimaryReportInfoForBRItemObject(ByRef objBRItemObject As Object)
         Dim varPrimaryReportFullName As Object
-        Dim varPrimaryReportName As Object
-        Dim varPrimaryReportID As Object = Nothing
+        Dim varPrimaryReportID As Object
+        Dim varPrimaryReportTabNames As Object = Nothing
 
-        varPrimaryReportName = Nothing
+        varPrimaryReportID = Nothing
         varPrimaryReportFullName = Nothing
 
         Try
             ' GetPrimaryReportNameForBRItem yields tab labels, which are turned into report IDs
             ' (e.g. "Links" becomes "GroupPolicyObjectReport2") and then into friendly names.
             ' PrimaryReportID therefore ends up holding report IDs, not labels.
-            If GetPrimaryReportNameForBRItem(objBRItemObject.ReportID, varPrimaryReportID) Then
-                Call GetBREditPrimaryReportName(varPrimaryReportID, varPrimaryReportName)
+            If GetPrimaryReportNameForBRItem(objBRItemObject.ReportID, varPrimaryReportTabNames) Then
+                Call GetBREditPrimaryReportName(varPrimaryReportTabNames, varPrimaryReportID)
 
-                objBRItemObject.PrimaryReportID = varPrimaryReportName
-                Call GetBRItemPrimaryReportFullName(varPrimaryReportName, varPrimaryReportFullName)
+                objBRItemObject.PrimaryReportID = varPrimaryReportID
+                Call GetBRItemPrimaryReportFullName(varPrimaryReportID, varPrimaryReportFullName)
                 objBRItemObject.PrimaryReportFullName = varPrimaryReportFullName
             End If
         Catch ex As Exception
             WriteToLog(0, ex.Message, CLASS_NAME, "InitPrimaryReportInfoForBRItemObject")
         Finally
+            varPrimaryReportTabNames = Nothing
             varPrimaryReportID = Nothing
-            varPrimaryReportName = Nothing
             varPrimaryReportFullName = Nothing
         End Try
     End Sub
 
     'Get Primary report name and ID
-    Private Function GetPrimaryReportNameForBRItem(ByVal strBRItemReportID As String, ByRef varPrimaryReportID As Object) As Boolean
+    Private Function GetPrimaryReportNameForBRItem(ByVal strBRItemReportID As String, ByRef varPrimaryReportTabNames As Object) As Boolean
         Dim booRetVal As Boolean = True
 
-        If Not IsNothing(varPrimaryReportID) Then
-            varPrimaryReportID = Nothing
+        If Not IsNothing(varPrimaryReportTabNames) Then
+            varPrimaryReportTabNames = Nothing
         End If
 
         Try
@@ -1296,14 +1296,14 @@ CheckDB_Err:
                 ' Links serves the Block Policy Inheritance reports.
                 Case "BRGPOReportItem1", "BRGPOReportItem2", "BRGPOReportItem3", "BRGPOReportItem10", "BRGPOReportItem11", _
                         "BRGPOReportItem12", "BRGPOReportItem13", "BRGPOReportItem14"
-                    ReDim varPrimaryReportID(0)
-                    varPrimaryReportID(0) = "General"
+                    ReDim varPrimaryReportTabNames(0)
+                    varPrimaryReportTabNames(0) = "General"
                 Case "BRGPOReportItem4", "BRGPOReportItem5", "BRGPOReportItem6", "BRGPOReportItem9", "BRGPOReportItem15"
-                    ReDim varPrimaryReportID(0)
-                    varPrimaryReportID(0) = "Links"
+                    ReDim varPrimaryReportTabNames(0)
+                    varPrimaryReportTabNames(0) = "Links"
                 Case "BRGPOReportItem7", "BRGPOReportItem8"
-                    ReDim varPrimaryReportID(0)
-                    varPrimaryReportID(0) = "SOM Links"
+                    ReDim varPrimaryReportTabNames(0)
+                    varPrimaryReportTabNames(0) = "SOM Links"
                 Case Else
                     ' Unknown IDs return False, and the caller then leaves the primary report info
                     ' unset.
@@ -1320,11 +1320,11 @@ CheckDB_Err:
     Private Sub StoreDefaultFieldsForBRItemObject(ByRef objBRItemObject As Object)
         Dim iAttrIdx, iIndex, iNoOfEntry As Integer
         Dim varPrimaryReportAttrNames As Object = Nothing
-        Dim varPrimaryReportTabNames As Object = Nothing
+        Dim varPrimaryReportTableNames As Object = Nothing
         Dim strDefaultFields As String = String.Empty
 
         Try
-            Dim strPrimaryDefaultFieldsTabNames As String
+            Dim strBRItemReportID As String
             Dim varAttrNames As Object
 
             ' DefaultFields holds one field list per primary report. It is built with report type
@@ -1338,12 +1338,12 @@ CheckDB_Err:
             objBRItemObject.DefaultSelectFields = GetReportAttributes(objBRItemObject.ReportID)
 
             'Get Primary Report Table Name
-            GetTableNameForBRItem(objBRItemObject.PrimaryReportID, varPrimaryReportTabNames)
+            GetTableNameForBRItem(objBRItemObject.PrimaryReportID, varPrimaryReportTableNames)
             'Set Primary Report Table Name
-            objBRItemObject.PrimaryReportTableName = varPrimaryReportTabNames
+            objBRItemObject.PrimaryReportTableName = varPrimaryReportTableNames
 
             ' Default fields are stored under the built-in report ID, not the primary report ID.
-            strPrimaryDefaultFieldsTabNames = objBRItemObject.ReportID
+            strBRItemReportID = objBRItemObject.ReportID
 
             ' Example for the General primary report: "[Object Name],[Unique ID],...,[Computer
             ' configuration version]". GetPrimaryReportNameForBRItem always gives a single primary
@@ -1363,7 +1363,7 @@ CheckDB_Err:
             Next iIndex
 
             'Add Default fields to built-in report DB Table
-            StoreBRItemDefaultFieldsInDB(GetAppPath("ARKADBRRpt.ark"), strPrimaryDefaultFieldsTabNames, BUILTIN_REPORT_FILTER_CLASS, strDefaultFields)
+            StoreBRItemDefaultFieldsInDB(GetAppPath("ARKADBRRpt.ark"), strBRItemReportID, BUILTIN_REPORT_FILTER_CLASS, strDefaultFields)
 
         Catch ex As Exception
             WriteToLog(0, ex.Message, CLASS_NAME, "StoreDefaultFieldsForBRItemObject")
@@ -1491,39 +1491,39 @@ CheckDB_Err:
     End Sub
 
     'Convert the primary report tab names to report IDs
-    Private Sub GetBREditPrimaryReportName(ByRef varPrimaryReportID As Object, ByRef varPrimaryReportName As Object)
-        If Not IsNothing(varPrimaryReportName) Then
-            varPrimaryReportName = Nothing
+    Private Sub GetBREditPrimaryReportName(ByRef varPrimaryReportTabNames As Object, ByRef varPrimaryReportID As Object)
+        If Not IsNothing(varPrimaryReportID) Then
+            varPrimaryReportID = Nothing
         End If
 
-        If Not IsNothing(varPrimaryReportID) Then
-            ReDim varPrimaryReportName(UBound(varPrimaryReportID))
+        If Not IsNothing(varPrimaryReportTabNames) Then
+            ReDim varPrimaryReportID(UBound(varPrimaryReportTabNames))
             Dim iIndex As Short
             Dim strReportID As String
             Dim strTabName As String
 
-            For iIndex = 0 To UBound(varPrimaryReportID)
-                strTabName = varPrimaryReportID(iIndex)
-                strReportID = GetCollectVBtnFields(varPrimaryReportID(iIndex))
-                varPrimaryReportName(iIndex) = strReportID
+            For iIndex = 0 To UBound(varPrimaryReportTabNames)
+                strTabName = varPrimaryReportTabNames(iIndex)
+                strReportID = GetCollectVBtnFields(varPrimaryReportTabNames(iIndex))
+                varPrimaryReportID(iIndex) = strReportID
             Next iIndex
         End If
     End Sub
 
     'Get the user friendly names of the primary reports
-    Private Sub GetBRItemPrimaryReportFullName(ByRef varPrimaryReportName As Object, ByRef varPrimaryReportFullName As Object)
+    Private Sub GetBRItemPrimaryReportFullName(ByRef varPrimaryReportID As Object, ByRef varPrimaryReportFullName As Object)
         If Not IsNothing(varPrimaryReportFullName) Then
             varPrimaryReportFullName = Nothing
         End If
 
-        If Not IsNothing(varPrimaryReportName) Then
-            ReDim varPrimaryReportFullName(UBound(varPrimaryReportName))
+        If Not IsNothing(varPrimaryReportID) Then
+            ReDim varPrimaryReportFullName(UBound(varPrimaryReportID))
             Dim iIndex As Short
             Dim strFullName As String
             Dim strReportID As String
 
-            For iIndex = 0 To UBound(varPrimaryReportName)
-                strReportID = varPrimaryReportName(iIndex)
+            For iIndex = 0 To UBound(varPrimaryReportID)
+                strReportID = varPrimaryReportID(iIndex)
                 strFullName = GetReportStatusUserFriendlyName(strReportID)
                 varPrimaryReportFullName(iIndex) = strFullName
             Next iIndex
