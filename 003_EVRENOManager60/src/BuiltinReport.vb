@@ -384,13 +384,13 @@ Err_Handler:
     ''' <summary>
     ''' This builds a WHERE clause over the first label. The first parameter pair is always added,
     ''' even with a blank value. Later pairs are added only when their value is not blank. Each
-    ''' further label is then joined to the first on every field in strarrSQLParam1. Example: labels
+    ''' further label is then joined to the first on every field in strarrFieldNames. Example: labels
     ''' (A, B), fields (Dom, Host), values (x, blank) gives "WHERE A.Dom = &lt;quoted x&gt; AND
     ''' A.Dom = B.Dom AND A.Host = B.Host".
     ''' </summary>
     Private Overloads Function ConstructQuery(ByRef arrOfSelectedLabels As Object, _
-                                ByRef strarrSQLParam1() As String, _
-                                ByRef strarrSQLParam2() As String) As String
+                                ByRef strarrFieldNames() As String, _
+                                ByRef strarrFieldValues() As String) As String
 
         Dim ShortInd As Short
         Dim ShortIndex As Short
@@ -398,18 +398,18 @@ Err_Handler:
         Dim strSQLCriteria As String = String.Empty
 
         ' If any argument is Nothing, an empty string is returned.
-        If Not IsNothing(arrOfSelectedLabels) And Not IsNothing(strarrSQLParam1) And Not IsNothing(strarrSQLParam2) Then
+        If Not IsNothing(arrOfSelectedLabels) And Not IsNothing(strarrFieldNames) And Not IsNothing(strarrFieldValues) Then
             ' Loop Accross all the collections for primary report id
-            For ShortInd = 0 To UBound(strarrSQLParam1)
+            For ShortInd = 0 To UBound(strarrFieldNames)
                 ' add the corresponding data field
                 If ShortInd = 0 Then
                     strSQL = "WHERE " & arrOfSelectedLabels(0) & "." _
-                        & strarrSQLParam1(ShortInd) & " = " & ReportDatabaseUtilities.Quotes(strarrSQLParam2(ShortInd))
+                        & strarrFieldNames(ShortInd) & " = " & ReportDatabaseUtilities.Quotes(strarrFieldValues(ShortInd))
                 Else
                     ' add the corresponding data field
-                    If Not ReportDatabaseUtilities.ISEmpty(Trim$(strarrSQLParam2(ShortInd))) Then
+                    If Not ReportDatabaseUtilities.ISEmpty(Trim$(strarrFieldValues(ShortInd))) Then
                         strSQL = strSQL & " AND " & arrOfSelectedLabels(0) & "." _
-                            & strarrSQLParam1(ShortInd) & " = " & ReportDatabaseUtilities.Quotes(strarrSQLParam2(ShortInd))
+                            & strarrFieldNames(ShortInd) & " = " & ReportDatabaseUtilities.Quotes(strarrFieldValues(ShortInd))
                     End If
                 End If
             Next
@@ -417,11 +417,11 @@ Err_Handler:
             If UBound(arrOfSelectedLabels) > 0 Then
                 ' add the corresponding data field
                 For ShortIndex = 1 To UBound(arrOfSelectedLabels)
-                    For ShortInd = 0 To UBound(strarrSQLParam1)
+                    For ShortInd = 0 To UBound(strarrFieldNames)
                         strSQL = strSQL & " AND " & arrOfSelectedLabels(0) & "." _
-                                            & strarrSQLParam1(ShortInd) & " = " _
+                                            & strarrFieldNames(ShortInd) & " = " _
                                             & arrOfSelectedLabels(ShortIndex) & "." _
-                                            & strarrSQLParam1(ShortInd)
+                                            & strarrFieldNames(ShortInd)
                     Next
                 Next ShortIndex
             End If

@@ -409,17 +409,17 @@ PROC_ERR:
     End Property
 
     'Added to read the Report criteria
-    Private Function GetReportCriteria(ByVal ByStrFileName As String, ByVal strReportID As String, ByVal sourceType As Short, ByVal filterConditionOutputFormatArray As FilterOutputFormat, ByRef varArrCriteria As Object) As Boolean
+    Private Function GetReportCriteria(ByVal strFileName As String, ByVal strReportID As String, ByVal sourceType As Short, ByVal filterConditionOutputFormat As FilterOutputFormat, ByRef varArrCriteria As Object) As Boolean
         On Error GoTo PROC_ERR
         Dim strReportCriteria As String = ""
         GetReportCriteria = False
         varArrCriteria = Nothing
 
-        If GetReportCriteriaInfo(ByStrFileName, String.Empty, strReportID, sourceType, strReportCriteria) Then
+        If GetReportCriteriaInfo(strFileName, String.Empty, strReportID, sourceType, strReportCriteria) Then
 
             'LIMIT PROPERTY VALUE TO 20 CHARACTERS SO CRITERIA MATCHES UP ON TO THREE       
             'FIELDS USED IN COMPARISONS
-            GetReportCriteria = GetReportFilterCriteria(strReportCriteria, filterConditionOutputFormatArray, 20, varArrCriteria, CurrentPath(String.Empty), CurrentPath("EVRENOErrorLog.Log"))
+            GetReportCriteria = GetReportFilterCriteria(strReportCriteria, filterConditionOutputFormat, 20, varArrCriteria, CurrentPath(String.Empty), CurrentPath("EVRENOErrorLog.Log"))
 
         End If
 EXIT_PROC:
