@@ -196,11 +196,11 @@ Namespace Support
                 End Select
 
             Else
-                Return storageID(AttributeSyntax)
+                Return GetStorageFieldType(AttributeSyntax)
             End If
         End Function
 
-        Private Shared Function storageID(ByVal syntax As System.DirectoryServices.ActiveDirectory.ActiveDirectorySyntax) As Common.ReportFieldTypeEnum
+        Private Shared Function GetStorageFieldType(ByVal syntax As System.DirectoryServices.ActiveDirectory.ActiveDirectorySyntax) As Common.ReportFieldTypeEnum
             Select Case syntax
 
                 Case ActiveDirectorySyntax.CaseIgnoreString, ActiveDirectorySyntax.DirectoryString, ActiveDirectorySyntax.OctetString, _

@@ -10,18 +10,18 @@ Namespace Support
         <DebuggerStepThrough()> _
         Public Function ToDatatable(sender As IDictionary, Optional ColumnNames As String() = Nothing) As DataTable
 
-            ToDatatable = mDtIDictionaryExtensions(sender, Nothing, ColumnNames)
+            ToDatatable = DictionaryToDataTable(sender, Nothing, ColumnNames)
 
         End Function
 
         <DebuggerStepThrough()> _
         Public Function ToDatatable(sender As IDictionary, TableName As String, Optional ColumnNames As String() = Nothing) As DataTable
 
-            ToDatatable = mDtIDictionaryExtensions(sender, TableName, ColumnNames)
+            ToDatatable = DictionaryToDataTable(sender, TableName, ColumnNames)
 
         End Function
 
-        Private Function mDtIDictionaryExtensions(sender As IDictionary, TableName As String, ColumnNames As String()) As DataTable
+        Private Function DictionaryToDataTable(sender As IDictionary, TableName As String, ColumnNames As String()) As DataTable
 
             Dim dt As New DataTable
 
@@ -124,7 +124,7 @@ Namespace Support
 
             End With
 
-            mDtIDictionaryExtensions = dt
+            DictionaryToDataTable = dt
 
         End Function
 
