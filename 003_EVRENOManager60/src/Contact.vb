@@ -136,13 +136,13 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
     ''' dropped, so "Contacts-Member Of" and "Member Of" both give "ContactReport5". Names not
     ''' listed give an empty string.
     ''' </summary>
-    Private ReadOnly Property ISort(ByVal strTabName As String) As String
+    Private ReadOnly Property ReportIdByTabName(ByVal strTabName As String) As String
 		Get
 			
 			
 			Dim strTrimmedTabName As String
 			
-			ISort = String.Empty
+			ReportIdByTabName = String.Empty
 			strTrimmedTabName = Trim(strTabName)
 			
 			If InStr(strTrimmedTabName, "-") Then
@@ -152,31 +152,31 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 					
 				Case "General"
 					
-					ISort = conRptContactGeneral
+					ReportIdByTabName = conRptContactGeneral
 					
 				Case "Address"
-					ISort = conRptContactAddress
+					ReportIdByTabName = conRptContactAddress
 					
 				Case "Telephones"
-					ISort = conRptContactTelephones
+					ReportIdByTabName = conRptContactTelephones
 					
 				Case "Organization"
-					ISort = conRptContactOrganization
+					ReportIdByTabName = conRptContactOrganization
 					
 				Case "Member Of"
-					ISort = conRptContactMemberOf
+					ReportIdByTabName = conRptContactMemberOf
 					
 				Case "Object"
-					ISort = conRptContactObject
+					ReportIdByTabName = conRptContactObject
 					
 				Case "Security"
-					ISort = conRptContactSecurity
+					ReportIdByTabName = conRptContactSecurity
 					
 				Case "Auditing"
-					ISort = conRptContactAuditing
+					ReportIdByTabName = conRptContactAuditing
 					
 				Case "Deleted Objects"
-					ISort = conRptContactDeletedObjects
+					ReportIdByTabName = conRptContactDeletedObjects
 			End Select
 			
 		End Get
@@ -223,7 +223,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 			End Select
 			strTabIndices = vbNullString
 			For iIndex = 0 To UBound(strTabNames)
-				strTabIndices = ISort(Trim(strTabNames(iIndex)))
+				strTabIndices = ReportIdByTabName(Trim(strTabNames(iIndex)))
 				strTabNames(iIndex) = strTabNames(iIndex) & ";" & strTabIndices
 			Next 
 			GetTabNames = VB6.CopyArray(strTabNames)
@@ -528,7 +528,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 	
 
 	''' <summary>
-	''' Unlisted report IDs still get the "Contacts-" prefix. Because ISort strips everything up to
+	''' Unlisted report IDs still get the "Contacts-" prefix. Because ReportIdByTabName strips everything up to
 	''' the first hyphen, the listed sheet names map back to their report IDs.
 	''' </summary>
 	Private Function IGetExcelSheetName(ByRef strReportID As String) As String

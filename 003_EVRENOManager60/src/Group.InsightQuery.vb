@@ -189,7 +189,7 @@ Partial Public Class Group
 			ReDim vReportIDs(UBound(vTabNames))
 
 			For i = 0 To UBound(vTabNames)
-				vReportIDs(i) = GroupData(vTabNames(i))
+				vReportIDs(i) = ReportIdByTabName(vTabNames(i))
 			Next 
 		End If
 	End Sub

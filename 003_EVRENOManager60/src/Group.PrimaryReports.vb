@@ -100,7 +100,7 @@ Partial Public Class Group
                                      ByVal DomainName As String, _
                                      ByVal HostName As String)
         'Get Table Name
-        Dim strTableName() As String = GetTableName(GroupData("Insight Summary"))
+        Dim strTableName() As String = GetTableName(ReportIdByTabName("Insight Summary"))
         Dim strSourceDatabaseName As String
 
 

@@ -125,7 +125,7 @@ Partial Public Class Group
     ''' so "Groups-Members" and "Members" both give "GroupReport2". An unknown name gives an empty
     ''' string.
     ''' </summary>
-    Private ReadOnly Property GroupData(ByVal strTabName As String) As String
+    Private ReadOnly Property ReportIdByTabName(ByVal strTabName As String) As String
         Get
             Dim strKey As String = String.Empty
             Dim strValue As String = Trim(strTabName)
@@ -192,7 +192,7 @@ Partial Public Class Group
             End Select
 
             For intCnt = 0 To UBound(strReportNames)
-                strReportName = GroupData(Trim(strReportNames(intCnt)))
+                strReportName = ReportIdByTabName(Trim(strReportNames(intCnt)))
                 strReportNames(intCnt) = String.Concat(strReportNames(intCnt), ";", strReportName)
             Next intCnt
             Return CType(VB6.CopyArray(strReportNames), String())
@@ -428,7 +428,7 @@ Partial Public Class Group
             Dim strReportID, strReportName As String
 
             strReportID = "Insight Summary"
-            strReportName = GroupData(strReportID)
+            strReportName = ReportIdByTabName(strReportID)
             strReportID = String.Concat(strReportID, ";", strReportName)
             GetInsightReportName = strReportID
 

@@ -176,8 +176,8 @@ Imports EVRENOManager60.Support
             For i = 0 To UBound(strTabs)
                 Dim strTabField As String
                 ' Each entry becomes "Tab;ReportID", e.g. "Comment;GroupPolicyObjectReport8". A
-                ' label GetCollectVBtnFields does not know gives "Label;" with an empty ID.
-                strTabField = GetCollectVBtnFields(Trim(strTabs(i)))
+                ' label ReportIdByTabName does not know gives "Label;" with an empty ID.
+                strTabField = ReportIdByTabName(Trim(strTabs(i)))
                 strTabs(i) = strTabs(i) & ";" & strTabField
             Next
 
@@ -597,26 +597,26 @@ RefreshData_Err:
     ''' is 6, SOM Links 7 and Comment 8. Labels must match GetTabNames and
     ''' GetPrimaryReportNameForBRItem exactly; anything else returns an empty string.
     ''' </summary>
-    Private Function GetCollectVBtnFields(ByVal strTabName As String) As String
+    Private Function ReportIdByTabName(ByVal strTabName As String) As String
 
-        GetCollectVBtnFields = String.Empty
+        ReportIdByTabName = String.Empty
         Select Case Trim(strTabName)
             Case "General"
-                GetCollectVBtnFields = strGroupPolicyObjectReport1
+                ReportIdByTabName = strGroupPolicyObjectReport1
             Case "Links"
-                GetCollectVBtnFields = strGroupPolicyObjectReport2
+                ReportIdByTabName = strGroupPolicyObjectReport2
             Case "Security Filtering"
-                GetCollectVBtnFields = strGroupPolicyObjectReport3
+                ReportIdByTabName = strGroupPolicyObjectReport3
             Case "Security"
-                GetCollectVBtnFields = strGroupPolicyObjectReport4
+                ReportIdByTabName = strGroupPolicyObjectReport4
             Case "Auditing"
-                GetCollectVBtnFields = strGroupPolicyObjectReport5
+                ReportIdByTabName = strGroupPolicyObjectReport5
             Case "Comment"
-                GetCollectVBtnFields = strGroupPolicyObjectReport8
+                ReportIdByTabName = strGroupPolicyObjectReport8
             Case "Deleted Objects"
-                GetCollectVBtnFields = strGroupPolicyObjectReport6
+                ReportIdByTabName = strGroupPolicyObjectReport6
             Case "SOM Links"
-                GetCollectVBtnFields = strGroupPolicyObjectReport7
+                ReportIdByTabName = strGroupPolicyObjectReport7
         End Select
 
     End Function
@@ -1504,7 +1504,7 @@ CheckDB_Err:
 
             For iIndex = 0 To UBound(varPrimaryReportTabNames)
                 strTabName = varPrimaryReportTabNames(iIndex)
-                strReportID = GetCollectVBtnFields(varPrimaryReportTabNames(iIndex))
+                strReportID = ReportIdByTabName(varPrimaryReportTabNames(iIndex))
                 varPrimaryReportID(iIndex) = strReportID
             Next iIndex
         End If
