@@ -14,7 +14,7 @@ Partial Public Class ComputerAccount
         ByVal reportId As String, _
         ByVal domain As String, _
         ByVal host As String, _
-        ByRef reportSources As Object _
+        ByRef primaryReportIds As Object _
     ) As String
 
         Dim query As String
@@ -38,10 +38,10 @@ Partial Public Class ComputerAccount
 
         tableNames = Nothing
 
-        ' When reportSources is Nothing, tableNames stays Nothing and any matching case fails on
+        ' When primaryReportIds is Nothing, tableNames stays Nothing and any matching case fails on
         ' tableNames(0).
-        If Not IsNothing(reportSources) Then
-            CollectTableNames(reportSources, tableNames)
+        If Not IsNothing(primaryReportIds) Then
+            CollectTableNames(primaryReportIds, tableNames)
         End If
 
 
@@ -49,7 +49,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem2"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -70,7 +70,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem3"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -89,7 +89,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem4"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -99,7 +99,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem5"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -109,7 +109,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem6"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -119,7 +119,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem7"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -243,7 +243,7 @@ Partial Public Class ComputerAccount
 
             Case "ComputerAccountInsightReportItem13"
 
-                fieldSource = reportSources(0)
+                fieldSource = primaryReportIds(0)
 
                 fieldList = Fields(fieldSource, "")
                 selectClause = "SELECT " & fieldList & " FROM " & tableNames(0)
@@ -381,7 +381,7 @@ Partial Public Class ComputerAccount
     End Sub
 
     Private Sub CollectTableNames( _
-        ByRef reportSources As Object, _
+        ByRef primaryReportIds As Object, _
         ByRef tableNames As String() _
     )
 
@@ -393,15 +393,15 @@ Partial Public Class ComputerAccount
             tableNames = Nothing
         End If
 
-        If Not IsNothing(reportSources) Then
+        If Not IsNothing(primaryReportIds) Then
             Dim lastIndex As Short = -1
-            For index = 0 To UBound(reportSources)
-                sourceName = reportSources(index)
+            For index = 0 To UBound(primaryReportIds)
+                sourceName = primaryReportIds(index)
                 sourceTables = GetTableName(sourceName)
                 If Not IsNothing(sourceTables) Then
                     lastIndex = lastIndex + 1
                     ' A source with no table is skipped rather than stored as a blank. tableNames
-                    ' can therefore be shorter than reportSources, and its indexes need not line
+                    ' can therefore be shorter than primaryReportIds, and its indexes need not line
                     ' up with source indexes.
                     ReDim Preserve tableNames(lastIndex)
                     ' Only the first table of each source is kept.
