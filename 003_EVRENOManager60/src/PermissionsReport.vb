@@ -1215,7 +1215,7 @@ LocalError:
                         ' 'adm'" has the quote at 13 and length 17, giving "starts with" and
                         ' Mid(s, 14, 3) = "adm".
                         strSecondPart = Trim(Mid(varAccountNameList(shCounter), shFirstIndex + 1, Len(varAccountNameList(shCounter)) - (shFirstIndex + 1)))
-                        strFinalStr = FilterConObject(strColumnName, strFirstPart, strSecondPart)
+                        strFinalStr = BuildFilterCondition(strColumnName, strFirstPart, strSecondPart)
                         If Not ReportDatabaseUtilities.ISEmpty(strFinalStr) Then
                             
                             If Not ReportDatabaseUtilities.ISEmpty(strCurrentFilter) Then
@@ -1266,9 +1266,9 @@ LocalError:
         blnRetVal = False
         Resume L2
     End Function
-    Private Function FilterConObject(ByVal strColumn As String, ByVal strCondition As String, ByVal strValue As String) As String
+    Private Function BuildFilterCondition(ByVal strColumn As String, ByVal strCondition As String, ByVal strValue As String) As String
         On Error GoTo LocalError
-        FilterConObject = String.Empty
+        BuildFilterCondition = String.Empty
         ' A blank value yields an empty string, and the caller then drops that account entry.
         If Len(Trim(strValue)) = 0 Then Exit Function
         Dim retVal As String
@@ -1300,7 +1300,7 @@ LocalError:
                 retVal = strColumn & Space(1) & strCondition & Quotes(strValue)
         End Select
 L2:
-        FilterConObject = retVal
+        BuildFilterCondition = retVal
         Exit Function
         
 LocalError:
