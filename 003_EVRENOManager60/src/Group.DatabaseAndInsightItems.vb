@@ -109,17 +109,17 @@ ERR_HANDLER:
     End Function
 
     ''' <summary>
-    ''' Fills strColumns with the column groups an insight item reads. Returns False and leaves
-    ''' strColumns as Nothing for unknown names, and also for GroupInsightReportItem1, whose count
-    ''' query needs no columns.
+    ''' Fills strTabNames with the tabs an insight item reads. Returns False and leaves
+    ''' strTabNames as Nothing for unknown names, and also for GroupInsightReportItem1, whose count
+    ''' query needs no tab.
     ''' </summary>
     Private Function SetInsightItemColumns(ByVal strItemName As String, _
-                                                ByRef strColumns As Object) As Boolean
+                                                ByRef strTabNames As Object) As Boolean
 
-        If IsNothing(strColumns) = False Then
-            ' Clear the array first so an unmatched name cannot hand back columns from an earlier
+        If IsNothing(strTabNames) = False Then
+            ' Clear the array first so an unmatched name cannot hand back tabs from an earlier
             ' call.
-            strColumns = Nothing
+            strTabNames = Nothing
         End If
         Dim bResult As Boolean = True
 
@@ -127,27 +127,27 @@ ERR_HANDLER:
             Case "GroupInsightReportItem2", "GroupInsightReportItem3"
                 'GroupInsightReportItem2    - (Number of recently created Groups)
                 'GroupInsightReportItem3    - (Number of recently modified Groups)
-                ReDim strColumns(0)
-                strColumns(0) = "Object"
+                ReDim strTabNames(0)
+                strTabNames(0) = "Object"
             Case "GroupInsightReportItem4"
                 'GroupInsightReportItem4    - (Number of Groups that have no members)
-                ReDim strColumns(1)
-                strColumns(0) = "Members"
-                strColumns(1) = "Object"
+                ReDim strTabNames(1)
+                strTabNames(0) = "Members"
+                strTabNames(1) = "Object"
             Case "GroupInsightReportItem5", "GroupInsightReportItem6"
                 'GroupInsightReportItem5    - (Number of Groups that have more than N members)
                 'GroupInsightReportItem6    - (Number of Groups that have less than N members)
-                ReDim strColumns(0)
-                strColumns(0) = "Members"
+                ReDim strTabNames(0)
+                strTabNames(0) = "Members"
             Case "GroupInsightReportItem7"
                 'GroupInsightReportItem7    - (Number of Groups that are not a member of any other group)
-                ReDim strColumns(1)
-                strColumns(0) = "Member Of"
-                strColumns(1) = "General"
+                ReDim strTabNames(1)
+                strTabNames(0) = "Member Of"
+                strTabNames(1) = "General"
             Case "GroupInsightReportItem8"
                 'GroupInsightReportItem8    - (Number of Groups that are member of more than N groups)
-                ReDim strColumns(0)
-                strColumns(0) = "Member Of"
+                ReDim strTabNames(0)
+                strTabNames(0) = "Member Of"
             Case "GroupInsightReportItem9", "GroupInsightReportItem10", _
                "GroupInsightReportItem11", "GroupInsightReportItem12", "GroupInsightReportItem13"
                 'GroupInsightReportItem9    - (Number of Universal groups)
@@ -155,11 +155,11 @@ ERR_HANDLER:
                 'GroupInsightReportItem11   - (Number of Domain local groups)
                 'GroupInsightReportItem12   - (Number of Distribution groups)
                 'GroupInsightReportItem13   - (Number of Security groups)
-                ReDim strColumns(0)
-                strColumns(0) = "General"
+                ReDim strTabNames(0)
+                strTabNames(0) = "General"
             Case "GroupInsightReportItem14"
-                ReDim strColumns(0)
-                strColumns(0) = "Deleted Objects"
+                ReDim strTabNames(0)
+                strTabNames(0) = "Deleted Objects"
             Case Else
                 bResult = False
         End Select
