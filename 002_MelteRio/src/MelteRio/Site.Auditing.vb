@@ -17,21 +17,21 @@ Partial Public Class Site
         ' on Err being cleared just before the call it tests.
         On Error Resume Next
 
-        Dim objADAMAdReportRecordSet As Object
-        Dim objADAMAdReportCon As Object
-        Dim objADAMAdEnumRecordSet As Object
-        Dim objADAMAdEnumCon As Object
+        Dim objReportRecordSet As Object
+        Dim objReportCon As Object
+        Dim objEnumRecordSet As Object
+        Dim objEnumCon As Object
         Dim objArrayOfACEs As Collections.Generic.Dictionary(Of String, AceCache)
         Dim objACEList As List(Of AceEntry)
 
-        Dim ADAMObjPath As String
-        Dim objADAMSystemAcl As Object
+        Dim strObjPath As String
+        Dim objSystemAcl As Object
 
         Dim CurrentObjectCanonicalName As String
-        Dim strEntry As Object
-        Dim objADAMDirectoryEntry As Object
+        Dim objAce As Object
+        Dim varErrorInfo As Object
         Dim strObjectName As String
-        Dim strSearchADAMPath As String
+        Dim strSQL As String
 
         Dim strOwner As String
         Dim objSecurityDescriptor As Object
@@ -39,10 +39,10 @@ Partial Public Class Site
         Dim bPermissionPresent As Boolean
         Dim objLDAPObjectHandle As Object
 
-        objADAMAdEnumCon = CreateObject("ADODB.Connection")
-        objADAMAdReportCon = CreateObject("ADODB.Connection")
+        objEnumCon = CreateObject("ADODB.Connection")
+        objReportCon = CreateObject("ADODB.Connection")
 
-        objADAMAdEnumRecordSet = Nothing
+        objEnumRecordSet = Nothing
 
         objACEList = New List(Of AceEntry)
 
@@ -52,48 +52,48 @@ Partial Public Class Site
         objProcessingDlg.EnableCancelButton(True)
 
         'Open report data
-        objADAMAdReportCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
+        objReportCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
 
-        If (objADAMAdReportCon.state) Then
+        If (objReportCon.state) Then
 
-            objADAMAdReportRecordSet = CreateObject("ADODB.Recordset")
+            objReportRecordSet = CreateObject("ADODB.Recordset")
 
             ' 1=2 returns no rows. The recordset is opened only to append rows, never to read
             ' existing ones.
-            strSearchADAMPath = "Select * from " & _tableName & " where 1=2"
+            strSQL = "Select * from " & _tableName & " where 1=2"
 
             'Open data recordset for Append
-            objADAMAdReportRecordSet.Open(strSearchADAMPath, objADAMAdReportCon, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
+            objReportRecordSet.Open(strSQL, objReportCon, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
-            If (objADAMAdReportRecordSet.state) Then
+            If (objReportRecordSet.state) Then
 
                 'Open enumeration data
-                objADAMAdEnumCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
+                objEnumCon.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
-                If (objADAMAdEnumCon.state) Then
+                If (objEnumCon.state) Then
 
-                    objADAMAdEnumRecordSet = CreateObject("ADODB.Recordset")
+                    objEnumRecordSet = CreateObject("ADODB.Recordset")
                     ' Cursor 0 and lock 1 open the enumeration rows forward-only and read-only,
                     ' which is enough for a single pass with MoveNext.
-                    objADAMAdEnumRecordSet.Open("Select * from " & "tblADEnum" & " where [" & "HostName" & "] = " & Quotes(_targetHost) & " And [ClassName] = " & Quotes(_className), objADAMAdEnumCon, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    objEnumRecordSet.Open("Select * from " & "tblADEnum" & " where [" & "HostName" & "] = " & Quotes(_targetHost) & " And [ClassName] = " & Quotes(_className), objEnumCon, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
-                    If (objADAMAdEnumRecordSet.state) Then
+                    If (objEnumRecordSet.state) Then
 
                         ' Cancel is checked once per enumerated object. Rows already written for
                         ' the current object stay in the report.
-                        Do While Not _cancelRequested And Not objADAMAdEnumRecordSet.EOF
+                        Do While Not _cancelRequested And Not objEnumRecordSet.EOF
 
                             ' Messages are pumped only when input is waiting, so the cancel button
                             ' can set _cancelRequested without slowing each iteration.
                             If (AdsConstants.GetInputState() <> 0) Then Application.DoEvents()
 
-                            ADAMObjPath = objADAMAdEnumRecordSet("adspath").Value
+                            strObjPath = objEnumRecordSet("adspath").Value
                             Err.Clear()
 
                             'Bind to the enumerated object
-                            If (ADsOpenObject(ADAMObjPath, strUserName, _password, objLDAPObjectHandle, objADAMDirectoryEntry)) Then
+                            If (ADsOpenObject(strObjPath, strUserName, _password, objLDAPObjectHandle, varErrorInfo)) Then
 
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objADAMAdEnumRecordSet("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objEnumRecordSet("Name").Value)
 
                                 Err.Clear()
 
@@ -123,7 +123,7 @@ Partial Public Class Site
                                     ' If canonicalName cannot be read, the distinguishedName from
                                     ' the enumeration row is used instead.
                                     If (Err.Number <> 0) Then
-                                        CurrentObjectCanonicalName = objADAMAdEnumRecordSet("distinguishedName").Value
+                                        CurrentObjectCanonicalName = objEnumRecordSet("distinguishedName").Value
                                     End If
 
                                     ' Reset so a failed Owner read writes an empty owner, not the
@@ -132,17 +132,17 @@ Partial Public Class Site
                                     strOwner = objSecurityDescriptor.Owner
 
                                     'Retrieve SACL
-                                    objADAMSystemAcl = objSecurityDescriptor.SystemAcl
+                                    objSystemAcl = objSecurityDescriptor.SystemAcl
 
                                     'Determine if Create or Delete right present in a SACL Record
-                                    bPermissionPresent = IsCreateOrDeleteRightPresentInACL(objADAMSystemAcl, objArrayOfACEs)
+                                    bPermissionPresent = IsCreateOrDeleteRightPresentInACL(objSystemAcl, objArrayOfACEs)
 
                                     ' An object with an empty SACL writes no rows.
                                     ' CollectAceDetails may add several entries per ACE, and all
                                     ' of them are drained below.
-                                    For Each strEntry In objADAMSystemAcl
+                                    For Each objAce In objSystemAcl
 
-                                        CollectAceDetails(strEntry, objACEList, objArrayOfACEs)
+                                        CollectAceDetails(objAce, objACEList, objArrayOfACEs)
 
                                         strObjectName = String.Empty
                                         strObjectName = Trim(objLDAPObjectHandle.Get("cn"))
@@ -158,39 +158,39 @@ Partial Public Class Site
                                         While (objACEList.Count > 0)
                                             Err.Clear()
 
-                                            objADAMAdReportRecordSet.AddNew()
+                                            objReportRecordSet.AddNew()
 
-                                            objADAMAdReportRecordSet("Object Name") = strObjectName
-                                            objADAMAdReportRecordSet("Fully qualified domain name of object") = CurrentObjectCanonicalName
+                                            objReportRecordSet("Object Name") = strObjectName
+                                            objReportRecordSet("Fully qualified domain name of object") = CurrentObjectCanonicalName
 
                                             ' Only object type 4 gets the "Site" label. Every
                                             ' other type gets the target host columns instead.
                                             If (_objectType = 4) Then
-                                                objADAMAdReportRecordSet("Object Type") = "Site"
+                                                objReportRecordSet("Object Type") = "Site"
                                             End If
 
-                                            objADAMAdReportRecordSet("DomainName") = _domainName
-                                            objADAMAdReportRecordSet("HostName") = _hostName
+                                            objReportRecordSet("DomainName") = _domainName
+                                            objReportRecordSet("HostName") = _hostName
 
                                             If (_objectType <> 4) Then
-                                                objADAMAdReportRecordSet("TargetHostName") = _targetHost
-                                                objADAMAdReportRecordSet("Domain Name") = _domainName
+                                                objReportRecordSet("TargetHostName") = _targetHost
+                                                objReportRecordSet("Domain Name") = _domainName
                                             End If
 
-                                            objADAMAdReportRecordSet("Owner") = strOwner
-                                            objADAMAdReportRecordSet("Name") = objACEList.Item(0).AccountName
-                                            objADAMAdReportRecordSet("Type") = objACEList.Item(0).ACEType
-                                            objADAMAdReportRecordSet("Permissions") = objACEList.Item(0).Permission
-                                            objADAMAdReportRecordSet("Inherited") = objACEList.Item(0).InheritedAce
-                                            objADAMAdReportRecordSet("Apply To") = objACEList.Item(0).ObjectNameToWhichACEApplies
+                                            objReportRecordSet("Owner") = strOwner
+                                            objReportRecordSet("Name") = objACEList.Item(0).AccountName
+                                            objReportRecordSet("Type") = objACEList.Item(0).ACEType
+                                            objReportRecordSet("Permissions") = objACEList.Item(0).Permission
+                                            objReportRecordSet("Inherited") = objACEList.Item(0).InheritedAce
+                                            objReportRecordSet("Apply To") = objACEList.Item(0).ObjectNameToWhichACEApplies
 
-                                            objADAMAdReportRecordSet.Update()
+                                            objReportRecordSet.Update()
 
                                             ' A failed row is logged and its pending edit
                                             ' cancelled, so the next AddNew starts clean.
                                             If (Err.Number <> 0) Then
                                                 WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
-                                                objADAMAdReportRecordSet.CancelUpdate()
+                                                objReportRecordSet.CancelUpdate()
                                             End If
 
                                             Err.Clear()
@@ -204,15 +204,15 @@ Partial Public Class Site
 
                             Else
 
-                                SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & ADAMObjPath, objADAMDirectoryEntry(0), objADAMDirectoryEntry(1), "Site", GetReportName(_reportName))
+                                SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strObjPath, varErrorInfo(0), varErrorInfo(1), "Site", GetReportName(_reportName))
 
                                 ' A critical bind error ends the whole enumeration. Any other bind
                                 ' failure is recorded and the loop moves on to the next row.
-                                If (IsCriticalErrorCode(objADAMDirectoryEntry(0))) Then
+                                If (IsCriticalErrorCode(varErrorInfo(0))) Then
                                     Exit Do
                                 Else
-                                    If (Not (IsNothing(objADAMDirectoryEntry))) Then
-                                        objADAMDirectoryEntry = Nothing
+                                    If (Not (IsNothing(varErrorInfo))) Then
+                                        varErrorInfo = Nothing
                                     End If
                                 End If
 
@@ -220,7 +220,7 @@ Partial Public Class Site
 
                             ' Reached after both a successful bind and a non-critical bind
                             ' failure.
-                            objADAMAdEnumRecordSet.MoveNext()
+                            objEnumRecordSet.MoveNext()
 
                         Loop
 
@@ -228,13 +228,13 @@ Partial Public Class Site
 
                 End If
 
-                objADAMAdReportRecordSet.Close()
-                If (objADAMAdEnumRecordSet.state) Then objADAMAdEnumRecordSet.Close()
+                objReportRecordSet.Close()
+                If (objEnumRecordSet.state) Then objEnumRecordSet.Close()
 
             End If
 
-            objADAMAdReportCon.Close()
-            If (objADAMAdEnumCon.state) Then objADAMAdEnumCon.Close()
+            objReportCon.Close()
+            If (objEnumCon.state) Then objEnumCon.Close()
 
         End If
 
@@ -242,21 +242,21 @@ Partial Public Class Site
 
         ' Second close pass for paths where an earlier open failed. A state check on an object
         ' that was never created is skipped by Resume Next.
-        If objADAMAdEnumCon.state Then objADAMAdEnumCon.Close()
-        If objADAMAdEnumRecordSet.state Then objADAMAdEnumRecordSet.Close()
-        If objADAMAdReportCon.state Then objADAMAdReportCon.Close()
-        If objADAMAdReportRecordSet.state Then objADAMAdReportRecordSet.Close()
+        If objEnumCon.state Then objEnumCon.Close()
+        If objEnumRecordSet.state Then objEnumRecordSet.Close()
+        If objReportCon.state Then objReportCon.Close()
+        If objReportRecordSet.state Then objReportRecordSet.Close()
 
-        If (Not (IsNothing(objADAMDirectoryEntry))) Then
-            objADAMDirectoryEntry = Nothing
+        If (Not (IsNothing(varErrorInfo))) Then
+            varErrorInfo = Nothing
         End If
 
         objACEList = Nothing
         objLDAPObjectHandle = Nothing
-        objADAMAdEnumCon = Nothing
-        objADAMAdEnumRecordSet = Nothing
-        objADAMAdReportCon = Nothing
-        objADAMAdReportRecordSet = Nothing
+        objEnumCon = Nothing
+        objEnumRecordSet = Nothing
+        objReportCon = Nothing
+        objReportRecordSet = Nothing
 
     End Sub
 
