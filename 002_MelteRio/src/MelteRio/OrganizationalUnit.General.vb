@@ -3,54 +3,54 @@ Partial Public Class OrganizationalUnit
 
     ''' <summary>
     ''' Copies one row per organizational unit listed in tblADEnum for this host and class into the
-    ''' report table. strConnection is the report database, dbConn holds the scan results, and
+    ''' report table. strReportDbPath is the report database, strEnumDbPath holds the scan results, and
     ''' strUserName with _password is used to bind to each unit.
     ''' </summary>
-    Private Sub ExportOuGeneralProperties(ByRef dbConn As String, ByRef strConnection As String, ByRef strUserName As String)
+    Private Sub ExportOuGeneralProperties(ByRef strEnumDbPath As String, ByRef strReportDbPath As String, ByRef strUserName As String)
 
         ' Errors never stop this routine. Each Err.Clear below resets Err so a later Err.Number
         ' check sees only the steps after it.
         On Error Resume Next
 
-        Dim dbConnTMP, dbConnSource As Object
-        Dim objDomain As Object = Nothing
-        dbConnTMP = Nothing
-        Dim objAdoRecordmyDCSource As Object = Nothing
-        dbConnSource = Nothing
+        Dim dbConnEnum, dbConnReport As Object
+        Dim objOU As Object = Nothing
+        dbConnEnum = Nothing
+        Dim objAdoRecordEnum As Object = Nothing
+        dbConnReport = Nothing
         Dim objAdoRecordNewProperty As Object = Nothing
-        Dim strADSPath, City, Country, NamingContext, strCanonicalName, strName, PostalCode, strRSSQL, State, StreetAddress As String
+        Dim strADSPath, City, Country, strDescription, strCanonicalName, strName, PostalCode, strRSSQL, State, StreetAddress As String
         Dim objError As Object = Nothing
 
-        dbConnTMP = CreateObject("ADODB.Connection")
-        dbConnSource = CreateObject("ADODB.Connection")
+        dbConnEnum = CreateObject("ADODB.Connection")
+        dbConnReport = CreateObject("ADODB.Connection")
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        dbConnSource.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strConnection)
+        dbConnReport.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
 
-        If dbConnSource.state Then
+        If dbConnReport.state Then
 
             objAdoRecordNewProperty = CreateObject("ADODB.Recordset") 'record set for new objects in domain of DB
             ' The condition is never true, so no existing rows are read. The empty recordset only
             ' supplies the table's columns for AddNew.
             strRSSQL = "Select * from " & _tableName & " where 1=2"
             ' Forward-only cursor with pessimistic locking, which allows AddNew and Update.
-            objAdoRecordNewProperty.Open(strRSSQL, dbConnSource, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            objAdoRecordNewProperty.Open(strRSSQL, dbConnReport, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objAdoRecordNewProperty.state Then
 
-                dbConnTMP.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & dbConn)
+                dbConnEnum.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
-                If dbConnTMP.state Then
+                If dbConnEnum.state Then
 
-                    objAdoRecordmyDCSource = CreateObject("ADODB.Recordset")
+                    objAdoRecordEnum = CreateObject("ADODB.Recordset")
                     ' Forward-only and read-only, because the scan rows are only walked once.
-                    objAdoRecordmyDCSource.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), dbConnTMP, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    objAdoRecordEnum.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), dbConnEnum, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
-                    If objAdoRecordmyDCSource.state Then
+                    If objAdoRecordEnum.state Then
 
-                        Do While (_isCancelled = False And Not objAdoRecordmyDCSource.EOF)
+                        Do While (_isCancelled = False And Not objAdoRecordEnum.EOF)
 
                             ' Yields to the UI only when input is waiting. This keeps the loop
                             ' fast while still letting the Cancel button set _isCancelled.
@@ -58,56 +58,56 @@ Partial Public Class OrganizationalUnit
                                 System.Windows.Forms.Application.DoEvents()
                             End If
 
-                            strADSPath = objAdoRecordmyDCSource("adspath").Value
+                            strADSPath = objAdoRecordEnum("adspath").Value
 
-                            If ActiveDirectory.AdHelper.ADsOpenObject(strADSPath, strUserName, _password, objDomain, objError) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(strADSPath, strUserName, _password, objOU, objError) Then
 
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objAdoRecordmyDCSource("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objAdoRecordEnum("Name").Value)
                                 'get object from Domain object
 
                                 Err.Clear()
                                 ' Loads all the needed attributes into the property cache in one
                                 ' call before the Get calls read them.
-                                objDomain.GetInfoEx(New Object() {"ou", "canonicalName", "description", "street", "l", "st", "postalCode", "co"}, 0)
+                                objOU.GetInfoEx(New Object() {"ou", "canonicalName", "description", "street", "l", "st", "postalCode", "co"}, 0)
                                 Err.Clear()
                                 ' Each value is reset before its Get. A failed Get leaves the
                                 ' variable unchanged, so without the reset the previous unit's
                                 ' value would be written again.
                                 strName = ""
-                                strName = Trim(objDomain.Get("ou")) 'get name of object
+                                strName = Trim(objOU.Get("ou")) 'get name of object
 
                                 Err.Clear()
                                 strCanonicalName = ""
-                                strCanonicalName = Trim(objDomain.Get("canonicalName"))
+                                strCanonicalName = Trim(objOU.Get("canonicalName"))
                                 ' If canonicalName can't be read, the distinguishedName stored by
                                 ' the scan is used instead.
                                 If Err.Number <> 0 Then
-                                    strCanonicalName = objAdoRecordmyDCSource("distinguishedName").Value
+                                    strCanonicalName = objAdoRecordEnum("distinguishedName").Value
                                 End If
                                 Err.Clear()
 
-                                NamingContext = ""
-                                NamingContext = Trim(objDomain.Get("Description"))
+                                strDescription = ""
+                                strDescription = Trim(objOU.Get("Description"))
 
                                 Err.Clear()
                                 StreetAddress = ""
-                                StreetAddress = Trim(objDomain.Get("street"))
+                                StreetAddress = Trim(objOU.Get("street"))
 
                                 Err.Clear()
                                 City = ""
-                                City = Trim(objDomain.Get("l"))
+                                City = Trim(objOU.Get("l"))
 
                                 Err.Clear()
                                 State = ""
-                                State = Trim(objDomain.Get("st"))
+                                State = Trim(objOU.Get("st"))
 
                                 Err.Clear()
                                 PostalCode = ""
-                                PostalCode = Trim(objDomain.Get("postalCode"))
+                                PostalCode = Trim(objOU.Get("postalCode"))
 
                                 Err.Clear()
                                 Country = ""
-                                Country = Trim(objDomain.Get("co"))
+                                Country = Trim(objOU.Get("co"))
 
                                 Err.Clear()
 
@@ -117,7 +117,7 @@ Partial Public Class OrganizationalUnit
                                 objAdoRecordNewProperty("HostName") = _hostName
                                 objAdoRecordNewProperty("Object Name") = strName
                                 objAdoRecordNewProperty("Fully qualified domain name of object") = strCanonicalName
-                                objAdoRecordNewProperty("Description") = NamingContext
+                                objAdoRecordNewProperty("Description") = strDescription
                                 objAdoRecordNewProperty("Street") = StreetAddress
                                 objAdoRecordNewProperty("City") = City
                                 objAdoRecordNewProperty("State/province") = State
@@ -152,7 +152,7 @@ Partial Public Class OrganizationalUnit
 
                             ' Runs after both a successful and a failed bind, so one bad unit
                             ' doesn't stall the loop.
-                            objAdoRecordmyDCSource.MoveNext()
+                            objAdoRecordEnum.MoveNext()
                         Loop
 
                     End If
@@ -161,30 +161,30 @@ Partial Public Class OrganizationalUnit
 
                 objAdoRecordNewProperty.Close()
 
-                If objAdoRecordmyDCSource.state Then
-                    objAdoRecordmyDCSource.Close()
+                If objAdoRecordEnum.state Then
+                    objAdoRecordEnum.Close()
                 End If
             End If
 
-            dbConnSource.Close()
+            dbConnReport.Close()
 
-            If dbConnTMP.state Then
-                dbConnTMP.Close()
+            If dbConnEnum.state Then
+                dbConnEnum.Close()
             End If
         End If
 
         ' Each close is guarded by state, so every object is closed whichever open the run
         ' reached.
-        If dbConnTMP.state Then
-            dbConnTMP.Close()
+        If dbConnEnum.state Then
+            dbConnEnum.Close()
         End If
 
-        If objAdoRecordmyDCSource.state Then
-            objAdoRecordmyDCSource.Close()
+        If objAdoRecordEnum.state Then
+            objAdoRecordEnum.Close()
         End If
 
-        If dbConnSource.state Then
-            dbConnSource.Close()
+        If dbConnReport.state Then
+            dbConnReport.Close()
         End If
 
         If objAdoRecordNewProperty.state Then
@@ -195,11 +195,11 @@ Partial Public Class OrganizationalUnit
             objError = Nothing
         End If
 
-        objDomain = Nothing
+        objOU = Nothing
 
-        dbConnTMP = Nothing
-        objAdoRecordmyDCSource = Nothing
-        dbConnSource = Nothing
+        dbConnEnum = Nothing
+        objAdoRecordEnum = Nothing
+        dbConnReport = Nothing
         objAdoRecordNewProperty = Nothing
 
         Exit Sub

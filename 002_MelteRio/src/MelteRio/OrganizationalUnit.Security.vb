@@ -19,7 +19,7 @@ Partial Public Class OrganizationalUnit
 
         Dim objACE As Object
 
-        Dim xDSObject As Object
+        Dim objOU As Object
         Dim objSD As Object
 
         Dim strADsPath As String
@@ -27,11 +27,11 @@ Partial Public Class OrganizationalUnit
         Dim strCanonicalName As String
         Dim strObjectOwner As String
 
-        Dim objADOADODBLogFileConnection As Object
-        Dim objADOADODBLogFileCommand As Object
+        Dim objEnumConnection As Object
+        Dim objEnumRecordset As Object
         Dim objADOADODBQueryCommand As Object
-        Dim objADOADODBAccessDBConnection As Object
-        Dim objADOADODBAccessDBCommand As Object
+        Dim objReportConnection As Object
+        Dim objReportRecordset As Object
         Dim strQuery As String
         Dim arrADsOpenObjectErrorInfo As Object = Nothing
         Dim colAuditResults As System.Collections.Generic.List(Of AccessControlEntry)
@@ -40,13 +40,13 @@ Partial Public Class OrganizationalUnit
 
         Dim dctArkEnumFlags As System.Collections.Generic.Dictionary(Of String, UserRightsEntry)
 
-        objADOADODBLogFileConnection = Nothing
-        objADOADODBLogFileCommand = Nothing
-        objADOADODBAccessDBConnection = Nothing
-        objADOADODBAccessDBCommand = Nothing
+        objEnumConnection = Nothing
+        objEnumRecordset = Nothing
+        objReportConnection = Nothing
+        objReportRecordset = Nothing
 
-        objADOADODBLogFileConnection = CreateObject("ADODB.Connection")
-        objADOADODBAccessDBConnection = CreateObject("ADODB.Connection")
+        objEnumConnection = CreateObject("ADODB.Connection")
+        objReportConnection = CreateObject("ADODB.Connection")
 
         colAuditResults = New System.Collections.Generic.List(Of AccessControlEntry)
 
@@ -55,29 +55,29 @@ Partial Public Class OrganizationalUnit
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objADOADODBAccessDBConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbPath)
+        objReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbPath)
 
         ' Because errors do not throw, a failed Open shows only as a zero state.
-        If objADOADODBAccessDBConnection.state Then
+        If objReportConnection.state Then
 
-            objADOADODBAccessDBCommand = CreateObject("ADODB.Recordset")
+            objReportRecordset = CreateObject("ADODB.Recordset")
 
             ' The 1=2 filter opens the report table with no rows, giving an updatable recordset
             ' (dynamic cursor, optimistic locking) for AddNew without loading existing data.
             strQuery = "Select * from " & _tableName & " where 1=2"
 
-            objADOADODBAccessDBCommand.Open(strQuery, objADOADODBAccessDBConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
+            objReportRecordset.Open(strQuery, objReportConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
-            If objADOADODBAccessDBCommand.state Then
+            If objReportRecordset.state Then
 
-                objADOADODBLogFileConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbPath)
+                objEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbPath)
 
-                If objADOADODBLogFileConnection.state Then
+                If objEnumConnection.state Then
 
-                    objADOADODBLogFileCommand = CreateObject("ADODB.Recordset")
+                    objEnumRecordset = CreateObject("ADODB.Recordset")
 
                     objADOADODBQueryCommand = CreateObject("ADODB.Command")
-                    objADOADODBQueryCommand.ActiveConnection = objADOADODBLogFileConnection
+                    objADOADODBQueryCommand.ActiveConnection = objEnumConnection
                     objADOADODBQueryCommand.CommandText = "Select * from tblADEnum" & " where [HostName] = ? And [ClassName] = ?"
                     ' The ? placeholders are positional, so HostName must be appended before
                     ' ClassName. 202 is adVarWChar and 1 is an input parameter; Nothing is sent as
@@ -86,31 +86,31 @@ Partial Public Class OrganizationalUnit
                     objADOADODBQueryCommand.Parameters.Append(objADOADODBQueryCommand.CreateParameter("ClassName", 202, 1, 255, If(_className, String.Empty)))
 
                     ' Forward-only, read-only cursor: rows are read once, in order, with MoveNext.
-                    objADOADODBLogFileCommand.Open(objADOADODBQueryCommand, Type.Missing, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    objEnumRecordset.Open(objADOADODBQueryCommand, Type.Missing, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
-                    If objADOADODBLogFileCommand.state Then
+                    If objEnumRecordset.state Then
 
-                        Do While Not _isCancelled And Not objADOADODBLogFileCommand.EOF
+                        Do While Not _isCancelled And Not objEnumRecordset.EOF
 
                             ' Messages are pumped only when input is pending, so the cancel button
                             ' can set _isCancelled, which the loop tests before each row.
                             If DirectoryConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
 
-                            strADsPath = objADOADODBLogFileCommand("adspath").Value
+                            strADsPath = objEnumRecordset("adspath").Value
 
                             Err.Clear()
 
-                            If DirectoryUtilities.ADsOpenObject(strADsPath, pUserName, _password, xDSObject, arrADsOpenObjectErrorInfo) = True Then
+                            If DirectoryUtilities.ADsOpenObject(strADsPath, pUserName, _password, objOU, arrADsOpenObjectErrorInfo) = True Then
 
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objADOADODBLogFileCommand("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objEnumRecordset("Name").Value)
 
                                 Err.Clear()
                                 ' Loads the three attributes into the property cache before Get
                                 ' reads them.
-                                xDSObject.GetInfoEx(New Object() {"ou", "canonicalName", "ntSecurityDescriptor"}, 0)
+                                objOU.GetInfoEx(New Object() {"ou", "canonicalName", "ntSecurityDescriptor"}, 0)
 
                                 Err.Clear()
-                                objSD = xDSObject.Get("ntSecurityDescriptor")
+                                objSD = objOU.Get("ntSecurityDescriptor")
 
                                 ' An object whose security descriptor cannot be read adds no rows,
                                 ' and the loop moves to the next row.
@@ -121,9 +121,9 @@ Partial Public Class OrganizationalUnit
                                     ' first keeps the previous object's value from being written;
                                     ' the owner and object name below follow the same rule.
                                     strCanonicalName = String.Empty
-                                    strCanonicalName = xDSObject.Get("canonicalName")
+                                    strCanonicalName = objOU.Get("canonicalName")
                                     If Err.Number <> 0 Then
-                                        strCanonicalName = objADOADODBLogFileCommand("distinguishedName").Value
+                                        strCanonicalName = objEnumRecordset("distinguishedName").Value
                                     End If
 
                                     Err.Clear()
@@ -141,7 +141,7 @@ Partial Public Class OrganizationalUnit
 
                                         Err.Clear()
                                         strObjectName = String.Empty
-                                        strObjectName = xDSObject.OU
+                                        strObjectName = objOU.OU
 
                                         While colAuditResults.Count > 0
 
@@ -151,32 +151,32 @@ Partial Public Class OrganizationalUnit
                                             ' assignment or Update itself; such a row is logged,
                                             ' discarded with CancelUpdate, and the next entry is
                                             ' written.
-                                            objADOADODBAccessDBCommand.AddNew()
+                                            objReportRecordset.AddNew()
 
-                                            objADOADODBAccessDBCommand("Object Name") = strObjectName
-                                            objADOADODBAccessDBCommand("Fully qualified domain name of object") = strCanonicalName
+                                            objReportRecordset("Object Name") = strObjectName
+                                            objReportRecordset("Fully qualified domain name of object") = strCanonicalName
 
                                             ' Only type 4 sets Object Type; for other values the
                                             ' field keeps the table's default.
                                             If _objectType = 4 Then
-                                                objADOADODBAccessDBCommand("Object Type") = "Organizational Unit"
+                                                objReportRecordset("Object Type") = "Organizational Unit"
                                             End If
 
-                                            objADOADODBAccessDBCommand("DomainName") = _domainName
-                                            objADOADODBAccessDBCommand("HostName") = _hostName
-                                            objADOADODBAccessDBCommand("Owner") = strObjectOwner
+                                            objReportRecordset("DomainName") = _domainName
+                                            objReportRecordset("HostName") = _hostName
+                                            objReportRecordset("Owner") = strObjectOwner
 
-                                            objADOADODBAccessDBCommand("Name") = colAuditResults(0).AccountName
-                                            objADOADODBAccessDBCommand("Type") = colAuditResults(0).ACEType
-                                            objADOADODBAccessDBCommand("Permissions") = colAuditResults(0).Permission
-                                            objADOADODBAccessDBCommand("Inherited") = colAuditResults(0).InheritedAce
-                                            objADOADODBAccessDBCommand("Apply To") = colAuditResults(0).ObjectNameToWhichACEApplies
+                                            objReportRecordset("Name") = colAuditResults(0).AccountName
+                                            objReportRecordset("Type") = colAuditResults(0).ACEType
+                                            objReportRecordset("Permissions") = colAuditResults(0).Permission
+                                            objReportRecordset("Inherited") = colAuditResults(0).InheritedAce
+                                            objReportRecordset("Apply To") = colAuditResults(0).ObjectNameToWhichACEApplies
 
-                                            objADOADODBAccessDBCommand.Update()
+                                            objReportRecordset.Update()
 
                                             If Err.Number <> 0 Then
                                                 DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "OrganizationalUnit", GetReportTitle(_reportName))
-                                                objADOADODBAccessDBCommand.CancelUpdate()
+                                                objReportRecordset.CancelUpdate()
                                             End If
 
                                             Err.Clear()
@@ -205,7 +205,7 @@ Partial Public Class OrganizationalUnit
 
                             End If 'BindOBject
 
-                            objADOADODBLogFileCommand.MoveNext()
+                            objEnumRecordset.MoveNext()
 
                         Loop
 
@@ -213,15 +213,15 @@ Partial Public Class OrganizationalUnit
 
                 End If
 
-                objADOADODBAccessDBCommand.Close()
+                objReportRecordset.Close()
 
-                If objADOADODBLogFileCommand.state Then objADOADODBLogFileCommand.Close()
+                If objEnumRecordset.state Then objEnumRecordset.Close()
 
             End If
 
-            objADOADODBAccessDBConnection.Close()
+            objReportConnection.Close()
 
-            If objADOADODBLogFileConnection.state Then objADOADODBLogFileConnection.Close()
+            If objEnumConnection.state Then objEnumConnection.Close()
 
         End If
 
@@ -229,19 +229,19 @@ Partial Public Class OrganizationalUnit
 
         ' These repeat the closes for paths where the nested blocks were skipped; if a recordset
         ' was never created, reading its state fails and is passed over.
-        If objADOADODBLogFileConnection.state Then objADOADODBLogFileConnection.Close()
-        If objADOADODBLogFileCommand.state Then objADOADODBLogFileCommand.Close()
-        If objADOADODBAccessDBConnection.state Then objADOADODBAccessDBConnection.Close()
-        If objADOADODBAccessDBCommand.state Then objADOADODBAccessDBCommand.Close()
+        If objEnumConnection.state Then objEnumConnection.Close()
+        If objEnumRecordset.state Then objEnumRecordset.Close()
+        If objReportConnection.state Then objReportConnection.Close()
+        If objReportRecordset.state Then objReportRecordset.Close()
 
         If IsNothing(arrADsOpenObjectErrorInfo) = False Then arrADsOpenObjectErrorInfo = Nothing
 
         colAuditResults = Nothing
-        xDSObject = Nothing
-        objADOADODBLogFileConnection = Nothing
-        objADOADODBLogFileCommand = Nothing
-        objADOADODBAccessDBConnection = Nothing
-        objADOADODBAccessDBCommand = Nothing
+        objOU = Nothing
+        objEnumConnection = Nothing
+        objEnumRecordset = Nothing
+        objReportConnection = Nothing
+        objReportRecordset = Nothing
 
     End Sub
 
