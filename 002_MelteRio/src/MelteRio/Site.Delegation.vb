@@ -30,20 +30,20 @@ Partial Public Class Site
         On Error Resume Next
 
         Dim objADSite As Object ' ADSI OBJECT WITH WHICH WE WORK
-        Dim sDC As String 'LDAP PATH OF AD OBJECT
-        Dim objOUSecD, objAce As Object
+        Dim sAdsPath As String 'LDAP PATH OF AD OBJECT
+        Dim objSiteSD, objAce As Object
         Dim colDelegatedGroups As Dictionary(Of String, AccountAccessEntry)
         Dim conn, conn_info As Object
         Dim objEntry As AccountAccessEntry
         Dim rs, rs_info As Object
 
         'Variables for storing found data
-        Dim strOU As String
-        Dim objOUDACL As Object
+        Dim strCanonicalName As String
+        Dim objSiteDACL As Object
         Dim strOwner As String
         Dim strLDAPCN As String
         Dim strSQL As String
-        Dim pvArg As Object
+        Dim varErrorInfo As Object
 
         conn = Nothing
         rs = Nothing
@@ -74,35 +74,35 @@ Partial Public Class Site
                     rs.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), conn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     If rs.state Then
                         While Not rs.EOF
-                            sDC = rs("adspath").Value
+                            sAdsPath = rs("adspath").Value
 
                             ' Drops errors from the previous row so they do not affect this bind.
                             Err.Clear()
                             'Try binding to the AD object
-                            If DirectoryUtilities.ADsOpenObject(sDC, strUserName, _password, objADSite, pvArg) = True Then
+                            If DirectoryUtilities.ADsOpenObject(sAdsPath, strUserName, _password, objADSite, varErrorInfo) = True Then
                                 Err.Clear()
                                 'Get the canonical name, ntSecurityDescriptor and CN properties of the object
                                 objADSite.GetInfoEx(New Object() {"cn", "canonicalName", "ntSecurityDescriptor"}, 0)
                                 Err.Clear()
                                 'Get the Security Descriptor of the object
-                                objOUSecD = objADSite.Get("ntSecurityDescriptor")
+                                objSiteSD = objADSite.Get("ntSecurityDescriptor")
                                 If Err.Number = 0 Then
                                     Err.Clear()
                                     ' Reset first because a failed Get leaves the variable
                                     ' unchanged and would keep the previous site's value.
-                                    strOU = String.Empty
+                                    strCanonicalName = String.Empty
                                     'Get the canonical Name of the object
-                                    strOU = objADSite.Get("canonicalName")
+                                    strCanonicalName = objADSite.Get("canonicalName")
                                     'If AD canonical is not found then get the information from the enumerated objects
                                     If Err.Number <> 0 Then
-                                        strOU = rs("distinguishedName").Value
+                                        strCanonicalName = rs("distinguishedName").Value
                                     End If
 
-                                    strOwner = objOUSecD.Owner
-                                    objOUDACL = objOUSecD.DiscretionaryAcl
+                                    strOwner = objSiteSD.Owner
+                                    objSiteDACL = objSiteSD.DiscretionaryAcl
                                     ' Several ACEs for the same trustee are merged into one entry
                                     ' by OR-ing their bits.
-                                    For Each objAce In objOUDACL
+                                    For Each objAce In objSiteDACL
                                         Call CollectTrusteeRights(objAce, colDelegatedGroups)
                                     Next objAce
 
@@ -127,7 +127,7 @@ Partial Public Class Site
 
                                             rs_info.AddNew()
                                             rs_info("Object Name") = strLDAPCN
-                                            rs_info("Fully qualified domain name of object") = strOU
+                                            rs_info("Fully qualified domain name of object") = strCanonicalName
                                             rs_info("DomainName") = _domainName
                                             rs_info("HostName") = _hostName
                                             rs_info("TargetHostName") = _targetHost
@@ -160,11 +160,11 @@ Partial Public Class Site
                                 End If
                             Else
                                 'Record the bind error
-                                Call DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & sDC, pvArg(0), pvArg(1), "Site", GetReportName(_reportName))
+                                Call DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & sAdsPath, varErrorInfo(0), varErrorInfo(1), "Site", GetReportName(_reportName))
                                 ' Cleared so that the next failed bind does not report stale error
                                 ' details.
-                                If Not IsNothing(pvArg) Then
-                                    pvArg = Nothing
+                                If Not IsNothing(varErrorInfo) Then
+                                    varErrorInfo = Nothing
                                 End If
                             End If
                             ' Runs on both the bind-success and bind-failure paths, so one bad
@@ -199,8 +199,8 @@ Partial Public Class Site
             rs_info.Close()
         End If
 
-        If Not IsNothing(pvArg) Then
-            pvArg = Nothing
+        If Not IsNothing(varErrorInfo) Then
+            varErrorInfo = Nothing
         End If
 
         objADSite = Nothing

@@ -10,39 +10,39 @@ Namespace MelteRio
             ' tests.
             On Error Resume Next
             Dim lRecordCounter As Short
-            Dim nElementID As Short
+            Dim nGPOptions As Short
             Dim objSiteConnection As Object
-            Dim objSiteRS As Object
+            Dim objReportConnection As Object
             Dim objRS As Object
-            Dim objSiteCMD As Object
+            Dim objReportRS As Object
             Dim objSiteObject As Object = Nothing
             objSiteConnection = Nothing
             objRS = Nothing
-            Dim objADSPath, strName, strDisabled, strDisplayName, strFullyQualifiedPath As String
+            Dim strADSPath, strGPOPath, strDisabled, strDisplayName, strFullyQualifiedPath As String
             Dim strGPOLinks As String = Nothing
-            Dim strNoOverride, strCN, strGPOOptionEnable, strFQDN As String
-            Dim objErrorHolder, varGpLinksArray, varGPOLinkParts As Object
+            Dim strNoOverride, strCN, strGPOOptionEnable, strSQL As String
+            Dim objErrorHolder, varGpLink, varGPOLinkParts As Object
             Dim varGroupPolicyObjectLinkedToObject As Object = Nothing
             objErrorHolder = Nothing
-            objSiteRS = Nothing
-            objSiteCMD = Nothing
+            objReportConnection = Nothing
+            objReportRS = Nothing
 
             'Create ADO connection object pointing to database
             objSiteConnection = CreateObject("ADODB.Connection")
-            objSiteRS = CreateObject("ADODB.Connection")
+            objReportConnection = CreateObject("ADODB.Connection")
 
             objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
             objProcessingDlg.EnableCancelButton(True)
 
-            objSiteRS.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
-            If objSiteRS.state Then
-                objSiteCMD = CreateObject("ADODB.Recordset")
+            objReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbPath)
+            If objReportConnection.state Then
+                objReportRS = CreateObject("ADODB.Recordset")
                 ' The condition 1=2 matches no rows, so this opens an empty updatable recordset
                 ' used only to add rows (forward-only cursor, pessimistic locking).
-                strFQDN = "Select * from " & _tableName & " where 1=2"
-                objSiteCMD.Open(strFQDN, objSiteRS, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+                strSQL = "Select * from " & _tableName & " where 1=2"
+                objReportRS.Open(strSQL, objReportConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
-                If objSiteCMD.state Then
+                If objReportRS.state Then
                     objSiteConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
                     If objSiteConnection.state Then
@@ -60,9 +60,9 @@ Namespace MelteRio
                                 If AdsConstants.GetInputState() <> 0 Then
                                     Application.DoEvents()
                                 End If
-                                objADSPath = CStr(objRS("adspath").Value)
+                                strADSPath = CStr(objRS("adspath").Value)
                                 Err.Clear()
-                                If AdHelper.ADsOpenObject(objADSPath, strLdapUserName, _password, objSiteObject, objErrorHolder) Then
+                                If AdHelper.ADsOpenObject(strADSPath, strLdapUserName, _password, objSiteObject, objErrorHolder) Then
 
                                     objProcessingDlg.SetReportItemDescription("Processing: " & objRS("Name").Value)
                                     Err.Clear()
@@ -84,19 +84,19 @@ Namespace MelteRio
                                     Err.Clear()
                                     ' Reset for each site, so a site with no gplink value is not
                                     ' given the previous site's links.
-                                    varGpLinksArray = Nothing
+                                    varGpLink = Nothing
 
-                                    varGpLinksArray = objSiteObject.Get("gplink")
+                                    varGpLink = objSiteObject.Get("gplink")
 
-                                    If Not IsNothing(varGpLinksArray) Then
-                                        varGroupPolicyObjectLinkedToObject = Split(CStr(varGpLinksArray), "]")
+                                    If Not IsNothing(varGpLink) Then
+                                        varGroupPolicyObjectLinkedToObject = Split(CStr(varGpLink), "]")
                                     End If
-                                    nElementID = 0
+                                    nGPOptions = 0
                                     strGPOOptionEnable = String.Empty
                                     ' If gPOptions is absent, the read fails and the value stays
                                     ' 0, which is reported as "False".
-                                    nElementID = objSiteObject.Get("gPOptions")
-                                    If nElementID = 1 Then
+                                    nGPOptions = objSiteObject.Get("gPOptions")
+                                    If nGPOptions = 1 Then
                                         strGPOOptionEnable = "True"
                                     Else
                                         strGPOOptionEnable = "False"
@@ -104,25 +104,25 @@ Namespace MelteRio
 
                                     ' A site with no links still gets one row, with the link
                                     ' columns left empty.
-                                    If IsNothing(varGpLinksArray) Then
+                                    If IsNothing(varGpLink) Then
                                         Err.Clear()
-                                        objSiteCMD.AddNew()
-                                        objSiteCMD("DomainName") = _domainName
-                                        objSiteCMD("HostName") = _hostName
-                                        objSiteCMD("TargetHostName") = _targetHost
-                                        objSiteCMD("Domain Name") = _domainName
-                                        objSiteCMD("Object Name") = strCN
-                                        objSiteCMD("Fully qualified domain name of object") = strFullyQualifiedPath
-                                        objSiteCMD("No Override") = Nothing
-                                        objSiteCMD("Disabled") = Nothing
-                                        objSiteCMD("Group Policy Object Links") = Nothing
-                                        objSiteCMD("Block Policy Inheritance") = strGPOOptionEnable
-                                        objSiteCMD.Update()
+                                        objReportRS.AddNew()
+                                        objReportRS("DomainName") = _domainName
+                                        objReportRS("HostName") = _hostName
+                                        objReportRS("TargetHostName") = _targetHost
+                                        objReportRS("Domain Name") = _domainName
+                                        objReportRS("Object Name") = strCN
+                                        objReportRS("Fully qualified domain name of object") = strFullyQualifiedPath
+                                        objReportRS("No Override") = Nothing
+                                        objReportRS("Disabled") = Nothing
+                                        objReportRS("Group Policy Object Links") = Nothing
+                                        objReportRS("Block Policy Inheritance") = strGPOOptionEnable
+                                        objReportRS.Update()
                                         ' CancelUpdate drops the failed pending row so the next
                                         ' AddNew starts clean.
                                         If Err.Number Then
                                             Call AdHelper.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
-                                            objSiteCMD.CancelUpdate()
+                                            objReportRS.CancelUpdate()
                                         End If
                                         Err.Clear()
                                     Else
@@ -137,9 +137,9 @@ Namespace MelteRio
                                             strDisplayName = Mid(varGPOLinkParts(0), 9)
                                             ' The path is rebuilt against _targetHost, so the
                                             ' policy is looked up on the same host as the site.
-                                            strName = "LDAP://" & _targetHost & "/" & Mid(varGPOLinkParts(0), 9)
+                                            strGPOPath = "LDAP://" & _targetHost & "/" & Mid(varGPOLinkParts(0), 9)
 
-                                            If AdHelper.GetGPOName(strName, strDisplayName, strLdapUserName, _password, strGPOLinks, objErrorHolder) Then
+                                            If AdHelper.GetGPOName(strGPOPath, strDisplayName, strLdapUserName, _password, strGPOLinks, objErrorHolder) Then
                                                 ' The link option value sets Disabled when it is 1
                                                 ' or 3 and No Override when it is 2 or 3. Any other
                                                 ' value leaves both fields empty.
@@ -159,21 +159,21 @@ Namespace MelteRio
                                                 End Select
                                                 Err.Clear()
 
-                                                objSiteCMD.AddNew()
-                                                objSiteCMD("DomainName") = _domainName
-                                                objSiteCMD("HostName") = _hostName
-                                                objSiteCMD("TargetHostName") = _targetHost
-                                                objSiteCMD("Domain Name") = _domainName
-                                                objSiteCMD("Object Name") = strCN
-                                                objSiteCMD("Fully qualified domain name of object") = strFullyQualifiedPath
-                                                objSiteCMD("Block Policy Inheritance") = strGPOOptionEnable
-                                                objSiteCMD("No Override") = strNoOverride
-                                                objSiteCMD("Disabled") = strDisabled
-                                                objSiteCMD("Group Policy Object Links") = strGPOLinks
-                                                objSiteCMD.Update()
+                                                objReportRS.AddNew()
+                                                objReportRS("DomainName") = _domainName
+                                                objReportRS("HostName") = _hostName
+                                                objReportRS("TargetHostName") = _targetHost
+                                                objReportRS("Domain Name") = _domainName
+                                                objReportRS("Object Name") = strCN
+                                                objReportRS("Fully qualified domain name of object") = strFullyQualifiedPath
+                                                objReportRS("Block Policy Inheritance") = strGPOOptionEnable
+                                                objReportRS("No Override") = strNoOverride
+                                                objReportRS("Disabled") = strDisabled
+                                                objReportRS("Group Policy Object Links") = strGPOLinks
+                                                objReportRS.Update()
                                                 If Err.Number <> 0 Then
                                                     Call AdHelper.WriteToLog(Err.Number, Err.Description, "Site", GetReportName(_reportName))
-                                                    objSiteCMD.CancelUpdate()
+                                                    objReportRS.CancelUpdate()
                                                 End If
                                                 Err.Clear()
                                                 varGPOLinkParts = Nothing
@@ -181,13 +181,13 @@ Namespace MelteRio
                                                 ' A failed policy lookup is recorded and skips only
                                                 ' this link; the remaining links of the site are
                                                 ' still processed.
-                                                AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & objADSPath, objErrorHolder(0), objErrorHolder(1), "Site", GetReportName(_reportName))
+                                                AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADSPath, objErrorHolder(0), objErrorHolder(1), "Site", GetReportName(_reportName))
                                                 If Not IsNothing(objErrorHolder) Then objErrorHolder = Nothing
                                             End If
                                         Next
                                     End If
                                 Else
-                                    AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & objADSPath, objErrorHolder(0), objErrorHolder(1), "Site", GetReportName(_reportName))
+                                    AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADSPath, objErrorHolder(0), objErrorHolder(1), "Site", GetReportName(_reportName))
                                     ' A critical bind error ends the whole run; any other bind
                                     ' error only skips this site.
                                     If AdHelper.IsCriticalErrorCode(objErrorHolder(0)) Then
@@ -202,12 +202,12 @@ Namespace MelteRio
                     End If
                     ' These closes run even after a cancel or an Exit Do, so partially collected
                     ' rows stay in the report.
-                    objSiteCMD.Close()
+                    objReportRS.Close()
                     If objRS.state Then
                         objRS.Close()
                     End If
                 End If
-                objSiteRS.Close()
+                objReportConnection.Close()
                 If objSiteConnection.state Then objSiteConnection.Close()
             End If
 
@@ -216,8 +216,8 @@ Namespace MelteRio
             ' skips.
             If objSiteConnection.state Then objSiteConnection.Close()
             If objRS.state Then objRS.Close()
-            If objSiteRS.state Then objSiteRS.Close()
-            If objSiteCMD.state Then objSiteCMD.Close()
+            If objReportConnection.state Then objReportConnection.Close()
+            If objReportRS.state Then objReportRS.Close()
             If Not IsNothing(objErrorHolder) Then
                 objErrorHolder = Nothing
             End If
@@ -225,8 +225,8 @@ Namespace MelteRio
             objSiteObject = Nothing
             objSiteConnection = Nothing
             objRS = Nothing
-            objSiteRS = Nothing
-            objSiteCMD = Nothing
+            objReportConnection = Nothing
+            objReportRS = Nothing
         End Sub
 
         ''' <summary>
