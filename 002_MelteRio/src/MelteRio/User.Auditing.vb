@@ -12,20 +12,20 @@ Partial Public Class User
         ' Err.Number afterwards.
         On Error Resume Next
 
-        Dim CurrentGroupUser As Object
-        Dim DestinationCurrentSecurity1 As Object
+        Dim objAce As Object
+        Dim objSystemAcl As Object
         Dim SecurityDescr As Object
         Dim bIsCreateDeleteRightPresent As Boolean
         Dim bytObjectGUID() As Byte = Nothing
         Dim bytObjectSID() As Byte = Nothing
         Dim dictGATs As Dictionary(Of String, UserRightsEntry)
         Dim collPermissions As List(Of AccessControlEntry)
-        Dim cTargetDB As Object = Nothing
+        Dim cEnumDB As Object = Nothing
         Dim cDB As Object
-        Dim rsTargetData As Object = Nothing
+        Dim rsEnumData As Object = Nothing
         Dim rsData As Object
         Dim objTargetObject As Object = Nothing
-        Dim strFolderPathToCollect As String
+        Dim strAdsPath As String
         Dim strObjectDN As String
         Dim strObjectGUID As String
         Dim strAccountName As String
@@ -37,7 +37,7 @@ Partial Public Class User
         cDB = Nothing
         rsData = Nothing
 
-        cTargetDB = CreateObject("ADODB.Connection")
+        cEnumDB = CreateObject("ADODB.Connection")
         cDB = CreateObject("ADODB.Connection")
 
         collPermissions = New List(Of AccessControlEntry)
@@ -54,28 +54,28 @@ Partial Public Class User
             strQuery = "Select * from " & _tableName & " where 1=2"
             rsData.Open(strQuery, cDB, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
             If rsData.state Then
-                cTargetDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
+                cEnumDB.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbPath)
 
-                If cTargetDB.state Then
-                    rsTargetData = CreateObject("ADODB.Recordset")
-                    rsTargetData.Open("Select * from tblADEnum where [HostName] = " &
+                If cEnumDB.state Then
+                    rsEnumData = CreateObject("ADODB.Recordset")
+                    rsEnumData.Open("Select * from tblADEnum where [HostName] = " &
                                       DirectoryUtilities.Quotes(_targetHostName) & " And [ClassName] = " &
-                                      DirectoryUtilities.Quotes(_className), cTargetDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
-                    If rsTargetData.state Then
+                                      DirectoryUtilities.Quotes(_className), cEnumDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    If rsEnumData.state Then
                         ' A cancel from the dialog stops the loop before the next object.
-                        Do While Not _stopRequested And Not rsTargetData.EOF
+                        Do While Not _stopRequested And Not rsEnumData.EOF
                             ' Pumping messages only when input is pending keeps the cancel button
                             ' responsive without slowing every row.
                             If DirectoryConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
-                            strFolderPathToCollect = rsTargetData("adspath").Value
+                            strAdsPath = rsEnumData("adspath").Value
 
                             ' Cleared here so that a failure left from the previous object cannot
                             ' be taken as a failure of this one.
                             Err.Clear()
 
-                            If DirectoryUtilities.ADsOpenObject(strFolderPathToCollect,
+                            If DirectoryUtilities.ADsOpenObject(strAdsPath,
                                             strUserName, _password, objTargetObject, objErr) Then
-                                objProcessingDlg.SetReportItemDescription("Processing: " & rsTargetData("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & rsEnumData("Name").Value)
 
                                 Err.Clear()
 
@@ -117,19 +117,19 @@ Partial Public Class User
                                     strObjectDN = objTargetObject.Get("canonicalName")
                                     ' Falls back to the inventory's distinguished name when the
                                     ' canonical name cannot be read.
-                                    If Err.Number <> 0 Then strObjectDN = rsTargetData("distinguishedName").Value
+                                    If Err.Number <> 0 Then strObjectDN = rsEnumData("distinguishedName").Value
 
                                     strOwner = String.Empty
                                     strOwner = SecurityDescr.Owner
 
-                                    DestinationCurrentSecurity1 = SecurityDescr.SystemAcl
-                                    bIsCreateDeleteRightPresent = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(DestinationCurrentSecurity1, dictGATs)
+                                    objSystemAcl = SecurityDescr.SystemAcl
+                                    bIsCreateDeleteRightPresent = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemAcl, dictGATs)
 
                                     ' One pass per SACL entry; whatever entries
                                     ' AppendAceSecurityInfo adds to collPermissions are drained
                                     ' below.
-                                    For Each CurrentGroupUser In DestinationCurrentSecurity1
-                                        AppendAceSecurityInfo(CurrentGroupUser, collPermissions, dictGATs)
+                                    For Each objAce In objSystemAcl
+                                        AppendAceSecurityInfo(objAce, collPermissions, dictGATs)
 
                                         strAccountName = String.Empty
                                         strAccountName = Trim(objTargetObject.Get("cn"))
@@ -185,7 +185,7 @@ Partial Public Class User
                                 End If
                             Else
                                 DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName,
-                                            "Bind to: " & strFolderPathToCollect, objErr(0), objErr(1), "User",
+                                            "Bind to: " & strAdsPath, objErr(0), objErr(1), "User",
                                             GetReportCategory(_reportName))
 
                                 ' A critical bind error ends the whole run; any other bind error
@@ -197,7 +197,7 @@ Partial Public Class User
 
                             ' Runs for failed binds as well, so one bad object does not stall the
                             ' loop.
-                            rsTargetData.MoveNext()
+                            rsEnumData.MoveNext()
                         Loop
 
                     End If
@@ -205,12 +205,12 @@ Partial Public Class User
                 End If
 
                 rsData.Close()
-                If rsTargetData.state Then rsTargetData.Close()
+                If rsEnumData.state Then rsEnumData.Close()
 
             End If
 
             cDB.Close()
-            If cTargetDB.state Then cTargetDB.Close()
+            If cEnumDB.state Then cEnumDB.Close()
 
         End If
 
@@ -218,8 +218,8 @@ Partial Public Class User
 
         ' Repeats the cleanup for paths where an open failed part way; with errors resumed, a call
         ' on an object never created is skipped.
-        If cTargetDB.state Then cTargetDB.Close()
-        If rsTargetData.state Then rsTargetData.Close()
+        If cEnumDB.state Then cEnumDB.Close()
+        If rsEnumData.state Then rsEnumData.Close()
         If cDB.state Then cDB.Close()
         If rsData.state Then rsData.Close()
 
@@ -229,8 +229,8 @@ Partial Public Class User
 
         collPermissions = Nothing
         objTargetObject = Nothing
-        cTargetDB = Nothing
-        rsTargetData = Nothing
+        cEnumDB = Nothing
+        rsEnumData = Nothing
         cDB = Nothing
         rsData = Nothing
 

@@ -30,7 +30,7 @@ Partial Public Class User
 
         'local variables
         Dim objConnection As Object              'ADO Connection object
-        Dim objConnectionLogFile As Object
+        Dim objReportConnection As Object
         Dim objRecordset As Object               'Adodb recordset for table to save data to
         Dim objRs As Object                      'Adodb.recordset used for retrieving data from target domain
         Dim strAdsPath As String
@@ -60,20 +60,20 @@ Partial Public Class User
         objError = Nothing
         objConnection = Nothing
         objRs = Nothing
-        objConnectionLogFile = Nothing
+        objReportConnection = Nothing
         objRecordset = Nothing
 
         'create objects
         objConnection = CreateObject("ADODB.Connection")
-        objConnectionLogFile = CreateObject("ADODB.Connection")
+        objReportConnection = CreateObject("ADODB.Connection")
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
         'open database connection for results
-        objConnectionLogFile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportConnectionString)
+        objReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportConnectionString)
         'verify that the connection is open
-        If CBool(objConnectionLogFile.state) = True Then
+        If CBool(objReportConnection.state) = True Then
 
             'open recordset and insert data
             objRecordset = CreateObject("ADODB.Recordset")
@@ -82,7 +82,7 @@ Partial Public Class User
             strSQL = "Select * from " & _tableName & " where 1=2"
             ' ADO cursor type 0 is forward-only and lock type 2 is pessimistic; the recordset is
             ' only appended to.
-            objRecordset.Open(strSQL, objConnectionLogFile, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            objRecordset.Open(strSQL, objReportConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             'verify that recordset is open
             If CBool(objRecordset.state) = True Then
@@ -402,7 +402,7 @@ Partial Public Class User
 
             End If
 
-            objConnectionLogFile.Close()
+            objReportConnection.Close()
 
             If CBool(objConnection.state) = True Then
                 objConnection.Close()
@@ -428,8 +428,8 @@ Partial Public Class User
             objRs.Close()
         End If
 
-        If CBool(objConnectionLogFile.state) = True Then
-            objConnectionLogFile.Close()
+        If CBool(objReportConnection.state) = True Then
+            objReportConnection.Close()
         End If
 
         If CBool(objRecordset.state) = True Then
@@ -450,7 +450,7 @@ Partial Public Class User
         objErrObject = Nothing
         objConnection = Nothing
         objRs = Nothing
-        objConnectionLogFile = Nothing
+        objReportConnection = Nothing
         objRecordset = Nothing
         Exit Sub
 

@@ -70,9 +70,9 @@ Partial Public Class User
 
         ' This receives bind error details from ADsOpenObject: the code at index 0 and the
         ' description at index 1.
-        Dim objADsPathName_NetMessage As Object = Nothing
-        Dim ADOConnection_NetMessage As Object
-        Dim ADOConnection_LDAP As Object
+        Dim varErrorInfo As Object = Nothing
+        Dim ADOConnection_Enum As Object
+        Dim ADOConnection_Report As Object
 
 
         Dim bIsHomePhoneEx As Boolean
@@ -85,27 +85,27 @@ Partial Public Class User
         Dim byteSID() As Byte
 
         'Initialization
-        ADOConnection_NetMessage = Nothing
+        ADOConnection_Enum = Nothing
         objRs = Nothing
-        ADOConnection_LDAP = Nothing
+        ADOConnection_Report = Nothing
         objRs2 = Nothing
 
         'Open the Database pTmpDBName.MDB
         'This Database is used to store Objects and their properties
-        ADOConnection_NetMessage = CreateObject("ADODB.Connection")
+        ADOConnection_Enum = CreateObject("ADODB.Connection")
         ' Both connections are created before either is opened, so the state checks at the end
         ' always have an object to test.
-        ADOConnection_LDAP = CreateObject("ADODB.Connection")
+        ADOConnection_Report = CreateObject("ADODB.Connection")
 
         'Initialize progression dialog
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportCategory(_reportName) & "' report for '" & _domainName & "'")
         'Enable cancel button of progression dialog
         objProcessingDlg.EnableCancelButton(True)
         'Open connection to the LDAP Database
-        ADOConnection_LDAP.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbName)
+        ADOConnection_Report.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pReportDbName)
 
         'If the LDAP Database can be opened
-        If (ADOConnection_LDAP.state) Then
+        If (ADOConnection_Report.state) Then
             'Create new ADO recordset showing contents of class
             objRs2 = CreateObject("ADODB.Recordset")
             'Does the class contains any object ?
@@ -114,18 +114,18 @@ Partial Public Class User
             ' The "where 1=2" filter opens the report table with no rows, only to append new
             ' records through AddNew. Cursor 0 is forward-only and lock 2 is pessimistic, which
             ' allows writing.
-            objRs2.Open(SQLQuery, ADOConnection_LDAP, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            objRs2.Open(SQLQuery, ADOConnection_Report, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             ' The enumeration database is opened only when the report recordset is open. Without a
             ' place to write rows, no account is read.
             If (objRs2.state) Then
-                ADOConnection_NetMessage.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbName)
+                ADOConnection_Enum.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & pEnumDbName)
                 'If the NetMessage Database can be opened
-                If (ADOConnection_NetMessage.state) Then
+                If (ADOConnection_Enum.state) Then
                     'Create new ADO recordset showing contents of class
                     objRs = CreateObject("ADODB.Recordset")
                     'Retrieve every object of tblADEnum class
-                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), ADOConnection_NetMessage, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    objRs.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), ADOConnection_Enum, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
                     'Select the first object of the class
                     If (objRs.state) Then
                         'While not reach the last object of the class
@@ -152,8 +152,8 @@ Partial Public Class User
 
 
                             ' A failed bind leaves the error code in element 0 and its text in
-                            ' element 1 of objADsPathName_NetMessage. The Else branch reads both.
-                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, pUserName, _password, pADsObj, objADsPathName_NetMessage)) Then
+                            ' element 1 of varErrorInfo. The Else branch reads both.
+                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, pUserName, _password, pADsObj, varErrorInfo)) Then
 
                                 'Update progression dialog
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objRs("Name").Value)
@@ -575,18 +575,18 @@ Partial Public Class User
                                 End If
                             Else
                                 'Report error in ReportError recordset
-                                Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & strADsPath, objADsPathName_NetMessage(0), CStr(objADsPathName_NetMessage(1)), "User", GetReportCategory(_reportName))
+                                Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & strADsPath, varErrorInfo(0), CStr(varErrorInfo(1)), "User", GetReportCategory(_reportName))
 
                                 ' A critical bind error ends the whole enumeration, not just this
                                 ' account, so the remaining rows of tblADEnum are not processed.
-                                If (ActiveDirectory.AdHelper.IsCriticalErrorCode(objADsPathName_NetMessage(0))) Then
+                                If (ActiveDirectory.AdHelper.IsCriticalErrorCode(varErrorInfo(0))) Then
                                     Exit While
                                 End If
 
                                 ' The bind error details are released once they have been
                                 ' reported, before the next account is bound.
-                                If Not (IsNothing(objADsPathName_NetMessage)) Then
-                                    objADsPathName_NetMessage = Nothing
+                                If Not (IsNothing(varErrorInfo)) Then
+                                    varErrorInfo = Nothing
                                 End If
                             End If
 
@@ -624,9 +624,9 @@ Partial Public Class User
 
         ' Each object is closed only when its state shows it open. Opening can fail at any step
         ' above without ending the method.
-        If ADOConnection_NetMessage.state Then
+        If ADOConnection_Enum.state Then
             'Close connection to Database
-            ADOConnection_NetMessage.Close()
+            ADOConnection_Enum.Close()
         End If
 
         If objRs.state Then
@@ -634,9 +634,9 @@ Partial Public Class User
             objRs.Close()
         End If
 
-        If ADOConnection_LDAP.state Then
+        If ADOConnection_Report.state Then
             'Close connection to Database
-            ADOConnection_LDAP.Close()
+            ADOConnection_Report.Close()
         End If
 
         If objRs2.state Then
@@ -644,8 +644,8 @@ Partial Public Class User
             objRs2.Close()
         End If
 
-        If Not (IsNothing(objADsPathName_NetMessage)) Then
-            objADsPathName_NetMessage = Nothing
+        If Not (IsNothing(varErrorInfo)) Then
+            varErrorInfo = Nothing
         End If
 
         If Not (IsNothing(byteGUID)) Then
@@ -658,9 +658,9 @@ Partial Public Class User
 
         'Release object
         pADsObj = Nothing
-        ADOConnection_NetMessage = Nothing
+        ADOConnection_Enum = Nothing
         objRs = Nothing
-        ADOConnection_LDAP = Nothing
+        ADOConnection_Report = Nothing
         objRs2 = Nothing
         ' Exit Sub stops normal completion before the ErrorHandler block.
         Exit Sub
