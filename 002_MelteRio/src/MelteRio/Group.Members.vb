@@ -12,11 +12,11 @@ Partial Public Class Group
         ' and sets its target to empty first; a failed read leaves the empty value.
         On Error Resume Next
         Dim objADGroup As Object = Nothing
-        Dim objADMembersADOCompatible As Object
+        Dim objADOEnumRecordSet As Object
         Dim objADOConn As Object
         Dim objADORecordSet As Object
-        Dim objADOfile As Object
-        Dim sADsNTPath As String
+        Dim objADOReportConn As Object
+        Dim sADsPath As String
         Dim sSearchBasePath As String
         Dim baObjectGUID() As Byte
         Dim baObjectSID() As Byte
@@ -25,39 +25,39 @@ Partial Public Class Group
         Dim sGUIDString As String
         Dim sSIDString As String
         Dim sDN As String
-        Dim nsObjectADs As Object = Nothing
+        Dim varErrorInfo As Object = Nothing
         Dim nsFileADs As Object = Nothing
 
         objADOConn = Nothing
-        objADMembersADOCompatible = Nothing
-        objADOfile = Nothing
+        objADOEnumRecordSet = Nothing
+        objADOReportConn = Nothing
         objADORecordSet = Nothing
 
-        sSearchBasePath = DirectoryUtilities.PrepareAdsPath(_targetHost, sUserName, _password, "defaultNamingContext", String.Empty, DirectoryConstants.MonikerType2.MonikerTypeLDAP, nsObjectADs)
+        sSearchBasePath = DirectoryUtilities.PrepareAdsPath(_targetHost, sUserName, _password, "defaultNamingContext", String.Empty, DirectoryConstants.MonikerType2.MonikerTypeLDAP, varErrorInfo)
 
-        If Not IsNothing(nsObjectADs) Then
-            DirectoryUtilities.WriteToLog(nsObjectADs(0), nsObjectADs(1), "Group", "GetGroupMembers-PrepareAdsPath")
-            nsObjectADs = Nothing
+        If Not IsNothing(varErrorInfo) Then
+            DirectoryUtilities.WriteToLog(varErrorInfo(0), varErrorInfo(1), "Group", "GetGroupMembers-PrepareAdsPath")
+            varErrorInfo = Nothing
         End If
 
         _memberCache = New MemberInfoStore
 
         objADOConn = CreateObject("ADODB.Connection")
-        objADOfile = CreateObject("ADODB.Connection")
+        objADOReportConn = CreateObject("ADODB.Connection")
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
         'Open connection to the CSV for reading
-        objADOfile.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDbPath)
+        objADOReportConn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDbPath)
 
-        If objADOfile.state Then
+        If objADOReportConn.state Then
             objADORecordSet = CreateObject("ADODB.Recordset")
 
             ' The condition 1=2 returns no rows. The recordset is opened with lock type 2 only so
             ' SaveGroupMembers can add rows to the report table.
             Dim sSQL As String = "Select * from " & _tableName & " where 1=2"
-            objADORecordSet.Open(sSQL, objADOfile, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
+            objADORecordSet.Open(sSQL, objADOReportConn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
 
             If objADORecordSet.state Then
 
@@ -66,27 +66,27 @@ Partial Public Class Group
                 If objADOConn.state Then
 
                     'create recordset
-                    objADMembersADOCompatible = CreateObject("ADODB.Recordset")
+                    objADOEnumRecordSet = CreateObject("ADODB.Recordset")
 
                     ' Forward-only, read-only cursor over the groups that the prior enumeration
                     ' stored for this host and class.
-                    objADMembersADOCompatible.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADOConn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    objADOEnumRecordSet.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_targetHost) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objADOConn, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
                     'Read each record 
-                    If objADMembersADOCompatible.state Then
-                        While (Not _cancelRequested And Not objADMembersADOCompatible.EOF)
+                    If objADOEnumRecordSet.state Then
+                        While (Not _cancelRequested And Not objADOEnumRecordSet.EOF)
                             ' Pumps messages only when input is pending, so the Cancel button can
                             ' set _cancelRequested between groups without slowing the loop.
                             If DirectoryConstants.GetInputState() <> 0 Then Application.DoEvents()
 
-                            sADsNTPath = objADMembersADOCompatible("adspath").Value
+                            sADsPath = objADOEnumRecordSet("adspath").Value
 
                             ' Cleared so that Err reflects only this group's bind.
                             Err.Clear()
 
-                            If DirectoryUtilities.ADsOpenObject(sADsNTPath, sUserName, _password, objADGroup, nsObjectADs) Then
+                            If DirectoryUtilities.ADsOpenObject(sADsPath, sUserName, _password, objADGroup, varErrorInfo) Then
 
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objADMembersADOCompatible("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objADOEnumRecordSet("Name").Value)
 
                                 Err.Clear()
 
@@ -128,7 +128,7 @@ Partial Public Class Group
                                 sDN = String.Empty
                                 ' The distinguished name comes from the enumeration table, not
                                 ' from the directory.
-                                sDN = objADMembersADOCompatible("distinguishedName").Value
+                                sDN = objADOEnumRecordSet("distinguishedName").Value
 
                                 Err.Clear()
                                 sCName = String.Empty
@@ -139,7 +139,7 @@ Partial Public Class Group
                                 _groupDistinguishedNames = New List(Of String)
                                 EnumerateGroupMembers(sCN, sCName, sDN, sGUIDString, sSIDString, sCN, sDN, 0, sSearchBasePath)
                                 _groupDistinguishedNames.Clear()
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objADMembersADOCompatible("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objADOEnumRecordSet("Name").Value)
 
                                 ' This group's members are saved before the cache is emptied, so
                                 ' each group writes only its own rows.
@@ -148,22 +148,22 @@ Partial Public Class Group
                                 'Clear the AD object arrray
                                 _memberCache.RemoveAll()
                             Else
-                                ' A failed bind is recorded against this group. nsObjectADs holds
+                                ' A failed bind is recorded against this group. varErrorInfo holds
                                 ' the error number at 0 and the description at 1.
-                                DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & sADsNTPath, nsObjectADs(0), nsObjectADs(1), "Group", GetReportName(_reportName))
+                                DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & sADsPath, varErrorInfo(0), varErrorInfo(1), "Group", GetReportName(_reportName))
 
                                 ' A critical error stops all remaining groups; any other error
                                 ' skips only this group.
-                                If DirectoryUtilities.IsCriticalErrorCode(nsObjectADs(0)) Then
+                                If DirectoryUtilities.IsCriticalErrorCode(varErrorInfo(0)) Then
                                     Exit While
                                 Else
                                     ' Reset so the next bind starts with no error array.
-                                    If Not IsNothing(nsObjectADs) Then nsObjectADs = Nothing
+                                    If Not IsNothing(varErrorInfo) Then varErrorInfo = Nothing
                                 End If
                             End If
 
                             'Move to next object in the enumeration recordset
-                            objADMembersADOCompatible.MoveNext()
+                            objADOEnumRecordSet.MoveNext()
                         End While
                     End If
                 End If
@@ -171,10 +171,10 @@ Partial Public Class Group
                 objADORecordSet.Close()
 
                 'Close the recordset.
-                If objADMembersADOCompatible.state Then objADMembersADOCompatible.Close()
+                If objADOEnumRecordSet.state Then objADOEnumRecordSet.Close()
             End If
             'Close the CSV                
-            objADOfile.Close()
+            objADOReportConn.Close()
             'Close the enumeration connection.                
             If objADOConn.state Then objADOConn.Close()
         End If
@@ -183,19 +183,19 @@ Partial Public Class Group
         If objADOConn.state Then objADOConn.Close()
         ' Cleanup runs on every path. Under Resume Next, closing an object that is already closed
         ' is skipped.
-        If objADMembersADOCompatible.state Then objADMembersADOCompatible.Close()
-        If objADOfile.state Then objADOfile.Close()
+        If objADOEnumRecordSet.state Then objADOEnumRecordSet.Close()
+        If objADOReportConn.state Then objADOReportConn.Close()
         If objADORecordSet.state Then objADORecordSet.Close()
 
         If Not IsNothing(nsFileADs) Then nsFileADs = Nothing
-        If Not IsNothing(nsObjectADs) Then nsObjectADs = Nothing
+        If Not IsNothing(varErrorInfo) Then varErrorInfo = Nothing
         objADGroup = Nothing
 
         objADOConn = Nothing
 
-        objADMembersADOCompatible = Nothing
+        objADOEnumRecordSet = Nothing
 
-        objADOfile = Nothing
+        objADOReportConn = Nothing
         objADORecordSet = Nothing
 
         ' Emptied even when the loop ended early through cancel or a critical error.

@@ -23,71 +23,71 @@ Partial Public Class PasswordSettingsObject
         ' Failures do not raise. Each step that matters clears Err first and checks Err.Number
         ' afterwards.
         On Error Resume Next
-        Dim objSyncConnection As Object
+        Dim objEnumConnection As Object
         Dim objADsObj As Object = Nothing
-        Dim objSyncCommand As Object = Nothing
+        Dim objEnumRecordset As Object = Nothing
         Dim objSecurityDescriptorObj As Object
         Dim strObjectOwner As String
         Dim objAceObj As Object
         Dim objSystemACL As Object
-        Dim objSecurityDescriptorsCollection As Object
+        Dim objReportConnection As Object
         Dim strObjectFullyQualifiedDomainName As String
         Dim strObjectName As String
         Dim strADsPath As String
-        Dim objADsPath As Object
+        Dim objReportRecordset As Object
         Dim objRetInfo As Object = Nothing
         Dim arrDACLTrustee As List(Of AccessControlEntry)
         Dim dicSIDInfo As Dictionary(Of String, UserRightsEntry)
         Dim bIsACLPresent As Boolean
 
-        objSyncConnection = Nothing
+        objEnumConnection = Nothing
         objSystemACL = Nothing
         objAceObj = Nothing
         objSecurityDescriptorObj = Nothing
-        objSecurityDescriptorsCollection = Nothing
-        objADsPath = Nothing
+        objReportConnection = Nothing
+        objReportRecordset = Nothing
 
-        objSyncConnection = CreateObject("ADODB.Connection")
+        objEnumConnection = CreateObject("ADODB.Connection")
 
         ' This connection opens the report database (strReportDbName). The inventory comes from
         ' strEnumDbName instead.
-        objSecurityDescriptorsCollection = CreateObject("ADODB.Connection")
+        objReportConnection = CreateObject("ADODB.Connection")
         arrDACLTrustee = New List(Of AccessControlEntry)
         dicSIDInfo = New Dictionary(Of String, UserRightsEntry)
 
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        objSecurityDescriptorsCollection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbName)
-        If (CBool(objSecurityDescriptorsCollection.state)) Then
-            objADsPath = CreateObject("ADODB.Recordset")
+        objReportConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportDbName)
+        If (CBool(objReportConnection.state)) Then
+            objReportRecordset = CreateObject("ADODB.Recordset")
             ' The where clause matches no rows. It opens the report table empty so that AddNew can
             ' append to it.
             strObjectFullyQualifiedDomainName = ("Select * from " & _tableName & " where 1=2")
             ' Cursor type 2 is a dynamic cursor and lock type 3 is optimistic locking, which
             ' AddNew and Update require.
-            objADsPath.Open(strObjectFullyQualifiedDomainName, objSecurityDescriptorsCollection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
-            If (CBool(objADsPath.state)) Then
-                objSyncConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbName)
-                If CBool(objSyncConnection.state) Then
-                    objSyncCommand = CreateObject("ADODB.Recordset")
+            objReportRecordset.Open(strObjectFullyQualifiedDomainName, objReportConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
+            If (CBool(objReportRecordset.state)) Then
+                objEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strEnumDbName)
+                If CBool(objEnumConnection.state) Then
+                    objEnumRecordset = CreateObject("ADODB.Recordset")
                     ' Cursor type 0 is forward-only and lock type 1 is read-only, which is enough
                     ' for a single pass over the inventory.
-                    objSyncCommand.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objSyncConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
-                    If CBool(objSyncCommand.state) Then
-                        While Not _stopRequested And Not objSyncCommand.EOF
+                    objEnumRecordset.Open("Select * from tblADEnum where [HostName] = " & DirectoryUtilities.Quotes(_hostName) & " And [ClassName] = " & DirectoryUtilities.Quotes(_className), objEnumConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    If CBool(objEnumRecordset.state) Then
+                        While Not _stopRequested And Not objEnumRecordset.EOF
                             ' Messages are pumped only when input is waiting. This keeps the
                             ' progress dialog responsive without slowing every record.
                             If DirectoryConstants.GetInputState() <> 0 Then
                                 System.Windows.Forms.Application.DoEvents()
                             End If
 
-                            strADsPath = objSyncCommand("adspath").Value
+                            strADsPath = objEnumRecordset("adspath").Value
                             ' Clearing here stops an error from an earlier record being taken as
                             ' this record's error.
                             Err.Clear()
                             If DirectoryUtilities.ADsOpenObject(strADsPath, strUserName, _password, objADsObj, objRetInfo) Then
-                                objProcessingDlg.SetReportItemDescription("Processing: " & objSyncCommand("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & objEnumRecordset("Name").Value)
                                 Err.Clear()
 
                                 ' The mask includes SACL_SECURITY_INFORMATION. Without it, the
@@ -107,7 +107,7 @@ Partial Public Class PasswordSettingsObject
                                     ' If canonicalName cannot be read, the inventory's
                                     ' distinguishedName is used instead.
                                     If (Err.Number <> 0) Then
-                                        strObjectFullyQualifiedDomainName = objSyncCommand("distinguishedName").Value
+                                        strObjectFullyQualifiedDomainName = objEnumRecordset("distinguishedName").Value
                                     End If
                                     strObjectOwner = objSecurityDescriptorObj.Owner
                                     objSystemACL = objSecurityDescriptorObj.SystemAcl
@@ -132,30 +132,30 @@ Partial Public Class PasswordSettingsObject
 
                                         While arrDACLTrustee.Count > 0
                                             Err.Clear()
-                                            objADsPath.AddNew()
-                                            objADsPath("Object Name") = strObjectName
-                                            objADsPath("Fully qualified domain name of object") = strObjectFullyQualifiedDomainName
+                                            objReportRecordset.AddNew()
+                                            objReportRecordset("Object Name") = strObjectName
+                                            objReportRecordset("Fully qualified domain name of object") = strObjectFullyQualifiedDomainName
                                             ' The Object Type column is filled only when
                                             ' _objectType is 4. Otherwise the column is left
                                             ' unset.
                                             If _objectType = 4 Then
-                                                objADsPath("Object Type") = "Password Settings Object"
+                                                objReportRecordset("Object Type") = "Password Settings Object"
                                             End If
-                                            objADsPath("DomainName") = _domainName
-                                            objADsPath("HostName") = _hostName
-                                            objADsPath("Owner") = strObjectOwner
-                                            objADsPath("Name") = arrDACLTrustee.Item(0).AccountName
-                                            objADsPath("Type") = arrDACLTrustee.Item(0).ACEType
-                                            objADsPath("Permissions") = arrDACLTrustee.Item(0).Permission
+                                            objReportRecordset("DomainName") = _domainName
+                                            objReportRecordset("HostName") = _hostName
+                                            objReportRecordset("Owner") = strObjectOwner
+                                            objReportRecordset("Name") = arrDACLTrustee.Item(0).AccountName
+                                            objReportRecordset("Type") = arrDACLTrustee.Item(0).ACEType
+                                            objReportRecordset("Permissions") = arrDACLTrustee.Item(0).Permission
 
-                                            objADsPath("Inherited") = arrDACLTrustee.Item(0).InheritedAce
-                                            objADsPath("Apply To") = arrDACLTrustee.Item(0).ObjectNameToWhichACEApplies
-                                            objADsPath.Update()
+                                            objReportRecordset("Inherited") = arrDACLTrustee.Item(0).InheritedAce
+                                            objReportRecordset("Apply To") = arrDACLTrustee.Item(0).ObjectNameToWhichACEApplies
+                                            objReportRecordset.Update()
                                             ' A failed Update is logged, and CancelUpdate discards
                                             ' the pending row so the next AddNew starts clean.
                                             If (Err.Number <> 0) Then
                                                 Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "PasswordSettingsObject", GetReportTitle(_reportName))
-                                                objADsPath.CancelUpdate()
+                                                objReportRecordset.CancelUpdate()
                                             End If
                                             Err.Clear()
                                             ' This runs whether or not the write failed, so a row
@@ -181,20 +181,20 @@ Partial Public Class PasswordSettingsObject
                             End If
 
                             'Advance to the next record
-                            objSyncCommand.MoveNext()
+                            objEnumRecordset.MoveNext()
                         End While
                     End If
                 End If
 
-                objADsPath.Close()
-                If objSyncCommand.state Then
-                    objSyncCommand.Close()
+                objReportRecordset.Close()
+                If objEnumRecordset.state Then
+                    objEnumRecordset.Close()
                 End If
             End If
 
-            objSecurityDescriptorsCollection.Close()
-            If objSyncConnection.state Then
-                objSyncConnection.Close()
+            objReportConnection.Close()
+            If objEnumConnection.state Then
+                objEnumConnection.Close()
             End If
         End If
 
@@ -202,19 +202,19 @@ Partial Public Class PasswordSettingsObject
         dicSIDInfo.Clear()
         ' Cleanup checks state before closing, so it also runs safely after an early exit or a
         ' failed open.
-        If objSyncConnection.state Then
-            objSyncConnection.Close()
+        If objEnumConnection.state Then
+            objEnumConnection.Close()
         End If
-        If objSyncCommand.state Then
-            objSyncCommand.Close()
-        End If
-
-        If objSecurityDescriptorsCollection.state Then
-            objSecurityDescriptorsCollection.Close()
+        If objEnumRecordset.state Then
+            objEnumRecordset.Close()
         End If
 
-        If objADsPath.state Then
-            objADsPath.Close()
+        If objReportConnection.state Then
+            objReportConnection.Close()
+        End If
+
+        If objReportRecordset.state Then
+            objReportRecordset.Close()
         End If
 
         If (Not IsNothing(objRetInfo)) Then
@@ -223,10 +223,10 @@ Partial Public Class PasswordSettingsObject
 
         arrDACLTrustee = Nothing
         objADsObj = Nothing
-        objSyncConnection = Nothing
-        objSyncCommand = Nothing
-        objSecurityDescriptorsCollection = Nothing
-        objADsPath = Nothing
+        objEnumConnection = Nothing
+        objEnumRecordset = Nothing
+        objReportConnection = Nothing
+        objReportRecordset = Nothing
 
     End Sub
 #End Region

@@ -44,7 +44,7 @@ Partial Public Class PasswordSettingsObject
         '* Ado variables
         '*
         Dim RsPasswordSettingsObjects As Object = Nothing
-        Dim RsPaswordSettingsLog As Object
+        Dim RsPasswordSettingsReport As Object
         Dim iScope As Short
 
         Dim strPath As String
@@ -71,10 +71,10 @@ Partial Public Class PasswordSettingsObject
         Dim strSelect As String
 
         'Used to perform general tasks
-        Dim objGeneralAdoConnection As Object
+        Dim objReportAdoConnection As Object
 
-        objGeneralAdoConnection = Nothing
-        RsPaswordSettingsLog = Nothing
+        objReportAdoConnection = Nothing
+        RsPasswordSettingsReport = Nothing
 
         'LDAP filter to find all Password Settings objects.
         strLDAPQueryString = "(objectClass=msDS-PasswordSettings)"
@@ -86,7 +86,7 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If (Not DirectoryUtilities.OpenConnection(objGeneralAdoConnection, strReportDbName)) Then
+        If (Not DirectoryUtilities.OpenConnection(objReportAdoConnection, strReportDbName)) Then
 
             GoTo CleanupAndExit
 
@@ -96,7 +96,7 @@ Partial Public Class PasswordSettingsObject
         ' AddNew can append rows without reading existing data.
         strSelect = "Select * from " & _tableName & " where 1=2"
 
-        If (Not DirectoryUtilities.OpenRecordSet(RsPaswordSettingsLog, strSelect, objGeneralAdoConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer)) Then
+        If (Not DirectoryUtilities.OpenRecordSet(RsPasswordSettingsReport, strSelect, objReportAdoConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic, DirectoryConstants.CursorLocation.adUseServer)) Then
 
             GoTo CleanupAndExit
 
@@ -199,20 +199,20 @@ Partial Public Class PasswordSettingsObject
                                             ' row's field writes.
                                             Err.Clear()
 
-                                            RsPaswordSettingsLog.AddNew()
+                                            RsPasswordSettingsReport.AddNew()
 
-                                            RsPaswordSettingsLog("Object Name") = strObjectName
-                                            RsPaswordSettingsLog("Fully qualified domain name of object") = strObjectCanonicalName
-                                            RsPaswordSettingsLog("Object Type") = "Password Settings Object"
-                                            RsPaswordSettingsLog("DomainName") = _domainName
-                                            RsPaswordSettingsLog("HostName") = _hostName
-                                            RsPaswordSettingsLog("Owner") = strOwner
-                                            RsPaswordSettingsLog("Name") = liAceCollection.Item(0).AccountName
-                                            RsPaswordSettingsLog("Type") = liAceCollection.Item(0).ACEType
-                                            RsPaswordSettingsLog("Permissions") = liAceCollection.Item(0).Permission
-                                            RsPaswordSettingsLog("Inherited") = liAceCollection.Item(0).InheritedAce
-                                            RsPaswordSettingsLog("Apply To") = liAceCollection.Item(0).ObjectNameToWhichACEApplies
-                                            RsPaswordSettingsLog.Update()
+                                            RsPasswordSettingsReport("Object Name") = strObjectName
+                                            RsPasswordSettingsReport("Fully qualified domain name of object") = strObjectCanonicalName
+                                            RsPasswordSettingsReport("Object Type") = "Password Settings Object"
+                                            RsPasswordSettingsReport("DomainName") = _domainName
+                                            RsPasswordSettingsReport("HostName") = _hostName
+                                            RsPasswordSettingsReport("Owner") = strOwner
+                                            RsPasswordSettingsReport("Name") = liAceCollection.Item(0).AccountName
+                                            RsPasswordSettingsReport("Type") = liAceCollection.Item(0).ACEType
+                                            RsPasswordSettingsReport("Permissions") = liAceCollection.Item(0).Permission
+                                            RsPasswordSettingsReport("Inherited") = liAceCollection.Item(0).InheritedAce
+                                            RsPasswordSettingsReport("Apply To") = liAceCollection.Item(0).ObjectNameToWhichACEApplies
+                                            RsPasswordSettingsReport.Update()
 
                                             ' A failed row is logged and then discarded by
                                             ' CancelUpdate, so later AddNew calls are not blocked
@@ -222,7 +222,7 @@ Partial Public Class PasswordSettingsObject
                                                 '*
                                                 '* The recordset had an error, clear it out.
                                                 '*
-                                                RsPaswordSettingsLog.CancelUpdate()
+                                                RsPasswordSettingsReport.CancelUpdate()
                                             End If
 
                                             Err.Clear()
@@ -280,8 +280,8 @@ CleanupAndExit:
         DirectoryUtilities.CloseRecordset(RsPasswordSettingsObjects, True)
         DirectoryUtilities.CloseConnection(objEnumAdoConnection)
 
-        DirectoryUtilities.CloseRecordset(RsPaswordSettingsLog, True)
-        DirectoryUtilities.CloseConnection(objGeneralAdoConnection)
+        DirectoryUtilities.CloseRecordset(RsPasswordSettingsReport, True)
+        DirectoryUtilities.CloseConnection(objReportAdoConnection)
 
         If (Not IsNothing(arrDisplayAttribute)) Then
             arrDisplayAttribute = Nothing
