@@ -24,8 +24,8 @@ Partial Public Class User
         Dim guidBytes As Byte()
         Dim sidBytes As Byte()
 
-        Dim iTPFlag As Short
-        Dim iConnectionFlag As Short
+        Dim iScope As Short
+        Dim iContainer As Short
 
         Dim trustees As Dictionary(Of String, ActiveDirectory.AceCache)
         Dim aceList As List(Of ActiveDirectory.AceEntry)
@@ -40,9 +40,9 @@ Partial Public Class User
 
         Dim objConnection As Object = Nothing
         Dim objRootConnection As Object
-        Dim objCommand As Object
+        Dim objReportRecordset As Object
         Dim objRecordset As Object = Nothing
-        Dim GetArray As Object = Nothing
+        Dim varErrorInfo As Object = Nothing
 
         Dim bstrPath As String
         Dim bstrCanonical As String
@@ -52,7 +52,7 @@ Partial Public Class User
         Dim strCN As String
 
         objRootConnection = Nothing
-        objCommand = Nothing
+        objReportRecordset = Nothing
 
         Dim pvsLdapfilter As String
 
@@ -71,34 +71,34 @@ Partial Public Class User
             ' cursor on the table's columns for AddNew.
             vpSQLStatement = "Select * from " & _tableName & " where 1=2"
 
-            If ActiveDirectory.AdHelper.OpenRecordSet(objCommand, vpSQLStatement, objRootConnection, ActiveDirectory.AdsConstants.CursorType.adOpenDynamic, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
+            If ActiveDirectory.AdHelper.OpenRecordSet(objReportRecordset, vpSQLStatement, objRootConnection, ActiveDirectory.AdsConstants.CursorType.adOpenDynamic, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) Then
                 'if there are no results then exit
                 If Not IsNothing(TargetNames) Then
 
                     'from each dns server groups and users will be enumerated
-                    For iConnectionFlag = 0 To UBound(TargetNames)
+                    For iContainer = 0 To UBound(TargetNames)
                         Dim vpLDAP$
-                        vpLDAP = "LDAP://" & _hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(TargetNames(iConnectionFlag))
+                        vpLDAP = "LDAP://" & _hostName & "/" & ActiveDirectory.AdHelper.GetValidDNSegment(TargetNames(iContainer))
 
 
                         ' ScopeLevels is read by the same index as TargetNames. A zero level is
                         ' replaced by 1 before enumerating.
-                        iTPFlag = ScopeLevels(iConnectionFlag)
+                        iScope = ScopeLevels(iContainer)
 
                         'test for security flag 0
-                        If iTPFlag = 0 Then iTPFlag = 1
+                        If iScope = 0 Then iScope = 1
 
 
                         'OpenConnection
-                        ActiveDirectory.AdHelper.EnumerateDirectoryPersistAdoRecordset(vpLDAP, UserName, _password, pvsLdapfilter, iTPFlag, "distinguishedName", objConnection, objRecordset, GetArray)
+                        ActiveDirectory.AdHelper.EnumerateDirectoryPersistAdoRecordset(vpLDAP, UserName, _password, pvsLdapfilter, iScope, "distinguishedName", objConnection, objRecordset, varErrorInfo)
 
-                        ' On failure GetArray carries the error number at index 0 and the
+                        ' On failure varErrorInfo carries the error number at index 0 and the
                         ' description at index 1. It is logged and then cleared, so the error is
                         ' not reported again further down.
-                        If Not IsNothing(GetArray) Then
-                            If Not IsNothing(GetArray) Then
-                                ActiveDirectory.AdHelper.WriteToLog(GetArray(0), GetArray(1), "User", "GetUserAuditingPermissions: EnumerateDirectory")
-                                GetArray = Nothing
+                        If Not IsNothing(varErrorInfo) Then
+                            If Not IsNothing(varErrorInfo) Then
+                                ActiveDirectory.AdHelper.WriteToLog(varErrorInfo(0), varErrorInfo(1), "User", "GetUserAuditingPermissions: EnumerateDirectory")
+                                varErrorInfo = Nothing
                             End If
 
                         End If
@@ -130,7 +130,7 @@ Partial Public Class User
                                     ' Clears any error left from the previous object, so the bind
                                     ' result is judged on its own.
                                     Err.Clear()
-                                    If ActiveDirectory.AdHelper.ADsOpenObject(vpLDAP, bindUser, _password, objADs, GetArray) Then
+                                    If ActiveDirectory.AdHelper.ADsOpenObject(vpLDAP, bindUser, _password, objADs, varErrorInfo) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & objADs.name)
 
@@ -230,33 +230,33 @@ Partial Public Class User
 
                                                     'add new record
                                                     Err.Clear()
-                                                    objCommand.AddNew()
+                                                    objReportRecordset.AddNew()
 
-                                                    objCommand.Fields("Object Name").Value = strCN
-                                                    objCommand.Fields("Object GUID").Value = strObjectGUID
-                                                    objCommand.Fields("Object SID").Value = strSDDLSid
-                                                    objCommand.Fields("Fully qualified domain name of object").Value = bstrCanonical
-                                                    objCommand.Fields("Object Type").Value = "User"
+                                                    objReportRecordset.Fields("Object Name").Value = strCN
+                                                    objReportRecordset.Fields("Object GUID").Value = strObjectGUID
+                                                    objReportRecordset.Fields("Object SID").Value = strSDDLSid
+                                                    objReportRecordset.Fields("Fully qualified domain name of object").Value = bstrCanonical
+                                                    objReportRecordset.Fields("Object Type").Value = "User"
 
                                                     'domin
-                                                    objCommand.Fields("DomainName").Value = _domainName
-                                                    objCommand.Fields("HostName").Value = _hostName
-                                                    objCommand.Fields("TargetHostName").Value = _targetHostName
+                                                    objReportRecordset.Fields("DomainName").Value = _domainName
+                                                    objReportRecordset.Fields("HostName").Value = _hostName
+                                                    objReportRecordset.Fields("TargetHostName").Value = _targetHostName
 
-                                                    objCommand.Fields("Owner").Value = strOwner
+                                                    objReportRecordset.Fields("Owner").Value = strOwner
 
-                                                    objCommand.Fields("Name").Value = aceList(0).AccountName
-                                                    objCommand.Fields("Type").Value = aceList(0).ACEType
-                                                    objCommand.Fields("Permissions").Value = aceList(0).Permission
-                                                    objCommand.Fields("Inherited").Value = aceList(0).InheritedAce
-                                                    objCommand.Fields("Apply To").Value = aceList(0).ObjectNameToWhichACEApplies
+                                                    objReportRecordset.Fields("Name").Value = aceList(0).AccountName
+                                                    objReportRecordset.Fields("Type").Value = aceList(0).ACEType
+                                                    objReportRecordset.Fields("Permissions").Value = aceList(0).Permission
+                                                    objReportRecordset.Fields("Inherited").Value = aceList(0).InheritedAce
+                                                    objReportRecordset.Fields("Apply To").Value = aceList(0).ObjectNameToWhichACEApplies
 
-                                                    objCommand.Update()
+                                                    objReportRecordset.Update()
                                                     If Err.Number Then
                                                         ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "User", GetReportCategory(_reportName))
                                                         ' Discards the failed pending row, so the next
                                                         ' AddNew starts from a clean record.
-                                                        objCommand.CancelUpdate()
+                                                        objReportRecordset.CancelUpdate()
                                                     End If
                                                     Err.Clear()
                                                     aceList.RemoveAt(0)
@@ -271,12 +271,12 @@ Partial Public Class User
                                         End If
                                     Else
                                         'cannot bind to object -- most likely depreciated object.
-                                        ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & vpLDAP, GetArray(0), GetArray(1), "User", GetReportCategory(_reportName))
+                                        ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & vpLDAP, varErrorInfo(0), varErrorInfo(1), "User", GetReportCategory(_reportName))
                                         ' A critical bind error ends processing for the current
                                         ' target. MoveNext is skipped and the recordset is closed
                                         ' below.
-                                        If ActiveDirectory.AdHelper.IsCriticalErrorCode(GetArray(0)) Then Exit Do
-                                        If Not (IsNothing(GetArray)) Then GetArray = Nothing
+                                        If ActiveDirectory.AdHelper.IsCriticalErrorCode(varErrorInfo(0)) Then Exit Do
+                                        If Not (IsNothing(varErrorInfo)) Then varErrorInfo = Nothing
                                     End If
 
                                     ' The cursor advances even when the bind failed, so one bad
@@ -313,12 +313,12 @@ Partial Public Class User
 
         ActiveDirectory.AdHelper.CloseRecordset(objRecordset, True)
         ActiveDirectory.AdHelper.CloseConnection(objConnection)
-        ActiveDirectory.AdHelper.CloseRecordset(objCommand, True)
+        ActiveDirectory.AdHelper.CloseRecordset(objReportRecordset, True)
         ActiveDirectory.AdHelper.CloseConnection(objRootConnection)
 
 
-        If Not (IsNothing(GetArray)) Then
-            GetArray = Nothing
+        If Not (IsNothing(varErrorInfo)) Then
+            varErrorInfo = Nothing
         End If
 
 
@@ -338,7 +338,7 @@ Partial Public Class User
     Private Sub LoadUserInfo(ByVal reportDbPath As String, ByVal userName As String)
         On Error GoTo UserError
 
-        Dim objADUser As Object
+        Dim objADInfo As Object
 
         Dim HWNDDialog As Integer
         Dim HWNDCancelButton As Integer
@@ -354,14 +354,14 @@ Partial Public Class User
 
         ' The object is created by ProgID at run time. If creation fails, control jumps to
         ' UserError.
-        objADUser = CreateObject("EVRENO60Support.ADInfo")
+        objADInfo = CreateObject("EVRENO60Support.ADInfo")
 
-        objADUser.ErrorLogFileName = ErrorLogFile2
-        objADUser.GetADUserInfo(_hostName, _domainName, Account, _password, _reportName, _className, ReportDatabasePath, HWNDDialog, HWNDNameIndicator, HWNDItemIndicator, HWNDCancelButton)
+        objADInfo.ErrorLogFileName = ErrorLogFile2
+        objADInfo.GetADUserInfo(_hostName, _domainName, Account, _password, _reportName, _className, ReportDatabasePath, HWNDDialog, HWNDNameIndicator, HWNDItemIndicator, HWNDCancelButton)
 
 UserExit:
         ' release the object
-        objADUser = Nothing
+        objADInfo = Nothing
 
         Exit Sub
 

@@ -28,22 +28,22 @@ Partial Public Class User
 
         Dim objPermissionResultset As Object = Nothing
 
-        Dim objADOResultSet As Object = Nothing
-        Dim objTempVar2 As Object = Nothing
+        Dim objEnumConnection As Object = Nothing
+        Dim objUser As Object = Nothing
         Dim objPermission As Object
         Dim objSecurityDescriptor As Object
         Dim objObjectSecurity As Object
-        Dim objTempVar As Object
+        Dim objReportRecordset As Object
         Dim bCreateOrDeletePermissionFound As Boolean
-        Dim sADName As String = String.Empty
+        Dim sADsPath As String = String.Empty
         Dim arrObjectSid() As Byte = Nothing
         Dim arrObjectGUID() As Byte = Nothing
         Dim lstAceEntries As List(Of ActiveDirectory.AceEntry)
         Dim dicIdRightMapping As New Dictionary(Of String, ActiveDirectory.AceCache)
         Dim objErrorInfo As Object = Nothing
         objPermissionConnection = Nothing
-        objTempVar = Nothing
-        objADOResultSet = CreateObject("ADODB.Connection")
+        objReportRecordset = Nothing
+        objEnumConnection = CreateObject("ADODB.Connection")
 
         objPermissionConnection = CreateObject("ADODB.Connection")
 
@@ -56,20 +56,20 @@ Partial Public Class User
         objPermissionConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sReportDbPath)
         If (objPermissionConnection.state) Then
 
-            objTempVar = CreateObject("ADODB.Recordset")
+            objReportRecordset = CreateObject("ADODB.Recordset")
 
             ' The condition 1=2 matches no rows, so this opens an empty, updatable recordset on
             ' the report table. AddNew can then append rows without loading the existing ones. 2
             ' and 3 are the ADO dynamic cursor and optimistic lock.
-            Dim strInput As String = "Select * from " & _tableName & " where 1=2"
-            objTempVar.Open(strInput, objPermissionConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
+            Dim strSQL As String = "Select * from " & _tableName & " where 1=2"
+            objReportRecordset.Open(strSQL, objPermissionConnection, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
-            If (objTempVar.state) Then
+            If (objReportRecordset.state) Then
 
 
-                objADOResultSet.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDbPath)
+                objEnumConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & sEnumDbPath)
 
-                If (objADOResultSet.state) Then
+                If (objEnumConnection.state) Then
 
 
                     objPermissionResultset = CreateObject("ADODB.Recordset")
@@ -78,7 +78,7 @@ Partial Public Class User
                     ' enumeration can only be walked once with MoveNext.
                     objPermissionResultset.Open("Select * from tblADEnum" & " where [HostName] = " & _
                                                 ActiveDirectory.AdHelper.Quotes(_targetHostName) & " And [ClassName] = " & _
-                                                ActiveDirectory.AdHelper.Quotes(_className), objADOResultSet, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                                                ActiveDirectory.AdHelper.Quotes(_className), objEnumConnection, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
 
 
                     If (objPermissionResultset.state) Then
@@ -94,10 +94,10 @@ Partial Public Class User
                                 System.Windows.Forms.Application.DoEvents()
                             End If
 
-                            sADName = objPermissionResultset("adspath").Value
+                            sADsPath = objPermissionResultset("adspath").Value
 
                             Err.Clear()
-                            If ActiveDirectory.AdHelper.ADsOpenObject(sADName, sUserName, _password, objTempVar2, objErrorInfo) Then
+                            If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objUser, objErrorInfo) Then
 
 
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objPermissionResultset("Name").Value)
@@ -106,9 +106,9 @@ Partial Public Class User
                                 ' Any error from the attribute preload is cleared and ignored.
                                 ' Only the security descriptor read below decides whether the
                                 ' object is exported.
-                                objTempVar2.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "ntSecurityDescriptor"}, 0)
+                                objUser.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "ntSecurityDescriptor"}, 0)
                                 Err.Clear()
-                                objSecurityDescriptor = objTempVar2.[Get]("ntSecurityDescriptor")
+                                objSecurityDescriptor = objUser.[Get]("ntSecurityDescriptor")
 
                                 ' If the security descriptor cannot be read, the object is skipped
                                 ' with no row and no log entry.
@@ -119,7 +119,7 @@ Partial Public Class User
 
                                     ' If the GUID or SID cannot be read, its string stays empty
                                     ' and the rows are still written.
-                                    arrObjectGUID = CType(objTempVar2.[Get]("objectGUID"), Byte())
+                                    arrObjectGUID = CType(objUser.[Get]("objectGUID"), Byte())
                                     If (Err.Number = 0) Then
                                         ActiveDirectory.AdHelper.GetStringGUID(arrObjectGUID, sObjectGuid)
 
@@ -132,7 +132,7 @@ Partial Public Class User
 
                                     Dim sObjectSID As String = String.Empty
 
-                                    arrObjectSid = CType(objTempVar2.[Get]("objectSID"), Byte())
+                                    arrObjectSid = CType(objUser.[Get]("objectSID"), Byte())
                                     If (Err.Number = 0) Then
                                         ActiveDirectory.AdHelper.GetStringSID(arrObjectSid, sObjectSID)
 
@@ -148,7 +148,7 @@ Partial Public Class User
 
                                     ' If canonicalName is not available, the distinguishedName
                                     ' from the enumeration table is used instead.
-                                    sFQDN = CType(objTempVar2.[Get]("canonicalName"), String)
+                                    sFQDN = CType(objUser.[Get]("canonicalName"), String)
                                     If Err.Number <> 0 Then
                                         sFQDN = CType(objPermissionResultset("distinguishedName").Value, String)
                                     End If
@@ -172,41 +172,41 @@ Partial Public Class User
                                         AppendAceSecurityInfo(objPermission, lstAceEntries, dicIdRightMapping)
                                         Dim sDisplayObjectName As String = String.Empty
                                         ' An empty or missing cn falls back to the object's Name.
-                                        sDisplayObjectName = Trim(objTempVar2.[Get]("cn"))
+                                        sDisplayObjectName = Trim(objUser.[Get]("cn"))
 
                                         If (String.IsNullOrEmpty(sDisplayObjectName)) Then
                                             Err.Clear()
-                                            sDisplayObjectName = objTempVar2.Name
+                                            sDisplayObjectName = objUser.Name
                                         End If
 
                                         While (lstAceEntries.Count > 0)
 
                                             Err.Clear()
-                                            objTempVar.AddNew()
-                                            objTempVar("Object Name") = sDisplayObjectName
-                                            objTempVar("Object GUID") = sObjectGuid
-                                            objTempVar("Object SID") = sObjectSID
-                                            objTempVar("Fully qualified domain name of object") = sFQDN
+                                            objReportRecordset.AddNew()
+                                            objReportRecordset("Object Name") = sDisplayObjectName
+                                            objReportRecordset("Object GUID") = sObjectGuid
+                                            objReportRecordset("Object SID") = sObjectSID
+                                            objReportRecordset("Fully qualified domain name of object") = sFQDN
 
                                             ' Object Type is filled only when _objectKind is 4.
                                             ' For any other value the field is left unset.
                                             If (_objectKind = 4) Then
-                                                objTempVar("Object Type") = "User"
+                                                objReportRecordset("Object Type") = "User"
                                             End If
 
-                                            objTempVar("DomainName") = _domainName
-                                            objTempVar("HostName") = _hostName
-                                            objTempVar("TargetHostName") = _targetHostName
+                                            objReportRecordset("DomainName") = _domainName
+                                            objReportRecordset("HostName") = _hostName
+                                            objReportRecordset("TargetHostName") = _targetHostName
 
-                                            objTempVar("Owner") = sOwner
+                                            objReportRecordset("Owner") = sOwner
 
-                                            objTempVar("Name") = lstAceEntries(0).AccountName
-                                            objTempVar("Type") = lstAceEntries(0).ACEType
-                                            objTempVar("Permissions") = lstAceEntries(0).Permission
-                                            objTempVar("Inherited") = lstAceEntries(0).InheritedAce
-                                            objTempVar("Apply To") = lstAceEntries(0).ObjectNameToWhichACEApplies
+                                            objReportRecordset("Name") = lstAceEntries(0).AccountName
+                                            objReportRecordset("Type") = lstAceEntries(0).ACEType
+                                            objReportRecordset("Permissions") = lstAceEntries(0).Permission
+                                            objReportRecordset("Inherited") = lstAceEntries(0).InheritedAce
+                                            objReportRecordset("Apply To") = lstAceEntries(0).ObjectNameToWhichACEApplies
 
-                                            objTempVar.Update()
+                                            objReportRecordset.Update()
 
                                             ' A row that fails is logged and its pending insert is
                                             ' cancelled, so the next AddNew starts clean and later
@@ -216,7 +216,7 @@ Partial Public Class User
                                                 ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "User", _
                                                              GetReportCategory(_reportName))
 
-                                                objTempVar.CancelUpdate()
+                                                objReportRecordset.CancelUpdate()
                                             End If
 
                                             ' The entry is removed even after a failed insert, so
@@ -229,9 +229,9 @@ Partial Public Class User
                                     Next
                                 End If
                             Else
-                                'here we are trying to collect only one BIND error for sADName
+                                'here we are trying to collect only one BIND error for sADsPath
                                 ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _
-                                               _reportName, "Bind to: " & sADName, objErrorInfo(0), _
+                                               _reportName, "Bind to: " & sADsPath, objErrorInfo(0), _
                                                objErrorInfo(1), "User", GetReportCategory(_reportName))
 
                                 'If the error code is critical we stop processing the remaining objects
@@ -256,7 +256,7 @@ Partial Public Class User
                 End If
 
                 'Close recordset.
-                objTempVar.Close()
+                objReportRecordset.Close()
 
                 If (objPermissionResultset.state) Then
                     'Close the enumeration recordset if still open.
@@ -266,8 +266,8 @@ Partial Public Class User
 
             objPermissionConnection.Close()
 
-            If (objADOResultSet.state) Then
-                objADOResultSet.Close()
+            If (objEnumConnection.state) Then
+                objEnumConnection.Close()
             End If
         End If
 
@@ -275,8 +275,8 @@ Partial Public Class User
 
         ' The second round of closes covers paths where an open failed and the earlier block did
         ' not run. The state test keeps already-closed objects from being closed again.
-        If (objADOResultSet.state) Then
-            objADOResultSet.Close()
+        If (objEnumConnection.state) Then
+            objEnumConnection.Close()
         End If
 
         If (objPermissionResultset.state) Then
@@ -287,8 +287,8 @@ Partial Public Class User
             objPermissionConnection.Close()
         End If
 
-        If (objTempVar.state) Then
-            objTempVar.Close()
+        If (objReportRecordset.state) Then
+            objReportRecordset.Close()
         End If
 
         If (Not IsNothing(objErrorInfo)) Then
@@ -305,12 +305,12 @@ Partial Public Class User
 
         lstAceEntries = Nothing
 
-        objTempVar2 = Nothing
+        objUser = Nothing
 
-        objADOResultSet = Nothing
+        objEnumConnection = Nothing
         objPermissionResultset = Nothing
         objPermissionConnection = Nothing
-        objTempVar = Nothing
+        objReportRecordset = Nothing
     End Sub
 #End Region
 
