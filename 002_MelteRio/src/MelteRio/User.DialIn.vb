@@ -34,7 +34,7 @@ Partial Public Class User
 		Dim strRemoteDialinPermission As String
 		Dim strQuery As String
 		Dim strObjectSID As String
-		Dim oSecOps As Object
+		Dim varErrorInfo As Object
 
 		RecordSet = Nothing
 		ADObject = Nothing
@@ -73,7 +73,7 @@ Partial Public Class User
 							strADsPath = RecordSet("adspath").Value
 							Err.Clear()
 							
-							If ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, BindName, _password, ADObject, oSecOps) Then
+							If ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, BindName, _password, ADObject, varErrorInfo) Then
 								objProcessingDlg.SetReportItemDescription("Processing: " & RecordSet("Name").Value)
 
 								Err.Clear()
@@ -205,13 +205,13 @@ Partial Public Class User
 								
 								Err.Clear()
 							Else
-								Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & strADsPath, CInt(oSecOps(0)), CStr(oSecOps(1)), "User", GetReportCategory(_reportName))
+								Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _hostName, _reportName, "Bind to: " & strADsPath, CInt(varErrorInfo(0)), CStr(varErrorInfo(1)), "User", GetReportCategory(_reportName))
 								
 								' A critical bind error ends the whole scan; other bind errors are
 								' logged and the account is skipped.
-								If ActiveDirectory.AdHelper.IsCriticalErrorCode(CInt(oSecOps(0))) Then Exit Do
-								If Not IsNothing(oSecOps) Then
-									oSecOps = Nothing
+								If ActiveDirectory.AdHelper.IsCriticalErrorCode(CInt(varErrorInfo(0))) Then Exit Do
+								If Not IsNothing(varErrorInfo) Then
+									varErrorInfo = Nothing
 								End If
 							End If
 							
@@ -242,8 +242,8 @@ Partial Public Class User
 			TemporaryDBRecordset.Close()
 		End If
 		
-		If Not IsNothing(oSecOps) Then
-			oSecOps = Nothing
+		If Not IsNothing(varErrorInfo) Then
+			varErrorInfo = Nothing
 		End If
 		
 		'clean the guid object

@@ -770,8 +770,8 @@ Err_Handler:
         Dim objWMIFilter As Object
         Dim varSearchCriteria As Object
         Dim objCollection As Object
-        Dim targetUserObj As Object
-        Dim targetUserName As String
+        Dim objLinkedGpo As Object
+        Dim strLinkedGpoName As String
         Dim strGPOPath As String
         Dim strGPOCanonicalPath As String
         Dim varExceptions As Object
@@ -898,14 +898,14 @@ Err_Handler:
                                                 ' with empty Linked GPO columns; otherwise it gets
                                                 ' one row per linked GPO.
                                                 If objCollection.Count <> 0 Then
-                                                    For Each targetUserObj In objCollection
-                                                        targetUserName = String.Empty
-                                                        targetUserName = targetUserObj.DisplayName
+                                                    For Each objLinkedGpo In objCollection
+                                                        strLinkedGpoName = String.Empty
+                                                        strLinkedGpoName = objLinkedGpo.DisplayName
 
                                                         'retrieve GPO canonical path
                                                         strGPOPath = String.Empty
                                                         strGPOCanonicalPath = String.Empty
-                                                        strGPOPath = targetUserObj.Path
+                                                        strGPOPath = objLinkedGpo.Path
                                                         ' A failed canonical name lookup is only logged; the
                                                         ' row is still written with an empty Linked GPO
                                                         ' FQDN.
@@ -933,7 +933,7 @@ Err_Handler:
                                                         objResultPropValueCollection("Description") = strWMIFilterDN
                                                         If dtCreationDate <> #1/1/1601# Then objResultPropValueCollection("Created") = dtCreationDate
                                                         If dtModifiedDate <> #1/1/1601# Then objResultPropValueCollection("Modified") = dtModifiedDate
-                                                        objResultPropValueCollection("Linked GPO") = targetUserName
+                                                        objResultPropValueCollection("Linked GPO") = strLinkedGpoName
                                                         objResultPropValueCollection("Linked GPO FQDN") = strGPOCanonicalPath
 
                                                         objResultPropValueCollection.Update()
@@ -947,7 +947,7 @@ Err_Handler:
 
                                                     Next
                                                 Else
-                                                    targetUserName = String.Empty
+                                                    strLinkedGpoName = String.Empty
                                                     strGPOPath = String.Empty
                                                     Err.Clear()
                                                     objResultPropValueCollection.AddNew()
@@ -962,7 +962,7 @@ Err_Handler:
                                                     objResultPropValueCollection("Description") = strWMIFilterDN
                                                     If dtCreationDate <> #1/1/1601# Then objResultPropValueCollection("Created") = dtCreationDate
                                                     If dtModifiedDate <> #1/1/1601# Then objResultPropValueCollection("Modified") = dtModifiedDate
-                                                    objResultPropValueCollection("Linked GPO") = targetUserName
+                                                    objResultPropValueCollection("Linked GPO") = strLinkedGpoName
                                                     objResultPropValueCollection("Linked GPO FQDN") = strGPOPath
 
                                                     objResultPropValueCollection.Update()
@@ -1015,7 +1015,7 @@ Exit_Sub:
         objCollection = Nothing
         objWMIFilter = Nothing
         varSearchCriteria = Nothing
-        targetUserObj = Nothing
+        objLinkedGpo = Nothing
         objADsWMIFilter = Nothing
         If Not IsNothing(varExceptions) Then varExceptions = Nothing
 
