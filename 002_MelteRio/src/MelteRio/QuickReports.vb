@@ -27,7 +27,7 @@ Public Class QuickReports
     Private m_strConnectAsPassword As String
     Private m_strReportID As String
     Private m_strClassName As String
-    Private m_strFullyQualifiedDomainName As String
+    Private m_strBindUserName As String
     Private m_lngWndHandle As Integer
     Private m_blnUserCancel As Boolean
     Private m_strADEnumerationDBName As String
@@ -127,9 +127,9 @@ Public Class QuickReports
         ' is used as given.
         If Not Len(Trim(m_strConnectAsUser)) = 0 And Not Len(Trim(m_strDomainName)) = 0 Then
             If Not m_strConnectAsUser.Contains("\") Then
-                m_strFullyQualifiedDomainName = m_strDomainName + "\" + m_strConnectAsUser
+                m_strBindUserName = m_strDomainName + "\" + m_strConnectAsUser
             Else
-                m_strFullyQualifiedDomainName = m_strConnectAsUser
+                m_strBindUserName = m_strConnectAsUser
             End If
         End If
 
@@ -179,7 +179,7 @@ Public Class QuickReports
         ' class.
         blnResult = QuickReportCollectData()
         If blnResult Then
-            UpdateObjectClass(m_strADEnumerationDBName, m_strOUReportDBName, m_strFullyQualifiedDomainName)
+            UpdateObjectClass(m_strADEnumerationDBName, m_strOUReportDBName, m_strBindUserName)
         End If
 
         objProcessingDlg.CloseDialog()
@@ -206,7 +206,7 @@ Public Class QuickReports
     ''' Reads every tblADEnum row for this host and class. It binds to each adspath with the
     ''' connect-as credentials and appends one report row per object that binds.
     ''' </summary>
-    Private Sub UpdateObjectClass(ByRef strADEnumerationDBName As String, ByRef strOUReportDBName As String, ByRef strFullyQualifiedDomainName As String)
+    Private Sub UpdateObjectClass(ByRef strADEnumerationDBName As String, ByRef strOUReportDBName As String, ByRef strBindUserName As String)
         On Error Resume Next
         Dim objByteArray As Byte()
         Dim objSID As Byte()
@@ -218,7 +218,7 @@ Public Class QuickReports
         Dim objOUReport As Object
         Dim rsADEnumeration As Object
         Dim rsReport As Object
-        Dim objTempIn As Object
+        Dim objADsObject As Object
 
         Dim strObjectADsPath As String
         Dim objErrorInfo As Object = Nothing
@@ -267,30 +267,30 @@ Public Class QuickReports
                             strObjectADsPath = rsADEnumeration("adspath").Value
                             Err.Clear()
                             Err.Clear()
-                            ' On success objTempIn holds the bound object. On failure objErrorInfo
+                            ' On success objADsObject holds the bound object. On failure objErrorInfo
                             ' holds the error code at index 0 and the text at index 1.
-                            If DirectoryUtilities.ADsOpenObject(strObjectADsPath, strFullyQualifiedDomainName, m_strConnectAsPassword, objTempIn, objErrorInfo) = True Then
+                            If DirectoryUtilities.ADsOpenObject(strObjectADsPath, strBindUserName, m_strConnectAsPassword, objADsObject, objErrorInfo) = True Then
                                 objProcessingDlg.SetReportItemDescription("Processing: " & rsADEnumeration("Name").Value)
 
                                 Err.Clear()
                                 ' Loads the listed attributes into the property cache in a single
                                 ' call. The second argument is reserved and must be 0.
-                                objTempIn.GetInfoEx(New Object() {"name", "objectGUID", "objectSID", "cn", "canonicalName", "distinguishedname", "mail", "whenCreated", "whenChanged"}, 0)
+                                objADsObject.GetInfoEx(New Object() {"name", "objectGUID", "objectSID", "cn", "canonicalName", "distinguishedname", "mail", "whenCreated", "whenChanged"}, 0)
                                 Err.Clear()
 
                                 Dim strObjectName As String = String.Empty
-                                strObjectName = Trim(CStr(objTempIn.Get("cn")))
+                                strObjectName = Trim(CStr(objADsObject.Get("cn")))
                                 If DirectoryUtilities.ISEmpty(strObjectName) Then
                                     ' If cn user attribute is not set then get the value of name user attribute
                                     Err.Clear()
-                                    strObjectName = objTempIn.get("name")
+                                    strObjectName = objADsObject.get("name")
                                 End If
                                 ' Err is cleared after every read, so each Err.Number test below
                                 ' reflects only the Get just before it.
                                 Err.Clear()
 
                                 Dim strGUIDString As String = String.Empty
-                                objByteArray = objTempIn.Get("objectGUID")
+                                objByteArray = objADsObject.Get("objectGUID")
                                 ' The GUID and SID are converted only when their Get succeeded.
                                 ' Otherwise the column receives an empty string.
                                 If Err.Number = 0 Then
@@ -302,7 +302,7 @@ Public Class QuickReports
                                 Err.Clear()
 
                                 Dim strSid As String = String.Empty
-                                objSID = objTempIn.Get("objectSID")
+                                objSID = objADsObject.Get("objectSID")
                                 If Err.Number = 0 Then
                                     DirectoryUtilities.GetStringSID(objSID, strSid)
                                     If Not IsNothing(objSID) Then
@@ -312,7 +312,7 @@ Public Class QuickReports
                                 Err.Clear()
 
                                 Dim strCanonicalName As String = String.Empty
-                                strCanonicalName = objTempIn.Get("canonicalName")
+                                strCanonicalName = objADsObject.Get("canonicalName")
                                 ' If canonicalName cannot be read, the distinguishedName stored
                                 ' during enumeration is used instead.
                                 If Err.Number <> 0 Then
@@ -321,11 +321,11 @@ Public Class QuickReports
                                 Err.Clear()
 
                                 Dim email As String = String.Empty
-                                email = Trim(CStr(objTempIn.Get("mail")))
+                                email = Trim(CStr(objADsObject.Get("mail")))
                                 Err.Clear()
 
                                 Dim strDescription As String = String.Empty
-                                strDescription = Trim(CStr(objTempIn.Get("description")))
+                                strDescription = Trim(CStr(objADsObject.Get("description")))
                                 Err.Clear()
 
 
@@ -333,7 +333,7 @@ Public Class QuickReports
                                 ' assignment is skipped and the marker stays. The Created or
                                 ' Modified column is then left unset.
                                 Dim dtmDateCreated As Date = #1/1/1601#
-                                dtmDateCreated = CDate(objTempIn.Get("whenCreated"))
+                                dtmDateCreated = CDate(objADsObject.Get("whenCreated"))
 
                                 If dtmDateCreated <> #1/1/1601# Then
                                     dtmDateCreated = DateAdd(DateInterval.Minute, D, dtmDateCreated)
@@ -343,7 +343,7 @@ Public Class QuickReports
                                 Err.Clear()
 
                                 Dim dtmLastModified As Date = #1/1/1601#
-                                dtmLastModified = CDate(objTempIn.Get("whenChanged"))
+                                dtmLastModified = CDate(objADsObject.Get("whenChanged"))
 
                                 If dtmDateCreated <> #1/1/1601# Then
                                     dtmLastModified = DateAdd(DateInterval.Minute, D, dtmLastModified)
@@ -428,7 +428,7 @@ Public Class QuickReports
             objSID = Nothing
         End If
 
-        objTempIn = Nothing
+        objADsObject = Nothing
         objADEnumeration = Nothing
         rsADEnumeration = Nothing
         objOUReport = Nothing
