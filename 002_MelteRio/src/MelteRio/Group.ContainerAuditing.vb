@@ -21,27 +21,27 @@ Partial Public Class Group
         Dim adoRecordset As Object
         Dim adoConnection As Object
         Dim strSearchFilter As String
-        Dim strLDAPCon As String
-        Dim intCounter As Short
-        Dim intControlCode As Short
+        Dim strLDAPPath As String
+        Dim intScope As Short
+        Dim intContainer As Short
         Dim strADsPath As String
         Dim ObjDistinguishedName As String
-        Dim strTargetHostName As String
-        Dim strRecordSetData As String
+        Dim strCanonicalName As String
+        Dim strObjectName As String
         Dim strSQLQuery As String
         Dim strObjectGUID As String
         Dim strObjectSID As String
-        Dim OperationCanceled As Boolean
+        Dim bCreateOrDeleteRightPresent As Boolean
         Dim ObjectGUID() As Byte
         Dim ObjectSID() As Byte
-        Dim objVTPermissions As Object
-        Dim arrSubRecordset As Object
+        Dim objSystemAcl As Object
+        Dim varErrorInfo As Object
         Dim ObjectNameTrusteeHashTab As Dictionary(Of String, UserRightsEntry)
         Dim ObjectGroupOwner As String
         Dim ObjEffectivePermissions As List(Of AccessControlEntry)
 
 
-        arrSubRecordset = Nothing
+        varErrorInfo = Nothing
         adoConnection = Nothing
         adoRecordset = Nothing
 
@@ -65,27 +65,27 @@ Partial Public Class Group
 
                     ' _accessLevels is indexed in step with _containerDnList, so it needs at least
                     ' as many entries.
-                    For intControlCode = 0 To CShort(UBound(_containerDnList, 1))
+                    For intContainer = 0 To CShort(UBound(_containerDnList, 1))
 
-                        strLDAPCon = "LDAP://" & _targetHost & "/" & DirectoryUtilities.GetValidDNSegment(_containerDnList(intControlCode))
+                        strLDAPPath = "LDAP://" & _targetHost & "/" & DirectoryUtilities.GetValidDNSegment(_containerDnList(intContainer))
                         ' The level is cast to SearchScope2 for the search below, and 0 is raised
                         ' to 1 so every container is searched.
-                        intCounter = CShort(_accessLevels(intControlCode))
+                        intScope = CShort(_accessLevels(intContainer))
 
-                        If intCounter = 0 Then
-                            intCounter = 1 'make default value to retrieve one level only the base domains.
+                        If intScope = 0 Then
+                            intScope = 1 'make default value to retrieve one level only the base domains.
                         End If
 
                         'IMPORTANT : WE DON'T CONTROL FOR FALSE BECAUSE ALWAYS SEARCHING AT LEAST ONE LEVEL.
-                        DirectoryUtilities.EnumerateDirectoryPersistAdoRecordset(strLDAPCon, _userName2, _password, strSearchFilter, CType(intCounter, DirectoryConstants.SearchScope2), "distinguishedName", adoADsPathsConnection, adoADSPathsRecordset, arrSubRecordset)
+                        DirectoryUtilities.EnumerateDirectoryPersistAdoRecordset(strLDAPPath, _userName2, _password, strSearchFilter, CType(intScope, DirectoryConstants.SearchScope2), "distinguishedName", adoADsPathsConnection, adoADSPathsRecordset, varErrorInfo)
 
-                        ' arrSubRecordset(0) holds an error code and arrSubRecordset(1) its text.
+                        ' varErrorInfo(0) holds an error code and varErrorInfo(1) its text.
                         ' Clearing it here stops a stale enumeration error from being reported
                         ' again on a later bind failure.
-                        If Not IsNothing(arrSubRecordset) Then
-                            If Not IsNothing(arrSubRecordset) Then
-                                DirectoryUtilities.WriteToLog(arrSubRecordset(0), arrSubRecordset(1), "Group", "GetComputerAuditingPermissions: EnumerateDirectory")
-                                arrSubRecordset = Nothing
+                        If Not IsNothing(varErrorInfo) Then
+                            If Not IsNothing(varErrorInfo) Then
+                                DirectoryUtilities.WriteToLog(varErrorInfo(0), varErrorInfo(1), "Group", "GetComputerAuditingPermissions: EnumerateDirectory")
+                                varErrorInfo = Nothing
                             End If
 
                         End If
@@ -111,7 +111,7 @@ Partial Public Class Group
 
                                     Err.Clear()
 
-                                    If DirectoryUtilities.ADsOpenObject(strADsPath, _userName2, _password, ADsObject, arrSubRecordset) Then
+                                    If DirectoryUtilities.ADsOpenObject(strADsPath, _userName2, _password, ADsObject, varErrorInfo) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & ADsObject.name)
 
@@ -166,16 +166,16 @@ Partial Public Class Group
                                             End If
 
                                             Err.Clear()
-                                            strTargetHostName = String.Empty
+                                            strCanonicalName = String.Empty
 
                                             ' canonicalName is preferred, and the
                                             ' distinguishedName from the search is used when it
                                             ' cannot be read.
-                                            strTargetHostName = CStr(ADsObject.Get("canonicalName"))
+                                            strCanonicalName = CStr(ADsObject.Get("canonicalName"))
 
                                             If Err.Number <> 0 Then
 
-                                                strTargetHostName = CStr(adoADSPathsRecordset("distinguishedName").Value)
+                                                strCanonicalName = CStr(adoADSPathsRecordset("distinguishedName").Value)
 
                                             End If
 
@@ -185,10 +185,10 @@ Partial Public Class Group
                                             ' Only the system ACL (the auditing entries) is
                                             ' walked, so the DACL requested above produces no
                                             ' rows.
-                                            objVTPermissions = ObjSecurityDescriptor.SystemAcl
-                                            OperationCanceled = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objVTPermissions, ObjectNameTrusteeHashTab)
+                                            objSystemAcl = ObjSecurityDescriptor.SystemAcl
+                                            bCreateOrDeleteRightPresent = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemAcl, ObjectNameTrusteeHashTab)
 
-                                            For Each ACEObj In objVTPermissions
+                                            For Each ACEObj In objSystemAcl
 
                                                 ' DescribeAce appends to ObjEffectivePermissions,
                                                 ' and the loop below drains it completely, so
@@ -196,15 +196,15 @@ Partial Public Class Group
                                                 DescribeAce(ACEObj, ObjEffectivePermissions, ObjectNameTrusteeHashTab)
 
                                                 Err.Clear()
-                                                strRecordSetData = String.Empty
+                                                strObjectName = String.Empty
                                                 ' cn is read again for every ACE; when it is blank
                                                 ' the object's name is used.
-                                                strRecordSetData = Trim(ADsObject.Get("cn"))
+                                                strObjectName = Trim(ADsObject.Get("cn"))
 
-                                                If DirectoryUtilities.ISEmpty(strRecordSetData) Then
+                                                If DirectoryUtilities.ISEmpty(strObjectName) Then
 
                                                     Err.Clear()
-                                                    strRecordSetData = ADsObject.name
+                                                    strObjectName = ADsObject.name
 
                                                 End If
 
@@ -216,10 +216,10 @@ Partial Public Class Group
 
                                                     adoRecordset.AddNew()
 
-                                                    adoRecordset("Object Name") = strRecordSetData
+                                                    adoRecordset("Object Name") = strObjectName
                                                     adoRecordset("Object GUID") = strObjectGUID
                                                     adoRecordset("Object SID") = strObjectSID
-                                                    adoRecordset("Fully qualified domain name of object") = strTargetHostName
+                                                    adoRecordset("Fully qualified domain name of object") = strCanonicalName
                                                     adoRecordset("Object Type") = "Group"
                                                     adoRecordset("DomainName") = _domainName
                                                     adoRecordset("HostName") = _hostName
@@ -257,9 +257,9 @@ Partial Public Class Group
 
                                         ' Bind failures are recorded with the path that failed,
                                         ' and the loop then moves on to the next group.
-                                        DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADsPath, arrSubRecordset(0), arrSubRecordset(1), "Group", GetReportName(_reportName))
+                                        DirectoryUtilities.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADsPath, varErrorInfo(0), varErrorInfo(1), "Group", GetReportName(_reportName))
 
-                                        If DirectoryUtilities.IsCriticalErrorCode(arrSubRecordset(0)) Then
+                                        If DirectoryUtilities.IsCriticalErrorCode(varErrorInfo(0)) Then
 
                                             ' Leaves only the current container's loop. Its
                                             ' recordset is closed below, and the next container is
@@ -269,8 +269,8 @@ Partial Public Class Group
                                         End If
 
                                         'THIS IS INFORMATIONAL NO INFORMATION RETRIEVED
-                                        If Not IsNothing(arrSubRecordset) Then
-                                            arrSubRecordset = Nothing
+                                        If Not IsNothing(varErrorInfo) Then
+                                            varErrorInfo = Nothing
                                         End If
 
                                     End If
@@ -298,7 +298,7 @@ Partial Public Class Group
 
                         End If
 
-                    Next intControlCode
+                    Next intContainer
 
                 End If
 
@@ -308,8 +308,8 @@ Partial Public Class Group
 
         ObjectNameTrusteeHashTab.Clear()
         'RELEASE 
-        If Not IsNothing(arrSubRecordset) Then
-            arrSubRecordset = Nothing
+        If Not IsNothing(varErrorInfo) Then
+            varErrorInfo = Nothing
         End If
 
         ' Repeated on the final exit path. Any error from closing something already closed or

@@ -9,11 +9,11 @@ Partial Public Class Group
         ' Every failing statement falls through to the next one, so each attribute read below is
         ' followed by an Err.Number check or Err.Clear to decide on a fallback.
         On Error Resume Next
-        Dim rs As Object = Nothing
+        Dim cnEnum As Object = Nothing
         Dim dbsMDB As Object = Nothing
         Dim strADsPath As String
         Dim rsGroups As Object = Nothing
-        Dim obADsPath As Object = Nothing
+        Dim rsEnum As Object = Nothing
         Dim objGroup As Object = Nothing
         Dim strSQLQuery As String
         Dim strCommonName As String
@@ -21,11 +21,11 @@ Partial Public Class Group
         Dim strObjectSID As String
         Dim strCCN As String
         Dim strManagedBy As String
-        Dim errMe As Object = Nothing
+        Dim varErrorInfo As Object = Nothing
         Dim byteGUID() As Byte = Nothing
         Dim byteSID() As Byte = Nothing
 
-        rs = CreateObject("ADODB.Connection")
+        cnEnum = CreateObject("ADODB.Connection")
         dbsMDB = CreateObject("ADODB.Connection")
         objProcessingDlg.SetReportDescription("Collecting '" & GetReportName(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
@@ -38,28 +38,28 @@ Partial Public Class Group
             strSQLQuery = "Select * from " & _tableName & " where 1=2"
             rsGroups.Open(strSQLQuery, dbsMDB, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockPessimistic)
             If rsGroups.state Then
-                rs.Open("Provider=Microsoft.Jet.OLEDB.4.0;" & _
+                cnEnum.Open("Provider=Microsoft.Jet.OLEDB.4.0;" & _
                             "Data Source= " & strSourceMDBPath)
-                If rs.state Then
-                    obADsPath = CreateObject("ADODB.Recordset")
-                    obADsPath.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & _
+                If cnEnum.state Then
+                    rsEnum = CreateObject("ADODB.Recordset")
+                    rsEnum.Open("Select * from tblADEnum where [HostName] = " & AdHelper.Quotes(_targetHost) & _
                                    " And [ClassName] = " & AdHelper.Quotes(_className), _
-                                    rs, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
-                    If obADsPath.state Then
+                                    cnEnum, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    If rsEnum.state Then
                         ' Cancellation is checked once per entry, so the entry being processed
                         ' finishes before the loop stops.
-                        Do While _cancelRequested = False And Not obADsPath.EOF
+                        Do While _cancelRequested = False And Not rsEnum.EOF
                             ' Pending input is pumped only when some is waiting, which keeps the
                             ' dialog and its cancel button responsive.
                             If AdsConstants.GetInputState <> 0 Then
                                 System.Windows.Forms.Application.DoEvents()
                             End If
-                            strADsPath = obADsPath("adspath").Value
+                            strADsPath = rsEnum("adspath").Value
                             ' Clearing here means Err.Number reflects only the bind and the reads
                             ' that follow.
                             Call Err.Clear()
-                            If AdHelper.ADsOpenObject(strADsPath, strNTLogin, _password, objGroup, errMe) Then
-                                objProcessingDlg.SetReportItemDescription("Processing: " & (obADsPath("Name").Value))
+                            If AdHelper.ADsOpenObject(strADsPath, strNTLogin, _password, objGroup, varErrorInfo) Then
+                                objProcessingDlg.SetReportItemDescription("Processing: " & (rsEnum("Name").Value))
                                 Call Err.Clear()
                                 ' This loads all five attributes into the property cache in one
                                 ' request, so the Get calls below read from the cache. A failure
@@ -109,7 +109,7 @@ Partial Public Class Group
                                 ' in the enumeration table is used instead.
                                 strCCN = CType(objGroup.Get("canonicalName"), String)
                                 If Err.Number <> 0 Then
-                                    strCCN = obADsPath("distinguishedName").Value
+                                    strCCN = rsEnum("distinguishedName").Value
                                 End If
                                 Call Err.Clear()
 
@@ -144,33 +144,33 @@ Partial Public Class Group
                                           _targetHost, _
                                           _reportName, _
                                           "Bind to: " & strADsPath, _
-                                          errMe(0), _
-                                          errMe(1), _
+                                          varErrorInfo(0), _
+                                          varErrorInfo(1), _
                                           "Group", _
                                           GetReportName(_reportName))
                                 ' A critical bind error ends the whole run. Other bind errors are
                                 ' logged and only that entry is skipped.
-                                If AdHelper.IsCriticalErrorCode(errMe(0)) Then
+                                If AdHelper.IsCriticalErrorCode(varErrorInfo(0)) Then
                                     Exit Do
                                 End If
-                                If Not IsNothing(errMe) Then
-                                    errMe = Nothing
+                                If Not IsNothing(varErrorInfo) Then
+                                    varErrorInfo = Nothing
                                 End If
                             End If
                             ' Both the success and the failure branch reach this line, so a failed
                             ' bind still advances to the next entry.
-                            Call obADsPath.MoveNext()
+                            Call rsEnum.MoveNext()
                         Loop
                     End If
                 End If
             End If
         End If
-        If rs.state Then rs.Close()
-        If obADsPath.state Then obADsPath.Close()
+        If cnEnum.state Then cnEnum.Close()
+        If rsEnum.state Then rsEnum.Close()
         If dbsMDB.state Then dbsMDB.Close()
         If rsGroups.state Then rsGroups.Close()
-        If Not IsNothing(errMe) Then
-            errMe = Nothing
+        If Not IsNothing(varErrorInfo) Then
+            varErrorInfo = Nothing
         End If
         If Not IsNothing(byteGUID) Then
             byteGUID = Nothing
@@ -179,8 +179,8 @@ Partial Public Class Group
             byteSID = Nothing
         End If
         objGroup = Nothing
-        rs = Nothing
-        obADsPath = Nothing
+        cnEnum = Nothing
+        rsEnum = Nothing
         dbsMDB = Nothing
         rsGroups = Nothing
         Exit Sub

@@ -12,7 +12,7 @@ Partial Public Class Group
         ' Every failing statement is skipped, so each property read below is preceded by Err.Clear
         ' to make Err.Number reflect only that read.
         On Error Resume Next 
-        Dim objTmpProp As Object
+        Dim varErrorInfo As Object
         Dim DaylightBias As Integer
         Dim Bias As Integer
         Dim objConnDst As Object
@@ -21,7 +21,7 @@ Partial Public Class Group
         Dim intLowD As Integer
         Dim intHighD As Integer
         Dim strSQL As String
-        Dim adsPM As Object
+        Dim rsEnum As Object
         Dim strName As String
         Dim strCategory As String
         Dim strGUID As String
@@ -31,13 +31,13 @@ Partial Public Class Group
         Dim arrSID() As Byte
         Dim objUsnCreated As Object
         Dim objUsnChanged As Object
-        Dim adsG As Object
+        Dim objGroup As Object
         Dim strADsPath As String
-        objTmpProp = Nothing
+        varErrorInfo = Nothing
         objConnSrc = Nothing
         adoGroups = Nothing
         objConnDst = Nothing
-        adsPM = Nothing
+        rsEnum = Nothing
 
         objConnDst = CreateObject("ADODB.Connection")
         objConnSrc = CreateObject("ADODB.Connection")
@@ -45,10 +45,10 @@ Partial Public Class Group
 
         objProcessingDlg.SetReportItemDescription("Retrieving Time Zone information from '" & Environ("COMPUTERNAME") & "'...")
 
-        If (Not (ActiveDirectory.AdHelper.GetTimeZoneInformation(DaylightBias, Bias, objTmpProp))) Then
-            Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", objTmpProp(0), objTmpProp(1), "Group", GetReportName(_reportName))
-            If (Not (IsNothing(objTmpProp))) Then
-                objTmpProp = Nothing
+        If (Not (ActiveDirectory.AdHelper.GetTimeZoneInformation(DaylightBias, Bias, varErrorInfo))) Then
+            Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, Environ("COMPUTERNAME"), Environ("COMPUTERNAME"), _reportName, "Time Zone information", varErrorInfo(0), varErrorInfo(1), "Group", GetReportName(_reportName))
+            If (Not (IsNothing(varErrorInfo))) Then
+                varErrorInfo = Nothing
             End If
         End If
 
@@ -69,43 +69,43 @@ Partial Public Class Group
                 objConnDst.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strReportSrcCon)
                 If (objConnDst.state) Then
 
-                    adsPM = CreateObject("ADODB.Recordset")
-                    adsPM.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnDst, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
-                    If (adsPM.state) Then
+                    rsEnum = CreateObject("ADODB.Recordset")
+                    rsEnum.Open("Select * from tblADEnum where [HostName] = " & ActiveDirectory.AdHelper.Quotes(_targetHost) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), objConnDst, DirectoryConstants.CursorType.adOpenForwardOnly, DirectoryConstants.LockType.adLockReadOnly)
+                    If (rsEnum.state) Then
 
                         ' The loop ends on cancel, at the last enumerated row, or on a critical
                         ' bind error.
-                        While ((Not _cancelRequested) And (Not adsPM.EOF))
+                        While ((Not _cancelRequested) And (Not rsEnum.EOF))
                             ' Pending input is pumped here so that a click on the Cancel button
                             ' can set _cancelRequested while the loop runs.
                             If (ActiveDirectory.AdsConstants.GetInputState() <> 0) Then
                                 System.Windows.Forms.Application.DoEvents()
                             End If
-                            strADsPath = adsPM("adspath").Value
+                            strADsPath = rsEnum("adspath").Value
 
                             Err.Clear()
                             ' Bind to Object
-                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strUserName, _password, adsG, objTmpProp)) Then
-                                objProcessingDlg.SetReportItemDescription("Processing: " & adsPM("Name").Value)
+                            If (ActiveDirectory.AdHelper.ADsOpenObject(strADsPath, strUserName, _password, objGroup, varErrorInfo)) Then
+                                objProcessingDlg.SetReportItemDescription("Processing: " & rsEnum("Name").Value)
 
                                 Err.Clear()
                                 ' This loads all listed attributes into the property cache in one
                                 ' request before the individual Get calls.
-                                adsG.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "Class", "whenCreated", "whenChanged", "uSNCreated", "uSNChanged"}, 0)
+                                objGroup.GetInfoEx(New Object() {"cn", "objectGUID", "objectSID", "canonicalName", "Class", "whenCreated", "whenChanged", "uSNCreated", "uSNChanged"}, 0)
 
                                 Err.Clear()
                                 strName = String.Empty
                                 ' If cn cannot be read or is empty, the relative name of the bound
                                 ' object is used instead.
-                                strName = Trim(adsG.Get("cn"))
+                                strName = Trim(objGroup.Get("cn"))
                                 If (ActiveDirectory.AdHelper.ISEmpty(strName)) Then
                                     Err.Clear()
-                                    strName = adsG.name
+                                    strName = objGroup.name
                                 End If
 
                                 Err.Clear()
                                 strGUID = String.Empty
-                                arrGUID = adsG.Get("objectGUID")
+                                arrGUID = objGroup.Get("objectGUID")
                                 ' The GUID is converted only when the read succeeded; otherwise
                                 ' the column gets an empty string.
                                 If Err.Number = 0 Then
@@ -117,7 +117,7 @@ Partial Public Class Group
 
                                 Err.Clear()
                                 strSID = String.Empty
-                                arrSID = adsG.Get("objectSID")
+                                arrSID = objGroup.Get("objectSID")
                                 If Err.Number = 0 Then
                                     ActiveDirectory.AdHelper.GetStringSID(arrSID, strSID)
                                     If (Not (IsNothing(arrSID))) Then
@@ -127,22 +127,22 @@ Partial Public Class Group
 
                                 Err.Clear()
                                 strCanonicalName = String.Empty
-                                strCanonicalName = adsG.Get("canonicalName")
+                                strCanonicalName = objGroup.Get("canonicalName")
                                 ' If the directory gives no canonical name, the distinguished name
                                 ' from the enumeration row is stored in its place.
                                 If Err.Number <> 0 Then
-                                    strCanonicalName = adsPM("distinguishedName").Value
+                                    strCanonicalName = rsEnum("distinguishedName").Value
                                 End If
 
                                 Err.Clear()
                                 strCategory = String.Empty
-                                strCategory = adsG.Class
+                                strCategory = objGroup.Class
                                 Err.Clear()
                                 ' This value marks "not read": if Get fails, the assignment is
                                 ' skipped, the value stays, and both the time zone shift and the
                                 ' column write are left out.
                                 Dim created As New Date(504911232000000000)
-                                created = adsG.Get("whenCreated")
+                                created = objGroup.Get("whenCreated")
                                 If (created <> New Date(504911232000000000)) Then
                                     created = DateAdd(DateInterval.Minute, DaylightBias, created)
                                     ' Both biases are in minutes. For example, with Bias 300 and
@@ -152,7 +152,7 @@ Partial Public Class Group
                                 Err.Clear()
                                 Dim modified As New Date(504911232000000000)
 
-                                modified = adsG.Get("whenChanged")
+                                modified = objGroup.Get("whenChanged")
                                 If (modified <> New Date(504911232000000000)) Then
                                     modified = DateAdd(DateInterval.Minute, DaylightBias, modified)
                                     modified = DateAdd(DateInterval.Minute, Bias, modified)
@@ -163,7 +163,7 @@ Partial Public Class Group
                                 ' Math.Abs makes any successful result zero or more, so -1 can
                                 ' only mean that the read failed.
                                 Dim originalUsn As Double = -1
-                                objUsnCreated = adsG.Get("uSNCreated")
+                                objUsnCreated = objGroup.Get("uSNCreated")
                                 If Err.Number = 0 Then
                                     intHighD = objUsnCreated.HighPart
                                     intLowD = objUsnCreated.LowPart
@@ -182,7 +182,7 @@ Partial Public Class Group
                                 objUsnCreated = Nothing
                                 Err.Clear()
                                 Dim currentUsn As Double = -1
-                                objUsnChanged = adsG.Get("uSNChanged")
+                                objUsnChanged = objGroup.Get("uSNChanged")
                                 If Err.Number = 0 Then
                                     intHighD = objUsnChanged.HighPart
                                     intLowD = objUsnChanged.LowPart
@@ -230,19 +230,19 @@ Partial Public Class Group
                             Else
 
                                 ' A failed bind is logged, and the object is skipped.
-                                Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADsPath, objTmpProp(0), objTmpProp(1), "Group", GetReportName(_reportName))
+                                Call ActiveDirectory.AdHelper.SetErrorInfo(_errorSource, _hostName, _targetHost, _reportName, "Bind to: " & strADsPath, varErrorInfo(0), varErrorInfo(1), "Group", GetReportName(_reportName))
                                 ' A critical bind error stops the whole collection rather than
                                 ' only skipping this object.
-                                If (ActiveDirectory.AdHelper.IsCriticalErrorCode(objTmpProp(0))) Then
+                                If (ActiveDirectory.AdHelper.IsCriticalErrorCode(varErrorInfo(0))) Then
                                     Exit While
                                 End If
-                                If (Not (IsNothing(objTmpProp))) Then
-                                    objTmpProp = Nothing
+                                If (Not (IsNothing(varErrorInfo))) Then
+                                    varErrorInfo = Nothing
                                 End If
                             End If
                             ' The cursor advances on both a successful and a failed bind, so one
                             ' bad object cannot stall the loop.
-                            adsPM.MoveNext()
+                            rsEnum.MoveNext()
                         End While
                     End If
 
@@ -258,8 +258,8 @@ Partial Public Class Group
         If (objConnDst.state) Then
             objConnDst.Close()
         End If
-        If (adsPM.state) Then
-            adsPM.Close()
+        If (rsEnum.state) Then
+            rsEnum.Close()
         End If
         If (objConnSrc.state) Then
             objConnSrc.Close()
@@ -268,8 +268,8 @@ Partial Public Class Group
             adoGroups.Close()
         End If
 
-        If (Not (IsNothing(objTmpProp))) Then
-            objTmpProp = Nothing
+        If (Not (IsNothing(varErrorInfo))) Then
+            varErrorInfo = Nothing
         End If
         If (Not (IsNothing(arrGUID))) Then
             arrGUID = Nothing
@@ -278,11 +278,11 @@ Partial Public Class Group
             arrSID = Nothing
         End If
 
-        adsG = Nothing
+        objGroup = Nothing
         objUsnChanged = Nothing
         objUsnCreated = Nothing
         objConnDst = Nothing
-        adsPM = Nothing
+        rsEnum = Nothing
         objConnSrc = Nothing
         adoGroups = Nothing
         Exit Sub
