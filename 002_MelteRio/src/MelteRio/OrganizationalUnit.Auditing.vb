@@ -17,8 +17,8 @@ Partial Public Class OrganizationalUnit
         ' reflects only the calls after that point.
         On Error Resume Next
 
-        Dim colSystemACL As Object 'ACE Object
-        Dim objColSystemACL As Object 'ACL Object
+        Dim objAce As Object 'ACE Object
+        Dim objSystemACL As Object 'ACL Object
         Dim objOU As Object 'Organizational Object
         Dim objSD As Object 'Security Descriptor
         Dim bRet As Boolean
@@ -27,18 +27,18 @@ Partial Public Class OrganizationalUnit
         Dim objCn As Object 'ADODB.Connection
         Dim objReportCn As Object 'ADODB.Connection
         Dim objOUList As Object 'ADODB.Recordset
-        Dim objSE As Object 'ADODB.Recordset
-        Dim strOU As String
+        Dim objReportRs As Object 'ADODB.Recordset
+        Dim strOUPath As String
         Dim strObjectName As String
         Dim strOuNameFromGetObject As String
-        Dim strDM_DN As String
+        Dim strOwner As String
         Dim strFilter As String
         Dim oError As Object
 
         objCn = Nothing
         objOUList = Nothing
         objReportCn = Nothing
-        objSE = Nothing
+        objReportRs = Nothing
         oError = Nothing
 
         objCn = CreateObject("ADODB.Connection")
@@ -60,17 +60,17 @@ Partial Public Class OrganizationalUnit
         ' A nonzero state means the connection is open. If the open failed, nothing is collected
         ' and the method goes straight to cleanup.
         If objReportCn.state Then
-            objSE = CreateObject("ADODB.Recordset")
+            objReportRs = CreateObject("ADODB.Recordset")
 
             ' Build the report filter
             strFilter = "Select * from " & _tableName & " where 1=2"
 
             ' Open an empty recordset on the report table to add the rows to
-            objSE.Open(strFilter, objReportCn, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
+            objReportRs.Open(strFilter, objReportCn, DirectoryConstants.CursorType.adOpenDynamic, DirectoryConstants.LockType.adLockOptimistic)
 
             ' The 1=2 filter returns no rows. The dynamic, optimistic-lock recordset (2, 3) is
             ' used only to append new rows through AddNew.
-            If objSE.state Then
+            If objReportRs.state Then
                 ' Connect to the enumeration database
                 objCn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source= " & strConnString)
 
@@ -93,13 +93,13 @@ Partial Public Class OrganizationalUnit
                                 System.Windows.Forms.Application.DoEvents()
                             End If
 
-                            strOU = objOUList("adspath").Value
+                            strOUPath = objOUList("adspath").Value
 
                             ' Bind to the OU to get the named properties
                             Call Err.Clear()
                             ' On failure, oError holds the error code at index 0 and the
                             ' description at index 1.
-                            If DirectoryUtilities.ADsOpenObject(strOU, strUserName, _password, objOU, oError) Then
+                            If DirectoryUtilities.ADsOpenObject(strOUPath, strUserName, _password, objOU, oError) Then
                                 ' Display the name of the current OU object that is being processed.
                                 objProcessingDlg.SetReportItemDescription("Processing: " & objOUList("Name").Value)
 
@@ -137,20 +137,20 @@ Partial Public Class OrganizationalUnit
 
                                     ' The value is reset so that a failed Owner read writes an
                                     ' empty owner rather than the previous unit's owner.
-                                    strDM_DN = String.Empty
-                                    strDM_DN = objSD.Owner
+                                    strOwner = String.Empty
+                                    strOwner = objSD.Owner
 
                                     ' Get the System ACL from the security descriptor
-                                    objColSystemACL = objSD.SystemAcl
+                                    objSystemACL = objSD.SystemAcl
 
                                     'check if Create and Delete rights are in this class
-                                    bRet = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objColSystemACL, objHash)
+                                    bRet = DirectoryUtilities.IsCreateOrDeleteRightPresentInACL(objSystemACL, objHash)
 
                                     ' objHash is never cleared between units, only after the whole
                                     ' scan.
-                                    For Each colSystemACL In objColSystemACL
+                                    For Each objAce In objSystemACL
                                         ' Get specific ACE
-                                        Call AppendAceSecurityInfo(colSystemACL, lAceCount, objHash)
+                                        Call AppendAceSecurityInfo(objAce, lAceCount, objHash)
 
                                         ' Reset the Error object
                                         Call Err.Clear()
@@ -168,34 +168,34 @@ Partial Public Class OrganizationalUnit
                                             Call Err.Clear()
 
                                             ' Write to the AD permission and inheritance table
-                                            objSE.AddNew()
-                                            objSE("Object Name") = strOuNameFromGetObject
-                                            objSE("Fully qualified domain name of object") = strObjectName
+                                            objReportRs.AddNew()
+                                            objReportRs("Object Name") = strOuNameFromGetObject
+                                            objReportRs("Fully qualified domain name of object") = strObjectName
 
                                             ' For any other object type the column keeps the new
                                             ' row's default.
                                             If _objectType = 4 Then
                                                 'Object Type
-                                                objSE("Object Type") = "Organizational Unit"
+                                                objReportRs("Object Type") = "Organizational Unit"
                                             End If
 
-                                            objSE("DomainName") = _domainName
-                                            objSE("HostName") = _hostName
-                                            objSE("Owner") = strDM_DN
-                                            objSE("Name") = lAceCount(0).AccountName
-                                            objSE("Type") = lAceCount(0).ACEType
-                                            objSE("Permissions") = lAceCount(0).Permission
-                                            objSE("Inherited") = lAceCount(0).InheritedAce
-                                            objSE("Apply To") = lAceCount(0).ObjectNameToWhichACEApplies
+                                            objReportRs("DomainName") = _domainName
+                                            objReportRs("HostName") = _hostName
+                                            objReportRs("Owner") = strOwner
+                                            objReportRs("Name") = lAceCount(0).AccountName
+                                            objReportRs("Type") = lAceCount(0).ACEType
+                                            objReportRs("Permissions") = lAceCount(0).Permission
+                                            objReportRs("Inherited") = lAceCount(0).InheritedAce
+                                            objReportRs("Apply To") = lAceCount(0).ObjectNameToWhichACEApplies
 
-                                            objSE.Update()
+                                            objReportRs.Update()
 
                                             ' This check covers every field assignment and the
                                             ' Update. CancelUpdate drops the pending row so the
                                             ' next AddNew starts clean.
                                             If (Err.Number <> 0) Then
                                                 Call DirectoryUtilities.WriteToLog(Err.Number, Err.Description, "OrganizationalUnit", GetReportTitle(_reportName))
-                                                objSE.CancelUpdate()
+                                                objReportRs.CancelUpdate()
                                             End If
 
                                             ' Reset the Error object
@@ -212,7 +212,7 @@ Partial Public Class OrganizationalUnit
                             Else
                                 ' Fail to bind to OU object.
                                 ' Trace the error in the LogFile
-                                Call DirectoryUtilities.SetErrorInfo(_componentName, _hostName, _hostName, _reportName, "Bind to: " & strOU, oError(0), oError(1), "OrganizationalUnit", GetReportTitle(_reportName))
+                                Call DirectoryUtilities.SetErrorInfo(_componentName, _hostName, _hostName, _reportName, "Bind to: " & strOUPath, oError(0), oError(1), "OrganizationalUnit", GetReportTitle(_reportName))
 
                                 ' A critical bind error stops the whole scan. Any other bind error
                                 ' is logged and the next unit is tried.
@@ -231,7 +231,7 @@ Partial Public Class OrganizationalUnit
                     End If
                 End If
 
-                Call objSE.Close()
+                Call objReportRs.Close()
 
                 If objOUList.state Then
                     Call objOUList.Close()
@@ -261,8 +261,8 @@ Partial Public Class OrganizationalUnit
             Call objReportCn.Close()
         End If
 
-        If objSE.state Then
-            Call objSE.Close()
+        If objReportRs.state Then
+            Call objReportRs.Close()
         End If
 
         If Not IsNothing(oError) Then
@@ -274,7 +274,7 @@ Partial Public Class OrganizationalUnit
         objCn = Nothing
         objOUList = Nothing
         objReportCn = Nothing
-        objSE = Nothing
+        objReportRs = Nothing
     End Sub
 
 #End Region

@@ -14,7 +14,7 @@ Partial Public Class OrganizationalUnit
         ' an earlier step is never read as its own.
         On Error Resume Next
 
-        Dim oObjectEntry As String
+        Dim strObjectPath As String
         Dim objAce As Object
         Dim varObjSysACL As Object
         Dim objOU As Object = Nothing
@@ -22,16 +22,16 @@ Partial Public Class OrganizationalUnit
         Dim varADOConnection As Object = Nothing
         Dim varADORecordsetOutput As Object = Nothing
         Dim blnIsCreateOrDeleteRightPresent As Boolean
-        Dim varTmp As Object = Nothing
+        Dim varErrorInfo As Object = Nothing
         Dim strGroupOrUserName As String
-        Dim strOUCommonName As String
+        Dim strOUDistinguishedName As String
         Dim strOUCanonicalName As String
         Dim strOUName As String
         Dim strFilter As String
         Dim strSQL As String
-        Dim varADOConnection_Error As Object = Nothing
-        Dim varADORecordset_Error As Object = Nothing
-        Dim nCtxUsrGrp As Short
+        Dim varADOConnection_Search As Object = Nothing
+        Dim varADORecordset_Search As Object = Nothing
+        Dim nContainer As Short
         Dim nScope As Short
 
         Dim objDictCreateOrDeleteRightGroupesOrUsersACEs As Dictionary(Of String, AceCache)
@@ -55,23 +55,23 @@ Partial Public Class OrganizationalUnit
                 If (Not IsNothing(_containerDnList)) Then
                     ' _containerDnList and _containerEnumLevel are read at the same index. Each
                     ' container's search scope comes from the matching element.
-                    For nCtxUsrGrp = 0 To UBound(_containerDnList)
-                        oObjectEntry = "LDAP://" & _hostName & "/" & GetValidDNSegment(_containerDnList(nCtxUsrGrp))
-                        nScope = _containerEnumLevel(nCtxUsrGrp)
-                        EnumerateDirectoryPersistAdoRecordset(oObjectEntry, _userName, _password, strFilter, nScope, "distinguishedName", varADOConnection_Error, varADORecordset_Error, varTmp)
+                    For nContainer = 0 To UBound(_containerDnList)
+                        strObjectPath = "LDAP://" & _hostName & "/" & GetValidDNSegment(_containerDnList(nContainer))
+                        nScope = _containerEnumLevel(nContainer)
+                        EnumerateDirectoryPersistAdoRecordset(strObjectPath, _userName, _password, strFilter, nScope, "distinguishedName", varADOConnection_Search, varADORecordset_Search, varErrorInfo)
 
-                        ' A non-Nothing varTmp here means the enumeration reported an error as
+                        ' A non-Nothing varErrorInfo here means the enumeration reported an error as
                         ' code and description. It is reset because the bind below reuses it for
                         ' its own error.
-                        If (Not IsNothing(varTmp)) Then
-                            If (Not IsNothing(varTmp)) Then
-                                WriteToLog(varTmp(0), varTmp(1), "OrganizationalUnit", "GetSecurityPermissions: EnumerateDirectory")
-                                varTmp = Nothing
+                        If (Not IsNothing(varErrorInfo)) Then
+                            If (Not IsNothing(varErrorInfo)) Then
+                                WriteToLog(varErrorInfo(0), varErrorInfo(1), "OrganizationalUnit", "GetSecurityPermissions: EnumerateDirectory")
+                                varErrorInfo = Nothing
                             End If
                         End If
-                        If (Not (varADORecordset_Error Is Nothing)) Then
-                            If (varADORecordset_Error.state) Then
-                                Do While (Not _isCancelled) And (Not varADORecordset_Error.EOF)
+                        If (Not (varADORecordset_Search Is Nothing)) Then
+                            If (varADORecordset_Search.state) Then
+                                Do While (Not _isCancelled) And (Not varADORecordset_Search.EOF)
                                     ' DoEvents runs only when input is pending. This keeps the
                                     ' dialog responsive and lets Cancel set _isCancelled, which
                                     ' the loop condition checks on every record.
@@ -79,14 +79,14 @@ Partial Public Class OrganizationalUnit
                                         System.Windows.Forms.Application.DoEvents()
                                     End If
 
-                                    strOUCommonName = varADORecordset_Error("distinguishedName").Value
+                                    strOUDistinguishedName = varADORecordset_Search("distinguishedName").Value
 
-                                    oObjectEntry = "LDAP://" & _hostName & "/" & GetValidDNSegment(strOUCommonName)
+                                    strObjectPath = "LDAP://" & _hostName & "/" & GetValidDNSegment(strOUDistinguishedName)
 
                                     ' The error is cleared so the bind result is judged only by
                                     ' its own return value.
                                     Err.Clear()
-                                    If (ADsOpenObject(oObjectEntry, strUserName, _password, objOU, varTmp)) Then
+                                    If (ADsOpenObject(strObjectPath, strUserName, _password, objOU, varErrorInfo)) Then
 
                                         objProcessingDlg.SetReportItemDescription("Processing: " & objOU.OU)
 
@@ -114,7 +114,7 @@ Partial Public Class OrganizationalUnit
                                             ' cannot be read, so the row still identifies the
                                             ' object.
                                             If (Err.Number <> 0) Then
-                                                strOUCanonicalName = varADORecordset_Error("distinguishedName").Value
+                                                strOUCanonicalName = varADORecordset_Search("distinguishedName").Value
                                             End If
 
                                             Err.Clear()
@@ -172,24 +172,24 @@ Partial Public Class OrganizationalUnit
                                         End If
                                         ' End of item processing
                                     Else
-                                        ' On a failed bind, varTmp holds the error code at index 0
+                                        ' On a failed bind, varErrorInfo holds the error code at index 0
                                         ' and the description at index 1. A critical code leaves
                                         ' only this container's loop. Later containers in
                                         ' _containerDnList are still processed.
-                                        SetErrorInfo(_componentName, _hostName, _hostName, _reportName, "Bind to: " & oObjectEntry, CInt(varTmp(0)), CStr(varTmp(1)), "OrganizationalUnit", GetReportTitle(_reportName))
-                                        If CBool(IsCriticalErrorCode(CInt(varTmp(0)))) Then
+                                        SetErrorInfo(_componentName, _hostName, _hostName, _reportName, "Bind to: " & strObjectPath, CInt(varErrorInfo(0)), CStr(varErrorInfo(1)), "OrganizationalUnit", GetReportTitle(_reportName))
+                                        If CBool(IsCriticalErrorCode(CInt(varErrorInfo(0)))) Then
                                             Exit Do
                                         End If
 
-                                        If Not IsNothing(varTmp) Then varTmp = Nothing
+                                        If Not IsNothing(varErrorInfo) Then varErrorInfo = Nothing
                                     End If
 
-                                    varADORecordset_Error.MoveNext()
+                                    varADORecordset_Search.MoveNext()
 
                                 Loop
 
-                                If Not varADORecordset_Error Is Nothing Then CloseRecordset(varADORecordset_Error, True)
-                                If Not varADOConnection_Error Is Nothing Then CloseConnection(varADOConnection_Error)
+                                If Not varADORecordset_Search Is Nothing Then CloseRecordset(varADORecordset_Search, True)
+                                If Not varADOConnection_Search Is Nothing Then CloseConnection(varADOConnection_Search)
                             End If
                         End If
                     Next
@@ -198,12 +198,12 @@ Partial Public Class OrganizationalUnit
         End If
 
         objDictCreateOrDeleteRightGroupesOrUsersACEs.Clear()
-        Call CloseRecordset(varADORecordset_Error, True)
-        Call CloseConnection(varADOConnection_Error)
+        Call CloseRecordset(varADORecordset_Search, True)
+        Call CloseConnection(varADOConnection_Search)
         Call CloseRecordset(varADORecordsetOutput, True)
         Call CloseConnection(varADOConnection)
 
-        If (Not IsNothing(varTmp)) Then varTmp = Nothing
+        If (Not IsNothing(varErrorInfo)) Then varErrorInfo = Nothing
         colCreateOrDeleteACEsForAcl = Nothing
 
         objOU = Nothing

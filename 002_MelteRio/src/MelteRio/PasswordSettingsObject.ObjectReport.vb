@@ -15,16 +15,16 @@ Partial Public Class PasswordSettingsObject
         Dim lOrigUSN As Double
         Dim high As Integer
         Dim low As Integer
-        Dim rsCommon As Object
-        Dim rsTable As Object
+        Dim rsReport As Object
+        Dim rsEnum As Object
         Dim sADsPath As String
         Dim sName As String
         Dim objEntry As Object
         Dim lOffset As Integer
         Dim lDaylightOffset As Integer
         Dim arrTimeZoneInfo As Object
-        Dim conTableCon As Object
-        Dim conAD As Object
+        Dim conEnum As Object
+        Dim conReport As Object
         Dim sCanonicalName As String
         Dim sClass As String
         Dim sType As String
@@ -32,10 +32,10 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportItemDescription("Retrieving Time Zone information from '" & Environ("COMPUTERNAME") & "'...")
 
         objEntry = Nothing
-        conTableCon = Nothing
-        conAD = Nothing
-        rsCommon = Nothing
-        rsTable = Nothing
+        conEnum = Nothing
+        conReport = Nothing
+        rsReport = Nothing
+        rsEnum = Nothing
         objCreated = Nothing
         objChanged = Nothing
         arrTimeZoneInfo = Nothing
@@ -55,31 +55,31 @@ Partial Public Class PasswordSettingsObject
         objProcessingDlg.SetReportDescription("Collecting " & "'" & GetReportTitle(_reportName) & "' report for '" & _domainName & "'")
         objProcessingDlg.EnableCancelButton(True)
 
-        If ActiveDirectory.AdHelper.OpenConnection(conAD, sReportDbName) = True Then 'Open ADO connection
+        If ActiveDirectory.AdHelper.OpenConnection(conReport, sReportDbName) = True Then 'Open ADO connection
 
             ' This condition never matches, so the recordset opens empty and only supplies the
             ' table schema for AddNew.
             sType = "SELECT * FROM " & _tableName & " WHERE 1=2"
 
-            If ActiveDirectory.AdHelper.OpenRecordSet(rsCommon, sType, conAD, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
+            If ActiveDirectory.AdHelper.OpenRecordSet(rsReport, sType, conReport, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockOptimistic, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
 
-                If ActiveDirectory.AdHelper.OpenConnection(conTableCon, sEnumDbName) = True Then 'Open ADO connection
+                If ActiveDirectory.AdHelper.OpenConnection(conEnum, sEnumDbName) = True Then 'Open ADO connection
 
                     'Get all the password settings objects from the table that enumerated them
-                    If ActiveDirectory.AdHelper.OpenRecordSet(rsTable, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), conTableCon, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
-                        Do While Not _stopRequested And Not rsTable.EOF
+                    If ActiveDirectory.AdHelper.OpenRecordSet(rsEnum, "SELECT * FROM [tblADEnum] WHERE [HostName] = " & ActiveDirectory.AdHelper.Quotes(_hostName) & " And [ClassName] = " & ActiveDirectory.AdHelper.Quotes(_className), conEnum, ActiveDirectory.AdsConstants.CursorType.adOpenForwardOnly, ActiveDirectory.AdsConstants.LockType.adLockReadOnly, ActiveDirectory.AdsConstants.CursorLocation.adUseServer) = True Then
+                        Do While Not _stopRequested And Not rsEnum.EOF
 
                             ' Pending messages are pumped only when input is waiting, which keeps
                             ' the Cancel button responsive so it can set _stopRequested.
                             If ActiveDirectory.AdsConstants.GetInputState() <> 0 Then System.Windows.Forms.Application.DoEvents()
 
-                            sADsPath = rsTable("adspath").Value
+                            sADsPath = rsEnum("adspath").Value
 
                             Err.Clear()
 
                             If ActiveDirectory.AdHelper.ADsOpenObject(sADsPath, sUserName, _password, objEntry, arrTimeZoneInfo) Then
 
-                                objProcessingDlg.SetReportItemDescription("Processing: " & rsTable("Name").Value)
+                                objProcessingDlg.SetReportItemDescription("Processing: " & rsEnum("Name").Value)
 
                                 Err.Clear()
 
@@ -112,7 +112,7 @@ Partial Public Class PasswordSettingsObject
 
                                 ' Falls back to the distinguished name stored by the enumeration
                                 ' when canonicalName cannot be read.
-                                If Err.Number <> 0 Then sCanonicalName = rsTable("distinguishedName").Value
+                                If Err.Number <> 0 Then sCanonicalName = rsEnum("distinguishedName").Value
 
                                 Err.Clear()
 
@@ -196,26 +196,26 @@ Partial Public Class PasswordSettingsObject
                                 Err.Clear()
 
                                 'Insert Password Settings information into table
-                                rsCommon.AddNew()
-                                rsCommon("DomainName") = _domainName
-                                rsCommon("HostName") = _hostName
-                                rsCommon("Object Name") = sName
-                                rsCommon("Fully qualified domain name of object") = sCanonicalName
-                                rsCommon("Object class") = sClass
+                                rsReport.AddNew()
+                                rsReport("DomainName") = _domainName
+                                rsReport("HostName") = _hostName
+                                rsReport("Object Name") = sName
+                                rsReport("Fully qualified domain name of object") = sCanonicalName
+                                rsReport("Object class") = sClass
 
-                                If dCreated <> #1/1/1601# Then rsCommon("Created") = dCreated
-                                If dChanged <> #1/1/1601# Then rsCommon("Modified") = dChanged
-                                If lOrigUSN <> -1 Then rsCommon("Original USN") = lOrigUSN
-                                If lCurrUSN <> -1 Then rsCommon("Current USN") = lCurrUSN
+                                If dCreated <> #1/1/1601# Then rsReport("Created") = dCreated
+                                If dChanged <> #1/1/1601# Then rsReport("Modified") = dChanged
+                                If lOrigUSN <> -1 Then rsReport("Original USN") = lOrigUSN
+                                If lCurrUSN <> -1 Then rsReport("Current USN") = lCurrUSN
 
-                                rsCommon.Update()
+                                rsReport.Update()
 
                                 If Err.Number <> 0 Then
                                     'Log this error to the log file
                                     ActiveDirectory.AdHelper.WriteToLog(Err.Number, Err.Description, "PasswordSettingsObject", GetReportTitle(_reportName))
                                     ' Discards the partly filled row so the next AddNew starts
                                     ' clean.
-                                    rsCommon.CancelUpdate()
+                                    rsReport.CancelUpdate()
 
                                 End If
                             Else
@@ -233,7 +233,7 @@ Partial Public Class PasswordSettingsObject
                                 If Not IsNothing(arrTimeZoneInfo) Then arrTimeZoneInfo = Nothing
                             End If
 
-                            rsTable.MoveNext()
+                            rsEnum.MoveNext()
                         Loop
 
                     End If
@@ -243,10 +243,10 @@ Partial Public Class PasswordSettingsObject
         End If
 
         ' Runs whichever open failed, because the nested Ifs all fall through to here.
-        ActiveDirectory.AdHelper.CloseRecordset(rsTable, True)
-        ActiveDirectory.AdHelper.CloseRecordset(rsCommon, True)
-        ActiveDirectory.AdHelper.CloseConnection(conTableCon)
-        ActiveDirectory.AdHelper.CloseConnection(conAD)
+        ActiveDirectory.AdHelper.CloseRecordset(rsEnum, True)
+        ActiveDirectory.AdHelper.CloseRecordset(rsReport, True)
+        ActiveDirectory.AdHelper.CloseConnection(conEnum)
+        ActiveDirectory.AdHelper.CloseConnection(conReport)
         If Not IsNothing(arrTimeZoneInfo) Then arrTimeZoneInfo = Nothing
         objEntry = Nothing
         objChanged = Nothing
