@@ -23,6 +23,9 @@ Public Class MailTests
         Using objTimer As New Timer With {.Interval = 200}
             AddHandler objTimer.Tick, Sub()
                                           For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              ' The E-mail window is acted on once Activated has filled its fields (the subject
+                                              ' and the format among them); until then the window manager may activate it later.
+                                              If objOpen.Name = "E_MailWindow" AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text = "" Then Continue For
                                               If objOpen.Visible Then onTick(objOpen)
                                           Next
                                       End Sub
@@ -102,8 +105,7 @@ Public Class MailTests
         Dim strSubject As String = "OU summary " & Guid.NewGuid().ToString("N")
         Dim intStep As Integer = 0
         EmailTheReport(Sub(objOpen)
-                           ' The fields are set once Activated has filled them (the subject among them).
-                           If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text <> "" Then
+                           If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 Then
                                intStep = 1
                                objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test;"
                                objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
