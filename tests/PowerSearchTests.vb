@@ -21,10 +21,12 @@ Public Class PowerSearchTests
     ''' Runs a menu handler while the user acts on each dialog it opens: every 300 ms, act is given
     ''' the topmost open form, until the handler returns. A message box is answered Yes or OK; its
     ''' text is given back. Mono's timer doesn't tick again while its handler waits on a dialog, so
-    ''' three of them take turns, and a dialog that an action opens is acted on too.
+    ''' three of them take turns, and a dialog that an action opens is acted on too. A form is not
+    ''' acted on again while an action on it waits, as on a dialog that has yet to show.
     ''' </summary>
     Private Shared Function WithUser(ByVal handler As Action, ByVal act As Action(Of Form)) As List(Of String)
         Dim lstMessages As New List(Of String)
+        Dim lstActing As New List(Of Form)
         Dim lstTimers As New List(Of Timer)
         For intTimer As Integer = 0 To 2
             Dim objTimer As New Timer With {.Interval = 300 + 100 * intTimer}
@@ -34,8 +36,13 @@ Public Class PowerSearchTests
                     If frm.GetType().Name = "MessageBoxForm" Then
                         lstMessages.Add(MoreReportJobsTests.MessageText(frm))
                         frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "Yes" OrElse b.Text = "OK").PerformClick()
-                    Else
-                        act(frm)
+                    ElseIf Not lstActing.Contains(frm) Then
+                        lstActing.Add(frm)
+                        Try
+                            act(frm)
+                        Finally
+                            lstActing.Remove(frm)
+                        End Try
                     End If
                 End Sub
             objTimer.Start()
