@@ -265,7 +265,9 @@ Public Class StartupTests
                               objForm.Show()
                               objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupReport2")
                               Dim expected = FormsByItem("Export Groups-Members:mnuFileExport", "E_MailWindow:mnuFileEmail", "frmCustomView:mnuViewCustomize", "frmConnectAs:mnuFileConnectAs", "frmADReports:mnuFileNewWindow", "frmProgressDialog:mnuViewRefreshData")
-                              For Each item As ToolStripMenuItem In New ToolStripMenuItem() {frmMain.mnuFileExport, frmMain.PasteMenuItem, frmMain.ExitMenuItem, frmMain.mnuFileConnectAs, frmMain.mnuFileNewWindow, frmMain.mnuViewRefreshData}
+                              ' New Window comes last: the window that it opens, once closed, leaves the main window's
+                              ' menus set for itself (the report menus off), and Mono doesn't activate the report again.
+                              For Each item As ToolStripMenuItem In New ToolStripMenuItem() {frmMain.mnuFileExport, frmMain.PasteMenuItem, frmMain.ExitMenuItem, frmMain.mnuFileConnectAs, frmMain.mnuViewRefreshData, frmMain.mnuFileNewWindow}
                                   Dim opened = FormsOpenedBy(frmMain, AddressOf item.PerformClick)
                                   Assert.True(opened.Contains(expected(item.Name)), item.Name & " opened " & String.Join(",", opened))
                               Next
