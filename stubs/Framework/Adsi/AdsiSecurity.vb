@@ -48,26 +48,39 @@ Friend Class AdsSecurityDescriptor
         End Get
     End Property
 
+    ''' <summary>The open connections, by server, user and password.</summary>
+    Private Shared ReadOnly _connections As New Dictionary(Of String, Object)
+
     ''' <summary>
     ''' The bytes of a binary attribute of the object, or Nothing when it has none. Novell's
     ''' LdapConnection is bound late: it is Mono's own library, not one that the project references.
+    ''' A connection stays open for the next read with the same credentials: Novell's Disconnect
+    ''' aborts the connection's reader thread, which Mono now and then doesn't survive.
     ''' </summary>
     Friend Shared Function ReadBinaryValue(ByVal server As String, ByVal dn As String, ByVal attribute As String, ByVal user As String, ByVal password As String) As Byte()
-        Dim asmLdap As Reflection.Assembly = Reflection.Assembly.Load("Novell.Directory.Ldap, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756")
-        Dim objConnection As Object = Activator.CreateInstance(asmLdap.GetType("Novell.Directory.Ldap.LdapConnection", True))
-        Dim strHost() As String = server.Split(":"c)
-        objConnection.Connect(strHost(0), If(strHost.Length > 1, CInt(strHost(1)), 389))
-        Try
-            If Not String.IsNullOrEmpty(user) Then objConnection.Bind(user, password)
+        Dim objConnection As Object = Nothing
+        SyncLock _connections
+            Dim strKey As String = server & "|" & user & "|" & password
+            If Not _connections.TryGetValue(strKey, objConnection) Then
+                Dim asmLdap As Reflection.Assembly = Reflection.Assembly.Load("Novell.Directory.Ldap, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756")
+                objConnection = Activator.CreateInstance(asmLdap.GetType("Novell.Directory.Ldap.LdapConnection", True))
+                Dim strHost() As String = server.Split(":"c)
+                objConnection.Connect(strHost(0), If(strHost.Length > 1, CInt(strHost(1)), 389))
+                Try
+                    If Not String.IsNullOrEmpty(user) Then objConnection.Bind(user, password)
+                Catch
+                    objConnection.Disconnect()
+                    Throw
+                End Try
+                _connections.Add(strKey, objConnection)
+            End If
             Dim objAttribute As Object = objConnection.Read(dn, New String() {attribute}).getAttribute(attribute)
             If objAttribute Is Nothing Then Return Nothing
             Dim sbytValue As SByte() = objAttribute.ByteValue
             Dim bytValue(sbytValue.Length - 1) As Byte
             Buffer.BlockCopy(sbytValue, 0, bytValue, 0, sbytValue.Length)
             Return bytValue
-        Finally
-            objConnection.Disconnect()
-        End Try
+        End SyncLock
     End Function
 End Class
 
