@@ -89,6 +89,29 @@ Public Class ManagerTests
         Assert.Equal("", New EVRENOManager60.ADSummaryReport().Query("NoSuchReport"))
     End Sub
 
+    <Fact>
+    Public Sub UnusedGposAreThoseWithoutAnEnabledLink()
+        Dim strDb As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & "-gpos.ark")
+        Assert.True(New EVRENOManager60.GroupPolicyObject().CheckDB(strDb))
+        Dim cnn As Object = CreateObject("ADODB.Connection")
+        cnn.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strDb)
+        cnn.Execute("CREATE TABLE [tblBuiltinReportFields] ([Report ID] TEXT(50), [Fields Value] TEXT(255))")
+        cnn.Execute("INSERT INTO [tblBuiltinReportFields] VALUES ('BRGPOReportItem15', '[Object Name]')")
+        ' As the Links collector writes them: one row per link, one empty row for a GPO without links.
+        For Each strRow As String In {"Linked|Yes", "Linked|No", "Unlinked|"}
+            cnn.Execute("INSERT INTO [tblGPOLinks] ([DomainName], [HostName], [Object Name], [Unique ID], [Link Enabled]) VALUES ('corp.test', 'DC1', '" & strRow.Split("|"c)(0) & "', 'CN=" & strRow.Split("|"c)(0) & "', '" & strRow.Split("|"c)(1) & "')")
+        Next
+        Dim objItem As New EVRENOManager60.BuiltinReportItem With {.ReportID = "BRGPOReportItem15", .PrimaryReportID = {"GroupPolicyObjectReport2"}, .PrimaryReportTableName = {"tblGPOLinks"}}
+        Dim rs As Object = cnn.Execute(New EVRENOManager60.GroupPolicyObject().GetBuiltinReportSQLQuery("corp.test", "DC1", strDb, objItem))
+        Dim lstNames As New List(Of String)
+        Do While Not rs.EOF
+            lstNames.Add(rs("Object Name").Value)
+            rs.MoveNext()
+        Loop
+        cnn.Close()
+        Assert.Equal({"Unlinked"}, lstNames)
+    End Sub
+
     Private Class LargeInteger
         Implements ActiveDs.IADsLargeInteger
         Public Property HighPart As Integer Implements ActiveDs.IADsLargeInteger.HighPart

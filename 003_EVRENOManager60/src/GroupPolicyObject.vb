@@ -1750,9 +1750,10 @@ CheckDB_Err:
                 strPrimarySQLSelect = "SELECT " & strConsolidatedFields
                 strSQLSelect = strPrimarySQLSelect & " FROM " & varPrimaryTableName(0)
 
-                ' Unused means no enabled link. Rows whose [Link Enabled] is Null fail the <> test
-                ' and are left out.
-                strSQLWhere = "WHERE [DomainName] = " & Quotes(strDomain) & " AND [HostName] = " & Quotes(strHost) & " AND [Link Enabled] <> 'Yes'"
+                ' Unused means no enabled link. The table holds one row per link, or one row with
+                ' an empty link for a GPO without links, so a GPO is left out when any of its rows
+                ' has an enabled link.
+                strSQLWhere = "WHERE [DomainName] = " & Quotes(strDomain) & " AND [HostName] = " & Quotes(strHost) & " AND [Unique ID] NOT IN (SELECT [Unique ID] FROM " & varPrimaryTableName(0) & " WHERE [DomainName] = " & Quotes(strDomain) & " AND [HostName] = " & Quotes(strHost) & " AND [Link Enabled] = 'Yes')"
 
         End Select
 
