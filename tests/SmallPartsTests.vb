@@ -143,6 +143,39 @@ Public Class SmallPartsTests
         Assert.Contains("Deleted|bob|B", rows)
     End Sub
 
+    ' An XLSX report as a spreadsheet program saves it: each cell with its reference, a blank cell left out.
+    Private Shared Sub WriteXlsx(ByVal fileName As String, ParamArray rows As String()())
+        Using doc = DocumentFormat.OpenXml.Packaging.SpreadsheetDocument.Create(fileName, DocumentFormat.OpenXml.SpreadsheetDocumentType.Workbook)
+            Dim sheetData As New DocumentFormat.OpenXml.Spreadsheet.SheetData()
+            For r As Integer = 0 To rows.Length - 1
+                Dim row As New DocumentFormat.OpenXml.Spreadsheet.Row With {.RowIndex = CUInt(r + 1)}
+                For c As Integer = 0 To rows(r).Length - 1
+                    If rows(r)(c) <> "" Then row.Append(New DocumentFormat.OpenXml.Spreadsheet.Cell With {.CellReference = ChrW(65 + c) & (r + 1), .DataType = DocumentFormat.OpenXml.Spreadsheet.CellValues.String, .CellValue = New DocumentFormat.OpenXml.Spreadsheet.CellValue(rows(r)(c))})
+                Next
+                sheetData.Append(row)
+            Next
+            Dim workbook = doc.AddWorkbookPart()
+            workbook.Workbook = New DocumentFormat.OpenXml.Spreadsheet.Workbook(New DocumentFormat.OpenXml.Spreadsheet.Sheets())
+            Dim sheet = workbook.AddNewPart(Of DocumentFormat.OpenXml.Packaging.WorksheetPart)()
+            sheet.Worksheet = New DocumentFormat.OpenXml.Spreadsheet.Worksheet(sheetData)
+            workbook.Workbook.Sheets.Append(New DocumentFormat.OpenXml.Spreadsheet.Sheet With {.Id = workbook.GetIdOfPart(sheet), .SheetId = 1UI, .Name = "Report"})
+        End Using
+    End Sub
+
+    ' A blank Description that the XLSX file leaves out keeps the Department in its own column.
+    <Fact>
+    Public Sub ComparisonOfTwoXlsxReportsKeepsTheValuesAfterABlankCellInTheirColumns()
+        Dim folder As String = NewFolder()
+        WriteXlsx(Path.Combine(folder, "Monday.xlsx"), {"Report Kit v8.5"}, {"Report Name", "Monday"}, {"Object Name", "Description", "Department"}, {"alice", "A", "Sales"}, {"bob", "", "Sales"})
+        WriteXlsx(Path.Combine(folder, "Tuesday.xlsx"), {"Report Kit v8.5"}, {"Report Name", "Tuesday"}, {"Object Name", "Description", "Department"}, {"alice", "A", "Sales"})
+        Dim settings As Object = Nothing
+        Dim comparer As New Pelvera.CompareReports.ReportComparer("Report Kit", "EVRENO", "8.5", folder, Path.Combine(folder, "error.log"), Path.Combine(folder, "Monday.xlsx"), Path.Combine(folder, "Tuesday.xlsx"), New List(Of String) From {"Report Name"}, settings)
+        comparer.CompareReportsUsingMDB(settings, "EVRENOCompareReports.ark")
+        Dim result As DataTable = comparer.CollectResultDataFromMDB()
+
+        Assert.Equal({"Deleted|bob||Sales"}, result.Rows.Cast(Of DataRow)().Select(Function(row) String.Join("|", row.ItemArray)))
+    End Sub
+
     <Fact>
     Public Sub ScheduledMailWithoutAReportNameFails()
         Dim folder As String = NewFolder()

@@ -642,10 +642,17 @@ Namespace ReportComparison
                         For rows = CInt(lastrow + 1) To objRows.Count - 1
                             Dim newRow As DataRow = dtTable.NewRow()
                             Dim coloumns As Integer = 0
-                            ' Cells are placed in the order they appear, not by their cell
-                            ' reference. A row that leaves out a cell shifts the later values
-                            ' left, and a row with more cells than columns throws.
+                            ' A cell goes to the column of its reference ("C5" to the third),
+                            ' as the file leaves out blank cells; a cell without a reference
+                            ' follows the one before it. A cell beyond the columns throws.
                             For Each dataCell As Cell In objRows.ElementAt(rows).Descendants(Of Cell)()
+                                If dataCell.CellReference IsNot Nothing Then
+                                    coloumns = 0
+                                    For Each chrColumn As Char In Regex.Match(dataCell.CellReference.Value, "^[A-Za-z]+").Value.ToUpper()
+                                        coloumns = coloumns * 26 + Asc(chrColumn) - Asc("A"c) + 1
+                                    Next
+                                    coloumns -= 1
+                                End If
                                 newRow(coloumns) = GetCellValue(objSpreadsheadDoc, dataCell)
                                 coloumns += 1
                             Next
