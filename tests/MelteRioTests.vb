@@ -131,4 +131,18 @@ Public Class MelteRioTests
         Assert.Contains("CORP\Domain Admins|Allow|Create All Child Objects", colRights)
         Assert.DoesNotContain("CORP\Domain Admins|Allow|Delete All Child Objects", colRights)
     End Sub
+
+    ''' <summary>
+    ''' Domain Security: a rule on the User class that grants create and delete child lists both
+    ''' rights, as the rules on the other classes do.
+    ''' </summary>
+    <Fact>
+    Public Sub DomainUserClassRuleListsCreateAndDeleteChild()
+        Dim colRights As New List(Of ActiveDirectory.AceEntry)
+        Dim objAce As Object = New With {.ObjectType = "{BF967ABA-0DE6-11D0-A285-00AA003049E2}", .AccessMask = 3, .Trustee = "CORP\Helpdesk"}
+
+        GetType(MelteRio.Domain).GetMethod("AddObjectClassSecurity", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(New MelteRio.Domain(), New Object() {"Allow", objAce, "", "", colRights})
+
+        Assert.Equal(New String() {"Create User Objects", "Delete User Objects"}, colRights.Select(Function(e) e.Permission).ToArray())
+    End Sub
 End Class

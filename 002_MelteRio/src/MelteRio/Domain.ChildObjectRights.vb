@@ -289,13 +289,12 @@ Partial Public Class Domain
 
         'Ajoute les droits de l'utilisateur pour créer un objet User
         If objUser.ObjectType = UCase("{BF967ABA-0DE6-11D0-A285-00AA003049E2}") Then
-            If objUser.AccessMask = AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
+            If (objUser.AccessMask And AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD) = AdsConstants.AccessRights.ADS_RIGHT_DS_CREATE_CHILD Then
                 'classe user
                 strString = "Create User Objects"
-                ' The branch reached here adds exactly one finding for this entry. ElseIf means
-                ' the delete text below is never recorded from the same entry.
                 AdHelper.AddSecurityInfoToCollection(strDesc, strString, objUser.Trustee, strContainer, strObject, arrSec)
-            ElseIf objUser.AccessMask = AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
+            End If
+            If (objUser.AccessMask And AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD) = AdsConstants.AccessRights.ADS_RIGHT_DS_DELETE_CHILD Then
                 strString = "Delete User Objects"
                 AdHelper.AddSecurityInfoToCollection(strDesc, strString, objUser.Trustee, strContainer, strObject, arrSec)
             End If
