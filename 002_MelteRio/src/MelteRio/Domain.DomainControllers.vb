@@ -438,7 +438,7 @@ Partial Public Class Domain
                                                                 adoRecordSet("Domain controller") = DomainController
                                                                 adoRecordSet("Global Catalog") = GlobalCatalog
 
-                                                                adoRecordSet("Read Only Domain Controller") = ROD
+                                                                adoRecordSet("Read-Only Domain Controller") = ROD
                                                                 adoRecordSet("FSMO role(s)") = FsmoRole
                                                                 adoRecordSet("Site Name") = SiteName
                                                                 adoRecordSet("IP Address") = ArrayIPAddrees(IPAddressCount)
@@ -461,7 +461,7 @@ Partial Public Class Domain
                                                             adoRecordSet("Fully qualified domain name of object") = strCanonicalName
                                                             adoRecordSet("Domain controller") = DomainController
                                                             adoRecordSet("Global Catalog") = GlobalCatalog
-                                                            adoRecordSet("Read Only Domain Controller") = ROD
+                                                            adoRecordSet("Read-Only Domain Controller") = ROD
                                                             adoRecordSet("FSMO role(s)") = FsmoRole
                                                             adoRecordSet("Site Name") = SiteName
                                                             ' Assigning Nothing stores a null in the IP Address
