@@ -839,7 +839,7 @@ Public Class DirectoryServiceUtilities
                                 DirectoryUtilities.WriteToLog(Err.Number, ex.Message & "for " & _DCName, _ClassName, "GetActiveDcsToDomain")
                             End Try
                         End If
-                        objDirectoryEntry.Dispose()
+                        If objDirectoryEntry IsNot Nothing Then objDirectoryEntry.Dispose()
                     Next
                     ' Returns Nothing, not an empty array, when the input is empty, the naming
                     ' context cannot be read, or no controller answers.
