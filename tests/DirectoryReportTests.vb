@@ -204,6 +204,30 @@ Public Class DirectoryReportTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' AD Summary on a Connect As account (CORP\alice) whose searches the directory refuses: the
+    ''' collector binds them with the name without its domain, which the stand-in's simple bind
+    ''' doesn't take. The Domain and the Organizational Units summaries show no rows, and the error
+    ''' dialog lists each failed search.
+    ''' </summary>
+    <Fact>
+    Public Sub ADSummaryWhoseSearchesFailListsTheErrorsAndNoCounts()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        WindowJobsTests.ShowMainWindow()
+        Dim strConnectionID As String = StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", Server, "CORP\alice", "Passw0rd!", ConnectionManager.ConnectionOption.ConMGRConnectionOptionSpecifiedUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+        Dim lstErrors As New List(Of String)
+        Using objForm As New EVRENO.frmADSummary With {.CurrentConnectionObjectID = strConnectionID, .CurrentHostName = Server, .CurrentDomainName = "corp.test"}
+            Using objClose As Timer = CloseDialogs(lstErrors)
+                WindowJobsTests.ShowActivated(objForm)
+                For Each strNode As String In {"domain", "organizationalunit"}
+                    objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes(strNode)
+                    Assert.Empty(GridRows(objForm.grdReportData))
+                Next
+            End Using
+            Assert.Contains(lstErrors, Function(e) e.Contains("|Search for Users: LDAP://"))
+        End Using
+    End Sub
+
     ''' <summary>Object Reports, WMI Filters › General: the domain's WMI filter, bound through GPMC.</summary>
     <Fact>
     Public Sub ObjectReportOfWmiFiltersListsTheFilter()

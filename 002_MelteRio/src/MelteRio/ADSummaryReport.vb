@@ -232,8 +232,8 @@ CollectData_Err:
         ''' To run Domain Summary Report from Active Directory
         ''' </summary>
         Private Sub ADSERDomain(ByVal strReportDBName As String, ByVal strConnectToDomain As String)
-            ' Writes one row per entry in arrDescriptions with DomainName, HostName, a description
-            ' and a count, for example "Total number of Users" with 250.
+            ' Writes one row per entry in arrDescriptions whose search succeeds, with DomainName,
+            ' HostName, a description and a count, for example "Total number of Users" with 250.
             Dim strQuery As String
             Dim strValue As Long
             Dim objConnection As Object
@@ -309,7 +309,15 @@ CollectData_Err:
 
                                 objDirSrchRoot.Filter = strSearch
 
+                                Err.Clear()
                                 objSearchResults = objDirSrchRoot.FindAll()
+
+                                ' A failed search (a refused bind, an unreachable server) is
+                                ' recorded as an error of the report and writes no count.
+                                If (Err.Number <> 0) Then
+                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                    Continue For
+                                End If
 
                                 ' Counting by enumeration pulls every page of results from the
                                 ' server.
@@ -440,7 +448,15 @@ CollectData_Err:
                         objProcessingDlg.SetReportItemDescription("Enumerating Organizational Units and its Members details in " & mDomainName + " ...")
 
                         objDirSrchContainer.Filter = strSearch
+                        Err.Clear()
                         objSearchResults = objDirSrchContainer.FindAll()
+
+                        ' A failed search (a refused bind, an unreachable server) is recorded as
+                        ' an error of the report and writes no row.
+                        If (Err.Number <> 0) Then
+                            Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for Organizational Units: " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                            GoTo OUsSearched
+                        End If
 
                         intTotalOUs = objSearchResults.Count
 
@@ -558,6 +574,7 @@ CollectData_Err:
                                 End If
                             End If
                         Next
+OUsSearched:
                         intTotalOUs = 0
                         objSearchResults.Dispose()
                         objDirSrchContainer.Dispose()
@@ -647,7 +664,14 @@ CollectData_Err:
                         objProcessingDlg.SetReportItemDescription("Enumerating Group Members details...")
 
                         objDirSrchGroup.Filter = strSearch
+                        Err.Clear()
                         objSearchResults = objDirSrchGroup.FindAll()
+                        ' A failed search (a refused bind, an unreachable server) is recorded as
+                        ' an error of the report and writes no row.
+                        If (Err.Number <> 0) Then
+                            Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for Groups: " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                            GoTo GroupsSearched
+                        End If
                         Err.Clear()
                         For Each objSearchResult In objSearchResults
                             lngTotalMemberCount = 0
@@ -750,6 +774,7 @@ CollectData_Err:
                                 End If
                             End If
                         Next
+GroupsSearched:
                         objSearchResults.Dispose()
                         objDirSrchGroup.Dispose()
                         objDirRoot.Dispose()
@@ -813,8 +838,8 @@ CollectData_Err:
         End Sub
 
         ''' <summary>
-        ''' Writes one row per groupType filter below with the number of groups it matches. The
-        ''' Groups row is the total of all groups.
+        ''' Writes one row per groupType filter below whose search succeeds, with the number of
+        ''' groups it matches. The Groups row is the total of all groups.
         ''' </summary>
         Private Sub ADSERGroupGeneralSummary(ByVal strReportDBName As String, ByVal strConnectToDomain As String)
             Dim strValue As Long
@@ -876,7 +901,12 @@ CollectData_Err:
                                 objProcessingDlg.SetReportItemDescription("Enumerating  " & strObjectType + " in " + mDomainName + "...")
 
                                 objDirSrchRoot.Filter = strSearch
+                                Err.Clear()
                                 objSearchResults = objDirSrchRoot.FindAll()
+                                If (Err.Number <> 0) Then
+                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                    Continue For
+                                End If
 
                                 For Each objSearchResult In objSearchResults
                                     strValue += 1
@@ -932,7 +962,8 @@ CollectData_Err:
         End Sub
 
         ''' <summary>
-        ''' Writes one row for all computers and one row for each listed operating system.
+        ''' Writes one row for all computers and one row for each listed operating system, each
+        ''' where its search succeeds.
         ''' </summary>
         Private Sub ADSERComputerSummary(ByVal strReportDBName As String, ByVal strConnectToDomain As String)
             Dim strQuery As String
@@ -996,7 +1027,12 @@ CollectData_Err:
                                 objProcessingDlg.SetReportItemDescription("Enumerating Computers in " + mDomainName + "...")
 
                                 objDirSrchRoot.Filter = strSearch
+                                Err.Clear()
                                 objSearchResults = objDirSrchRoot.FindAll()
+                                If (Err.Number <> 0) Then
+                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectClass & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                    Continue For
+                                End If
 
                                 For Each objSearchResult In objSearchResults
                                     lngCompMembersCount = lngCompMembersCount + 1
