@@ -11,8 +11,8 @@ Partial Public Class Group
 
         Dim objRootEntry As DirectoryEntry = Nothing
         Dim flagisMemberof As Boolean
-        Dim objSearchResults As SearchResultCollection
-        Dim objDirectorySearcher As DirectorySearcher
+        Dim objSearchResults As SearchResultCollection = Nothing
+        Dim objDirectorySearcher As DirectorySearcher = Nothing
         Dim objSearchResult As SearchResult
 
 
@@ -70,6 +70,10 @@ Partial Public Class Group
             AdHelper.WriteToLog(Err.Number, ex.Message, "Group", "GetSubGroupMembers")
 
 
+        Finally
+            If objSearchResults IsNot Nothing Then objSearchResults.Dispose()
+            If objDirectorySearcher IsNot Nothing Then objDirectorySearcher.Dispose()
+            If objRootEntry IsNot Nothing Then objRootEntry.Dispose()
         End Try
 
         Return flagFound
