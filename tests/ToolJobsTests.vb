@@ -106,6 +106,37 @@ Public Class ToolJobsTests
     End Sub
 
     ''' <summary>
+    ''' AD Summary, the Group node's Members tab: only the counts, from column 3 on, are links; the
+    ''' group's distinguished name in column 2 stays plain text, and the pointer moving over it
+    ''' gets the arrow back, as over any text.
+    ''' </summary>
+    <Fact>
+    Public Sub ADSummaryOfGroupMembersLinksOnlyTheCounts()
+        Dim strDomain As String = String.Empty
+        Dim strHost As String = String.Empty
+        Dim strConnectionID As String = String.Empty
+        ConnectToTestDomain()
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+        Using objForm As New EVRENO.frmADSummary
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.CurrentHostName = strHost
+            objForm.CurrentDomainName = strDomain
+            WindowJobsTests.ShowActivated(objForm)
+            objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("group")
+            objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupMembersSummary")
+            Dim objRow As DataGridViewRow = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Sales Team")
+            Assert.NotEqual(Drawing.Color.Blue, objRow.Cells(2).Style.ForeColor)
+            Assert.Equal(Drawing.Color.Blue, objRow.Cells(3).Style.ForeColor)
+            ' The pointer moves over the count, then over the distinguished name.
+            Dim MoveOver = Sub(intColumn As Integer) GetType(DataGridView).GetMethod("OnCellMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(objForm.grdReportData, New Object() {New DataGridViewCellMouseEventArgs(intColumn, objRow.Index, 5, 5, New MouseEventArgs(MouseButtons.None, 0, 5, 5, 0))})
+            MoveOver(3)
+            Assert.Equal(Cursors.Hand, objForm.Cursor)
+            MoveOver(2)
+            Assert.Equal(Cursors.Default, objForm.Cursor)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Connect As (mnuFileConnectAs) on each of two report windows, one on the test domain's server
     ''' and one on localhost: the dialog lists just the window's DC and binds the domain account typed
     ''' as CORP\name. A wrong password gets the directory's refusal; the right one reconnects the

@@ -706,7 +706,7 @@ Public Class frmADSummary
 
                     ElseIf mstrSWObjectType = "GroupMembersSummary" Then
 
-                        udtgrdPosAppliedFromColumn = 2
+                        udtgrdPosAppliedFromColumn = 3
 
                     End If
 
