@@ -1143,7 +1143,7 @@ Public Class frmADSummary
                         lngGridPosition = 1
 
                     ElseIf mstrSWObjectType = "GroupMembersSummary" Then
-                        lngGridPosition = 2
+                        lngGridPosition = 3
 
                     End If
 
