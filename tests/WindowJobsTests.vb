@@ -85,6 +85,26 @@ Public Class WindowJobsTests
     End Sub
 
     ''' <summary>
+    ''' The window of custom LDAP queries, as NewQuickReport opens it, with its domain's folder
+    ''' selected: the DNS name that Connect As hands it names the folder.
+    ''' </summary>
+    <Fact>
+    Public Sub CustomQueriesWindowTakesTheDnsNameOnItsDomainFolder()
+        Dim strConnectionID As String = MoreReportJobsTests.StartBehindLicenceCheck()
+        ShowMainWindow()
+        Using objForm As New EVRENO.frmQuickReports
+            objForm.CurrentConnectionObjectID = strConnectionID
+            objForm.CurrentDomainName = "corp.test"
+            objForm.CurrentHostName = Server
+            objForm.ShowCustomQueriesOnly = True
+            objForm.Show()
+            Assert.Equal("folder", objForm.tvwEnterprise.SelectedNode.ImageKey)
+            objForm.SetDNSNameforSelectedDomain = "corp.test"
+            Assert.StartsWith("corp.test (", objForm.tvwEnterprise.SelectedNode.Text)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' File › Export of an object report, the save dialog cancelled, and the report window closed:
     ''' the next report window still opens inside the main window, with its rows.
     ''' </summary>

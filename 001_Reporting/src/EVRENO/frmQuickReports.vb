@@ -271,8 +271,8 @@ Partial Public Class frmQuickReports
                     ' See if the node is not the enterprise or the domain controller level
                     nParentNode = tvwEnterprise.SelectedNode.Parent
                 Else
-                    'Check if the treenode selected is domain(if computers is selected).
-                    If tvwEnterprise.SelectedNode.ImageKey = "computers" Then
+                    'Check if the treenode selected is domain(if computers, or the custom queries' domain folder, is selected).
+                    If tvwEnterprise.SelectedNode.ImageKey = "computers" OrElse tvwEnterprise.SelectedNode.ImageKey = "folder" Then
                         nParentNode = tvwEnterprise.SelectedNode
                     End If
                 End If
