@@ -340,6 +340,9 @@ Public Class FrmTenant
                 ' If the module is absent, running Connect-MsolService raises
                 ' CommandNotFoundException, which is caught below.
                 config.ImportPSModule(New String() {"MSOnline"})
+                ' The remote session has done its check: it is closed before the local one takes its place.
+                Runspace.Close()
+                Runspace.Dispose()
                 Runspace = System.Management.Automation.Runspaces.RunspaceFactory.CreateRunspace(config)
                 Runspace.Open()
 
