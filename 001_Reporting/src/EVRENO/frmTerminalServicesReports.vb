@@ -288,6 +288,12 @@ Public Class frmTerminalServicesReports
             End If
 
         Catch ex As Exception
+            StartupHelpers.WriteToLog(c_ModuleName, "CollectData", ex.Message, 0L, "", "")
+            UpdateFilterControls(True)
+            EnableAdvancedFilterButtons(True)
+            InvalidateMDIToolBar(False)
+            EnableControls(False)
+            Me.fraDescriptionPanel.Visible = False
         End Try
     End Sub
     Private Sub ReleaseGroupsAdvancedFilters(ByRef colGroupsAdvancedFilters As Collection) 'Releases the stored filter objects
