@@ -72,6 +72,33 @@ Public Class ReportJobsTests
     End Sub
 
     ''' <summary>
+    ''' Connect As, as the report jobs open it on a connection that the current user can't use: closing
+    ''' it with the window's close button cancels the login, OK with the right password does not.
+    ''' </summary>
+    <Fact>
+    Public Sub ConnectAsClosedByItsWindowCancelsTheLogin()
+        Dim objConnection As ReportPropertyStore = Nothing
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        WindowJobsTests.ShowMainWindow()
+        Assert.True(ReportConstants.gobjConnectionMGR.GetConnectionObject(StartupHelpers.AddUserContextInfoOfDomainToConnMGR(ReportConstants.gobjConnectionMGR, "corp.test", "localhost", "", "", ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC), objConnection))
+        For Each blnOK As Boolean In {False, True}
+            objConnection.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, False)
+            Using objTimer As New Timer With {.Interval = 100}, frmConnectAs As New ConnectAsForm With {.gUserContextInfoEx = objConnection}
+                AddHandler objTimer.Tick, Sub()
+                                              If Not frmConnectAs.Visible OrElse frmConnectAs.cboDCName.Items.Count = 0 Then Exit Sub
+                                              objTimer.Stop()
+                                              frmConnectAs.txtUserName.Text = "CORP\alice"
+                                              frmConnectAs.txtPassword.Text = "Passw0rd!"
+                                              If blnOK Then frmConnectAs.cmdSave.PerformClick() Else frmConnectAs.Close()
+                                          End Sub
+                objTimer.Start()
+                frmConnectAs.ShowDialog()
+            End Using
+            Assert.Equal(Not blnOK, CBool(objConnection.GetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled)))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' The Insight Reports window opened for an action pane node, as mnuFileNewInsightReport_Click
     ''' opens it. The user agrees to collect the reports that the summary rests on, and closes any
     ''' message that follows.

@@ -67,6 +67,7 @@ Friend Class ConnectAsForm
             End If
         End If
         Cursor.Current = Cursors.Default
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
 	End Sub
 	
@@ -119,9 +120,9 @@ Friend Class ConnectAsForm
         ' Closes requested during setup are refused.
         If mbLoading Then Cancel = True
         If Not mbLoading Then
-            ' Only a close with reason None marks the login as canceled. Other close reasons leave
-            ' the flag as it is.
-            If UnloadMode = System.Windows.Forms.CloseReason.None Then
+            ' A close by the user (the window's close button) other than after a successful OK
+            ' marks the login as canceled. Other close reasons leave the flag as it is.
+            If UnloadMode = System.Windows.Forms.CloseReason.UserClosing AndAlso Me.DialogResult <> System.Windows.Forms.DialogResult.OK Then
                 gUserContextInfoEx.SetInfo(ConnectionManager.ConnectionProperty.ConMGRPropertyLoginCanceled, True)
             End If
         End If
