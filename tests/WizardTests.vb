@@ -62,4 +62,30 @@ Public Class WizardTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Power Export on a connection whose domain controller doesn't answer: Next on the domain
+    ''' controller step checks the controller, and the wizard stays on that step.
+    ''' </summary>
+    <Fact>
+    Public Sub PowerExportStaysOnTheDomainControllerStepWhenTheControllerDoesNotAnswer()
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Dim objTask As New Reporting.ReportTaskState With {.Mode = "Create", .ReportType = EVRENOManager60.Support.Common.ReportTypeEnum.ReportTypeObjectReport, .IsAzureReport = "False"}
+        Reporting.ReportFunctions.MoveDataForTask(Reporting.ReportConstants.TaskDataMoveTarget.MoveTaskDataToTempDatabase, objTask)
+        Dim strConnectionID As String = Reporting.StartupHelpers.AddUserContextInfoOfDomainToConnMGR(Reporting.ReportConstants.gobjConnectionMGR, "corp.test", "127.0.0.2", "", "", Reporting.ConnectionManager.ConnectionOption.ConMGRConnectionOptionCurrentUser, Reporting.DomainSelectionInfo.DcNameInputOption.DCNameInputOptionSpecifiedDC)
+        Using objTimer As Timer = ToolJobsTests.AnswerPowerExportPrompts(), objForm As New Reporting.PowerExportForm
+            objForm.ReportSelectionInfoObject = New Reporting.ReportSelectionInfo With {.ConnectionObjectID = strConnectionID, .TargetServerName = "127.0.0.2"}
+            objForm.gTaskSettings = objTask
+            objForm.Show()
+            Application.DoEvents()
+            Dim objNode As TreeNode = objForm.tvwReports.Nodes.Find("UserReport1", True)(0)
+            objNode.Parent.Checked = True
+            objNode.Checked = True
+            objForm.tvwReports.SelectedNode = objNode
+            objForm.cmdNext.PerformClick()
+            Dim strStep As String = objForm.lblInfo.Text
+            objForm.cmdNext.PerformClick()
+            Assert.Equal(strStep, objForm.lblInfo.Text)
+        End Using
+    End Sub
+
 End Class

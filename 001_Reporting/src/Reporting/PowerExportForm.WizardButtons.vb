@@ -220,11 +220,14 @@ Partial Friend Class PowerExportForm
 				oDirSearchForm.SelectedHostName = strDCName
 				oDirSearchForm.CanChangeDomain = False
 				oDirSearchForm.AlertType = DomainSelectionInfo.AlertKind.AlertTypeReportTargetDomainImmutable
-				' The domain name is read back from the search form. If it is empty or only
-				' whitespace, the wizard stays on step 3 and DomainName and DomainControllerName
-				' keep their earlier values.
+				My.Forms.DomainListStatusForm.DomainSelectionObject = oDirSearchForm
+				My.Forms.DomainListStatusForm.ShowDialog()
+				My.Forms.DomainListStatusForm = Nothing
+				' The domain name is read back from the search form. If the domain controller did
+				' not validate, or the name is empty or only whitespace, the wizard stays on step 3
+				' and DomainName and DomainControllerName keep their earlier values.
 				strDomainName = oDirSearchForm.DomainName
-				If Not String.IsNullOrEmpty(VB.Trim(strDomainName)) Then
+				If oDirSearchForm.IsDomainSelectionValid AndAlso Not String.IsNullOrEmpty(VB.Trim(strDomainName)) Then
 					DomainName = oDirSearchForm.DomainName
 					DomainControllerName = oDirSearchForm.DCName
 				Else
