@@ -96,6 +96,40 @@ Public Class MailTests
         Assert.Contains("attachment; filename=", message)
     End Sub
 
+    ''' <summary>A report that the E-mail window sends is reported to its caller as sent.</summary>
+    <Fact>
+    Public Sub SentReportIsReportedAsSent()
+        Dim strStore As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".mdb")
+        Dim strSubject As String = "Mail list " & Guid.NewGuid().ToString("N")
+        Dim blnSent As Boolean
+        MoreReportJobsTests.StartBehindLicenceCheck()
+        Assert.True(ReportFunctions.CreateMDB(strStore))
+        Dim objConnection As Object = CreateObject("ADODB.Connection")
+        objConnection.Open("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strStore)
+        objConnection.Execute("CREATE TABLE [tblMail] ([Name] Text(50))")
+        objConnection.Execute("INSERT INTO [tblMail] ([Name]) VALUES ('Alice Archer')")
+        objConnection.Close()
+        Using objTimer As New Timer With {.Interval = 200}
+            AddHandler objTimer.Tick, Sub()
+                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                              If objOpen.Name <> "E_MailWindow" OrElse Not objOpen.Visible OrElse objOpen.Controls.Find("txtEmailSubject", True)(0).Text = "" Then Continue For
+                                              objTimer.Stop()
+                                              objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
+                                              objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                                              objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                                              objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                                              CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
+                                              objOpen.Close()
+                                          Next
+                                      End Sub
+            objTimer.Start()
+            blnSent = ReportFunctions.ShowNewEmailDialog("Mail list", "corp.test(DC01)", "SELECT * FROM [tblMail]", strStore, True)
+        End Using
+        IO.File.Delete(strStore)
+        Assert.Contains(IO.Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf IO.File.ReadAllText), Function(text) text.Contains(strSubject))
+        Assert.True(blnSent)
+    End Sub
+
     ''' <summary>
     ''' A To box that ends with the separator, as typed or left by the address book, still sends
     ''' the report.

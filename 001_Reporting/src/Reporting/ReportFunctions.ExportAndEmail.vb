@@ -189,7 +189,7 @@ Partial Friend Module ReportFunctions
     ''' <summary>
     ''' Shows the e-mail dialog for a report built from one database file. If the send succeeds with
     ''' a different server or sender, those are saved as the new defaults. When IsInteractiveMode is
-    ''' False, nothing is shown or sent.
+    ''' False, nothing is shown or sent. Returns True only when the report was sent.
     ''' </summary>
     Public Function ShowNewEmailDialog(ByVal ReportName As String, ByVal ServerName As String, ByRef strExportQuery As String, ByVal strMDBFileName As String, ByVal IsInteractiveMode As Boolean, Optional ByVal IsCompareReport As Boolean = False, Optional ByVal ValueCount As Long = 0) As Boolean
         Dim xMailer As Pelvera.DirectoryServices.Mailer = Nothing
@@ -242,6 +242,7 @@ Partial Friend Module ReportFunctions
                 If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then
                     StartupHelpers.WriteToLog("mFunctions", "SendEMailReport", "Error occured while sending mail" & IIf(String.IsNullOrEmpty(SenderAddress), ".", " to " & SenderAddress & "."), 0, "", "")
                 ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.Success Then
+                    ShowNewEmailDialog = True
                     ' Settings are written only after a successful send, and only when the server
                     ' or sender differs from the stored value. Case is ignored, so a change of
                     ' case alone is not saved.
@@ -291,6 +292,7 @@ Partial Friend Module ReportFunctions
                 If EmailStatus = Pelvera.DirectoryServices.EMailStaus.Failure Then
                     StartupHelpers.WriteToLog("mFunctions", "SendEMailReport", "Error occured while sending mail" & IIf(String.IsNullOrEmpty(SenderAddress), ".", " to " & SenderAddress & "."), 0, "", "")
                 ElseIf EmailStatus = Pelvera.DirectoryServices.EMailStaus.Success Then
+                    ShowNewEmailDialogEx = True
                     If String.Compare(xMailer.SMTPServerName, SmtpServeNme, True, System.Globalization.CultureInfo.InvariantCulture) <> 0 OrElse String.Compare(xMailer.FromAddress, SenderAddress, True, System.Globalization.CultureInfo.InvariantCulture) <> 0 Then
                         WriteSMTPServerSettingstoXML(Common.ApplicationSettingsPath("ServerSettings.XML"), xMailer.SMTPServerName, xMailer.FromAddress)
                     End If
