@@ -147,6 +147,7 @@ Partial Friend Class PermissionsReportWizard
             Case "&Finish"
                 Dim strReportName As String
                 Dim strReportDescription As String
+                Dim blnSaved As Boolean
 
                 strReportName = Trim(Me.txtPermissionsReportName.Text)
                 strReportDescription = Trim(Me.txtPermissionsReportDesc.Text)
@@ -223,8 +224,8 @@ Partial Friend Class PermissionsReportWizard
                 End If
 
                 ' A category index of 0 means no node is selected or the lookup found none. The
-                ' whole save chain is then skipped, but the cursor reset and close below still
-                ' run.
+                ' whole save chain is then skipped, but the cursor reset below still runs and
+                ' the wizard stays open.
                 If mintCategoryIndex <> 0 Then
 
                     ' If the manager has been released, the container collection stays Nothing and
@@ -241,7 +242,7 @@ Partial Friend Class PermissionsReportWizard
 
                     ' Each save runs only when the previous one returned True. At the first False,
                     ' the later saves, the criteria update, the message and the event are all
-                    ' skipped.
+                    ' skipped, and the wizard stays open below.
                     If WizardMode = WizardEditModeEnum.ModeCreate Then
                         'Saving selected objects
                         If (SaveReportObjectList(strReportName, mintCategoryIndex, tvwADObjects)) Then
@@ -266,6 +267,7 @@ Partial Friend Class PermissionsReportWizard
                                                 MsgBox("Permissions report created successfully.", MsgBoxStyle.Information, "EVRENO")
 
                                                 RaiseEvent OnPermissionsReportSave(strReportName, mintCategoryIndex)
+                                                blnSaved = True
                                             End If
                                         End If
                                     End If
@@ -300,6 +302,7 @@ Partial Friend Class PermissionsReportWizard
                                             MsgBox(ReportFunctions.Quotes(strReportName) & " has been updated.", MsgBoxStyle.Information, "EVRENO")
 
                                             RaiseEvent OnPermissionsReportSave(strReportName, mintCategoryIndex)
+                                            blnSaved = True
                                         End If
                                     End If
                                 End If
@@ -310,6 +313,10 @@ Partial Friend Class PermissionsReportWizard
                 End If
                 System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
                 ReportConstants.LockWindowUpdate(0) 'unfreeze control
+                If Not blnSaved Then
+                    MsgBox("The permissions report could not be saved.", MsgBoxStyle.Exclamation, "EVRENO")
+                    Exit Sub
+                End If
 
                 ' Setting this flag makes ConfirmClose skip its prompt, so closing after Finish
                 ' does not ask the user to confirm.
