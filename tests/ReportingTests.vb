@@ -112,6 +112,27 @@ Public Class ReportingTests
         Assert.Equal("contoso.test", dtStored.Rows(0)("Name"))
         IO.Directory.Delete(strFolder, True)
     End Sub
+    ''' <summary>A flex grid as MergeGridColumns reads it: the headers in row 0, and the columns it merges.</summary>
+    Public Class FlexGrid
+        Public Headers As String()
+        Public ReadOnly Merged As New List(Of Integer)
+        Public Function get_Cols() As Integer
+            Return Headers.Length
+        End Function
+        Public Function get_TextMatrix(ByVal row As Integer, ByVal col As Integer) As String
+            Return Headers(col)
+        End Function
+        Public Sub set_MergeCol(ByVal col As Integer, ByVal value As Boolean)
+            If value Then Merged.Add(col)
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub MergeGridColumnsMergesTheFirstColumnAndTheObjectGUIDOfAFlexGrid()
+        Dim objGrid As Object = New FlexGrid With {.Headers = {"Name", "Object GUID", "Description"}}
+        ReportConstants.MergeGridColumns(objGrid, "General")
+        Assert.Equal(New Integer() {0, 1}, CType(objGrid, FlexGrid).Merged.ToArray())
+    End Sub
     <Fact>
     Public Sub ConnectionManagerSettingsAreSavedWithoutThePassword()
         Dim strSettings As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xml")

@@ -601,19 +601,19 @@ Friend Module ReportConstants
 
 
     ''' <summary>
-    ''' Returns the index of the first column whose header, wrapped in square brackets, equals
-    ''' strFieldName, or -1 when none matches or the grid has no columns. The DB_ field constants
-    ''' already carry the brackets, so a header "Object GUID" matches DB_OBJECT_GUID_FIELD "[Object
-    ''' GUID]".
+    ''' Returns the index of the first column of the flex grid whose header (the text in row 0),
+    ''' wrapped in square brackets, equals strFieldName, or -1 when none matches or the grid has no
+    ''' columns. The DB_ field constants already carry the brackets, so a header "Object GUID"
+    ''' matches DB_OBJECT_GUID_FIELD "[Object GUID]".
     ''' </summary>
-    Public Function IsFieldPresentInGrid(ByRef objGrid As DataGridView, strFieldName As String) As Short
+    Public Function IsFieldPresentInGrid(ByRef objGrid As Object, strFieldName As String) As Short
 
         Dim iCol As Short
         IsFieldPresentInGrid = -1
-        For iCol = 0 To objGrid.ColumnCount - 1
+        For iCol = 0 To objGrid.get_Cols() - 1
             ' The header is compared whole, so a header that differs only in spacing or wording
             ' does not match.
-            If ("[" & objGrid.Columns(iCol).HeaderText & "]") = strFieldName Then
+            If ("[" & objGrid.get_TextMatrix(0, iCol) & "]") = strFieldName Then
                 IsFieldPresentInGrid = iCol
                 Exit For
             End If
