@@ -205,11 +205,11 @@ err_proc:
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=262144))"
             ElseIf strReportID = "QUReport011" Then  'User-Trusted for delegation
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=524288))"
-            ElseIf strReportID = "QUReport012" Then  'User Not Trusted for delegation
+            ElseIf strReportID = "QUReport012" Then  'User-Sensitive and cannot be delegated
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=1048576))"
-            ElseIf strReportID = "QUReport013" Then  'User-Sensitive and cannot be delegated
+            ElseIf strReportID = "QUReport013" Then  'User-Use DES encryption types for keys
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=2097152))"
-            ElseIf strReportID = "QUReport014" Then  'User-Use DES encryption types for this account
+            ElseIf strReportID = "QUReport014" Then  'User-Does not require Kerberos pre-authentication
                 strLDAPFilterString = "(&(objectclass=user)(objectcategory=person)(userAccountControl:1.2.840.113556.1.4.803:=4194304))"
             ElseIf strReportID = "QUReport015" Then 'Administrators (Admins in Builtin container)
                 ' A token of 0 means the group was not found or has no primaryGroupToken. In that
