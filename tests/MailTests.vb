@@ -20,6 +20,22 @@ Public Class MailTests
         Dim strConnectionID As String = String.Empty
         MoreReportJobsTests.StartBehindLicenceCheck()
         ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+        WhileEmailWindowWaits(onTick, Sub()
+                                          Using objForm As New EVRENO.frmADSummary
+                                              objForm.CurrentConnectionObjectID = strConnectionID
+                                              objForm.CurrentHostName = strHost
+                                              objForm.CurrentDomainName = strDomain
+                                              WindowJobsTests.ShowActivated(objForm)
+                                              objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
+                                              Application.DoEvents()
+                                              objForm.ExportOrEmailCurrentReport("email")
+                                              If afterwards IsNot Nothing Then afterwards(objForm)
+                                          End Using
+                                      End Sub)
+    End Sub
+
+    ''' <summary>Runs run while onTick acts, every 200 ms, on each open window that the user sees.</summary>
+    Private Shared Sub WhileEmailWindowWaits(ByVal onTick As Action(Of Form), ByVal run As Action)
         Using objTimer As New Timer With {.Interval = 200}
             AddHandler objTimer.Tick, Sub()
                                           For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
@@ -30,16 +46,7 @@ Public Class MailTests
                                           Next
                                       End Sub
             objTimer.Start()
-            Using objForm As New EVRENO.frmADSummary
-                objForm.CurrentConnectionObjectID = strConnectionID
-                objForm.CurrentHostName = strHost
-                objForm.CurrentDomainName = strDomain
-                WindowJobsTests.ShowActivated(objForm)
-                objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
-                Application.DoEvents()
-                objForm.ExportOrEmailCurrentReport("email")
-                If afterwards IsNot Nothing Then afterwards(objForm)
-            End Using
+            run()
         End Using
     End Sub
 
@@ -102,6 +109,7 @@ Public Class MailTests
         Dim strStore As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".mdb")
         Dim strSubject As String = "Mail list " & Guid.NewGuid().ToString("N")
         Dim blnSent As Boolean
+        Dim intStep As Integer = 0
         MoreReportJobsTests.StartBehindLicenceCheck()
         Assert.True(ReportFunctions.CreateMDB(strStore))
         Dim objConnection As Object = CreateObject("ADODB.Connection")
@@ -109,22 +117,17 @@ Public Class MailTests
         objConnection.Execute("CREATE TABLE [tblMail] ([Name] Text(50))")
         objConnection.Execute("INSERT INTO [tblMail] ([Name]) VALUES ('Alice Archer')")
         objConnection.Close()
-        Using objTimer As New Timer With {.Interval = 200}
-            AddHandler objTimer.Tick, Sub()
-                                          For Each objOpen As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                              If objOpen.Name <> "E_MailWindow" OrElse Not objOpen.Visible OrElse objOpen.Controls.Find("txtEmailSubject", True)(0).Text = "" Then Continue For
-                                              objTimer.Stop()
-                                              objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
-                                              objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
-                                              objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
-                                              objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
-                                              CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
-                                              objOpen.Close()
-                                          Next
-                                      End Sub
-            objTimer.Start()
-            blnSent = ReportFunctions.ShowNewEmailDialog("Mail list", "corp.test(DC01)", "SELECT * FROM [tblMail]", strStore, True)
-        End Using
+        WhileEmailWindowWaits(Sub(objOpen)
+                                  If objOpen.Name <> "E_MailWindow" OrElse intStep <> 0 Then Exit Sub
+                                  intStep = 1
+                                  objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
+                                  objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+                                  objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+                                  objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                                  CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
+                                  objOpen.Close()
+                              End Sub,
+                              Sub() blnSent = ReportFunctions.ShowNewEmailDialog("Mail list", "corp.test(DC01)", "SELECT * FROM [tblMail]", strStore, True))
         IO.File.Delete(strStore)
         Assert.Contains(IO.Directory.GetFiles(Environment.GetEnvironmentVariable("EVR_SMTP_MAIL")).Select(AddressOf IO.File.ReadAllText), Function(text) text.Contains(strSubject))
         Assert.True(blnSent)
