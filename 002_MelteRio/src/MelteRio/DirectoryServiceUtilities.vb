@@ -407,7 +407,7 @@ Public Class DirectoryServiceUtilities
                     End If
                 End If
 
-                objADEntry.Dispose()
+                If objADEntry IsNot Nothing Then objADEntry.Dispose()
 
             Next strDCName
             ' The latest value wins; for example, 10:00 on one controller and 10:05 on another
