@@ -242,8 +242,10 @@ Public Class DirectoryServiceUtilities
         Catch ex As Exception
             DirectoryUtilities.WriteToLog(Err.Number, ex.Message, _ClassName, "ConvertSIDToDesiredProperty")
         Finally
-            _objEntry.Dispose()
-            _objEntry.Close()
+            If _objEntry IsNot Nothing Then
+                _objEntry.Dispose()
+                _objEntry.Close()
+            End If
             _objEntry = Nothing
         End Try
 
