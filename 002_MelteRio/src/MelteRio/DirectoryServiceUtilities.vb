@@ -550,7 +550,7 @@ Public Class DirectoryServiceUtilities
                     DirectoryUtilities.WriteToLog(Err.Number, ex.Message, _ClassName, "GetOtherPropertiesForDN")
                     objResult = strDN
                 Finally
-                    _objEntry.Dispose()
+                    If _objEntry IsNot Nothing Then _objEntry.Dispose()
                 End Try
             End If
         End If
