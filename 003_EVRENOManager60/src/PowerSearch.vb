@@ -639,7 +639,7 @@ CollectData:
             ' are selected is decided in GetRequiredFields.
             strTableStruct = "([DomainName] Text (255),[HostName] Text(255),[Object Name] Text(255), [Object Type] Text(255), [Fully qualified domain name of object] Memo, [Account Name] Text(255),[SID] Text(100),[Account Status] Text(100),[Permissions] Text(255),[Obtained From] Text(255),[Type] Text(25), [Inherited] Text(10),[Apply To] Text(255)"
         Else
-            strTableStruct = "([DomainName] Text(25), [HostName] Text(255), [Object Name] Text(255), [Object Type] Text(255), [Fully qualified domain name of object] Memo,  [Account Name] Text(255),[SID] Text(100),[Account Status] Text(100),[Permission Task Name] Text(120), [Permissions] Text(255)"
+            strTableStruct = "([DomainName] Text(255), [HostName] Text(255), [Object Name] Text(255), [Object Type] Text(255), [Fully qualified domain name of object] Memo,  [Account Name] Text(255),[SID] Text(100),[Account Status] Text(100),[Permission Task Name] Text(120), [Permissions] Text(255)"
         End If
 
         ' [Other Permissions] (and, for delegation, [Other Permission Task Name]) exists only for
