@@ -834,7 +834,10 @@ GroupsSearched:
                     lngContMembersCount += 1
                 End If
                 lngTotalMemeberCount += 1
+                objGetDirRoot.Dispose()
             Next
+            objSearchResults.Dispose()
+            objDirSrchGroupToken.Dispose()
         End Sub
 
         ''' <summary>
