@@ -1045,6 +1045,11 @@ GroupsSearched:
                                 For Each objSearchResult In objSearchResults
                                     lngCompMembersCount = lngCompMembersCount + 1
                                 Next
+                                If (Err.Number <> 0) Then
+                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectClass & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                    objSearchResults.Dispose()
+                                    Continue For
+                                End If
 
                                 Err.Clear()
 
