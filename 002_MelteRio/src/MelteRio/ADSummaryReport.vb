@@ -325,8 +325,17 @@ CollectData_Err:
                                     strValue += 1
                                 Next
 
-                                ' Clears errors left by the search or counting, so the check after
-                                ' Update sees only errors raised while adding and saving this row.
+                                ' The directory may run the search only as its results are read,
+                                ' so a search that fails while they are counted is recorded the
+                                ' same way and writes no count.
+                                If (Err.Number <> 0) Then
+                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                    objSearchResults.Dispose()
+                                    Continue For
+                                End If
+
+                                ' Starts clean, so the check after Update sees only errors raised
+                                ' while adding and saving this row.
                                 Err.Clear()
 
                                 objRecordset.AddNew()
