@@ -303,7 +303,7 @@ ErrHandler:
     ''' </summary>
     Public Function SaveCustomReportDetails(ByVal strReportName As String, ByVal strADObjectName As String, ByRef objSelectedFieldsList As ListView, ByRef colFieldsInfo As Collection, Optional ByVal colDynamicReports As List(Of EVRENOManager60.Support.AttributeInfo) = Nothing) As Boolean
 
-        On Error Resume Next
+        On Error GoTo ErrHandler
 
         Dim bIsSaved As Boolean
         Dim i As Int16
@@ -341,11 +341,13 @@ ErrHandler:
                             ' Lowercased to match the keys set in AddFieldInfoToCollection.
                             strFieldName = LCase(objSelectedFieldsList.Items(i).Text)
 
+                            On Error Resume Next
                             Err.Clear()
                             objFieldInfo = colFieldsInfo.Item(strFieldName)
                             ' Selected items with no entry in the collection are skipped. i still
                             ' advances, so Sno values can have gaps.
                             If (Err.Number = 0) Then
+                                On Error GoTo ErrHandler
 
                                 objRS.AddNew()
                                 objRS("Custom Report Name") = strReportName
@@ -396,6 +398,7 @@ ErrHandler:
                             End If
 
                         Next
+                        On Error GoTo ErrHandler
 
                         Call ReportFunctions.CloseRecordset(objRS, True)
 
@@ -459,7 +462,8 @@ ErrHandler:
             End If
         End If
 
-' Final cleanup, reached when execution falls through from the main body.
+' Final cleanup, reached when execution falls through from the main body, and from ErrHandler
+' after an error.
 L0:
         If Not objRS Is Nothing Then
             Call ReportFunctions.CloseRecordset(objRS, True)
