@@ -314,10 +314,7 @@ CollectData_Err:
 
                                 ' A failed search (a refused bind, an unreachable server) is
                                 ' recorded as an error of the report and writes no count.
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
-                                    Continue For
-                                End If
+                                If SearchFailed(strObjectType, strDefaultNamingContext) Then Continue For
 
                                 ' Counting by enumeration pulls every page of results from the
                                 ' server.
@@ -328,8 +325,7 @@ CollectData_Err:
                                 ' The directory may run the search only as its results are read,
                                 ' so a search that fails while they are counted is recorded the
                                 ' same way and writes no count.
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                If SearchFailed(strObjectType, strDefaultNamingContext) Then
                                     objSearchResults.Dispose()
                                     Continue For
                                 End If
@@ -462,10 +458,7 @@ CollectData_Err:
 
                         ' A failed search (a refused bind, an unreachable server) is recorded as
                         ' an error of the report and writes no row.
-                        If (Err.Number <> 0) Then
-                            Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for Organizational Units: " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
-                            GoTo OUsSearched
-                        End If
+                        If SearchFailed("Organizational Units", strDefaultNamingContext) Then GoTo OUsSearched
 
                         intTotalOUs = objSearchResults.Count
 
@@ -677,10 +670,7 @@ OUsSearched:
                         objSearchResults = objDirSrchGroup.FindAll()
                         ' A failed search (a refused bind, an unreachable server) is recorded as
                         ' an error of the report and writes no row.
-                        If (Err.Number <> 0) Then
-                            Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for Groups: " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
-                            GoTo GroupsSearched
-                        End If
+                        If SearchFailed("Groups", strDefaultNamingContext) Then GoTo GroupsSearched
                         Err.Clear()
                         For Each objSearchResult In objSearchResults
                             lngTotalMemberCount = 0
@@ -801,6 +791,16 @@ GroupsSearched:
         End Sub
 
         ''' <summary>
+        ''' Records the error left by a failed search as an error of the report, for example "Search
+        ''' for Groups: DC=corp,DC=test"; True when there was one.
+        ''' </summary>
+        Private Function SearchFailed(ByVal strSearchFor As String, ByVal strDefaultNamingContext As String) As Boolean
+            If (Err.Number = 0) Then Return False
+            Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strSearchFor & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+            Return True
+        End Function
+
+        ''' <summary>
         ''' Enumerating different types of members available in the inputted group 
         ''' </summary>
         Private Sub GetGroupObjectsInfo(ByRef objDirRoot As DirectoryEntry, ByVal lngPrimaryGroupToken As Integer, ByRef lngTotalMemeberCount As Long, ByRef lngUserMembersCount As Long, ByRef lngGroupMembersCount As Long, ByRef lngCompMembersCount As Long, ByRef lngContMembersCount As Long)
@@ -915,16 +915,12 @@ GroupsSearched:
                                 objDirSrchRoot.Filter = strSearch
                                 Err.Clear()
                                 objSearchResults = objDirSrchRoot.FindAll()
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
-                                    Continue For
-                                End If
+                                If SearchFailed(strObjectType, strDefaultNamingContext) Then Continue For
 
                                 For Each objSearchResult In objSearchResults
                                     strValue += 1
                                 Next
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectType & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                If SearchFailed(strObjectType, strDefaultNamingContext) Then
                                     objSearchResults.Dispose()
                                     Continue For
                                 End If
@@ -1046,16 +1042,12 @@ GroupsSearched:
                                 objDirSrchRoot.Filter = strSearch
                                 Err.Clear()
                                 objSearchResults = objDirSrchRoot.FindAll()
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectClass & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
-                                    Continue For
-                                End If
+                                If SearchFailed(strObjectClass, strDefaultNamingContext) Then Continue For
 
                                 For Each objSearchResult In objSearchResults
                                     lngCompMembersCount = lngCompMembersCount + 1
                                 Next
-                                If (Err.Number <> 0) Then
-                                    Call DirectoryUtilities.SetErrorInfo(mReportsDBName, mHostName, mHostName, mCurrentReportID, "Search for " & strObjectClass & ": " & strDefaultNamingContext, Err.Number, Err.Description, MODULE_NAME, GetReportName(mObjectClassName, mCurrentReportID))
+                                If SearchFailed(strObjectClass, strDefaultNamingContext) Then
                                     objSearchResults.Dispose()
                                     Continue For
                                 End If
