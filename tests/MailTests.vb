@@ -15,23 +15,26 @@ Public Class MailTests
     ''' afterwards, if given, acts on the report window once E-mail has returned to it.
     ''' </summary>
     Friend Shared Sub EmailTheReport(ByVal onTick As Action(Of Form), Optional ByVal afterwards As Action(Of EVRENO.frmADSummary) = Nothing)
-        Dim strDomain As String = String.Empty
-        Dim strHost As String = String.Empty
-        Dim strConnectionID As String = String.Empty
         MoreReportJobsTests.StartBehindLicenceCheck()
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
         WhileEmailWindowWaits(onTick, Sub()
-                                          Using objForm As New EVRENO.frmADSummary
-                                              objForm.CurrentConnectionObjectID = strConnectionID
-                                              objForm.CurrentHostName = strHost
-                                              objForm.CurrentDomainName = strDomain
-                                              WindowJobsTests.ShowActivated(objForm)
+                                          Using objForm As EVRENO.frmADSummary = ToolJobsTests.ShowADSummaryOfTheLastConnection()
                                               objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
                                               Application.DoEvents()
                                               objForm.ExportOrEmailCurrentReport("email")
                                               If afterwards IsNot Nothing Then afterwards(objForm)
                                           End Using
                                       End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' Fills the E-mail window as the user does: the recipient, the mail stand-in on this machine as
+    ''' the SMTP server, the sender and the subject.
+    ''' </summary>
+    Friend Shared Sub FillEmailWindow(ByVal objOpen As Form, ByVal strTo As String, ByVal strSubject As String)
+        objOpen.Controls.Find("txtToAddress", True)(0).Text = strTo
+        objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
+        objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
+        objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
     End Sub
 
     ''' <summary>Runs run while onTick acts, every 200 ms, on each open window that the user sees.</summary>
@@ -120,10 +123,7 @@ Public Class MailTests
         WhileEmailWindowWaits(Sub(objOpen)
                                   If objOpen.Name <> "E_MailWindow" OrElse intStep <> 0 Then Exit Sub
                                   intStep = 1
-                                  objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
-                                  objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
-                                  objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
-                                  objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                                  FillEmailWindow(objOpen, "alice@corp.test", strSubject)
                                   CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
                                   objOpen.Close()
                               End Sub,
@@ -144,10 +144,7 @@ Public Class MailTests
         EmailTheReport(Sub(objOpen)
                            If objOpen.Name = "E_MailWindow" AndAlso intStep = 0 Then
                                intStep = 1
-                               objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test;"
-                               objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
-                               objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
-                               objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                               FillEmailWindow(objOpen, "alice@corp.test;", strSubject)
                                CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
                                objOpen.Close()
                            ElseIf objOpen.GetType().Name = "MessageBoxForm" Then

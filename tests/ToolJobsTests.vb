@@ -41,6 +41,23 @@ Public Class ToolJobsTests
         Return objTimer
     End Function
 
+    ''' <summary>
+    ''' The AD Summary window on the last connection, shown and activated as OpenADSummaryReport
+    ''' opens it.
+    ''' </summary>
+    Friend Shared Function ShowADSummaryOfTheLastConnection() As EVRENO.frmADSummary
+        Dim strDomain As String = String.Empty
+        Dim strHost As String = String.Empty
+        Dim strConnectionID As String = String.Empty
+        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
+        Dim objForm As New EVRENO.frmADSummary
+        objForm.CurrentConnectionObjectID = strConnectionID
+        objForm.CurrentHostName = strHost
+        objForm.CurrentDomainName = strDomain
+        WindowJobsTests.ShowActivated(objForm)
+        Return objForm
+    End Function
+
     Private Shared Function GridCells(ByVal grid As DataGridView) As List(Of String)
         Dim lstCells As New List(Of String)
         For Each objRow As DataGridViewRow In grid.Rows
@@ -59,18 +76,10 @@ Public Class ToolJobsTests
     ''' </summary>
     <Fact>
     Public Sub ADSummaryOfTheDomainCountsItsUsersAndGroups()
-        Dim strDomain As String = String.Empty
-        Dim strHost As String = String.Empty
-        Dim strConnectionID As String = String.Empty
         MoreReportJobsTests.StartBehindLicenceCheck()
         Dim frmMain As MainForm = WindowJobsTests.ShowMainWindow()
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
 
-        Using objForm As New EVRENO.frmADSummary
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentHostName = strHost
-            objForm.CurrentDomainName = strDomain
-            WindowJobsTests.ShowActivated(objForm)
+        Using objForm As EVRENO.frmADSummary = ShowADSummaryOfTheLastConnection()
             objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("domain")
 
             Dim lstRows = GridCells(objForm.grdReportData)
@@ -112,16 +121,8 @@ Public Class ToolJobsTests
     ''' </summary>
     <Fact>
     Public Sub ADSummaryOfGroupMembersLinksOnlyTheCounts()
-        Dim strDomain As String = String.Empty
-        Dim strHost As String = String.Empty
-        Dim strConnectionID As String = String.Empty
         ConnectToTestDomain()
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
-        Using objForm As New EVRENO.frmADSummary
-            objForm.CurrentConnectionObjectID = strConnectionID
-            objForm.CurrentHostName = strHost
-            objForm.CurrentDomainName = strDomain
-            WindowJobsTests.ShowActivated(objForm)
+        Using objForm As EVRENO.frmADSummary = ShowADSummaryOfTheLastConnection()
             objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("group")
             objForm.tabReportTabs1.SelectedTab = objForm.tabReportTabs1.TabPages("GroupMembersSummary")
             Dim objRow As DataGridViewRow = objForm.grdReportData.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value) = "Sales Team")
@@ -353,12 +354,8 @@ Public Class ToolJobsTests
     ''' </summary>
     <Fact>
     Public Sub ExportOfTheActiveReportWritesItsRowsToTheChosenFile()
-        Dim strDomain As String = String.Empty
-        Dim strHost As String = String.Empty
-        Dim strConnectionID As String = String.Empty
         Dim strFile As String = Path.Combine(Path.GetTempPath(), "ou-summary-" & Guid.NewGuid().ToString("N") & ".csv")
         ConnectToTestDomain()
-        ReportFunctions.AddNewConnectionFromConnectionID(ReportConstants.gobjConnectionMGR.GetLastConnectionID(), strDomain, strHost, strConnectionID)
 
         ' The user names a CSV file in the save dialog.
         Using objTimer As New Timer With {.Interval = 100}
@@ -374,11 +371,7 @@ Public Class ToolJobsTests
                                           Next
                                       End Sub
             objTimer.Start()
-            Using objForm As New EVRENO.frmADSummary
-                objForm.CurrentConnectionObjectID = strConnectionID
-                objForm.CurrentHostName = strHost
-                objForm.CurrentDomainName = strDomain
-                WindowJobsTests.ShowActivated(objForm)
+            Using objForm As EVRENO.frmADSummary = ShowADSummaryOfTheLastConnection()
                 objForm.ObjectTree.SelectedNode = objForm.ObjectTree.Nodes(0).Nodes("organizationalunit")
                 Assert.True(objForm.grdReportData.RowCount > 0)
                 ' The user picks Export later, after the window has handled its pending messages.
@@ -404,10 +397,7 @@ Public Class ToolJobsTests
         ' then confirms any message box.
         MailTests.EmailTheReport(Sub(objOpen)
                                      If objOpen.Name = "E_MailWindow" AndAlso objOpen.Controls.Find("txtEmailSubject", True)(0).Text <> strSubject Then
-                                         objOpen.Controls.Find("txtToAddress", True)(0).Text = "alice@corp.test"
-                                         objOpen.Controls.Find("txtSMTPServerName", True)(0).Text = "127.0.0.1"
-                                         objOpen.Controls.Find("txtFromAddress", True)(0).Text = "admin@corp.test"
-                                         objOpen.Controls.Find("txtEmailSubject", True)(0).Text = strSubject
+                                         MailTests.FillEmailWindow(objOpen, "alice@corp.test", strSubject)
                                          CType(objOpen.Controls.Find("chkZip", True)(0), CheckBox).Checked = False
                                          CType(objOpen.Controls.Find("cmdSend", True)(0), Button).PerformClick()
                                      End If
